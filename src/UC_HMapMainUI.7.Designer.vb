@@ -1,0 +1,4 @@
+Partial Class UC_HMapMainUI
+    Inherits System.Windows.Forms.UserControl
+
+End Class
