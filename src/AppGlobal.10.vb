@@ -40,7 +40,7 @@ Partial Public Class AppGlobal
     ''' <param name="Tolerance">Punkt-Linienzug Zugehoerigkeit, oder zu verwendende Segmentierungsdistanz</param>
     ''' <returns>True, wenn Befehl durchgelaufen</returns>
     ''' <remarks>Projektion auf Geländemodell</remarks>
-    Public Shared Function projectPolyTo3D(ByRef AcadDoc As Document, ByRef TrAct As Transaction, ByVal LayerFromSourceobject As Boolean, ByVal eraseSourceObject As Boolean, _
+    Public Overloads Shared Function projectPolyTo3D(ByRef AcadDoc As Document, ByRef TrAct As Transaction, ByVal LayerFromSourceobject As Boolean, ByVal eraseSourceObject As Boolean, _
            ByVal Tolerance As Double, ByVal SegDist As Double) As Boolean
 
         ' Stays False on an empty selection, a cancelled keyword or tolerance prompt, an

@@ -12,8 +12,6 @@ Imports TORTERIO.HMap.HMapObjects
 
 Partial Public Class AppGlobal
 
-    Public Shared WithEvents HMapMainUI As UC_HMapMainUI
-    Public Shared WithEvents AcadDocHandler As AcadDocHandler
 
     ''' <summary>
     ''' Writes the station pairs of an axis into its XData under the application name

@@ -18,8 +18,6 @@ Imports TORTERIO.TORTERIOGeometry
 Imports TORTERIO.HMapValisDbConnector
 
 Partial Public Class AppGlobal
-    Private Shared pHMapMainUI As UC_HMapMainUI
-    Public Shared HMapDWGMassstab As Double
 
 #Region "AcadProperties"
     Public Shared Sub getAcadSelectionPropertiesByType(ByVal ComboListtext As String)

@@ -1,14 +1,22 @@
 Option Strict Off
 Option Explicit On
 
+#If BRICSCAD Then
 Imports Teigha.DatabaseServices
 Imports Teigha.Geometry
 Imports Teigha.BoundaryRepresentation
 Imports Teigha.Colors
 Imports Bricscad.ApplicationServices
+#Else
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry
+Imports Autodesk.AutoCAD.Colors
+Imports Autodesk.AutoCAD.ApplicationServices
+#End If
 
 Partial Public Class HMapObjects
 
+#If BRICSCAD Then
   Partial Public Class HMapCrossSections
     Inherits HMapObjectBase
 
@@ -187,9 +195,11 @@ Partial Public Class HMapObjects
   End Class
 
 
+#End If
   Partial Public Class HMapProfile
     Inherits HMapObjectBase
 
+#If BRICSCAD Then
     ''' <summary>
     ''' Collects the points of one drawing object as station/elevation pairs keyed by station.
     ''' </summary>
@@ -339,7 +349,9 @@ Partial Public Class HMapObjects
     End Class
 
 
+#End If
     Partial Friend Class HMapProfilePoint
+#If BRICSCAD Then
       Friend Sub New(ByRef TrAct As Transaction, ByRef AcadDoc As Document, ByRef Pnt As Point3d, ByRef DgmObjID As ObjectId, ByRef Achse As Curve)
         pIsValid = False
         pCadCoordOK = False
@@ -484,6 +496,7 @@ Partial Public Class HMapObjects
         Return retVal
       End Function
 
+#End If
       Friend Function createPntLines(ByRef TrAct As Transaction, ByRef AcadDoc As Document, ByRef ModSp As BlockTableRecord, ByRef ProfObj As HMapProfile, ByRef LayID As ObjectId, ByRef ObjIDs As ObjectIdCollection) As Boolean
         Dim retval As Boolean = False
         Dim vertexPoint As Point3d

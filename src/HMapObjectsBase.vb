@@ -1,8 +1,15 @@
 Imports System.ComponentModel
+#If BRICSCAD Then
 Imports Bricscad.ApplicationServices
 Imports Teigha.DatabaseServices
 Imports Bricscad.EditorInput
 Imports Teigha.Geometry
+#Else
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.EditorInput
+Imports Autodesk.AutoCAD.Geometry
+#End If
 Imports TORTERIO.TORTERIOAcadConn
 
 
@@ -10,6 +17,7 @@ Partial Public Class HMapObjects
 
 #Region "Classes based on 'HMapObject' class"
 
+#If BRICSCAD Then
     Partial Class HMapSigZaun
         Inherits HMapSigBase
         ''' <summary>
@@ -186,6 +194,8 @@ Partial Public Class HMapObjects
 
     End Class
 
+#End If
+#If BRICSCAD Then
     Partial Public Class HMapCrossSections
         Inherits HMapObjectBase
 
@@ -529,9 +539,11 @@ Partial Public Class HMapObjects
         End Function
     End Class
 
+#End If
     Partial Public Class HMapProfile
         Inherits HMapObjectBase
 
+#If BRICSCAD Then
         ''' <summary>
         ''' Returns the internal list itself, so changes made by callers alter this profile's
         ''' stations.
@@ -542,6 +554,7 @@ Partial Public Class HMapObjects
             End Get
         End Property
 
+#End If
         Public Sub New(ByRef ParentClassType As Type)
             MyBase.New(ParentClassType)
             ' -999 means "calculate automatically" for BaseHeight and ProfileElevMaxManual.

@@ -1,0 +1,2 @@
+Namespace Oracle.DataAccess.Client
+End Namespace

@@ -1,0 +1,2 @@
+Namespace TORTERIO.TORTERIOTools
+End Namespace
