@@ -1,75 +1,33 @@
 ' Stand-in for the AutoCAD .NET API (Autodesk.AutoCAD.DatabaseServices): only what the plug-in calls, working in memory.
+' Placeholders of entity types until the entity stand-in (Entities*.vb) declares them.
 Namespace Autodesk.AutoCAD.DatabaseServices
 
-    Public Class Transaction
+    Public Class Curve : Inherits Entity
     End Class
 
-    Public Class Database
+    Public Class Entity : Inherits DBObject
     End Class
 
-    Public Class Curve
+    Public Class Polyline : Inherits Curve
     End Class
 
-    Public Class BlockTableRecord
+    Public Class BlockReference : Inherits Entity
     End Class
 
-    Public Class ObjectIdCollection
+    Public Class AttributeReference : Inherits Entity
     End Class
 
-    Public Class BlockReference
+    Public Class Dimension : Inherits Entity
     End Class
 
-    Public Class ObjectContextCollection
+    Public Class DBText : Inherits Entity
     End Class
-
-    Public Class AnnotationScale
-    End Class
-
-    Public Class Entity
-    End Class
-
-    Public Class Polyline
-    End Class
-
-    Public Class DBObject
-    End Class
-
-    Public Class AttributeReference
-    End Class
-
-    Public Class ResultBuffer
-    End Class
-
-    Public Class Dimension
-    End Class
-
-    Public Class LayerTableRecord
-    End Class
-
-    Public Class DBText
-    End Class
-
-    Public Class DBObjectCollection
-    End Class
-
-    Public Structure ObjectId
-    End Structure
-
-    Public Structure TypedValue
-    End Structure
-
-    Public Structure Handle
-    End Structure
 
     Public Structure Extents3d
     End Structure
 
     Public Enum LineWeight
-        None = 0
-    End Enum
-
-    Public Enum OpenMode
-        None = 0
+        ByLineWeightDefault = -3
     End Enum
 
 End Namespace

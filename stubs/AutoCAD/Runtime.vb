@@ -1,17 +1,93 @@
 ' Stand-in for the AutoCAD .NET API (Autodesk.AutoCAD.Runtime): only what the plug-in calls, working in memory.
 Namespace Autodesk.AutoCAD.Runtime
 
-    Public Class CommandMethodAttribute : Inherits System.Attribute
+    ''' <summary>Marks a method as an AutoCAD command; the host registers it under GlobalName (case-insensitive).</summary>
+    <AttributeUsage(AttributeTargets.Method, AllowMultiple:=True)>
+    Public NotInheritable Class CommandMethodAttribute : Inherits System.Attribute
+        Private ReadOnly m_name As String
+        Private ReadOnly m_flags As CommandFlags
+
+        Public Sub New(ByVal globalName As String)
+            Me.New(globalName, CommandFlags.Modal)
+        End Sub
+
+        Public Sub New(ByVal globalName As String, ByVal flags As CommandFlags)
+            m_name = globalName : m_flags = flags
+        End Sub
+
+        Public ReadOnly Property GlobalName As String
+            Get
+                Return m_name
+            End Get
+        End Property
+
+        Public ReadOnly Property Flags As CommandFlags
+            Get
+                Return m_flags
+            End Get
+        End Property
     End Class
 
-    Public Class LispFunctionAttribute : Inherits System.Attribute
+    ''' <summary>Marks a function as a LISP function (called as "(Name args…)").</summary>
+    <AttributeUsage(AttributeTargets.Method, AllowMultiple:=True)>
+    Public NotInheritable Class LispFunctionAttribute : Inherits System.Attribute
+        Private ReadOnly m_name As String
+
+        Public Sub New(ByVal globalName As String)
+            m_name = globalName
+        End Sub
+
+        Public ReadOnly Property GlobalName As String
+            Get
+                Return m_name
+            End Get
+        End Property
     End Class
 
+    ''' <summary>Initialize is called when the host loads the assembly, Terminate when the host shuts down.</summary>
     Public Interface IExtensionApplication
+        Sub Initialize()
+        Sub Terminate()
     End Interface
 
+    <Flags>
     Public Enum CommandFlags
-        None = 0
+        Modal = 0
+        Transparent = 1
+        UsePickSet = 2
+        Redraw = 4
+        NoPerspective = 8
+        NoMultiple = &H10
+        NoTileMode = &H20
+        NoPaperSpace = &H40
+        NoOem = &H100
+        Undefined = &H200
+        InProgress = &H400
+        Defun = &H800
+        NoNewStack = &H10000
+        NoInternalLock = &H20000
+        DocReadLock = &H80000
+        DocExclusiveLock = &H100000
+        Session = &H200000
+        Interruptible = &H400000
+        NoHistory = &H800000
+        NoUndoMarker = &H1000000
+        NoBlockEditor = &H2000000
+        NoActionRecording = &H4000000
+        ActionMacro = &H8000000
+        NoInferConstraint = &H40000000
+        TempShowDynDimension = -2147483648
+    End Enum
+
+    ''' <summary>Type codes of LISP values in a ResultBuffer.</summary>
+    Public Enum LispDataType
+        None = 5000
+        [Double] = 5001
+        Int16 = 5003
+        Text = 5005
+        Int32 = 5010
+        Nil = 5019
+        T_atom = 5021
     End Enum
 
 End Namespace

@@ -1,0 +1,355 @@
+' Host side of the AutoCAD stand-in (not AutoCAD API): the command line that the host program (stubs/Host) and the tests
+' drive: an input queue, the registered commands and LISP functions, and running a command by name.
+Imports System.Reflection
+Imports System.Text.RegularExpressions
+Imports System.Threading
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Runtime
+
+Namespace Autodesk.AutoCAD.Internal
+
+    Public NotInheritable Class CommandLine
+
+        Private Sub New()
+        End Sub
+
+        Private Class Entry
+            Public Method As MethodInfo
+            Public Flags As CommandFlags
+            Public Action As Action
+        End Class
+
+        Private Shared ReadOnly s_lock As New Object
+        Private Shared ReadOnly s_queue As New LinkedList(Of String)
+        Private Shared ReadOnly s_front As New List(Of String)
+        Private Shared s_ended As Boolean
+        Private Shared ReadOnly s_signal As New AutoResetEvent(False)
+        Private Shared ReadOnly s_commands As New Dictionary(Of String, Entry)(StringComparer.OrdinalIgnoreCase)
+        Private Shared ReadOnly s_lisp As New Dictionary(Of String, MethodInfo)(StringComparer.OrdinalIgnoreCase)
+        Private Shared ReadOnly s_instances As New Dictionary(Of Type, Object)
+        Private Shared ReadOnly s_apps As New List(Of IExtensionApplication)
+
+        ''' <summary>Pump window messages (Application.DoEvents) while waiting for input; set by a host with a display.</summary>
+        Public Shared Property PumpMessages As Boolean
+
+        ''' <summary>Echo each line read (for input that comes from a file or pipe, so the transcript shows it).</summary>
+        Public Shared Property EchoInput As Boolean
+
+        ''' <summary>Set by QUIT: the command loop ends.</summary>
+        Public Shared Property QuitRequested As Boolean
+
+        ''' <summary>Flags of the running command (Modal when none runs).</summary>
+        Friend Shared ReadOnly Property CurrentFlags As CommandFlags
+            Get
+                Return s_currentFlags
+            End Get
+        End Property
+        Private Shared s_currentFlags As CommandFlags
+
+#Region "Input queue"
+
+        ''' <summary>Adds a line typed by the user (thread-safe; the reader thread calls it).</summary>
+        Public Shared Sub Feed(ByVal line As String)
+            SyncLock s_lock
+                s_queue.AddLast(line)
+            End SyncLock
+            s_signal.Set()
+        End Sub
+
+        ''' <summary>No more lines will come: a prompt that finds the queue empty is cancelled, the command loop ends.</summary>
+        Public Shared Sub EndInput()
+            SyncLock s_lock
+                s_ended = True
+            End SyncLock
+            s_signal.Set()
+        End Sub
+
+        ''' <summary>Puts text before the user's lines (SendStringToExecute); CR/LF end lines, as Enter does.</summary>
+        Public Shared Sub FeedFront(ByVal text As String)
+            Dim lines As String() = text.Replace(vbCrLf, vbLf).Replace(vbCr, vbLf).Split(ControlChars.Lf)
+            Dim count As Integer = If(lines.Length > 1 AndAlso lines(lines.Length - 1) = "", lines.Length - 1, lines.Length)
+            SyncLock s_lock
+                For i As Integer = 0 To count - 1
+                    s_front.Add(lines(i))
+                Next
+            End SyncLock
+            s_signal.Set()
+        End Sub
+
+        Private Shared s_atLineStart As Boolean = True
+
+        ''' <summary>Prints on the command line. As on AutoCAD's, a text that starts with a line feed starts a new line only
+        ''' when the current one is not empty.</summary>
+        Public Shared Sub Write(ByVal text As String)
+            If String.IsNullOrEmpty(text) Then Return
+            text = text.Replace(vbCrLf, vbLf).Replace(vbCr, vbLf)
+            If s_atLineStart AndAlso text.StartsWith(vbLf) Then text = text.Substring(1)
+            If text = "" Then Return
+            Console.Write(text)
+            s_atLineStart = text.EndsWith(vbLf)
+        End Sub
+
+        ''' <summary>Prints the prompt and waits for the next line (pumping window messages meanwhile).
+        ''' Returns Nothing when the input has ended.</summary>
+        Public Shared Function ReadLine(ByVal prompt As String) As String
+            If Not String.IsNullOrEmpty(prompt) Then
+                If Not s_atLineStart AndAlso Not prompt.StartsWith(vbLf) AndAlso Not prompt.StartsWith(vbCr) Then prompt = vbLf & prompt
+                Write(prompt)
+            End If
+            Do
+                Dim line As String = Nothing, ended As Boolean
+                SyncLock s_lock
+                    If s_front.Count > 0 Then
+                        line = s_front(0) : s_front.RemoveAt(0)
+                    ElseIf s_queue.Count > 0 Then
+                        line = s_queue.First.Value : s_queue.RemoveFirst()
+                    End If
+                    ended = s_ended
+                End SyncLock
+                If line IsNot Nothing Then
+                    If EchoInput Then Console.WriteLine(line)
+                    s_atLineStart = True
+                    Return line
+                End If
+                If ended Then
+                    If EchoInput Then Console.WriteLine()
+                    s_atLineStart = True
+                    Return Nothing
+                End If
+                If PumpMessages Then
+                    System.Windows.Forms.Application.DoEvents()
+                    s_signal.WaitOne(20)
+                Else
+                    s_signal.WaitOne(200)
+                End If
+            Loop
+        End Function
+
+        ''' <summary>Reads a line for a prompt: a transparent command typed as 'NAME runs first and the prompt reads on.</summary>
+        Friend Shared Function ReadPromptLine(ByVal prompt As String) As String
+            Do
+                Dim line As String = ReadLine(prompt)
+                If line Is Nothing Then Return Nothing
+                Dim t As String = line.Trim()
+                If t.StartsWith("'") Then
+                    Dim e As Entry = Nothing
+                    If s_commands.TryGetValue(StripPrefix(t.Substring(1)), e) AndAlso (e.Flags And CommandFlags.Transparent) <> 0 Then
+                        Invoke(StripPrefix(t.Substring(1)), e, True)
+                        Continue Do
+                    End If
+                End If
+                Return line
+            Loop
+        End Function
+
+#End Region
+
+#Region "Commands"
+
+        Private Shared Function StripPrefix(ByVal name As String) As String
+            Return name.TrimStart("_"c, "."c, "'"c)
+        End Function
+
+        ''' <summary>Registers a command of the host itself.</summary>
+        Public Shared Sub Register(ByVal name As String, ByVal action As Action)
+            s_commands(name) = New Entry With {.Action = action}
+        End Sub
+
+        Public Shared Function IsCommand(ByVal name As String) As Boolean
+            Return s_commands.ContainsKey(StripPrefix(name))
+        End Function
+
+        ''' <summary>Loads a plug-in as AutoCAD does: each IExtensionApplication is created and initialized (a failure is
+        ''' printed and loading goes on), then every CommandMethod and LispFunction is registered.</summary>
+        Public Shared Sub LoadPlugin(ByVal asm As Assembly)
+            Dim types As Type()
+            Try
+                types = asm.GetTypes()
+            Catch ex As ReflectionTypeLoadException
+                types = ex.Types.Where(Function(t) t IsNot Nothing).ToArray()
+            End Try
+            For Each t As Type In types
+                If t.IsClass AndAlso Not t.IsAbstract AndAlso GetType(IExtensionApplication).IsAssignableFrom(t) Then
+                    Try
+                        Dim app As IExtensionApplication = CType(Activator.CreateInstance(t), IExtensionApplication)
+                        s_apps.Add(app)
+                        app.Initialize()
+                    Catch ex As System.Exception
+                        Dim inner As System.Exception = If(TypeOf ex Is TargetInvocationException AndAlso ex.InnerException IsNot Nothing, ex.InnerException, ex)
+                        Write(vbLf & "Initialize of " & t.FullName & " failed: " & inner.Message & vbLf)
+                    End Try
+                End If
+            Next
+            For Each t As Type In types
+                For Each m As MethodInfo In t.GetMethods(BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static Or BindingFlags.Instance Or BindingFlags.DeclaredOnly)
+                    For Each a As CommandMethodAttribute In m.GetCustomAttributes(GetType(CommandMethodAttribute), False)
+                        s_commands(a.GlobalName) = New Entry With {.Method = m, .Flags = a.Flags}
+                    Next
+                    For Each a As LispFunctionAttribute In m.GetCustomAttributes(GetType(LispFunctionAttribute), False)
+                        s_lisp(a.GlobalName) = m
+                    Next
+                Next
+            Next
+        End Sub
+
+        ''' <summary>Calls Terminate of every loaded IExtensionApplication (host shutdown); failures are printed.</summary>
+        Public Shared Sub TerminatePlugins()
+            For Each app As IExtensionApplication In s_apps
+                Try
+                    app.Terminate()
+                Catch ex As System.Exception
+                    Write(vbLf & "Terminate of " & app.GetType().FullName & " failed: " & ex.Message & vbLf)
+                End Try
+            Next
+            s_apps.Clear()
+        End Sub
+
+        ''' <summary>Runs one command line: "(name args…)" calls a LISP function, otherwise the first word names a command
+        ''' (leading _ . ' ignored) and the rest of the line is its first input. An empty line does nothing.</summary>
+        Public Shared Sub Execute(ByVal line As String)
+            Dim t As String = If(line, "").Trim()
+            If t = "" Then Return
+            If t.StartsWith("(") Then
+                CallLisp(t)
+                Return
+            End If
+            Dim sp As Integer = t.IndexOfAny(New Char() {" "c, ControlChars.Tab})
+            Dim name As String = StripPrefix(If(sp < 0, t, t.Substring(0, sp)))
+            Dim e As Entry = Nothing
+            If Not s_commands.TryGetValue(name, e) Then
+                Write(vbLf & "Unknown command """ & name.ToUpperInvariant() & """." & vbLf)
+                Return
+            End If
+            If sp >= 0 Then FeedFront(t.Substring(sp + 1).Trim())
+            Invoke(name, e, False)
+        End Sub
+
+        Private Shared Sub Invoke(ByVal name As String, ByVal e As Entry, ByVal transparent As Boolean)
+            Dim doc As Document = Core.Application.DocumentManager.MdiActiveDocument
+            Dim globalName As String = name.ToUpperInvariant()
+            Dim oldFlags As CommandFlags = s_currentFlags
+            If Not transparent Then s_currentFlags = e.Flags
+            If doc IsNot Nothing AndAlso Not transparent Then doc.OnCommandWillStart(globalName)
+            Try
+                If e.Action IsNot Nothing Then
+                    e.Action()
+                Else
+                    Dim target As Object = Nothing
+                    If Not e.Method.IsStatic Then
+                        If Not s_instances.TryGetValue(e.Method.DeclaringType, target) Then
+                            target = Activator.CreateInstance(e.Method.DeclaringType, True)
+                            s_instances(e.Method.DeclaringType) = target
+                        End If
+                    End If
+                    e.Method.Invoke(target, Nothing)
+                End If
+            Catch ex As System.Exception
+                Dim inner As System.Exception = If(TypeOf ex Is TargetInvocationException AndAlso ex.InnerException IsNot Nothing, ex.InnerException, ex)
+                Write(vbLf & "Command " & globalName & " failed: " & inner.GetType().Name & ": " & inner.Message & vbLf)
+            Finally
+                s_currentFlags = oldFlags
+                If doc IsNot Nothing AndAlso Not transparent Then
+                    doc.OnCommandEnded(globalName)
+                    doc.Editor.EndForeignCommand()
+                    doc.Editor.OnEnteringQuiescentState()
+                End If
+            End Try
+        End Sub
+
+        ''' <summary>"(Name arg…)": numbers, "strings", nil and T are handed over in a ResultBuffer; the result is printed.</summary>
+        Private Shared Sub CallLisp(ByVal text As String)
+            Dim tokens As New List(Of String)
+            Dim m As MatchCollection = Regex.Matches(text.Trim().TrimStart("("c).TrimEnd(")"c), """((?:[^""\\]|\\.)*)""|[^\s""]+")
+            For Each x As Match In m
+                tokens.Add(x.Value)
+            Next
+            If tokens.Count = 0 Then Return
+            Dim fn As MethodInfo = Nothing
+            If Not s_lisp.TryGetValue(tokens(0), fn) Then
+                Write(vbLf & "; error: no function definition: " & tokens(0).ToUpperInvariant() & vbLf)
+                Return
+            End If
+            Dim args As ResultBuffer = Nothing
+            If tokens.Count > 1 Then
+                args = New ResultBuffer()
+                For Each tok As String In tokens.Skip(1)
+                    Dim d As Double, i As Integer
+                    If tok.StartsWith("""") Then
+                        args.Add(New TypedValue(LispDataType.Text, Regex.Unescape(tok.Substring(1, tok.Length - 2))))
+                    ElseIf tok.Equals("nil", StringComparison.OrdinalIgnoreCase) Then
+                        args.Add(New TypedValue(LispDataType.Nil))
+                    ElseIf tok.Equals("T", StringComparison.OrdinalIgnoreCase) Then
+                        args.Add(New TypedValue(LispDataType.T_atom))
+                    ElseIf Integer.TryParse(tok, Globalization.NumberStyles.Integer, Globalization.CultureInfo.InvariantCulture, i) Then
+                        args.Add(If(i >= Short.MinValue AndAlso i <= Short.MaxValue, New TypedValue(LispDataType.Int16, CShort(i)), New TypedValue(LispDataType.Int32, i)))
+                    ElseIf Double.TryParse(tok, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, d) Then
+                        args.Add(New TypedValue(LispDataType.Double, d))
+                    Else
+                        Write(vbLf & "; error: bad argument: " & tok & vbLf)
+                        Return
+                    End If
+                Next
+            End If
+            Try
+                Dim target As Object = If(fn.IsStatic, Nothing, Activator.CreateInstance(fn.DeclaringType, True))
+                Dim result As Object = fn.Invoke(target, If(fn.GetParameters().Length = 0, Nothing, New Object() {args}))
+                Write(vbLf & LispText(result) & vbLf)
+            Catch ex As System.Exception
+                Dim inner As System.Exception = If(TypeOf ex Is TargetInvocationException AndAlso ex.InnerException IsNot Nothing, ex.InnerException, ex)
+                Write(vbLf & "; error: " & inner.Message & vbLf)
+            End Try
+        End Sub
+
+        Private Shared Function LispText(ByVal value As Object) As String
+            If value Is Nothing Then Return "nil"
+            If TypeOf value Is ResultBuffer Then
+                Dim parts As New List(Of String)
+                For Each tv As TypedValue In CType(value, ResultBuffer)
+                    Select Case tv.TypeCode
+                        Case LispDataType.Nil : parts.Add("nil")
+                        Case LispDataType.T_atom : parts.Add("T")
+                        Case LispDataType.Text : parts.Add("""" & CStr(tv.Value) & """")
+                        Case Else : parts.Add(Convert.ToString(tv.Value, Globalization.CultureInfo.InvariantCulture))
+                    End Select
+                Next
+                Return If(parts.Count = 1, parts(0), "(" & String.Join(" ", parts) & ")")
+            End If
+            If TypeOf value Is String Then Return """" & CStr(value) & """"
+            If TypeOf value Is Boolean Then Return If(CBool(value), "T", "nil")
+            Return Convert.ToString(value, Globalization.CultureInfo.InvariantCulture)
+        End Function
+
+        ''' <summary>The command loop: "Command:" prompt, one command per line, until QUIT or the end of the input.</summary>
+        Public Shared Sub Run()
+            Do Until QuitRequested
+                Dim line As String = ReadLine(vbLf & "Command: ")
+                If line Is Nothing Then Exit Do
+                Execute(line)
+            Loop
+        End Sub
+
+#End Region
+
+#Region "Documents"
+
+        ''' <summary>Opens a drawing file (read through Database.ReadDwgFile) as the active document.</summary>
+        Public Shared Function OpenDocument(ByVal fileName As String) As Document
+            Return Core.Application.DocumentManager.Open(fileName)
+        End Function
+
+        ''' <summary>Closes every document (DocumentToBeDestroyed), raises BeginQuit and terminates the plug-ins.</summary>
+        Public Shared Sub Quit()
+            QuitRequested = True
+            Core.Application.OnBeginQuit()
+            For Each d As Document In Core.Application.DocumentManager
+                Core.Application.DocumentManager.Close(d)
+            Next
+            TerminatePlugins()
+        End Sub
+
+#End Region
+
+    End Class
+
+End Namespace

@@ -1,0 +1,727 @@
+' Stand-in for the AutoCAD .NET API (Autodesk.AutoCAD.DatabaseServices: Database, collections, dictionaries): only what the plug-in calls, working in memory.
+Imports Autodesk.AutoCAD.Runtime
+
+Namespace Autodesk.AutoCAD.DatabaseServices
+
+    ''' <summary>A drawing in memory: handle table, symbol tables, named objects dictionary, header variables.</summary>
+    Partial Public Class Database
+        Inherits DisposableWrapper
+
+        Private ReadOnly m_slots As New Dictionary(Of Long, IdSlot)
+        Private m_nextHandle As Long = 1
+        Friend ReadOnly Transactions As New List(Of Transaction)
+        Private ReadOnly m_tm As TransactionManager
+
+        Friend m_blockTableId, m_layerTableId, m_textStyleTableId, m_dimStyleTableId, m_linetypeTableId As ObjectId
+        Friend m_regAppTableId, m_ucsTableId, m_viewTableId, m_viewportTableId, m_namedObjectsId As ObjectId
+
+        Public Sub New()
+            Me.New(True, False)
+        End Sub
+
+        Public Sub New(ByVal buildDefaultDrawing As Boolean, ByVal noDocument As Boolean)
+            m_tm = New TransactionManager(Me)
+            If buildDefaultDrawing Then BuildDefaults()
+        End Sub
+
+        Public ReadOnly Property TransactionManager As TransactionManager
+            Get
+                Return m_tm
+            End Get
+        End Property
+
+        ' ---- handle table ----
+
+        ''' <summary>Puts a new object into the database under owner (handle 0: the next free one).</summary>
+        Friend Function AddObject(ByVal obj As DBObject, ByVal owner As ObjectId, ByVal handle As Long) As ObjectId
+            If handle = 0 Then handle = m_nextHandle
+            Dim slot As IdSlot = Nothing
+            If Not m_slots.TryGetValue(handle, slot) Then
+                slot = New IdSlot(Me, handle)
+                m_slots(handle) = slot
+            ElseIf slot.Obj IsNot Nothing Then
+                Throw New Exception(ErrorStatus.DuplicateKey)
+            End If
+            If handle >= m_nextHandle Then m_nextHandle = handle + 1
+            slot.Obj = obj
+            obj.m_slot = slot
+            obj.SetOwner(owner)
+            Dim top = m_tm.TopTransaction
+            If top IsNot Nothing Then top.NoteCreated(obj)
+            Return New ObjectId(slot)
+        End Function
+
+        ''' <summary>Takes an object out (aborted creation): its id no longer resolves.</summary>
+        Friend Sub RemoveObject(ByVal obj As DBObject)
+            If obj.m_slot Is Nothing OrElse obj.m_slot.Db IsNot Me Then Return
+            obj.m_slot.Obj = Nothing
+            obj.m_slot = Nothing
+        End Sub
+
+        Friend Function AllObjects() As List(Of DBObject)
+            Return m_slots.Values.Where(Function(s) s.Obj IsNot Nothing).OrderBy(Function(s) s.Handle).Select(Function(s) s.Obj).ToList()
+        End Function
+
+        Public Function GetObjectId(ByVal createIfNotFound As Boolean, ByVal objHandle As Handle, ByVal identifier As Integer) As ObjectId
+            Dim slot As IdSlot = Nothing
+            If m_slots.TryGetValue(objHandle.Value, slot) Then Return New ObjectId(slot)
+            If Not createIfNotFound OrElse objHandle.Value <= 0 Then Throw New Exception(ErrorStatus.KeyNotFound)
+            slot = New IdSlot(Me, objHandle.Value)
+            m_slots(objHandle.Value) = slot
+            If objHandle.Value >= m_nextHandle Then m_nextHandle = objHandle.Value + 1
+            Return New ObjectId(slot)
+        End Function
+
+        Public Function TryGetObjectId(ByVal objHandle As Handle, ByRef id As ObjectId) As Boolean
+            Dim slot As IdSlot = Nothing
+            If m_slots.TryGetValue(objHandle.Value, slot) AndAlso slot.Obj IsNot Nothing Then
+                id = New ObjectId(slot)
+                Return True
+            End If
+            id = ObjectId.Null
+            Return False
+        End Function
+
+        Public ReadOnly Property Handseed As Handle
+            Get
+                Return New Handle(m_nextHandle)
+            End Get
+        End Property
+
+        ' ---- tables ----
+
+        Public ReadOnly Property BlockTableId As ObjectId
+            Get
+                Return m_blockTableId
+            End Get
+        End Property
+
+        Public ReadOnly Property LayerTableId As ObjectId
+            Get
+                Return m_layerTableId
+            End Get
+        End Property
+
+        Public ReadOnly Property TextStyleTableId As ObjectId
+            Get
+                Return m_textStyleTableId
+            End Get
+        End Property
+
+        Public ReadOnly Property DimStyleTableId As ObjectId
+            Get
+                Return m_dimStyleTableId
+            End Get
+        End Property
+
+        Public ReadOnly Property LinetypeTableId As ObjectId
+            Get
+                Return m_linetypeTableId
+            End Get
+        End Property
+
+        Public ReadOnly Property RegAppTableId As ObjectId
+            Get
+                Return m_regAppTableId
+            End Get
+        End Property
+
+        Public ReadOnly Property UcsTableId As ObjectId
+            Get
+                Return m_ucsTableId
+            End Get
+        End Property
+
+        Public ReadOnly Property ViewTableId As ObjectId
+            Get
+                Return m_viewTableId
+            End Get
+        End Property
+
+        Public ReadOnly Property ViewportTableId As ObjectId
+            Get
+                Return m_viewportTableId
+            End Get
+        End Property
+
+        Public ReadOnly Property NamedObjectsDictionaryId As ObjectId
+            Get
+                Return m_namedObjectsId
+            End Get
+        End Property
+
+        Friend ReadOnly Property BlockTableInternal As BlockTable
+            Get
+                Return DirectCast(m_blockTableId.Target, BlockTable)
+            End Get
+        End Property
+
+        Friend ReadOnly Property LayerTableInternal As LayerTable
+            Get
+                Return DirectCast(m_layerTableId.Target, LayerTable)
+            End Get
+        End Property
+
+        Friend ReadOnly Property LinetypeTableInternal As LinetypeTable
+            Get
+                Return DirectCast(m_linetypeTableId.Target, LinetypeTable)
+            End Get
+        End Property
+
+        Friend ReadOnly Property RegAppTableInternal As RegAppTable
+            Get
+                Return DirectCast(m_regAppTableId.Target, RegAppTable)
+            End Get
+        End Property
+
+        Friend ReadOnly Property NamedObjects As DBDictionary
+            Get
+                Return DirectCast(m_namedObjectsId.Target, DBDictionary)
+            End Get
+        End Property
+
+        Public ReadOnly Property ContinuousLinetype As ObjectId
+            Get
+                Return LinetypeTableInternal.Find("Continuous", False)
+            End Get
+        End Property
+
+        Public ReadOnly Property ByLayerLinetype As ObjectId
+            Get
+                Return LinetypeTableInternal.Find("ByLayer", False)
+            End Get
+        End Property
+
+        Public ReadOnly Property ByBlockLinetype As ObjectId
+            Get
+                Return LinetypeTableInternal.Find("ByBlock", False)
+            End Get
+        End Property
+
+        ''' <summary>Layer by name, made (color 7, Continuous) when missing — used for entities read from a file.</summary>
+        Friend Function GetOrAddLayer(ByVal name As String) As ObjectId
+            Dim lt = LayerTableInternal
+            Dim id = lt.Find(name, False)
+            If Not id.IsNull Then Return id
+            Dim r As New LayerTableRecord()
+            r.Name = name
+            id = AddObject(r, lt.ObjectId, 0)
+            lt.RecordIds.Add(id)
+            Return id
+        End Function
+
+        ' ---- default drawing ----
+
+        Friend Function NewTable(Of T As {SymbolTable, New})() As ObjectId
+            Return AddObject(New T(), ObjectId.Null, 0)
+        End Function
+
+        Private Sub BuildDefaults()
+            EnsureStructure()
+            EnsureDefaultRecords()
+        End Sub
+
+        ''' <summary>Tables and named objects dictionary (made when missing, e.g. after reading a hand-written file).</summary>
+        Friend Sub EnsureStructure()
+            If m_blockTableId.IsNull Then m_blockTableId = AddObject(New BlockTable(), ObjectId.Null, 0)
+            If m_layerTableId.IsNull Then m_layerTableId = AddObject(New LayerTable(), ObjectId.Null, 0)
+            If m_textStyleTableId.IsNull Then m_textStyleTableId = AddObject(New TextStyleTable(), ObjectId.Null, 0)
+            If m_dimStyleTableId.IsNull Then m_dimStyleTableId = AddObject(New DimStyleTable(), ObjectId.Null, 0)
+            If m_linetypeTableId.IsNull Then m_linetypeTableId = AddObject(New LinetypeTable(), ObjectId.Null, 0)
+            If m_regAppTableId.IsNull Then m_regAppTableId = AddObject(New RegAppTable(), ObjectId.Null, 0)
+            If m_ucsTableId.IsNull Then m_ucsTableId = AddObject(New UcsTable(), ObjectId.Null, 0)
+            If m_viewTableId.IsNull Then m_viewTableId = AddObject(New ViewTable(), ObjectId.Null, 0)
+            If m_viewportTableId.IsNull Then m_viewportTableId = AddObject(New ViewportTable(), ObjectId.Null, 0)
+            If m_namedObjectsId.IsNull Then m_namedObjectsId = AddObject(New DBDictionary(), ObjectId.Null, 0)
+        End Sub
+
+        Private Function AddRecord(ByVal table As ObjectId, ByVal r As SymbolTableRecord, ByVal name As String) As ObjectId
+            Dim t = DirectCast(table.Target, SymbolTable)
+            Dim id = t.Find(name, False)
+            If Not id.IsNull Then Return id
+            r.DxfIn(2, name)
+            id = AddObject(r, table, 0)
+            t.RecordIds.Add(id)
+            Return id
+        End Function
+
+        ''' <summary>The records every drawing has: *Model_Space, *Paper_Space, layer 0, linetypes ByBlock/ByLayer/Continuous,
+        ''' text and dimension style Standard, reg app ACAD.</summary>
+        Friend Sub EnsureDefaultRecords()
+            AddRecord(m_blockTableId, New BlockTableRecord(), BlockTableRecord.ModelSpace)
+            AddRecord(m_blockTableId, New BlockTableRecord(), BlockTableRecord.PaperSpace)
+            AddRecord(m_linetypeTableId, New LinetypeTableRecord(), "ByBlock")
+            AddRecord(m_linetypeTableId, New LinetypeTableRecord(), "ByLayer")
+            Dim cont = AddRecord(m_linetypeTableId, New LinetypeTableRecord(), "Continuous")
+            DirectCast(cont.Target, LinetypeTableRecord).DxfIn(3, "Solid line")
+            AddRecord(m_layerTableId, New LayerTableRecord(), "0")
+            AddRecord(m_textStyleTableId, New TextStyleTableRecord(), "Standard")
+            AddRecord(m_dimStyleTableId, New DimStyleTableRecord(), "Standard")
+            AddRecord(m_regAppTableId, New RegAppTableRecord(), "ACAD")
+            AddRecord(m_viewportTableId, New ViewportTableRecord(), "*Active")
+            EnsureLayouts()
+        End Sub
+
+        Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+            For Each t In Transactions.ToArray()
+                t.Abort()
+            Next
+        End Sub
+
+    End Class
+
+    Public Class ObjectIdCollection
+        Inherits DisposableWrapper
+        Implements IList
+
+        Private ReadOnly m_ids As New List(Of ObjectId)
+
+        Public Sub New()
+        End Sub
+
+        Public Sub New(ByVal ids As ObjectId())
+            If ids IsNot Nothing Then m_ids.AddRange(ids)
+        End Sub
+
+        Public Function Add(ByVal value As ObjectId) As Integer
+            m_ids.Add(value)
+            Return m_ids.Count - 1
+        End Function
+
+        Private Function IList_Add(ByVal value As Object) As Integer Implements IList.Add
+            Return Add(CType(value, ObjectId))
+        End Function
+
+        Default Public Property Item(ByVal index As Integer) As ObjectId
+            Get
+                Return m_ids(index)
+            End Get
+            Set(ByVal value As ObjectId)
+                m_ids(index) = value
+            End Set
+        End Property
+
+        Private Property IList_Item(ByVal index As Integer) As Object Implements IList.Item
+            Get
+                Return m_ids(index)
+            End Get
+            Set(ByVal value As Object)
+                m_ids(index) = CType(value, ObjectId)
+            End Set
+        End Property
+
+        Public ReadOnly Property Count As Integer Implements ICollection.Count
+            Get
+                Return m_ids.Count
+            End Get
+        End Property
+
+        Public Function Contains(ByVal value As ObjectId) As Boolean
+            Return m_ids.Contains(value)
+        End Function
+
+        Private Function IList_Contains(ByVal value As Object) As Boolean Implements IList.Contains
+            Return TypeOf value Is ObjectId AndAlso m_ids.Contains(CType(value, ObjectId))
+        End Function
+
+        Public Function IndexOf(ByVal value As ObjectId) As Integer
+            Return m_ids.IndexOf(value)
+        End Function
+
+        Private Function IList_IndexOf(ByVal value As Object) As Integer Implements IList.IndexOf
+            Return If(TypeOf value Is ObjectId, m_ids.IndexOf(CType(value, ObjectId)), -1)
+        End Function
+
+        Public Sub Insert(ByVal index As Integer, ByVal value As ObjectId)
+            m_ids.Insert(index, value)
+        End Sub
+
+        Private Sub IList_Insert(ByVal index As Integer, ByVal value As Object) Implements IList.Insert
+            m_ids.Insert(index, CType(value, ObjectId))
+        End Sub
+
+        Public Sub Remove(ByVal value As ObjectId)
+            m_ids.Remove(value)
+        End Sub
+
+        Private Sub IList_Remove(ByVal value As Object) Implements IList.Remove
+            If TypeOf value Is ObjectId Then m_ids.Remove(CType(value, ObjectId))
+        End Sub
+
+        Public Sub RemoveAt(ByVal index As Integer) Implements IList.RemoveAt
+            m_ids.RemoveAt(index)
+        End Sub
+
+        Public Sub Clear() Implements IList.Clear
+            m_ids.Clear()
+        End Sub
+
+        Public Sub CopyTo(ByVal array As ObjectId(), ByVal index As Integer)
+            m_ids.CopyTo(array, index)
+        End Sub
+
+        Private Sub ICollection_CopyTo(ByVal array As Array, ByVal index As Integer) Implements ICollection.CopyTo
+            CType(m_ids, ICollection).CopyTo(array, index)
+        End Sub
+
+        Private ReadOnly Property IList_IsReadOnly As Boolean Implements IList.IsReadOnly
+            Get
+                Return False
+            End Get
+        End Property
+
+        Private ReadOnly Property IList_IsFixedSize As Boolean Implements IList.IsFixedSize
+            Get
+                Return False
+            End Get
+        End Property
+
+        Private ReadOnly Property ICollection_SyncRoot As Object Implements ICollection.SyncRoot
+            Get
+                Return Me
+            End Get
+        End Property
+
+        Private ReadOnly Property ICollection_IsSynchronized As Boolean Implements ICollection.IsSynchronized
+            Get
+                Return False
+            End Get
+        End Property
+
+        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return m_ids.GetEnumerator()
+        End Function
+
+    End Class
+
+    Public Class DBObjectCollection
+        Inherits DisposableWrapper
+        Implements IList
+
+        Private ReadOnly m_items As New List(Of DBObject)
+
+        Public Sub New()
+        End Sub
+
+        Public Function Add(ByVal value As DBObject) As Integer
+            m_items.Add(value)
+            Return m_items.Count - 1
+        End Function
+
+        Private Function IList_Add(ByVal value As Object) As Integer Implements IList.Add
+            Return Add(DirectCast(value, DBObject))
+        End Function
+
+        Default Public Property Item(ByVal index As Integer) As DBObject
+            Get
+                Return m_items(index)
+            End Get
+            Set(ByVal value As DBObject)
+                m_items(index) = value
+            End Set
+        End Property
+
+        Private Property IList_Item(ByVal index As Integer) As Object Implements IList.Item
+            Get
+                Return m_items(index)
+            End Get
+            Set(ByVal value As Object)
+                m_items(index) = DirectCast(value, DBObject)
+            End Set
+        End Property
+
+        Public ReadOnly Property Count As Integer Implements ICollection.Count
+            Get
+                Return m_items.Count
+            End Get
+        End Property
+
+        Public Function Contains(ByVal value As DBObject) As Boolean
+            Return m_items.Contains(value)
+        End Function
+
+        Private Function IList_Contains(ByVal value As Object) As Boolean Implements IList.Contains
+            Return m_items.Contains(TryCast(value, DBObject))
+        End Function
+
+        Public Function IndexOf(ByVal value As DBObject) As Integer
+            Return m_items.IndexOf(value)
+        End Function
+
+        Private Function IList_IndexOf(ByVal value As Object) As Integer Implements IList.IndexOf
+            Return m_items.IndexOf(TryCast(value, DBObject))
+        End Function
+
+        Private Sub IList_Insert(ByVal index As Integer, ByVal value As Object) Implements IList.Insert
+            m_items.Insert(index, DirectCast(value, DBObject))
+        End Sub
+
+        Public Sub Remove(ByVal value As DBObject)
+            m_items.Remove(value)
+        End Sub
+
+        Private Sub IList_Remove(ByVal value As Object) Implements IList.Remove
+            m_items.Remove(TryCast(value, DBObject))
+        End Sub
+
+        Public Sub RemoveAt(ByVal index As Integer) Implements IList.RemoveAt
+            m_items.RemoveAt(index)
+        End Sub
+
+        Public Sub Clear() Implements IList.Clear
+            m_items.Clear()
+        End Sub
+
+        Private Sub ICollection_CopyTo(ByVal array As Array, ByVal index As Integer) Implements ICollection.CopyTo
+            CType(m_items, ICollection).CopyTo(array, index)
+        End Sub
+
+        Private ReadOnly Property IList_IsReadOnly As Boolean Implements IList.IsReadOnly
+            Get
+                Return False
+            End Get
+        End Property
+
+        Private ReadOnly Property IList_IsFixedSize As Boolean Implements IList.IsFixedSize
+            Get
+                Return False
+            End Get
+        End Property
+
+        Private ReadOnly Property ICollection_SyncRoot As Object Implements ICollection.SyncRoot
+            Get
+                Return Me
+            End Get
+        End Property
+
+        Private ReadOnly Property ICollection_IsSynchronized As Boolean Implements ICollection.IsSynchronized
+            Get
+                Return False
+            End Get
+        End Property
+
+        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return m_items.GetEnumerator()
+        End Function
+
+    End Class
+
+    Public Structure DBDictionaryEntry
+        Private ReadOnly m_key As String
+        Private ReadOnly m_value As ObjectId
+
+        Public Sub New(ByVal key As String, ByVal value As ObjectId)
+            m_key = key
+            m_value = value
+        End Sub
+
+        Public ReadOnly Property Key As String
+            Get
+                Return m_key
+            End Get
+        End Property
+
+        Public ReadOnly Property Value As ObjectId
+            Get
+                Return m_value
+            End Get
+        End Property
+    End Structure
+
+    ''' <summary>Named entries (case-insensitive keys) owning their objects; enumerates DBDictionaryEntry of objects not erased.</summary>
+    <DxfClass("DICTIONARY", "AcDbDictionary")> Public Class DBDictionary
+        Inherits DBObject
+        Implements IEnumerable
+
+        Private m_keys As New List(Of String)
+        Private m_ids As New List(Of ObjectId)
+
+        Public Sub New()
+        End Sub
+
+        Private Function IndexOfKey(ByVal key As String) As Integer
+            For i = 0 To m_keys.Count - 1
+                If String.Equals(m_keys(i), key, StringComparison.OrdinalIgnoreCase) AndAlso Not m_ids(i).IsErased Then Return i
+            Next
+            Return -1
+        End Function
+
+        Public Function Contains(ByVal entryName As String) As Boolean
+            Return IndexOfKey(entryName) >= 0
+        End Function
+
+        Public Function Contains(ByVal id As ObjectId) As Boolean
+            Return m_ids.Contains(id) AndAlso Not id.IsErased
+        End Function
+
+        Public Function GetAt(ByVal entryName As String) As ObjectId
+            Dim i = IndexOfKey(entryName)
+            If i < 0 Then Throw New Exception(ErrorStatus.KeyNotFound)
+            Return m_ids(i)
+        End Function
+
+        Default Public ReadOnly Property Item(ByVal entryName As String) As ObjectId
+            Get
+                Return GetAt(entryName)
+            End Get
+        End Property
+
+        ''' <summary>Adds (or replaces) the entry; an object not yet in the database is added to it.</summary>
+        Public Function SetAt(ByVal searchKey As String, ByVal newValue As DBObject) As ObjectId
+            If String.IsNullOrEmpty(searchKey) Then Throw New Exception(ErrorStatus.InvalidKey)
+            If Database Is Nothing Then Throw New Exception(ErrorStatus.NotInDatabase)
+            AssertWriteEnabled()
+            Dim id = newValue.ObjectId
+            If newValue.Database Is Nothing Then
+                id = Database.AddObject(newValue, Me.ObjectId, 0)
+            Else
+                newValue.AssertWriteEnabled()
+                newValue.SetOwner(Me.ObjectId)
+            End If
+            Dim i = IndexOfKey(searchKey)
+            If i >= 0 Then
+                Dim old = m_ids(i).Target
+                If old IsNot Nothing AndAlso old IsNot newValue Then old.Erase()
+                m_ids(i) = id
+            Else
+                m_keys.Add(searchKey)
+                m_ids.Add(id)
+            End If
+            Return id
+        End Function
+
+        Friend Sub AddRead(ByVal key As String, ByVal id As ObjectId)
+            m_keys.Add(key)
+            m_ids.Add(id)
+        End Sub
+
+        Public Function Remove(ByVal key As String) As ObjectId
+            Dim i = IndexOfKey(key)
+            If i < 0 Then Throw New Exception(ErrorStatus.KeyNotFound)
+            AssertWriteEnabled()
+            Dim id = m_ids(i)
+            m_keys.RemoveAt(i)
+            m_ids.RemoveAt(i)
+            Return id
+        End Function
+
+        Public Sub Remove(ByVal id As ObjectId)
+            Dim i = m_ids.IndexOf(id)
+            If i < 0 Then Throw New Exception(ErrorStatus.KeyNotFound)
+            AssertWriteEnabled()
+            m_keys.RemoveAt(i)
+            m_ids.RemoveAt(i)
+        End Sub
+
+        Public Function NameAt(ByVal id As ObjectId) As String
+            Dim i = m_ids.IndexOf(id)
+            If i < 0 Then Throw New Exception(ErrorStatus.KeyNotFound)
+            Return m_keys(i)
+        End Function
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return m_ids.Where(Function(i) Not i.IsErased).Count()
+            End Get
+        End Property
+
+        Friend Function Entries() As List(Of DBDictionaryEntry)
+            Dim r As New List(Of DBDictionaryEntry)
+            For i = 0 To m_keys.Count - 1
+                If Not m_ids(i).IsErased Then r.Add(New DBDictionaryEntry(m_keys(i), m_ids(i)))
+            Next
+            Return r
+        End Function
+
+        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return Entries().GetEnumerator()
+        End Function
+
+        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+            For Each e In Entries()
+                w.Write(3, e.Key)
+                w.Write(350, e.Value)
+            Next
+        End Sub
+
+        Private m_pendingKey As String
+
+        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+            Select Case code
+                Case 3 : m_pendingKey = value
+                Case 350, 360
+                    If m_pendingKey IsNot Nothing Then AddRead(m_pendingKey, DxfId(value))
+                    m_pendingKey = Nothing
+            End Select
+        End Sub
+
+    End Class
+
+    ''' <summary>Data record of a dictionary: a list of typed values (any codes but 5/102/330).</summary>
+    <DxfClass("XRECORD")> Public Class Xrecord
+        Inherits DBObject
+
+        Private m_data As New List(Of TypedValue)
+        <NotUndone> Private m_reader As TypedValueReader
+
+        Public Sub New()
+        End Sub
+
+        Public Property Data As ResultBuffer
+            Get
+                If m_data.Count = 0 Then Return Nothing
+                Return New ResultBuffer(m_data.ToArray())
+            End Get
+            Set(ByVal value As ResultBuffer)
+                AssertWriteEnabled()
+                m_data = If(value Is Nothing, New List(Of TypedValue), value.AsArray().ToList())
+            End Set
+        End Property
+
+        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+            w.Write(280, 1)
+            For Each tv In m_data
+                WriteTypedValue(w, tv)
+            Next
+        End Sub
+
+        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+            If m_reader Is Nothing Then
+                m_reader = New TypedValueReader(Me)
+                If code = 280 Then Return ' cloning flag before the data
+            End If
+            m_reader.Add(code, value)
+        End Sub
+
+        Friend Overrides Sub DxfInDone()
+            If m_reader IsNot Nothing Then m_data = m_reader.Values()
+            m_reader = Nothing
+        End Sub
+
+        ''' <summary>Writes one typed value (points as 3 codes).</summary>
+        Friend Shared Sub WriteTypedValue(ByVal w As DxfWriter, ByVal tv As TypedValue)
+            w.Write(tv.TypeCode, tv.Value)
+        End Sub
+
+        ''' <summary>Value of a group code as AutoCAD types it (strings, doubles, shorts, ints, handles).</summary>
+        Friend Shared Function ReadTypedValue(ByVal code As Integer, ByVal value As String) As TypedValue
+            Select Case DxfValueKind(code)
+                Case "d" : Return New TypedValue(code, DxfWriter.ToDouble(value))
+                Case "s" : Return New TypedValue(code, CShort(DxfWriter.ToInt(value)))
+                Case "i" : Return New TypedValue(code, DxfWriter.ToInt(value))
+                Case Else : Return New TypedValue(code, value)
+            End Select
+        End Function
+
+        Friend Shared Function DxfValueKind(ByVal code As Integer) As String
+            Select Case code
+                Case 10 To 59, 110 To 149, 210 To 239, 460 To 469, 1010 To 1059 : Return "d"
+                Case 60 To 79, 170 To 179, 270 To 289, 370 To 389, 400 To 409, 1060 To 1070 : Return "s"
+                Case 90 To 99, 420 To 429, 440 To 459, 1071 : Return "i"
+                Case Else : Return "t"
+            End Select
+        End Function
+
+    End Class
+
+End Namespace

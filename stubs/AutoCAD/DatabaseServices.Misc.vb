@@ -1,0 +1,269 @@
+' Stand-in for the AutoCAD .NET API (Autodesk.AutoCAD.DatabaseServices: groups, draw order, layouts, cloning, file enums): only what the plug-in calls, working in memory.
+Imports Autodesk.AutoCAD.Runtime
+
+Namespace Autodesk.AutoCAD.DatabaseServices
+
+    Public Enum FileOpenMode
+        OpenForReadAndReadShare = 1
+        OpenForReadAndWriteNoShare = 2
+        OpenForReadAndAllShare = 3
+        OpenTryForReadShare = 4
+    End Enum
+
+    Public Enum DwgVersion
+        AC1032 = 33
+        Current = 33
+        Newest = 33
+    End Enum
+
+    Public Enum DuplicateRecordCloning
+        NotApplicable = 0
+        Ignore = 1
+        Replace = 2
+        XrefMangleName = 3
+        MangleName = 4
+        Merge = 5
+    End Enum
+
+    ''' <summary>Source id → clone id of one cloning operation.</summary>
+    Public Class IdMapping
+        Inherits DisposableWrapper
+
+        Friend ReadOnly Map As New Dictionary(Of ObjectId, ObjectId)
+
+        Public Sub New()
+        End Sub
+    End Class
+
+    ''' <summary>Named selection set of entities (entry of the "ACAD_GROUP" dictionary).</summary>
+    <DxfClass("GROUP")> Public Class Group
+        Inherits DBObject
+
+        Private m_description As String = ""
+        Private m_selectable As Boolean = True
+        Private m_ids As New List(Of ObjectId)
+
+        Public Sub New()
+        End Sub
+
+        Public Sub New(ByVal grpDesc As String, ByVal selectable As Boolean)
+            m_description = If(grpDesc, "")
+            m_selectable = selectable
+        End Sub
+
+        Public Sub Append(ByVal ids As ObjectIdCollection)
+            AssertWriteEnabled()
+            For Each i As ObjectId In ids
+                If Not m_ids.Contains(i) Then m_ids.Add(i)
+            Next
+        End Sub
+
+        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+            w.Write(300, m_description)
+            w.Write(70, 0)
+            w.Write(71, m_selectable)
+            For Each i In m_ids
+                w.Write(340, i)
+            Next
+        End Sub
+
+        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+            Select Case code
+                Case 300 : m_description = value
+                Case 71 : m_selectable = DxfWriter.ToInt(value) <> 0
+                Case 340 : m_ids.Add(DxfId(value))
+            End Select
+        End Sub
+    End Class
+
+    ''' <summary>Draw order of a block's entities (kept in the block's extension dictionary as "ACAD_SORTENTS").</summary>
+    <DxfClass("SORTENTSTABLE")> Public Class DrawOrderTable
+        Inherits DBObject
+
+        Private m_blockId As ObjectId
+        Private m_order As New List(Of ObjectId)
+
+        Friend Sub New()
+        End Sub
+
+        Friend Sub New(ByVal blockId As ObjectId)
+            m_blockId = blockId
+        End Sub
+
+        ''' <summary>Current order: the block's entities, those moved first, the rest in the order they were appended.</summary>
+        Friend Function FullOrder() As List(Of ObjectId)
+            Dim btr = TryCast(m_blockId.Target, BlockTableRecord)
+            Dim r = m_order.Where(Function(i) Not i.IsErased).ToList()
+            If btr IsNot Nothing Then
+                For Each e In btr.EntityIds
+                    If Not e.IsErased AndAlso Not r.Contains(e) Then r.Add(e)
+                Next
+            End If
+            Return r
+        End Function
+
+        Public Sub MoveToBottom(ByVal objectIds As ObjectIdCollection)
+            AssertWriteEnabled()
+            Dim full = FullOrder()
+            Dim moved = objectIds.Cast(Of ObjectId)().Where(Function(i) full.Contains(i)).ToList()
+            If moved.Count <> objectIds.Count Then Throw New Exception(ErrorStatus.InvalidInput)
+            m_order = moved.Concat(full.Where(Function(i) Not moved.Contains(i))).ToList()
+        End Sub
+
+        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+            w.Write(330, m_blockId)
+            For Each i In m_order
+                w.Write(331, i)
+            Next
+        End Sub
+
+        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+            Select Case code
+                Case 330 : m_blockId = DxfId(value)
+                Case 331 : m_order.Add(DxfId(value))
+            End Select
+        End Sub
+    End Class
+
+    ''' <summary>A layout tab: its name, tab order and the block (*Model_Space, *Paper_Space…) it shows.</summary>
+    <DxfClass("LAYOUT")> Public Class Layout
+        Inherits DBObject
+
+        Private m_name As String = ""
+        Private m_tabOrder As Integer
+        Private m_blockId As ObjectId
+
+        Friend Sub New()
+        End Sub
+
+        Public ReadOnly Property LayoutName As String
+            Get
+                Return m_name
+            End Get
+        End Property
+
+        Public ReadOnly Property TabOrder As Integer
+            Get
+                Return m_tabOrder
+            End Get
+        End Property
+
+        Public ReadOnly Property BlockTableRecordId As ObjectId
+            Get
+                Return m_blockId
+            End Get
+        End Property
+
+        Public ReadOnly Property ModelType As Boolean
+            Get
+                Dim b = TryCast(m_blockId.Target, BlockTableRecord)
+                Return b IsNot Nothing AndAlso String.Equals(b.Name, BlockTableRecord.ModelSpace, StringComparison.OrdinalIgnoreCase)
+            End Get
+        End Property
+
+        Friend Sub Init(ByVal name As String, ByVal tabOrder As Integer, ByVal blockId As ObjectId)
+            m_name = name
+            m_tabOrder = tabOrder
+            m_blockId = blockId
+        End Sub
+
+        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+            w.Write(1, m_name)
+            w.Write(71, m_tabOrder)
+            w.Write(340, m_blockId)
+        End Sub
+
+        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+            Select Case code
+                Case 1 : m_name = value
+                Case 71 : m_tabOrder = DxfWriter.ToInt(value)
+                Case 340 : m_blockId = DxfId(value)
+            End Select
+        End Sub
+    End Class
+
+    ''' <summary>Layouts of the working database; CurrentLayout switches the space drawn in.</summary>
+    Public NotInheritable Class LayoutManager
+        Inherits RXObject
+
+        Private Shared ReadOnly s_current As New LayoutManager()
+
+        Private Sub New()
+        End Sub
+
+        Public Shared ReadOnly Property Current As LayoutManager
+            Get
+                Return s_current
+            End Get
+        End Property
+
+        Private Shared Function Db() As Database
+            Dim d = HostApplicationServices.WorkingDatabase
+            If d Is Nothing Then Throw New Exception(ErrorStatus.NoDatabase)
+            Return d
+        End Function
+
+        Public Property CurrentLayout As String
+            Get
+                Return Db().CurrentLayoutName
+            End Get
+            Set(ByVal value As String)
+                Dim d = Db()
+                If d.FindLayout(value) Is Nothing Then Throw New Exception(ErrorStatus.KeyNotFound)
+                d.CurrentLayoutName = d.FindLayout(value).LayoutName
+            End Set
+        End Property
+    End Class
+
+    Partial Public Class Database
+
+        Private m_currentLayout As String = "Model"
+
+        Friend Property CurrentLayoutName As String
+            Get
+                Return m_currentLayout
+            End Get
+            Set(ByVal value As String)
+                m_currentLayout = value
+            End Set
+        End Property
+
+        Friend Function FindLayout(ByVal name As String) As Layout
+            Dim dict = DirectCast(NamedDictionary("ACAD_LAYOUT").Target, DBDictionary)
+            For Each e In dict.Entries()
+                Dim l = TryCast(e.Value.Target, Layout)
+                If l IsNot Nothing AndAlso String.Equals(l.LayoutName, name, StringComparison.OrdinalIgnoreCase) Then Return l
+            Next
+            Return Nothing
+        End Function
+
+        ''' <summary>Layouts "Model" and "Layout1" for *Model_Space / *Paper_Space when missing.</summary>
+        Friend Sub EnsureLayouts()
+            Dim dictId = NamedDictionary("ACAD_LAYOUT")
+            Dim dict = DirectCast(dictId.Target, DBDictionary)
+            Dim bt = BlockTableInternal
+            Dim i = 0
+            For Each pair In {New String() {BlockTableRecord.ModelSpace, "Model"}, New String() {BlockTableRecord.PaperSpace, "Layout1"}}
+                Dim btr = DirectCast(bt.Find(pair(0), False).Target, BlockTableRecord)
+                If btr.LayoutId.IsNull OrElse Not btr.LayoutId.IsValid Then
+                    Dim l As New Layout()
+                    l.Init(pair(1), i, btr.ObjectId)
+                    Dim lid = AddObject(l, dictId, 0)
+                    dict.AddRead(pair(1), lid)
+                    btr.DxfIn(340, lid.Handle.ToString())
+                End If
+                i += 1
+            Next
+        End Sub
+
+        ''' <summary>Block definitions of the drawing's draw order tables.</summary>
+        Friend Function DrawOrderTableOf(ByVal btr As BlockTableRecord) As ObjectId
+            If btr.ExtensionDictionary.IsNull OrElse btr.ExtensionDictionary.IsErased Then btr.CreateExtensionDictionary()
+            Dim xd = DirectCast(btr.ExtensionDictionary.Target, DBDictionary)
+            If xd.Contains("ACAD_SORTENTS") Then Return xd.GetAt("ACAD_SORTENTS")
+            Return xd.SetAt("ACAD_SORTENTS", New DrawOrderTable(btr.ObjectId))
+        End Function
+
+    End Class
+
+End Namespace
