@@ -120,7 +120,7 @@ Partial Public Class AppGlobal
                                         ' An empty result leaves the source curve in place.
                                         TORTERIOAcConn.AcSendMessage(vbCr & "Element &h" & Hex(tcurve.Handle.Value) & " konnte nicht auf DGM projiziert werden", True, False, True)
                                     End If
-                                Catch ex As Exception
+                                Catch ex As System.Exception
                                     TORTERIO.TORTERIOTools.TORTERIOMessaging.MessageAdd("Fehler Linienzug &h" & Hex(tcurve.Handle.Value), "TORTERIO.HMap.AppGlobal.ProjectPolyTo3D", ex, TORTERIO.TORTERIOTools.TORTERIOMessaging.MsgTypes.Undefined, False, Nothing)
                                 End Try
                             Next
@@ -361,7 +361,7 @@ Partial Public Class AppGlobal
                                     Else
                                         TORTERIOTools.TORTERIOMessaging.MessageAdd2("Keine Vermessungspunkte fuer Linienzug &h" & Hex(tcurve.Handle.Value) & " innerhalb der Distanz gefunden", Nothing, TORTERIOTools.TORTERIOMessaging.MsgTypes.Undefined, False, Nothing)
                                     End If
-                                Catch ex As Exception
+                                Catch ex As System.Exception
                                     TORTERIOTools.TORTERIOMessaging.MessageAdd2("Fehler Linienzug &h" & Hex(tcurve.Handle.Value), ex, TORTERIOTools.TORTERIOMessaging.MsgTypes.Undefined, False, Nothing)
                                 End Try
                                 ' The helper polyline is not owned by the database, so it has

@@ -1,4 +1,3 @@
-Imports Microsoft.VisualBasic
 Imports Autodesk.AutoCAD.Interop.Common
 Imports Autodesk.AutoCAD.Interop
 Imports Autodesk.AutoCAD.DatabaseServices

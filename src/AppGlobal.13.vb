@@ -621,7 +621,7 @@ Partial Public Class AppGlobal
                             ' passed to the profile.
                             Dim ptLoc As Point3d = getWcsPoint(objAcDoc, prPointResult.Value)
                             objProfile.ManualPointAdd(objTrans, objAcDoc, ptLoc)
-                            objProfile.saveCacheData(objTrans, objAcDoc, False, True)
+                            If objProfile.saveCacheData(objTrans, objAcDoc, False, True) Then objTrans.Commit()
                         Else
                             blnDo = False
                         End If

@@ -1,6 +1,5 @@
 Imports TORTERIO.TORTERIOAcadConn
 Imports TORTERIO.TORTERIOTools
-Imports Microsoft.VisualBasic
 Imports TORTERIO.TORTERIOAcadConn.TORTERIOAcadTools
 Imports TORTERIO.HMap.HMapSymbols
 Imports TORTERIO.HMap.HMapObjects

@@ -216,7 +216,7 @@ Partial Public Class AppGlobal
           ' The COM handle is a hex string; "&h" makes CLng read it as hexadecimal.
           Dim pObj As BlockReference = TORTERIOAcTools.getObjectByHandle(ObjTrans, AcadDoc.Database, CLng("&h" & BlRef.Handle), OpenMode.ForRead)
 
-          F_HMapScaleListEdit.updateSymbAnnoScalable_Single(ObjTrans, pObj, Nothing)
+          F_HMapScaleListEdit.updateSymbAnnoScalable_Single(ObjTrans, pObj)
 
           ObjTrans.Commit()
         Catch ex As Exception

@@ -829,7 +829,7 @@ Public Class F_HMapScaleListEdit
                     Dim tBlReference As Autodesk.AutoCAD.DatabaseServices.BlockReference = DbObj
                     Dim tBlName As String = TORTERIOAcadConn.TORTERIOAcTools.getBlockName(TrAct, tBlReference, True)
                     If HMapSymbols.BlockNames_AUTOSCALE.Contains("," & tBlName.ToUpper & ",") Then
-                        F_HMapScaleListEdit.updateSymbAnnoScalable_Single(TrAct, tBlReference, Nothing)
+                        F_HMapScaleListEdit.updateSymbAnnoScalable_Single(TrAct, tBlReference)
                         tSuccessfullyUpdate = getInfo(TrAct, DbObj)
                     End If
                 End If

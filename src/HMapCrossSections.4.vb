@@ -159,7 +159,7 @@ Partial Public Class HMapObjects
                 Dim km As Double = Math.Truncate(Me.pSta / unit)
                 Dim m As Double = Me.pSta - (km * unit)
 
-                Return Format(km, "#0") & "+" & Format(m, unitFormat)
+                Return Strings.Format(km, "#0") & "+" & Strings.Format(m, unitFormat)
             End Function
 
             Private Shared Function loadLineType(ByRef AcadDocDB As Autodesk.AutoCAD.DatabaseServices.Database, ByRef TrAct As Autodesk.AutoCAD.DatabaseServices.Transaction, ByVal LinetypeName As String) As String

@@ -38,7 +38,7 @@ Partial Public Class HMapObjects
             Private pDistLeft As Double
             Private pDistRight As Double
             Private pAlignmentID As ObjectId
-            Private pDgmIDs() As Integer = Nothing
+            Private pDgmIDs As ObjectIdCollection = Nothing
 
             Public Sub New(ByRef Alignment As Curve,
                            ByVal ID As Integer,

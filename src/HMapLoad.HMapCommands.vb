@@ -5,7 +5,6 @@ Imports Autodesk.AutoCAD.ApplicationServices
 Imports Autodesk.AutoCAD.DatabaseServices
 Imports Autodesk.AutoCAD.Geometry
 Imports Autodesk.AutoCAD.EditorInput
-Imports Microsoft.VisualBasic
 Imports TORTERIO.TORTERIOAcadConn
 Imports TORTERIO.TORTERIOTools
 Imports TORTERIO.HMap.HMapVerkDB2

@@ -177,7 +177,7 @@ Imports Autodesk.Civil
         AddAllObj(CType(Obj, HMapObjectBase))
         pSelObjs_SigTreppe.Add(Obj, Obj.Key,, )
     End Sub
-    Public Sub AddDgm(ByRef Obj As HMapDGM)
+    Public Sub AddDgm(ByRef Obj As HMapObjects.HMapDGM)
         AddAllObj(CType(Obj, HMapObjectBase))
         pSelObjs_Dgm.Add(Obj, Obj.Key,, )
     End Sub
@@ -246,7 +246,7 @@ Imports Autodesk.Civil
                     Count = pSelObjs_SigZaun.Count
                 Case GetType(HMapSigTreppe).ToString
                     Count = pSelObjs_SigTreppe.Count
-                Case GetType(HMapDGM).ToString
+                Case GetType(HMapObjects.HMapDGM).ToString
                     Count = pSelObjs_Dgm.Count
                 Case GetType(HMapProfile).ToString
                     Count = pSelObjs_Profile.Count
@@ -426,8 +426,8 @@ Imports Autodesk.Civil
                                     DirectCast(HMapTmpObj, HMapSigZaun).saveCacheData(Trans, AcadDoc)
                                 Case GetType(HMapSigTreppe).ToString
                                     DirectCast(HMapTmpObj, HMapSigTreppe).saveCacheData(Trans, AcadDoc)
-                                Case GetType(HMapDGM).ToString
-                                    DirectCast(HMapTmpObj, HMapDGM).saveCacheData(Trans, AcadDoc)
+                                Case GetType(HMapObjects.HMapDGM).ToString
+                                    DirectCast(HMapTmpObj, HMapObjects.HMapDGM).saveCacheData(Trans, AcadDoc)
                                 Case GetType(HMapProfile).ToString
                                     DirectCast(HMapTmpObj, HMapProfile).saveCacheData(Trans, AcadDoc, True, True)
                                 Case GetType(HMapVerkFlaeche).ToString
@@ -548,7 +548,7 @@ Imports Autodesk.Civil
                                         End With
                                     ' Terrain and raster terrain objects are left as they are.
                                     ' Civil kinds have no case here and are skipped as well.
-                                    Case GetType(HMapDGM).ToString
+                                    Case GetType(HMapObjects.HMapDGM).ToString
                                         'Do nothing
                                     Case GetType(HMapRasterDGM).ToString
                                         'Do nothing

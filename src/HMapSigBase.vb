@@ -123,6 +123,11 @@ Partial Public Class HMapObjects
             Return True
         End Function
 
+        ''' <summary>Block name filter of all signature blocks (see CreateBlockName).</summary>
+        Public Shared Function getBlockNamesToSelect() As String
+            Return String.Join(",", {HMapSigBoesch_XDataAppName, HMapSigMauer_XDataAppName, HMapSigZaun_XDataAppName, HMapSigTreppe_XDataAppName}.Select(Function(p) p & HMapSig_Sep & "*"))
+        End Function
+
         Public Shared Function CreateSigKey(ByVal Prefix As String, ByVal HandleHex As String) As String
             Return Prefix & HMapSig_Sep & HandleHex
         End Function

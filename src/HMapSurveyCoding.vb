@@ -13,7 +13,7 @@ Imports ACAD = TORTERIO.TORTERIOAcadConn
 Imports ACTools = TORTERIO.TORTERIOAcadConn.TORTERIOAcTools
 
 Public Class HMapSurveyCoding
-    Private Const pConfigDirName As String = "HMapNET\HMapCodeLists"
+    Private Const pConfigDirName As String = "HMapNET/HMapCodeLists"
     Private Const pConfigFileExtensionFilter As String = "*.csv"
 
     Friend Const HMapSurveyCodingEnabled As Boolean = True

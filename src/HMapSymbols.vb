@@ -50,7 +50,7 @@ Public Class HMapSymbols
         ' end up as ",", and the function returns False.
         If My.Settings.HMapSymbolDir IsNot Nothing AndAlso My.Settings.HMapSymbolDir.Length > 0 Then
             Dim sa As String()
-            sa = {"*.DWG"}
+            sa = {"*.DWG", "*.dwg"} ' both spellings where file names are case-sensitive
             Dim listOfDWGs As System.Collections.ObjectModel.ReadOnlyCollection(Of String)
             Dim listOfCFGs As System.Collections.ObjectModel.ReadOnlyCollection(Of String)
             ' The preferred path is uppercased before the placeholder is replaced, so the
@@ -86,9 +86,9 @@ Public Class HMapSymbols
                 End If
                 For Each aFile As String In fullList
                     ' Files anywhere below a folder ending in "DONTUSE" (any case) are skipped.
-                    If aFile.ToUpper.Contains("DONTUSE\") Then Continue For
-                    Dim fName As String = aFile.Substring(aFile.LastIndexOf("\") + 1)
-                    Dim fPath As String = aFile.Substring(0, aFile.Length - fName.Length - 1)  ' <Filepath>
+                    If aFile.ToUpper.Replace("/", "\").Contains("DONTUSE\") Then Continue For
+                    Dim fName As String = IO.Path.GetFileName(aFile)
+                    Dim fPath As String = IO.Path.GetDirectoryName(aFile)  ' <Filepath>
                     ' This strips the four-character ".dwg" extension to get the block name.
                     Dim BlockName As String = fName.Substring(0, fName.Length - 4)
                     ' The first file for a block name wins. Later files with the same name, in any
@@ -96,8 +96,8 @@ Public Class HMapSymbols
                     If (Not BlockColl.Contains("TORTERIOKey_" + BlockName.ToUpper)) Then
                         ' A DWG is only used when a .cfg file with the same base name sits in the
                         ' same folder. Block data and flags come from that cfg.
-                        If My.Computer.FileSystem.FileExists(fPath + "\" + BlockName + ".cfg") Then
-                            Dim pType2Block As Type2Block = Type2Block.Point_ReadCfgFile((fPath + "\" + BlockName + ".cfg"))
+                        If My.Computer.FileSystem.FileExists(IO.Path.Combine(fPath, BlockName + ".cfg")) Then
+                            Dim pType2Block As Type2Block = Type2Block.Point_ReadCfgFile(IO.Path.Combine(fPath, BlockName + ".cfg"))
                             If pType2Block IsNot Nothing Then
                                 BlockColl.Add(pType2Block, "TORTERIOKey_" + pType2Block.BlockName.Trim.ToUpper)
                                 pBlockNames_ALL = pBlockNames_ALL + pBlockNameListSep + pType2Block.BlockName.ToUpper

@@ -30,7 +30,7 @@ Partial Public Class UC_HMapAsciiInOut
             If My.Computer.FileSystem.FileExists(Datei) Then
                 Try
                     My.Computer.FileSystem.CopyFile(Datei, ConfigFile)
-                Catch ex As Exception
+                Catch ex As System.Exception
 
                 End Try
                 'Datei kopieren
@@ -118,7 +118,7 @@ Partial Public Class UC_HMapAsciiInOut
                    Me.COMB_AsciiInOut_FileFormat.SelectedIndex < 0 Then
                     Me.COMB_AsciiInOut_FileFormat.SelectedIndex = 0
                 End If
-            Catch ex As Exception
+            Catch ex As System.Exception
 
             End Try
 
@@ -132,13 +132,13 @@ Partial Public Class UC_HMapAsciiInOut
         Dim sdir As String = System.Reflection.Assembly.GetExecutingAssembly.Location
         ' The config sits one folder above the assembly. For example, C:\Apps\Bin\x.dll gives
         ' C:\Apps\Bin\..\AsciiFormats.dat, which is C:\Apps\AsciiFormats.dat.
-        sdir = sdir.Substring(0, sdir.LastIndexOf("\"c))
-        Return sdir & "\..\AsciiFormats.dat"
+        sdir = sdir.Substring(0, sdir.LastIndexOfAny({"\"c, "/"c}))
+        Return sdir & "/../AsciiFormats.dat"
     End Function
     Private Function getConfigFileNameBASE() As String
         Dim sdir As String = System.Reflection.Assembly.GetExecutingAssembly.Location
-        sdir = sdir.Substring(0, sdir.LastIndexOf("\"c))
-        Return sdir & "\..\AsciiFormats_base.dat"
+        sdir = sdir.Substring(0, sdir.LastIndexOfAny({"\"c, "/"c}))
+        Return sdir & "/../AsciiFormats_base.dat"
     End Function
 
     Private Sub InitializeCodelistControls()

@@ -124,7 +124,7 @@ Partial Public Class UC_HMapAsciiInOut
     ''' before a format file is registered.
     ''' </summary>
     Private pFormatConfFile As String = ""      ' build dynamically and register by the HMapConfig manager, commit on Store
-    Private Const CodeListSubDir As String = "HMapNET\HMapCodeLists" ' sub-dire of eData dir
+    Private Const CodeListSubDir As String = "HMapNET/HMapCodeLists" ' sub-dire of eData dir
 
     ''' <summary>
     ''' Starts as an empty string rather than Nothing, so it can be compared safely before an import

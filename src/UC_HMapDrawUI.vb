@@ -64,7 +64,7 @@ Public Class UC_HMapDrawUI
             TREE_HMapDraw_Functions.SuspendLayout()
 
             Dim ConfigDir As String
-            ConfigDir = My.Computer.FileSystem.CombinePath(My.Settings.TORTERIOAcadAppsPath, "HMapNET\HMapDrawFunctions")
+            ConfigDir = My.Computer.FileSystem.CombinePath(My.Settings.TORTERIOAcadAppsPath, "HMapNET/HMapDrawFunctions")
             If My.Computer.FileSystem.DirectoryExists(ConfigDir) Then
                 ' Must be set before fillConfigFiles, because selecting an entry there raises
                 ' SelectedIndexChanged, which builds the file path from pConfigDirName.
@@ -582,15 +582,15 @@ Public Class UC_HMapDrawUI
                             Dim SymbKey As String = "TORTERIOKey_" & pLastDroppedDrawFunc.BlockName.ToUpper
                             If HMapSymbols.HMapBlockInfos.Contains(SymbKey) Then
                                 Dim SymbInfo As Type2Block = CType(HMapSymbols.HMapBlockInfos(SymbKey), Type2Block)
-                                AppGlobal.AcadInsertSimulate(SymbInfo.BlockFullName, True)
+                                AppGlobal.AcadInsertSimulate(SymbInfo.BlockFullName, True, Point3d.Origin)
                             ElseIf TORTERIOAcTools.BlockExistsInDocument(TrAct, AcadDoc, pLastDroppedDrawFunc.BlockName) Then
                                 Dim BlockName As String = pLastDroppedDrawFunc.BlockName.ToUpper
                                 ' For a block already in the drawing, ".DWG" is appended before
                                 ' handing the name to AcadInsertSimulate.
                                 If (Not BlockName.EndsWith(".DWG")) Then BlockName = BlockName & ".DWG"
-                                AppGlobal.AcadInsertSimulate(BlockName, True)
+                                AppGlobal.AcadInsertSimulate(BlockName, True, Point3d.Origin)
                             ElseIf ((pLastDroppedDrawFunc.BlockName.ToUpper).EndsWith(".DWG") AndAlso My.Computer.FileSystem.FileExists(pLastDroppedDrawFunc.BlockName)) Then
-                                AppGlobal.AcadInsertSimulate(pLastDroppedDrawFunc.BlockName, True)
+                                AppGlobal.AcadInsertSimulate(pLastDroppedDrawFunc.BlockName, True, Point3d.Origin)
                             Else
                                 TORTERIOMessaging.MessageAdd("Block für einfügen nicht gefunden '" & pLastDroppedDrawFunc.BlockName & "' aus HMapDrawFunctions", "TORTERIO.HMap.UC_HMapDrawUI.HMapDrawExecute")
                             End If

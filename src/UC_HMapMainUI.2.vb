@@ -47,16 +47,16 @@ Partial Public Class UC_HMapMainUI
 
 #Region "Drawing / Dwg Tab"
 
-    Private Sub CMD_DWGProperties_UpdateMassstab_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_DWGProperties_UpdateMassstab_Click(sender As Object, e As EventArgs) Handles CMD_DWGProperties_UpdateMassstab.Click
         HMapCommandStartFromInternal("rescalePointsAndDiv")
     End Sub
-    Private Sub CMD_DWGProperties_UpdateSignaturen_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_DWGProperties_UpdateSignaturen_Click(sender As Object, e As EventArgs) Handles CMD_DWGProperties_UpdateSignaturen.Click
         HMapCommandStartFromInternal("updateSig2")
     End Sub
-    Private Sub CMD_DWGProperties_TemplateReimport_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_DWGProperties_TemplateReimport_Click(sender As Object, e As EventArgs) Handles CMD_DWGProperties_TemplateReimport.Click
         HMapCommandStartFromInternal("insertTemplate")
     End Sub
-    Private Sub CMD_DWGProperties_GeomRaster_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_DWGProperties_GeomRaster_Click(sender As Object, e As EventArgs) Handles CMD_DWGProperties_GeomRaster.Click
         HMapCommandStartFromInternal("rasterGeom")
     End Sub
 
@@ -65,27 +65,27 @@ Partial Public Class UC_HMapMainUI
 
 #Region "Generelle Punktbearbeitung"
 
-    Private Sub CMD_AcadCreatePoints_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_AcadCreatePoints_Click(sender As Object, e As EventArgs) Handles CMD_AcadCreatePoints.Click
         HMapCommandStartFromInternal("createPointsFromHMapSymbols")
     End Sub
 
-    Private Sub CMD_AcadDrawOrder_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_AcadDrawOrder_Click(sender As Object, e As EventArgs) Handles CMD_AcadDrawOrder.Click
         HMapCommandStartFromInternal("setHMapSymbDrawOrder")
     End Sub
 
-    Private Sub CMD_Point_Textlesbar_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_Point_Textlesbar_Click(sender As Object, e As EventArgs) Handles CMD_Point_Textlesbar.Click
         HMapCommandStartFromInternal("setTextLesbar")
     End Sub
 
-    Private Sub CMD_AcadRenumberPoints_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_AcadRenumberPoints_Click(sender As Object, e As EventArgs) Handles CMD_AcadRenumberPoints.Click
         HMapCommandStartFromInternal("renumPoints")
     End Sub
 
-    Private Sub CMD_AcadPointsZtoHeight_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_AcadPointsZtoHeight_Click(sender As Object, e As EventArgs) Handles CMD_AcadPointsZtoHeight.Click
         HMapCommandStartFromInternal("setPointsZtoHeight")
     End Sub
 
-    Private Sub CMD_Point_InterpolateHeight_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_Point_InterpolateHeight_Click(sender As Object, e As EventArgs) Handles CMD_Point_InterpolateHeight.Click
         HMapCommandStartFromInternal("interpolatePoints")
     End Sub
 
@@ -98,7 +98,7 @@ Partial Public Class UC_HMapMainUI
         HMapCommandStartFromInternal("setPointsHeightZeroVisible")
     End Sub
 
-    Private Sub CMD_AcadDraw_PlinePointToPoint_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_AcadDraw_PlinePointToPoint_Click(sender As Object, e As EventArgs) Handles CMD_AcadDraw_PlinePointToPoint0.Click, CMD_AcadDraw_PlinePointToPoint1.Click
         ' Only the button named like CMD_AcadDraw_PlinePointToPoint0 draws 2D. Any other button
         ' routed here draws 3D.
         If CType(sender, Button).Name = CMD_AcadDraw_PlinePointToPoint0.Name Then
@@ -112,23 +112,23 @@ Partial Public Class UC_HMapMainUI
 
 #Region "Signaturen"
 
-    Private Sub CMD_AcadSig_Boeschung_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_AcadSig_Boeschung_Click(sender As Object, e As EventArgs) Handles CMD_AcadSig_Boeschung.Click
         HMapCommandStartFromInternal("createSigBoesch")
     End Sub
 
-    Private Sub CMD_AcadSig_Mauer0_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_AcadSig_Mauer0_Click(sender As Object, e As EventArgs) Handles CMD_AcadSig_Mauer0.Click
         HMapCommandStartFromInternal("createSigMauer2K")
     End Sub
 
-    Private Sub CMD_AcadSig_Mauer1_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_AcadSig_Mauer1_Click(sender As Object, e As EventArgs) Handles CMD_AcadSig_Mauer1.Click
         HMapCommandStartFromInternal("createSigMauer1K")
     End Sub
 
-    Private Sub CMD_AcadSig_Zaun0_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_AcadSig_Zaun0_Click(sender As Object, e As EventArgs) Handles CMD_AcadSig_Zaun0.Click
         HMapCommandStartFromInternal("createSigZaun2")
     End Sub
 
-    Private Sub CMD_AcadSig_Zaun1_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_AcadSig_Zaun1_Click(sender As Object, e As EventArgs) Handles CMD_AcadSig_Zaun1.Click
         HMapCommandStartFromInternal("createSigZaun1")
     End Sub
 
@@ -136,30 +136,30 @@ Partial Public Class UC_HMapMainUI
         HMapCommandStartFromInternal("createSigTreppe")
     End Sub
 
-    Private Sub CMD_AcadSig_Update_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_AcadSig_Update_Click(sender As Object, e As EventArgs) Handles CMD_AcadSig_Update.Click
         HMapCommandStartFromInternal("updateSig1")
     End Sub
 
-    Private Sub CMD_AcadSig_Explode0_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_AcadSig_Explode0_Click(sender As Object, e As EventArgs) Handles CMD_AcadSig_Explode0.Click
         HMapCommandStartFromInternal("explodeSig1")
     End Sub
 
-    Private Sub CMD_AcadSig_Explode1_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_AcadSig_Explode1_Click(sender As Object, e As EventArgs) Handles CMD_AcadSig_Explode1.Click
         HMapCommandStartFromInternal("explodeSig2")
     End Sub
 #End Region
 
 #Region "Bemassungen / Messungen"
 
-    Private Sub CMD_AcadBem_Sperrmass_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_AcadBem_Sperrmass_Click(sender As Object, e As EventArgs) Handles CMD_AcadBem_Sperrmass.Click
         HMapCommandStartFromInternal("createBemSperrmass")
     End Sub
 
-    Private Sub CMD_AcadBem_Polylinie_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_AcadBem_Polylinie_Click(sender As Object, e As EventArgs) Handles CMD_AcadBem_Polylinie.Click
         HMapCommandStartFromInternal("createBemSperrmassOnCurve")
     End Sub
 
-    Private Sub CMD_AcadBem_Laufmass_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_AcadBem_Laufmass_Click(sender As Object, e As EventArgs) Handles CMD_AcadBem_Laufmass.Click
         HMapCommandStartFromInternal("createBemLaufmass")
     End Sub
 
@@ -171,7 +171,7 @@ Partial Public Class UC_HMapMainUI
 
 #Region "DGM"
 
-    Private Sub CMD_DGMSurface_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_DGMSurface_Click(sender As Object, e As EventArgs) Handles CMD_DGMSurface0.Click
         HMapCommandStartFromInternal("createDGMbyPoints")
     End Sub
 
@@ -201,19 +201,19 @@ Partial Public Class UC_HMapMainUI
     Private Sub CMD_DGMSurfaceCreateIslandsOfIslands_Click(sender As Object, e As EventArgs) Handles CMD_DGMSurface_CreateIslandsOfIslands.Click
         HMapCommandStartFromInternal("createDGMIslandsOfIslands")
     End Sub
-    Private Sub CMD_DGMSurface6_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_DGMSurface6_Click(sender As Object, e As EventArgs) Handles CMD_DGMSurface6.Click
         HMapCommandStartFromInternal("setDGMBreakLines")
     End Sub
 
-    Private Sub CMD_DGMSurface8_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_DGMSurface8_Click(sender As Object, e As EventArgs) Handles CMD_DGMSurface8.Click
         HMapCommandStartFromInternal("setDGMBorder")
     End Sub
 
-    Private Sub CMD_DGMSurface1_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_DGMSurface1_Click(sender As Object, e As EventArgs) Handles CMD_DGMSurface1.Click
         HMapCommandStartFromInternal("setDGMContourText")
     End Sub
 
-    Private Sub CMD_DGMSurface7_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_DGMSurface7_Click(sender As Object, e As EventArgs) Handles CMD_DGMSurface7.Click
         HMapCommandStartFromInternal("setDGMContourBreaks")
     End Sub
 
@@ -246,7 +246,7 @@ Partial Public Class UC_HMapMainUI
         If HMapCommandCanStart() Then createHMapCrossSectionViews()
     End Sub
 
-    Private Sub CMD_AcadProfil_CreationTools1_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_AcadProfil_CreationTools1_Click(sender As Object, e As EventArgs) Handles CMD_AcadProfil_CreationTools1.Click
         HMapCommandStartFromInternal("createHMapProfile")
     End Sub
 
@@ -254,7 +254,7 @@ Partial Public Class UC_HMapMainUI
         HMapCommandStartFromInternal("createHMapProfileSecondary")
     End Sub
 
-    Private Sub CMD_AcadProfil_CreationTools3_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_AcadProfil_CreationTools3_Click(sender As Object, e As EventArgs) Handles CMD_AcadProfil_CreationTools3.Click
         HMapCommandStartFromInternal("setProfileBaseStationOffset")
     End Sub
 
@@ -262,11 +262,11 @@ Partial Public Class UC_HMapMainUI
         HMapCommandStartFromInternal("setProfileMultipleStations")
     End Sub
 
-    Private Sub CMD_AcadProfil_CreationTools2_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_AcadProfil_CreationTools2_Click(sender As Object, e As EventArgs) Handles CMD_AcadProfil_CreationTools2.Click
         HMapCommandStartFromInternal("reselectProfileBaseBlocks")
     End Sub
 
-    Private Sub CMD_AcadProfil_CreationTools6_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_AcadProfil_CreationTools6_Click(sender As Object, e As EventArgs) Handles CMD_AcadProfil_CreationTools6.Click
         HMapCommandStartFromInternal("transferProfileStyle")
     End Sub
 
@@ -274,13 +274,13 @@ Partial Public Class UC_HMapMainUI
     ''' The messages check runs right after the command is started, so it only catches messages
     ''' added while the start call is executing.
     ''' </summary>
-    Private Sub CMD_AcadProfil_CreationTools0_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_AcadProfil_CreationTools0_Click(sender As Object, e As EventArgs) Handles CMD_AcadProfil_CreationTools0.Click
         Dim msgLastID As Long = MessagesLastID
         HMapCommandStartFromInternal("updateProfile")
         If msgLastID < MessagesLastID Then MessagesShow(msgLastID)
     End Sub
 
-    Private Sub CMD_AcadProfil_CreationTools8_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_AcadProfil_CreationTools8_Click(sender As Object, e As EventArgs) Handles CMD_AcadProfil_CreationTools8.Click
         HMapCommandStartFromInternal("disableProfile")
     End Sub
 
@@ -288,36 +288,36 @@ Partial Public Class UC_HMapMainUI
         HMapCommandStartFromInternal("moveProfile")
     End Sub
 
-    Private Sub CMD_AcadProfil_CreationTools9_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_AcadProfil_CreationTools9_Click(sender As Object, e As EventArgs) Handles CMD_AcadProfil_CreationTools9.Click
         HMapCommandStartFromInternal("exportProfileToAscii")
     End Sub
 
-    Private Sub CMD_AcadProfil_CreationTools4_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_AcadProfil_CreationTools4_Click(sender As Object, e As EventArgs) Handles CMD_AcadProfil_CreationTools4.Click
         HMapCommandStartFromInternal("addManualProfilePoints")
     End Sub
 #End Region
 
 #Region "Verkehr"
 
-    Private Sub CMD_Verkehr_LinienTest_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_Verkehr_LinienTest_Click(sender As Object, e As EventArgs) Handles CMD_Verkehr_LinienTest.Click
         HMapCommandStartFromInternal("addVerkehrObj_Linie")
     End Sub
-    Private Sub CMD_Verkehr_FlaechenTest1_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_Verkehr_FlaechenTest1_Click(sender As Object, e As EventArgs) Handles CMD_Verkehr_FlaechenTest1.Click
         HMapCommandStartFromInternal("addVerkehrObj_Flaeche")
     End Sub
-    Private Sub CMD_Verkehr_InsertBefestigung_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_Verkehr_InsertBefestigung_Click(sender As Object, e As EventArgs) Handles CMD_Verkehr_InsertBefestigung.Click
         HMapCommandStartFromInternal("addVerkehrObj_Befestigung")
     End Sub
-    Private Sub CMD_Verkehr_InsertBetrachtung_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_Verkehr_InsertBetrachtung_Click(sender As Object, e As EventArgs) Handles CMD_Verkehr_InsertBetrachtung.Click
         HMapCommandStartFromInternal("addVerkehrObj_Betrachtung")
     End Sub
     Private Sub CMD_Verkehr_InsertBodenText_Click(sender As Object, e As EventArgs) Handles CMD_Verkehr_InsertBodenText.Click
         HMapCommandStartFromInternal("addVerkehrObj_BodenText")
     End Sub
-    Private Sub CMD_Verkehr_FlaechenTest0_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_Verkehr_FlaechenTest0_Click(sender As Object, e As EventArgs) Handles CMD_Verkehr_FlaechenTest0.Click
         HMapCommandStartFromInternal("addVerkehrObj_Richtungspfeil")
     End Sub
-    Private Sub CMD_Verkehr_BasisPunkt_Zuweisungen_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_Verkehr_BasisPunkt_Zuweisungen_Click(sender As Object, e As EventArgs) Handles CMD_Verkehr_BasisPunkt_Zuweisungen.Click
         HMapCommandStartFromInternal("zuweisenVerkehr_VZMastBetrachtung")
     End Sub
     Private Sub CMD_Verkehr_VerweisLinieDraw_Click(sender As Object, e As EventArgs) Handles CMD_Verkehr_VerweisLinieDraw.Click
@@ -361,7 +361,7 @@ Partial Public Class UC_HMapMainUI
 #End Region
 
 #Region "Skat-Integration"
-    Private Sub CMD_SkatInt_DBConnect0_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_SkatInt_DBConnect0_Click(sender As Object, e As EventArgs) Handles CMD_SkatInt_DBConnect0.Click
         ' Only setting values 1 and 2 start anything. Any other value makes the DB buttons do
         ' nothing, with no message.
         If My.Settings.HMapVerk_UseProgVersion = 1 Then
@@ -377,7 +377,7 @@ Partial Public Class UC_HMapMainUI
             HMapCommandStartFromInternal("HMapVerkDB2_Logout")
         End If
     End Sub
-    Private Sub CMD_SkatInt_DBgetVZ_Click(sender As Object, e As EventArgs)
+    Private Sub CMD_SkatInt_DBgetVZ_Click(sender As Object, e As EventArgs) Handles CMD_SkatInt_DBgetVZ.Click
         If My.Settings.HMapVerk_UseProgVersion = 1 Then
             ' Only version 1 copies the date filter from the UI into the query config before
             ' starting the command. Version 2 ignores the date checkbox and text box.

@@ -13,7 +13,7 @@ Imports enMsgTypes = TORTERIO.TORTERIOTools.TORTERIOMessaging.MsgTypes
 Partial Public Class UC_HMapMainUI
     Inherits System.Windows.Forms.UserControl
 
-    Private Sub UC_HMapMainUI_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub UC_HMapMainUI_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim ok As Boolean = True
 
         ' Each section's expanded height is kept in Tag before the section is collapsed, because
@@ -303,7 +303,7 @@ Partial Public Class UC_HMapMainUI
         End If
     End Function
 
-    Private Sub PIC_DWGThumbNail_FileName_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub PIC_DWGThumbNail_FileName_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles PIC_DWGThumbNail_FileName.MouseMove
         If e.Button = Windows.Forms.MouseButtons.Left Then
             Try
                 ' The lookup key is the prefix plus the uppercased block name. A missing entry
@@ -326,7 +326,7 @@ Partial Public Class UC_HMapMainUI
     End Sub
 
     Private Sub CHK_PanVisible_DrawEdit_CheckedChanged(ByVal sender As System.Object,
-                                                      ByVal e As System.EventArgs)
+                                                      ByVal e As System.EventArgs) Handles CHK_PanVisible_DrawEdit.CheckedChanged, CHK_PanVisible_DGM.CheckedChanged, CHK_PanVisible_Verkehr.CheckedChanged, CHK_PanVisible_VerkehrDB.CheckedChanged, CHK_PanVisible_Properties.CheckedChanged
 
         Dim LPAN As Panel = Nothing
 
@@ -359,7 +359,7 @@ Partial Public Class UC_HMapMainUI
 
     End Sub
 
-    Private Sub COMB_AcadBlockCodeGroups_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub COMB_AcadBlockCodeGroups_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles COMB_AcadBlockCodeGroups.SelectedIndexChanged
         ' Only assigned here. It is written to disk by the next My.Settings.Save call.
         My.Settings.LastSelected_COMB_AcadBlockCodeGroups = COMB_AcadBlockCodeGroups.Text
         Me.COMB_AcadBlockCodes.Items.Clear()
@@ -378,7 +378,7 @@ Partial Public Class UC_HMapMainUI
         Next
     End Sub
 
-    Private Sub COMB_AcadBlockCodes_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub COMB_AcadBlockCodes_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles COMB_AcadBlockCodes.SelectedIndexChanged
         ShowPreviewImage()
     End Sub
     Sub ShowPreviewImage()
@@ -397,7 +397,7 @@ Partial Public Class UC_HMapMainUI
         End Try
 
     End Sub
-    Private Sub COMB_DWGProperties_MassStab_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub COMB_DWGProperties_MassStab_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles COMB_DWGProperties_MassStab.TextChanged
 
         Dim lastmessageid As Long
         ' setScaleComboContent sets this flag while it refills the list, so the Clear, Add and

@@ -55,7 +55,7 @@ Partial Public Class UC_ValisMain
                     Dim vDataRowWrp As VDbDataRowWrapper = CType(vDescArr.Items, VDbDataRowWrapper())(0)
 
                     Dim pTableName As String = vDataRowWrp.TableName
-                    Dim pRowID As Integer = Convert.ToInt32(vDataRowWrp.pRow.Item("ID"))
+                    Dim pRowID As Integer = Convert.ToInt32(vDataRowWrp.DbRow.Item("ID"))
 
                     pSQL = "SELECT * FROM " & pTableName & " WHERE ID = " & pRowID.ToString
 

@@ -3,7 +3,7 @@ Imports System.ComponentModel
 Imports System.Net.NetworkInformation
 Imports Autodesk.AutoCAD.Publishing
 Imports HMapDGM
-Imports HMapValis3_AdminTables
+Imports TORTERIO.HMap.HMapValis3_AdminTables
 Imports TORTERIO.HMap.HMapValis.VGeom
 Imports TORTERIOAcadTextLesbar.HDll.Common
 Imports TORTERIOAcadTextLesbar.HDll.Ui.Tools
@@ -408,12 +408,12 @@ Public Class ValisDbConnect
     Public Shared Function getData2(
                                 ByRef DbConn As ValisDbConnect,
                                 ByVal SqlStr As String,
-                                ByVal EvalSpatialGeom As Boolean,
-                                ByVal convertVARRAY As Boolean,
-                                ByVal ReturnTableName As String,
-                                ByVal resetConnection As Boolean,
-                                ByVal outputMsgBox As Boolean,
-                                ByVal outputErrMsg As Boolean
+                                Optional ByVal EvalSpatialGeom As Boolean = False,
+                                Optional ByVal convertVARRAY As Boolean = False,
+                                Optional ByVal ReturnTableName As String = "",
+                                Optional ByVal resetConnection As Boolean = False,
+                                Optional ByVal outputMsgBox As Boolean = False,
+                                Optional ByVal outputErrMsg As Boolean = True
                                 ) As DataTable
 
         Dim ReturnValue As DataTable = Nothing
@@ -537,12 +537,12 @@ Public Class ValisDbConnect
     Public Shared Function getData3(
                                 ByRef DbConn As Oracle.DataAccess.Client.OracleConnection,
                                 ByVal SqlStr As String,
-                                ByVal EvalSpatialGeom As Boolean,
-                                ByVal convertVARRAY As Boolean,
-                                ByVal ReturnTableName As String,
-                                ByVal resetConnection As Boolean,
-                                ByVal outputMsgBox As Boolean,
-                                ByVal outputErrMsg As Boolean
+                                Optional ByVal EvalSpatialGeom As Boolean = False,
+                                Optional ByVal convertVARRAY As Boolean = False,
+                                Optional ByVal ReturnTableName As String = "",
+                                Optional ByVal resetConnection As Boolean = False,
+                                Optional ByVal outputMsgBox As Boolean = False,
+                                Optional ByVal outputErrMsg As Boolean = True
                                 ) As DataTable
 
         Dim ReturnValue As DataTable = Nothing
@@ -666,12 +666,12 @@ Public Class ValisDbConnect
 
     Public Shared Function getData(
                                 ByVal SqlStr As String,
-                                ByVal EvalSpatialGeom As Boolean,
-                                ByVal convertVARRAY As Boolean,
-                                ByVal ReturnTableName As String,
-                                ByVal resetConnection As Boolean,
-                                ByVal outputMsgBox As Boolean,
-                                ByVal outputErrMsg As Boolean
+                                Optional ByVal EvalSpatialGeom As Boolean = False,
+                                Optional ByVal convertVARRAY As Boolean = False,
+                                Optional ByVal ReturnTableName As String = "",
+                                Optional ByVal resetConnection As Boolean = False,
+                                Optional ByVal outputMsgBox As Boolean = False,
+                                Optional ByVal outputErrMsg As Boolean = True
                                 ) As DataTable
 
         Dim ReturnValue As DataTable = Nothing

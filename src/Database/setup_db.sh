@@ -1,6 +1,7 @@
 #!/bin/sh
 # Creates the Valis sample database on a running local PostgreSQL: role, database, then loads
-# oracle_compat.sql, valis_schema.sql and valis_sample.sql (an existing database of that name is dropped first).
+# oracle_compat.sql, valis_schema.sql and valis_sample.sql, then the traffic database verkehr_schema.sql and
+# verkehr_sample.sql (an existing database of that name is dropped first).
 # Defaults match the plug-in's settings (VALIS_ORA_ConnIP/Port/SID, user, password):
 #   PGHOST=localhost PGPORT=5432 VALIS_DB=hmapvalis VALIS_USER=hmap VALIS_PWD=hmap
 # Administrative steps run as the PostgreSQL superuser: through `su postgres` when started as root, else as the
@@ -28,7 +29,7 @@ DROP DATABASE IF EXISTS :"valis_db" WITH (FORCE);
 CREATE DATABASE :"valis_db" OWNER :"valis_user" ENCODING 'UTF8' TEMPLATE template0;
 SQL
 
-for f in oracle_compat.sql valis_schema.sql valis_sample.sql; do
+for f in oracle_compat.sql valis_schema.sql valis_sample.sql verkehr_schema.sql verkehr_sample.sql; do
     PGPASSWORD="$VALIS_PWD" psql -h "$PGHOST" -p "$PGPORT" -U "$VALIS_USER" -d "$VALIS_DB" \
         -v ON_ERROR_STOP=1 -q -1 -f "$DIR/$f"
 done

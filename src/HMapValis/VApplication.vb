@@ -133,7 +133,7 @@ Public Class VApplication
   ''' </summary>
   Public Shared Function getDbTables(ByVal ValisDbConnIP As String) As DataTable
     Try
-      Dim dbConn As New HMapValis.ValisDbConnect
+      Dim dbConn As New ValisDbConnect
 
 
       If pValisDbTables IsNot Nothing AndAlso
@@ -200,7 +200,7 @@ Public Class VApplication
         Dim taCommit As Boolean = True
 
 
-        Dim curDwgScale As Autodesk.AutoCAD.Geometry.Scale3d = HMapValis.ValisEnvironmentContent.getScaleFromScaleCode(AppGlobal.getDwgScale)
+        Dim curDwgScale As Autodesk.AutoCAD.Geometry.Scale3d = ValisEnvironmentContent.getScaleFromScaleCode(AppGlobal.getDwgScale)
 
         Dim gisPntOIDs As Autodesk.AutoCAD.EditorInput.SelectionSet = TORTERIOAcTools.getSelectionSet_ByEEDAppName(acadDoc.Editor, ValisEEDAppName_EntType_GisPunkt, False, "", False)
         If Not gisPntOIDs Is Nothing AndAlso gisPntOIDs.Count > 0 Then

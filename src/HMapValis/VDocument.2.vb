@@ -292,7 +292,7 @@ Partial Public Class VDocument
                                         Dim typ As Integer = arrTyps(i)
                                         Select Case typ
                                             Case 0 'GIS_PUNKT
-                                                Dim dtSeg As DataTable = getDbContentByIDs(arrSegs(i).ToString, tabNamePkt)
+                                                Dim dtSeg As DataTable = getDbContentByIDs(arrSegs(i).ToString, tabNamePkt, "ID")
                                                 If Not dtSeg Is Nothing AndAlso dtSeg.Rows.Count > 0 Then
                                                     If showDebugger Then TORTERIOAcConn.AcSendMessage(dtSeg.TableName & " - Abfrage X: " & dtSeg.Rows.Count.ToString)
                                                     dtPkt = addDbContent(dtSeg, tabNamePkt)
@@ -300,7 +300,7 @@ Partial Public Class VDocument
                                             Case 1 'X_GEO_LINE ?
                                                 MessageAdd2("Sprungmarke sollte nicht erreicht werden: SEGMENT_TYPE = " & typ.ToString)
                                             Case 2 'SYMBOL ?
-                                                Dim dtSeg2 As DataTable = getDbContentByIDs(arrSegs(i).ToString, tabNameSym)
+                                                Dim dtSeg2 As DataTable = getDbContentByIDs(arrSegs(i).ToString, tabNameSym, "ID")
                                                 If Not dtSeg2 Is Nothing AndAlso dtSeg2.Rows.Count > 0 Then
                                                     If showDebugger Then TORTERIOAcConn.AcSendMessage(dtSeg2.TableName & " - Abfrage X: " & dtSeg2.Rows.Count.ToString)
                                                     dtSym = addDbContent(dtSeg2, tabNameSym)
@@ -313,7 +313,7 @@ Partial Public Class VDocument
                                             Case 3 'x_GEO_POINT ?
                                                 MessageAdd2("Sprungmarke sollte nicht erreicht werden: SEGMENT_TYPE = " & typ.ToString)
                                             Case 4 'GRAFIK ?
-                                                Dim dtSeg As DataTable = getDbContentByIDs(arrSegs(i).ToString, tabNameGrafik)
+                                                Dim dtSeg As DataTable = getDbContentByIDs(arrSegs(i).ToString, tabNameGrafik, "ID")
                                                 If Not dtSeg Is Nothing AndAlso dtSeg.Rows.Count > 0 Then
                                                     If showDebugger Then TORTERIOAcConn.AcSendMessage(dtSeg.TableName & " - Abfrage X: " & dtSeg.Rows.Count.ToString)
                                                     dtGrafik = addDbContent(dtSeg, tabNameGrafik)

@@ -5,7 +5,7 @@ Imports Autodesk.AutoCAD.ApplicationServices
 Imports Autodesk.AutoCAD.EditorInput
 Imports TORTERIO.HMap.HMapDBConn
 
-Imports TORTERIO.HMap.HMapValis.AppGlobal
+Imports TORTERIO.HMap.AppGlobal
 Imports TORTERIO.TORTERIOAcadConn.TORTERIOAcTools
 Imports TORTERIO.TORTERIOAcadMemHelper.frmLocateMemElement
 

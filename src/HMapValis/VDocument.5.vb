@@ -12,7 +12,7 @@ Imports TORTERIO.TORTERIOGisConn
 Imports TORTERIO.TORTERIOTools
 Imports Oracle.DataAccess.Client
 Imports TORTERIO.HMap.HMapDGM.dgm
-Imports TORTERIO.ValisDbConnect
+Imports TORTERIO.HMap.ValisDbConnect
 Imports TORTERIO.TORTERIODkmTools
 Imports TORTERIO.HMap.Global
 Imports TORTERIO.ValisBasics

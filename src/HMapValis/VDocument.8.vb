@@ -24,7 +24,7 @@ Imports VSN.DGMlib.Dgn
 Imports SYSTEMFORMS = System.Windows.Forms
 Imports TORTERIO.TORTERIOStringLib
 
-Imports HMap.HMapValis
+Imports TORTERIO.HMap.ValisDbConnect
 Imports HMap.HMapDGM
 Imports TORTERIO.TORTERIOTools
 

@@ -242,7 +242,7 @@ Partial Public Class VDocument
     ''' </summary>
     Public Shared Sub registerEEDAppNames_ValisDataIndividuell(ByRef AcadDocDB As Autodesk.AutoCAD.DatabaseServices.Database, ByRef TrAct As Autodesk.AutoCAD.DatabaseServices.Transaction, ByVal EEDAppName As String)
         Dim acRegAppTbl As Autodesk.AutoCAD.DatabaseServices.RegAppTable
-        acRegAppTbl = TrAct.GetObject(AcadDocDB.RegAppTableId, AutoCAD.DatabaseServices.OpenMode.ForWrite)
+        acRegAppTbl = TrAct.GetObject(AcadDocDB.RegAppTableId, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForWrite)
         If Not acRegAppTbl.Has(EEDAppName) Then
             Dim acRegAppTblRec As New Autodesk.AutoCAD.DatabaseServices.RegAppTableRecord
             acRegAppTblRec.Name = EEDAppName

@@ -1,4 +1,4 @@
-Imports VGeom
+Imports TORTERIO.HMap.HMapValis.VGeom
 Imports System.Text
 Imports Autodesk.AutoCAD.Geometry
 Imports Autodesk.AutoCAD.DatabaseServices

@@ -764,7 +764,7 @@ Namespace My
 
         <Global.System.Configuration.UserScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("<TORTERIOAcadAppsPath>Symbols/HMapAutoRotate.txt")>  _
         Public Property HMapConfigFile_AutoRotate() As String
             Get
                 Return CType(Me("HMapConfigFile_AutoRotate"),String)
@@ -776,7 +776,7 @@ Namespace My
 
         <Global.System.Configuration.UserScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("<TORTERIOAcadAppsPath>Symbols/HMapSymbViewRotate.txt")>  _
         Public Property HMapConfigFile_SymbViewRotate() As String
             Get
                 Return CType(Me("HMapConfigFile_SymbViewRotate"),String)
@@ -1640,7 +1640,7 @@ Namespace My
 
         <Global.System.Configuration.UserScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("<TORTERIOAcadAppsPath>Symbols/HMap")>  _
         Public Property HMapSymbolDir() As String
             Get
                 Return CType(Me("HMapSymbolDir"),String)

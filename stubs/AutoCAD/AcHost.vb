@@ -22,6 +22,7 @@ Namespace Autodesk.AutoCAD.Internal
 
         Private Shared ReadOnly s_lock As New Object
         Private Shared ReadOnly s_queue As New LinkedList(Of String)
+        ' Lines before the user's (sent by the program, or the rest of a line after its first word); shown when read.
         Private Shared ReadOnly s_front As New List(Of String)
         Private Shared s_ended As Boolean
         Private Shared ReadOnly s_signal As New AutoResetEvent(False)
@@ -65,14 +66,29 @@ Namespace Autodesk.AutoCAD.Internal
             s_signal.Set()
         End Sub
 
-        ''' <summary>Puts text before the user's lines (SendStringToExecute); CR/LF end lines, as Enter does.</summary>
+        ''' <summary>Drops every waiting line and accepts new ones again (after EndInput).</summary>
+        Public Shared Sub ClearInput()
+            SyncLock s_lock
+                s_queue.Clear() : s_front.Clear() : s_ended = False
+            End SyncLock
+        End Sub
+
+        ''' <summary>Queues text before the user's lines, after text queued earlier (SendStringToExecute); CR/LF end lines,
+        ''' as Enter does.</summary>
         Public Shared Sub FeedFront(ByVal text As String)
+            AddFront(text, False)
+        End Sub
+
+        ''' <summary>Puts text at the very front: it answers the next prompt (the rest of a typed line, Command's input).</summary>
+        Friend Shared Sub PushFront(ByVal text As String)
+            AddFront(text, True)
+        End Sub
+
+        Private Shared Sub AddFront(ByVal text As String, ByVal atStart As Boolean)
             Dim lines As String() = text.Replace(vbCrLf, vbLf).Replace(vbCr, vbLf).Split(ControlChars.Lf)
             Dim count As Integer = If(lines.Length > 1 AndAlso lines(lines.Length - 1) = "", lines.Length - 1, lines.Length)
             SyncLock s_lock
-                For i As Integer = 0 To count - 1
-                    s_front.Add(lines(i))
-                Next
+                s_front.InsertRange(If(atStart, 0, s_front.Count), lines.Take(count))
             End SyncLock
             s_signal.Set()
         End Sub
@@ -90,25 +106,34 @@ Namespace Autodesk.AutoCAD.Internal
             s_atLineStart = text.EndsWith(vbLf)
         End Sub
 
-        ''' <summary>Prints the prompt and waits for the next line (pumping window messages meanwhile).
-        ''' Returns Nothing when the input has ended.</summary>
-        Public Shared Function ReadLine(ByVal prompt As String) As String
+        ''' <summary>Prints the prompt and waits for the next line (pumping window messages meanwhile); Nothing when the
+        ''' input has ended. Unless the whole line is asked for, a space ends the answer as Enter does on AutoCAD's command
+        ''' line, and the rest of the line answers the next prompt (a LISP call "(…)" is always one answer).</summary>
+        Public Shared Function ReadLine(ByVal prompt As String, Optional ByVal wholeLine As Boolean = True) As String
             If Not String.IsNullOrEmpty(prompt) Then
                 If Not s_atLineStart AndAlso Not prompt.StartsWith(vbLf) AndAlso Not prompt.StartsWith(vbCr) Then prompt = vbLf & prompt
                 Write(prompt)
             End If
             Do
-                Dim line As String = Nothing, ended As Boolean
+                Dim line As String = Nothing, ended As Boolean, sent As Boolean
                 SyncLock s_lock
                     If s_front.Count > 0 Then
-                        line = s_front(0) : s_front.RemoveAt(0)
+                        line = s_front(0) : s_front.RemoveAt(0) : sent = True
                     ElseIf s_queue.Count > 0 Then
                         line = s_queue.First.Value : s_queue.RemoveFirst()
                     End If
                     ended = s_ended
                 End SyncLock
                 If line IsNot Nothing Then
-                    If EchoInput Then Console.WriteLine(line)
+                    Dim t As String = line.Trim()
+                    Dim sp As Integer = t.IndexOfAny(New Char() {" "c, ControlChars.Tab})
+                    If Not wholeLine AndAlso sp >= 0 AndAlso Not t.StartsWith("(") Then
+                        PushFront(t.Substring(sp + 1).Trim())
+                        line = t.Substring(0, sp)
+                    End If
+                    ' What the program sent was never typed, so it is always shown; typed lines only when they come from a
+                    ' file or pipe.
+                    If EchoInput OrElse sent Then Console.WriteLine(line)
                     s_atLineStart = True
                     Return line
                 End If
@@ -127,15 +152,18 @@ Namespace Autodesk.AutoCAD.Internal
         End Function
 
         ''' <summary>Reads a line for a prompt: a transparent command typed as 'NAME runs first and the prompt reads on.</summary>
-        Friend Shared Function ReadPromptLine(ByVal prompt As String) As String
+        Friend Shared Function ReadPromptLine(ByVal prompt As String, ByVal wholeLine As Boolean) As String
             Do
-                Dim line As String = ReadLine(prompt)
+                Dim line As String = ReadLine(prompt, wholeLine)
                 If line Is Nothing Then Return Nothing
                 Dim t As String = line.Trim()
                 If t.StartsWith("'") Then
+                    Dim sp As Integer = t.IndexOfAny(New Char() {" "c, ControlChars.Tab})
+                    Dim name As String = StripPrefix(If(sp < 0, t, t.Substring(0, sp)))
                     Dim e As Entry = Nothing
-                    If s_commands.TryGetValue(StripPrefix(t.Substring(1)), e) AndAlso (e.Flags And CommandFlags.Transparent) <> 0 Then
-                        Invoke(StripPrefix(t.Substring(1)), e, True)
+                    If s_commands.TryGetValue(name, e) AndAlso (e.Flags And CommandFlags.Transparent) <> 0 Then
+                        If sp >= 0 Then PushFront(t.Substring(sp + 1).Trim())
+                        Invoke(name, e, True)
                         Continue Do
                     End If
                 End If
@@ -176,13 +204,12 @@ Namespace Autodesk.AutoCAD.Internal
                         s_apps.Add(app)
                         app.Initialize()
                     Catch ex As System.Exception
-                        Dim inner As System.Exception = If(TypeOf ex Is TargetInvocationException AndAlso ex.InnerException IsNot Nothing, ex.InnerException, ex)
-                        Write(vbLf & "Initialize of " & t.FullName & " failed: " & inner.Message & vbLf)
+                        Write(vbLf & "Initialize of " & t.FullName & " failed: " & Unwrap(ex).Message & vbLf)
                     End Try
                 End If
             Next
             For Each t As Type In types
-                For Each m As MethodInfo In t.GetMethods(BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static Or BindingFlags.Instance Or BindingFlags.DeclaredOnly)
+                For Each m As MethodInfo In t.GetMethods(BindingFlags.Public Or BindingFlags.Static Or BindingFlags.Instance Or BindingFlags.DeclaredOnly)
                     For Each a As CommandMethodAttribute In m.GetCustomAttributes(GetType(CommandMethodAttribute), False)
                         s_commands(a.GlobalName) = New Entry With {.Method = m, .Flags = a.Flags}
                     Next
@@ -221,7 +248,7 @@ Namespace Autodesk.AutoCAD.Internal
                 Write(vbLf & "Unknown command """ & name.ToUpperInvariant() & """." & vbLf)
                 Return
             End If
-            If sp >= 0 Then FeedFront(t.Substring(sp + 1).Trim())
+            If sp >= 0 Then PushFront(t.Substring(sp + 1).Trim())
             Invoke(name, e, False)
         End Sub
 
@@ -235,18 +262,10 @@ Namespace Autodesk.AutoCAD.Internal
                 If e.Action IsNot Nothing Then
                     e.Action()
                 Else
-                    Dim target As Object = Nothing
-                    If Not e.Method.IsStatic Then
-                        If Not s_instances.TryGetValue(e.Method.DeclaringType, target) Then
-                            target = Activator.CreateInstance(e.Method.DeclaringType, True)
-                            s_instances(e.Method.DeclaringType) = target
-                        End If
-                    End If
-                    e.Method.Invoke(target, Nothing)
+                    e.Method.Invoke(Target(e.Method), Nothing)
                 End If
             Catch ex As System.Exception
-                Dim inner As System.Exception = If(TypeOf ex Is TargetInvocationException AndAlso ex.InnerException IsNot Nothing, ex.InnerException, ex)
-                Write(vbLf & "Command " & globalName & " failed: " & inner.GetType().Name & ": " & inner.Message & vbLf)
+                Write(vbLf & "Command " & globalName & " failed: " & Unwrap(ex).GetType().Name & ": " & Unwrap(ex).Message & vbLf)
             Finally
                 s_currentFlags = oldFlags
                 If doc IsNot Nothing AndAlso Not transparent Then
@@ -292,14 +311,27 @@ Namespace Autodesk.AutoCAD.Internal
                 Next
             End If
             Try
-                Dim target As Object = If(fn.IsStatic, Nothing, Activator.CreateInstance(fn.DeclaringType, True))
-                Dim result As Object = fn.Invoke(target, If(fn.GetParameters().Length = 0, Nothing, New Object() {args}))
+                Dim result As Object = fn.Invoke(Target(fn), If(fn.GetParameters().Length = 0, Nothing, New Object() {args}))
                 Write(vbLf & LispText(result) & vbLf)
             Catch ex As System.Exception
-                Dim inner As System.Exception = If(TypeOf ex Is TargetInvocationException AndAlso ex.InnerException IsNot Nothing, ex.InnerException, ex)
-                Write(vbLf & "; error: " & inner.Message & vbLf)
+                Write(vbLf & "; error: " & Unwrap(ex).Message & vbLf)
             End Try
         End Sub
+
+        ''' <summary>Object an instance method runs on: one per class, as AutoCAD keeps one per document.</summary>
+        Private Shared Function Target(ByVal m As MethodInfo) As Object
+            If m.IsStatic Then Return Nothing
+            Dim o As Object = Nothing
+            If Not s_instances.TryGetValue(m.DeclaringType, o) Then
+                o = Activator.CreateInstance(m.DeclaringType, True)
+                s_instances(m.DeclaringType) = o
+            End If
+            Return o
+        End Function
+
+        Private Shared Function Unwrap(ByVal ex As System.Exception) As System.Exception
+            Return If(TypeOf ex Is TargetInvocationException AndAlso ex.InnerException IsNot Nothing, ex.InnerException, ex)
+        End Function
 
         Private Shared Function LispText(ByVal value As Object) As String
             If value Is Nothing Then Return "nil"
@@ -323,7 +355,7 @@ Namespace Autodesk.AutoCAD.Internal
         ''' <summary>The command loop: "Command:" prompt, one command per line, until QUIT or the end of the input.</summary>
         Public Shared Sub Run()
             Do Until QuitRequested
-                Dim line As String = ReadLine(vbLf & "Command: ")
+                Dim line As String = ReadLine(vbLf & "Command: ", False)
                 If line Is Nothing Then Exit Do
                 Execute(line)
             Loop

@@ -148,7 +148,9 @@ Namespace Autodesk.AutoCAD.GraphicsSystem
                 g.Clear(back)
                 Dim sx As Double = w / Math.Max(1.0E-9, m_max.X - m_min.X), sy As Double = h / Math.Max(1.0E-9, m_max.Y - m_min.Y)
                 Dim s As Double = Math.Min(sx, sy)
-                Dim toPx As Func(Of Point3d, PointF) = Function(p) New PointF(CSng((p.X - m_min.X) * s), CSng(h - (p.Y - m_min.Y) * s))
+                ' The window is centred in the frame, as ZoomWindow does.
+                Dim ox As Double = (w - (m_max.X - m_min.X) * s) / 2, oy As Double = (h - (m_max.Y - m_min.Y) * s) / 2
+                Dim toPx As Func(Of Point3d, PointF) = Function(p) New PointF(CSng(ox + (p.X - m_min.X) * s), CSng(h - oy - (p.Y - m_min.Y) * s))
                 Using p As New Pen(pen, 1), b As New SolidBrush(pen)
                     For Each o As DBObject In m_entities
                         Draw(g, o, toPx, s, p, b, 0)

@@ -15,8 +15,8 @@ Namespace Autodesk.AutoCAD.ApplicationServices.Core
         ' Session-wide system variables (those kept in a drawing are read through the document, see GetSystemVariable).
         Private Shared ReadOnly s_vars As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase) From {
             {"OSMODE", 4133}, {"VIEWTWIST", 0.0}, {"CVPORT", 2}, {"SNAPUNIT", New Geometry.Point2d(10, 10)},
-            {"TILEMODE", 1}, {"CTAB", "Model"}, {"ACADVER", "24.0s (LMS Tech)"}, {"CMDECHO", 1}, {"PICKFIRST", 1},
-            {"FILEDIA", 0}, {"ATTREQ", 1}, {"ATTDIA", 0}, {"CANNOSCALE", "1:1"},
+            {"TILEMODE", 1}, {"CTAB", "Model"}, {"ACADVER", "24.0s (LMS Tech)"}, {"FILEDIA", 0}, {"ATTREQ", 1}, {"ATTDIA", 0},
+            {"AUNITS", 0}, {"ANGDIR", 0}, {"LIGHTINGUNITS", 2},
             {"VIEWCTR", New Geometry.Point3d(0, 0, 0)}, {"VIEWSIZE", 1000.0}, {"SCREENSIZE", New Geometry.Point2d(1600, 900)}}
 
         Public Shared Event BeginQuit As EventHandler
@@ -38,7 +38,7 @@ Namespace Autodesk.AutoCAD.ApplicationServices.Core
         ''' <summary>The host's main window (the stand-in has none: focusing it does nothing).</summary>
         Public Shared ReadOnly Property MainWindow As Windows.Window
             Get
-                Return New Windows.Window(Nothing)
+                Return New Windows.Window()
             End Get
         End Property
 
@@ -61,9 +61,16 @@ Namespace Autodesk.AutoCAD.ApplicationServices.Core
                     Return dir & IO.Path.DirectorySeparatorChar
                 Case "CLAYER"
                     If doc Is Nothing Then Return "0"
-                    Using tr As Transaction = doc.Database.TransactionManager.StartTransaction()
+                    Using tr As Transaction = doc.Database.TransactionManager.StartOpenCloseTransaction()
                         Return CType(tr.GetObject(doc.Database.Clayer, OpenMode.ForRead), LayerTableRecord).Name
                     End Using
+                Case "CANNOSCALE"
+                    If doc Is Nothing Then Exit Select
+                    Dim sc As AnnotationScale = doc.Database.Cannoscale
+                    Return If(sc Is Nothing, "1:1", sc.Name)
+                Case "INSUNITS"
+                    If doc Is Nothing Then Exit Select
+                    Return CInt(doc.Database.Insunits)
                 Case "UCSXDIR", "UCSYDIR", "UCSORG"
                     Dim cs As Geometry.CoordinateSystem3d = If(doc Is Nothing, Geometry.Matrix3d.Identity, doc.Editor.CurrentUserCoordinateSystem).CoordinateSystem3d
                     If name.ToUpperInvariant() = "UCSORG" Then Return cs.Origin
@@ -80,12 +87,23 @@ Namespace Autodesk.AutoCAD.ApplicationServices.Core
             Select Case name.ToUpperInvariant()
                 Case "CLAYER"
                     If doc Is Nothing Then Exit Select
-                    Using tr As Transaction = doc.Database.TransactionManager.StartTransaction()
+                    Using tr As Transaction = doc.Database.TransactionManager.StartOpenCloseTransaction()
                         Dim lt As LayerTable = CType(tr.GetObject(doc.Database.LayerTableId, OpenMode.ForRead), LayerTable)
                         If Not lt.Has(CStr(value)) Then Throw New ArgumentException("eInvalidInput: no layer " & CStr(value))
                         doc.Database.Clayer = lt(CStr(value))
                         tr.Commit()
                     End Using
+                Case "CANNOSCALE"
+                    If doc Is Nothing Then Exit Select
+                    Dim sc As AnnotationScale = Nothing
+                    For Each c As AnnotationScale In doc.Database.ObjectContextManager.GetContextCollection("ACDB_ANNOTATIONSCALES")
+                        If String.Equals(c.Name, CStr(value), StringComparison.OrdinalIgnoreCase) Then sc = c
+                    Next
+                    If sc Is Nothing Then Throw New ArgumentException("eInvalidInput: no annotation scale " & CStr(value))
+                    doc.Database.Cannoscale = sc
+                Case "INSUNITS"
+                    If doc Is Nothing Then Exit Select
+                    doc.Database.Insunits = CType(CInt(value), UnitsValue)
                 Case "DWGNAME", "DWGPREFIX", "ACADVER", "UCSXDIR", "UCSYDIR", "UCSORG"
                     Throw New ArgumentException("eInvalidInput: " & name & " is read-only")
                 Case Else
@@ -151,21 +169,14 @@ Namespace Autodesk.AutoCAD.ApplicationServices
 
     Public Class SystemVariableChangedEventArgs : Inherits EventArgs
         Private ReadOnly m_name As String
-        Private ReadOnly m_changed As Boolean
 
         Public Sub New(ByVal name As String, ByVal changed As Boolean)
-            m_name = name : m_changed = changed
+            m_name = name
         End Sub
 
         Public ReadOnly Property Name As String
             Get
                 Return m_name
-            End Get
-        End Property
-
-        Public ReadOnly Property Changed As Boolean
-            Get
-                Return m_changed
             End Get
         End Property
     End Class
@@ -310,7 +321,6 @@ Namespace Autodesk.AutoCAD.ApplicationServices
 
         Public Event BeginDocumentClose As DocumentBeginCloseEventHandler
         Public Event CloseWillStart As EventHandler
-        Public Event CommandWillStart As CommandEventHandler
         Public Event CommandEnded As CommandEventHandler
         Public Event ImpliedSelectionChanged As EventHandler
 
@@ -401,7 +411,6 @@ Namespace Autodesk.AutoCAD.ApplicationServices
 
         Friend Sub OnCommandWillStart(ByVal name As String)
             CommandName = name
-            RaiseEvent CommandWillStart(Me, New CommandEventArgs(name))
         End Sub
 
         Friend Sub OnCommandEnded(ByVal name As String)

@@ -298,7 +298,9 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             m_erased = erasing
         End Sub
 
+        ''' <summary>From read to write; AutoCAD refuses an object already open for write (eWasOpenedForWrite).</summary>
         Public Sub UpgradeOpen()
+            If m_slot IsNot Nothing AndAlso m_openMode = OpenMode.ForWrite Then Throw New Exception(ErrorStatus.WasOpenedForWrite)
             m_openMode = OpenMode.ForWrite
             AssertWriteEnabled()
         End Sub
@@ -322,7 +324,8 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
             Set(ByVal value As ResultBuffer)
                 If value Is Nothing Then Return
-                Dim items = value.AsArray()
+                ' handles (1005) are kept as their hex text, as AutoCAD gives them back
+                Dim items = value.AsArray().Select(Function(t) If(t.TypeCode = DxfCode.ExtendedDataHandle AndAlso Not TypeOf t.Value Is String, New TypedValue(t.TypeCode, DxfWriter.Format(t.Value)), t)).ToArray()
                 If items.Length = 0 Then Return
                 If items(0).TypeCode <> DxfCode.ExtendedDataRegAppName Then Throw New Exception(ErrorStatus.InvalidInput)
                 Dim db = Me.Database

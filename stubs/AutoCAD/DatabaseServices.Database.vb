@@ -210,6 +210,14 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return id
         End Function
 
+        Friend Sub GetOrAddRegApp(ByVal name As String)
+            Dim t = RegAppTableInternal
+            If String.IsNullOrEmpty(name) OrElse Not t.Find(name, False).IsNull Then Return
+            Dim r As New RegAppTableRecord()
+            r.DxfIn(2, name)
+            t.RecordIds.Add(AddObject(r, t.ObjectId, 0))
+        End Sub
+
         ' ---- default drawing ----
 
         Friend Function NewTable(Of T As {SymbolTable, New})() As ObjectId
@@ -270,242 +278,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
     End Class
 
-    Public Class ObjectIdCollection
-        Inherits DisposableWrapper
-        Implements IList
-
-        Private ReadOnly m_ids As New List(Of ObjectId)
-
-        Public Sub New()
-        End Sub
-
-        Public Sub New(ByVal ids As ObjectId())
-            If ids IsNot Nothing Then m_ids.AddRange(ids)
-        End Sub
-
-        Public Function Add(ByVal value As ObjectId) As Integer
-            m_ids.Add(value)
-            Return m_ids.Count - 1
-        End Function
-
-        Private Function IList_Add(ByVal value As Object) As Integer Implements IList.Add
-            Return Add(CType(value, ObjectId))
-        End Function
-
-        Default Public Property Item(ByVal index As Integer) As ObjectId
-            Get
-                Return m_ids(index)
-            End Get
-            Set(ByVal value As ObjectId)
-                m_ids(index) = value
-            End Set
-        End Property
-
-        Private Property IList_Item(ByVal index As Integer) As Object Implements IList.Item
-            Get
-                Return m_ids(index)
-            End Get
-            Set(ByVal value As Object)
-                m_ids(index) = CType(value, ObjectId)
-            End Set
-        End Property
-
-        Public ReadOnly Property Count As Integer Implements ICollection.Count
-            Get
-                Return m_ids.Count
-            End Get
-        End Property
-
-        Public Function Contains(ByVal value As ObjectId) As Boolean
-            Return m_ids.Contains(value)
-        End Function
-
-        Private Function IList_Contains(ByVal value As Object) As Boolean Implements IList.Contains
-            Return TypeOf value Is ObjectId AndAlso m_ids.Contains(CType(value, ObjectId))
-        End Function
-
-        Public Function IndexOf(ByVal value As ObjectId) As Integer
-            Return m_ids.IndexOf(value)
-        End Function
-
-        Private Function IList_IndexOf(ByVal value As Object) As Integer Implements IList.IndexOf
-            Return If(TypeOf value Is ObjectId, m_ids.IndexOf(CType(value, ObjectId)), -1)
-        End Function
-
-        Public Sub Insert(ByVal index As Integer, ByVal value As ObjectId)
-            m_ids.Insert(index, value)
-        End Sub
-
-        Private Sub IList_Insert(ByVal index As Integer, ByVal value As Object) Implements IList.Insert
-            m_ids.Insert(index, CType(value, ObjectId))
-        End Sub
-
-        Public Sub Remove(ByVal value As ObjectId)
-            m_ids.Remove(value)
-        End Sub
-
-        Private Sub IList_Remove(ByVal value As Object) Implements IList.Remove
-            If TypeOf value Is ObjectId Then m_ids.Remove(CType(value, ObjectId))
-        End Sub
-
-        Public Sub RemoveAt(ByVal index As Integer) Implements IList.RemoveAt
-            m_ids.RemoveAt(index)
-        End Sub
-
-        Public Sub Clear() Implements IList.Clear
-            m_ids.Clear()
-        End Sub
-
-        Public Sub CopyTo(ByVal array As ObjectId(), ByVal index As Integer)
-            m_ids.CopyTo(array, index)
-        End Sub
-
-        Private Sub ICollection_CopyTo(ByVal array As Array, ByVal index As Integer) Implements ICollection.CopyTo
-            CType(m_ids, ICollection).CopyTo(array, index)
-        End Sub
-
-        Private ReadOnly Property IList_IsReadOnly As Boolean Implements IList.IsReadOnly
-            Get
-                Return False
-            End Get
-        End Property
-
-        Private ReadOnly Property IList_IsFixedSize As Boolean Implements IList.IsFixedSize
-            Get
-                Return False
-            End Get
-        End Property
-
-        Private ReadOnly Property ICollection_SyncRoot As Object Implements ICollection.SyncRoot
-            Get
-                Return Me
-            End Get
-        End Property
-
-        Private ReadOnly Property ICollection_IsSynchronized As Boolean Implements ICollection.IsSynchronized
-            Get
-                Return False
-            End Get
-        End Property
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return m_ids.GetEnumerator()
-        End Function
-
-    End Class
-
-    Public Class DBObjectCollection
-        Inherits DisposableWrapper
-        Implements IList
-
-        Private ReadOnly m_items As New List(Of DBObject)
-
-        Public Sub New()
-        End Sub
-
-        Public Function Add(ByVal value As DBObject) As Integer
-            m_items.Add(value)
-            Return m_items.Count - 1
-        End Function
-
-        Private Function IList_Add(ByVal value As Object) As Integer Implements IList.Add
-            Return Add(DirectCast(value, DBObject))
-        End Function
-
-        Default Public Property Item(ByVal index As Integer) As DBObject
-            Get
-                Return m_items(index)
-            End Get
-            Set(ByVal value As DBObject)
-                m_items(index) = value
-            End Set
-        End Property
-
-        Private Property IList_Item(ByVal index As Integer) As Object Implements IList.Item
-            Get
-                Return m_items(index)
-            End Get
-            Set(ByVal value As Object)
-                m_items(index) = DirectCast(value, DBObject)
-            End Set
-        End Property
-
-        Public ReadOnly Property Count As Integer Implements ICollection.Count
-            Get
-                Return m_items.Count
-            End Get
-        End Property
-
-        Public Function Contains(ByVal value As DBObject) As Boolean
-            Return m_items.Contains(value)
-        End Function
-
-        Private Function IList_Contains(ByVal value As Object) As Boolean Implements IList.Contains
-            Return m_items.Contains(TryCast(value, DBObject))
-        End Function
-
-        Public Function IndexOf(ByVal value As DBObject) As Integer
-            Return m_items.IndexOf(value)
-        End Function
-
-        Private Function IList_IndexOf(ByVal value As Object) As Integer Implements IList.IndexOf
-            Return m_items.IndexOf(TryCast(value, DBObject))
-        End Function
-
-        Private Sub IList_Insert(ByVal index As Integer, ByVal value As Object) Implements IList.Insert
-            m_items.Insert(index, DirectCast(value, DBObject))
-        End Sub
-
-        Public Sub Remove(ByVal value As DBObject)
-            m_items.Remove(value)
-        End Sub
-
-        Private Sub IList_Remove(ByVal value As Object) Implements IList.Remove
-            m_items.Remove(TryCast(value, DBObject))
-        End Sub
-
-        Public Sub RemoveAt(ByVal index As Integer) Implements IList.RemoveAt
-            m_items.RemoveAt(index)
-        End Sub
-
-        Public Sub Clear() Implements IList.Clear
-            m_items.Clear()
-        End Sub
-
-        Private Sub ICollection_CopyTo(ByVal array As Array, ByVal index As Integer) Implements ICollection.CopyTo
-            CType(m_items, ICollection).CopyTo(array, index)
-        End Sub
-
-        Private ReadOnly Property IList_IsReadOnly As Boolean Implements IList.IsReadOnly
-            Get
-                Return False
-            End Get
-        End Property
-
-        Private ReadOnly Property IList_IsFixedSize As Boolean Implements IList.IsFixedSize
-            Get
-                Return False
-            End Get
-        End Property
-
-        Private ReadOnly Property ICollection_SyncRoot As Object Implements ICollection.SyncRoot
-            Get
-                Return Me
-            End Get
-        End Property
-
-        Private ReadOnly Property ICollection_IsSynchronized As Boolean Implements ICollection.IsSynchronized
-            Get
-                Return False
-            End Get
-        End Property
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return m_items.GetEnumerator()
-        End Function
-
-    End Class
-
     Public Structure DBDictionaryEntry
         Private ReadOnly m_key As String
         Private ReadOnly m_value As ObjectId
@@ -527,6 +299,40 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
         End Property
     End Structure
+
+    ''' <summary>Walks the entries of a dictionary as they were when the enumeration began.</summary>
+    Public NotInheritable Class DbDictionaryEnumerator
+        Implements IEnumerator
+
+        Private ReadOnly m_entries As List(Of DBDictionaryEntry)
+        Private m_index As Integer = -1
+
+        Friend Sub New(ByVal entries As List(Of DBDictionaryEntry))
+            m_entries = entries
+        End Sub
+
+        Public ReadOnly Property Current As DBDictionaryEntry
+            Get
+                If m_index < 0 OrElse m_index >= m_entries.Count Then Throw New InvalidOperationException()
+                Return m_entries(m_index)
+            End Get
+        End Property
+
+        Private ReadOnly Property IEnumerator_Current As Object Implements IEnumerator.Current
+            Get
+                Return Current
+            End Get
+        End Property
+
+        Public Function MoveNext() As Boolean Implements IEnumerator.MoveNext
+            If m_index < m_entries.Count Then m_index += 1
+            Return m_index < m_entries.Count
+        End Function
+
+        Public Sub Reset() Implements IEnumerator.Reset
+            m_index = -1
+        End Sub
+    End Class
 
     ''' <summary>Named entries (case-insensitive keys) owning their objects; enumerates DBDictionaryEntry of objects not erased.</summary>
     <DxfClass("DICTIONARY", "AcDbDictionary")> Public Class DBDictionary
@@ -633,8 +439,12 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return r
         End Function
 
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return Entries().GetEnumerator()
+        Public Function GetEnumerator() As DbDictionaryEnumerator
+            Return New DbDictionaryEnumerator(Entries())
+        End Function
+
+        Private Function IEnumerable_GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return GetEnumerator()
         End Function
 
         Friend Overrides Sub DxfOut(ByVal w As DxfWriter)

@@ -264,6 +264,9 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend Function CloneInto(ByVal o As DBObject, ByVal ownerId As ObjectId) As ObjectId
             Dim existing As ObjectId
             If Mapping.Map.TryGetValue(o.ObjectId, existing) Then Return existing
+            If TypeOf o Is BlockReference Then
+                Dim unused = DirectCast(o, BlockReference).BlockTableRecord ' a name read from a file resolves to its id
+            End If
             Dim c = ObjectCopier.Copy(o)
             c.m_slot = Nothing
             c.m_openMode = -1
@@ -271,7 +274,34 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Mapping.Map(o.ObjectId) = id
             m_clones.Add(c)
             TranslateFields(c, o)
+            If TypeOf o Is Entity Then BringNamedRecords(DirectCast(o, Entity))
             Return id
+        End Function
+
+        ''' <summary>Records an entity names rather than points at (layer, linetype, text or dimension style) are
+        ''' brought over by name when the destination lacks them.</summary>
+        Private Sub BringNamedRecords(ByVal e As Entity)
+            MapByName(m_src.LayerTableId, e.Layer)
+            MapByName(m_src.LinetypeTableId, e.Linetype)
+            If TypeOf e Is DBText Then MapRecordId(DirectCast(e, DBText).TextStyleId)
+            If TypeOf e Is MText Then MapRecordId(DirectCast(e, MText).TextStyleId)
+            If TypeOf e Is Dimension Then MapRecordId(DirectCast(e, Dimension).DimensionStyle)
+        End Sub
+
+        Private Sub MapByName(ByVal tableId As ObjectId, ByVal name As String)
+            Dim t = TryCast(tableId.Target, SymbolTable)
+            If t Is Nothing OrElse String.IsNullOrEmpty(name) Then Return
+            MapRecordId(t.Find(name, False))
+        End Sub
+
+        Private Sub MapRecordId(ByVal id As ObjectId)
+            If Not id.IsNull AndAlso id.Database Is m_src AndAlso TypeOf id.Target Is SymbolTableRecord Then MapRecord(id.Target, DuplicateRecordCloning.Ignore)
+        End Sub
+
+        ''' <summary>The clone of an object held directly (e.g. the attributes of a block reference).</summary>
+        Private Function MapObject(ByVal o As DBObject, ByVal cloneOwner As DBObject) As DBObject
+            If o Is Nothing OrElse o.Database IsNot m_src Then Return o
+            Return MapId(o.ObjectId, cloneOwner).Target
         End Function
 
         ''' <summary>The destination's record of the same name (kept, or overwritten with Replace), else a copy.</summary>
@@ -360,6 +390,13 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                     For i = 0 To a.Length - 1
                         a(i) = MapId(a(i), original)
                     Next
+                ElseIf TypeOf v Is DBObject Then
+                    f.SetValue(c, MapObject(DirectCast(v, DBObject), original))
+                ElseIf TypeOf v Is IList AndAlso v.GetType().IsGenericType AndAlso GetType(DBObject).IsAssignableFrom(v.GetType().GetGenericArguments()(0)) Then
+                    Dim l = DirectCast(v, IList)
+                    For i = 0 To l.Count - 1
+                        l(i) = MapObject(DirectCast(l(i), DBObject), original)
+                    Next
                 ElseIf TypeOf v Is List(Of TypedValue) Then
                     Dim l = DirectCast(v, List(Of TypedValue))
                     For i = 0 To l.Count - 1
@@ -378,10 +415,13 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End If
         End Sub
 
-        ''' <summary>Clones' own hooks run (e.g. to rebuild lists) once all are in place.</summary>
+        ''' <summary>Attributes or other owned objects that were not referenced by id end up owned by their clone owner.</summary>
         Friend Sub Finish()
             For Each c In m_clones
-                c.DxfInDone()
+                If c.OwnerId.Database Is m_src Then
+                    Dim mapped As ObjectId
+                    c.SetOwner(If(Mapping.Map.TryGetValue(c.OwnerId, mapped), mapped, ObjectId.Null))
+                End If
             Next
         End Sub
     End Class

@@ -46,6 +46,14 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Private m_filename As String = ""
         Private m_undoRecording As Boolean = True
 
+        ''' <summary>A header variable set through its property changed (name as the system variable, e.g. "CANNOSCALE");
+        ''' for the host to raise Application.SystemVariableChanged, as AutoCAD does.</summary>
+        Friend Shared Event HeaderVariableChanged(ByVal db As Database, ByVal name As String)
+
+        Private Sub Changed(ByVal name As String, ByVal oldValue As Object, ByVal newValue As Object)
+            If Not Object.Equals(oldValue, newValue) Then RaiseEvent HeaderVariableChanged(Me, name)
+        End Sub
+
         ''' <summary>Raised for every object changed in a transaction, when the outermost transaction commits.</summary>
         Public Event ObjectModified As ObjectEventHandler
 
@@ -67,7 +75,9 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
             Set(ByVal value As ObjectId)
                 If Not (TypeOf value.Target Is LayerTableRecord) OrElse value.Database IsNot Me Then Throw New Exception(ErrorStatus.InvalidInput)
+                Dim old = m_clayer
                 m_clayer = value
+                Changed("CLAYER", old, value)
             End Set
         End Property
 
@@ -78,7 +88,9 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
             Set(ByVal value As ObjectId)
                 If Not (TypeOf value.Target Is LinetypeTableRecord) OrElse value.Database IsNot Me Then Throw New Exception(ErrorStatus.InvalidInput)
+                Dim old = m_celtype
                 m_celtype = value
+                Changed("CELTYPE", old, value)
             End Set
         End Property
 
@@ -89,7 +101,9 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
             Set(ByVal value As ObjectId)
                 If Not (TypeOf value.Target Is TextStyleTableRecord) OrElse value.Database IsNot Me Then Throw New Exception(ErrorStatus.InvalidInput)
+                Dim old = m_textstyle
                 m_textstyle = value
+                Changed("TEXTSTYLE", old, value)
             End Set
         End Property
 
@@ -105,7 +119,9 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 If value Is Nothing Then Throw New Exception(ErrorStatus.NullObjectId)
                 Dim coll = ObjectContextManager.GetContextCollection(AnnotationScale.CollectionKey)
                 If Not coll.HasContext(value.Name) Then Throw New Exception(ErrorStatus.KeyNotFound)
+                Dim old = m_cannoscale
                 m_cannoscale = value.Name
+                Changed("CANNOSCALE", old, m_cannoscale)
             End Set
         End Property
 
@@ -114,7 +130,9 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Return m_insunits
             End Get
             Set(ByVal value As UnitsValue)
+                Dim old = m_insunits
                 m_insunits = value
+                Changed("INSUNITS", old, value)
             End Set
         End Property
 
@@ -124,7 +142,9 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
             Set(ByVal value As Double)
                 If value < 0 Then Throw New Exception(ErrorStatus.InvalidInput)
+                Dim old = m_dimscale
                 m_dimscale = value
+                Changed("DIMSCALE", old, value)
             End Set
         End Property
 
@@ -133,7 +153,9 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Return m_angbase
             End Get
             Set(ByVal value As Double)
+                Dim old = m_angbase
                 m_angbase = value
+                Changed("ANGBASE", old, value)
             End Set
         End Property
 
@@ -144,10 +166,12 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
         End Property
 
-        ''' <summary>The space being drawn in: model space (the stand-in has no layout tabs to switch to).</summary>
+        ''' <summary>The space being drawn in: the block of the current layout (model space for "Model").</summary>
         Public ReadOnly Property CurrentSpaceId As ObjectId
             Get
-                Return SymbolUtilityServices.GetBlockModelSpaceId(Me)
+                Dim l = FindLayout(CurrentLayoutName)
+                If l Is Nothing OrElse l.BlockTableRecordId.IsErased Then Return SymbolUtilityServices.GetBlockModelSpaceId(Me)
+                Return l.BlockTableRecordId
             End Get
         End Property
 
@@ -163,6 +187,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Dim nod = NamedObjects
             If nod.Contains(key) Then Return nod.GetAt(key)
             Dim d As New DBDictionary()
+            nod.AssertWriteEnabled()
             Dim id = AddObject(d, nod.ObjectId, 0)
             nod.AddRead(key, id)
             Return id

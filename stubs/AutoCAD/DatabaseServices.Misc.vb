@@ -77,7 +77,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
     End Class
 
     ''' <summary>Draw order of a block's entities (kept in the block's extension dictionary as "ACAD_SORTENTS").</summary>
-    <DxfClass("SORTENTSTABLE")> Public Class DrawOrderTable
+    <DxfClass("SORTENTSTABLE", "AcDbSortentsTable")> Public Class DrawOrderTable
         Inherits DBObject
 
         Private m_blockId As ObjectId
@@ -103,12 +103,23 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Function
 
         Public Sub MoveToBottom(ByVal objectIds As ObjectIdCollection)
+            Dim moved = MovedIds(objectIds)
+            m_order = moved.Concat(FullOrder().Where(Function(i) Not moved.Contains(i))).ToList()
+        End Sub
+
+        Public Sub MoveToTop(ByVal objectIds As ObjectIdCollection)
+            Dim moved = MovedIds(objectIds)
+            m_order = FullOrder().Where(Function(i) Not moved.Contains(i)).Concat(moved).ToList()
+        End Sub
+
+        ''' <summary>The ids (in their current draw order); each must be an entity of the block.</summary>
+        Private Function MovedIds(ByVal objectIds As ObjectIdCollection) As List(Of ObjectId)
             AssertWriteEnabled()
             Dim full = FullOrder()
-            Dim moved = objectIds.Cast(Of ObjectId)().Where(Function(i) full.Contains(i)).ToList()
-            If moved.Count <> objectIds.Count Then Throw New Exception(ErrorStatus.InvalidInput)
-            m_order = moved.Concat(full.Where(Function(i) Not moved.Contains(i))).ToList()
-        End Sub
+            Dim ids = objectIds.Cast(Of ObjectId)().ToList()
+            If ids.Any(Function(i) Not full.Contains(i)) Then Throw New Exception(ErrorStatus.InvalidInput)
+            Return full.Where(Function(i) ids.Contains(i)).ToList()
+        End Function
 
         Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             w.Write(330, m_blockId)
@@ -125,9 +136,91 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Sub
     End Class
 
+    ''' <summary>Plot settings: device (PC3 / printer name) and paper (canonical media name).</summary>
+    <DxfClass("PLOTSETTINGS")> Public Class PlotSettings
+        Inherits DBObject
+
+        Private m_modelType As Boolean
+        Private m_device As String = "None"
+        Private m_media As String = ""
+
+        Friend Sub New()
+        End Sub
+
+        Public Sub New(ByVal modelType As Boolean)
+            m_modelType = modelType
+        End Sub
+
+        Public Overridable ReadOnly Property ModelType As Boolean
+            Get
+                Return m_modelType
+            End Get
+        End Property
+
+        Public ReadOnly Property PlotConfigurationName As String
+            Get
+                Return m_device
+            End Get
+        End Property
+
+        Public ReadOnly Property CanonicalMediaName As String
+            Get
+                Return m_media
+            End Get
+        End Property
+
+        Friend Sub SetDevice(ByVal device As String, ByVal media As String)
+            AssertWriteEnabled()
+            m_device = device
+            If media IsNot Nothing Then m_media = media
+        End Sub
+
+        ''' <summary>Takes over the plot settings of another PlotSettings or Layout.</summary>
+        Public Sub CopyFrom(ByVal otherObject As Autodesk.AutoCAD.Runtime.RXObject)
+            Dim o = TryCast(otherObject, PlotSettings)
+            If o Is Nothing Then Throw New Exception(ErrorStatus.WrongObjectType)
+            AssertWriteEnabled()
+            m_device = o.m_device
+            m_media = o.m_media
+        End Sub
+
+        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+            w.Write(2, m_device)
+            w.Write(4, m_media)
+            w.Write(70, If(m_modelType, 1024, 0))
+        End Sub
+
+        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+            Select Case code
+                Case 2 : m_device = value
+                Case 4 : m_media = value
+                Case 70 : m_modelType = (DxfWriter.ToInt(value) And 1024) <> 0
+            End Select
+        End Sub
+    End Class
+
+    ''' <summary>Sets plot settings values (the stand-in has no device list to check the names against).</summary>
+    Public NotInheritable Class PlotSettingsValidator
+        Private Shared ReadOnly s_current As New PlotSettingsValidator()
+
+        Private Sub New()
+        End Sub
+
+        Public Shared ReadOnly Property Current As PlotSettingsValidator
+            Get
+                Return s_current
+            End Get
+        End Property
+
+        Public Sub SetPlotConfigurationName(ByVal plotSet As PlotSettings, ByVal plotDeviceName As String, ByVal mediaName As String)
+            If plotSet Is Nothing OrElse String.IsNullOrEmpty(plotDeviceName) Then Throw New Exception(ErrorStatus.InvalidInput)
+            plotSet.SetDevice(plotDeviceName, mediaName)
+        End Sub
+    End Class
+
     ''' <summary>A layout tab: its name, tab order and the block (*Model_Space, *Paper_Space…) it shows.</summary>
     <DxfClass("LAYOUT")> Public Class Layout
-        Inherits DBObject
+        Inherits PlotSettings
 
         Private m_name As String = ""
         Private m_tabOrder As Integer
@@ -154,7 +247,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
         End Property
 
-        Public ReadOnly Property ModelType As Boolean
+        Public Overrides ReadOnly Property ModelType As Boolean
             Get
                 Dim b = TryCast(m_blockId.Target, BlockTableRecord)
                 Return b IsNot Nothing AndAlso String.Equals(b.Name, BlockTableRecord.ModelSpace, StringComparison.OrdinalIgnoreCase)
@@ -168,6 +261,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Sub
 
         Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+            MyBase.DxfOut(w)
             w.Write(1, m_name)
             w.Write(71, m_tabOrder)
             w.Write(340, m_blockId)
@@ -178,6 +272,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Case 1 : m_name = value
                 Case 71 : m_tabOrder = DxfWriter.ToInt(value)
                 Case 340 : m_blockId = DxfId(value)
+                Case Else : MyBase.DxfIn(code, value)
             End Select
         End Sub
     End Class
@@ -201,6 +296,20 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Dim d = HostApplicationServices.WorkingDatabase
             If d Is Nothing Then Throw New Exception(ErrorStatus.NoDatabase)
             Return d
+        End Function
+
+        ''' <summary>Id of the layout of that name, Null when there is none.</summary>
+        Public Function GetLayoutId(ByVal name As String) As ObjectId
+            Dim l = Db().FindLayout(name)
+            Return If(l Is Nothing, ObjectId.Null, l.ObjectId)
+        End Function
+
+        ''' <summary>New layout tab (last) with its own paper space block "*Paper_SpaceN".</summary>
+        Public Function CreateLayout(ByVal newName As String) As ObjectId
+            Dim d = Db()
+            SymbolUtilityServices.ValidateSymbolName(newName, False)
+            If d.FindLayout(newName) IsNot Nothing Then Throw New Exception(ErrorStatus.DuplicateKey)
+            Return d.AddLayout(newName)
         End Function
 
         Public Property CurrentLayout As String
@@ -255,6 +364,28 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 i += 1
             Next
         End Sub
+
+        Friend Function AddLayout(ByVal name As String) As ObjectId
+            Dim bt = BlockTableInternal
+            Dim n = 0
+            While bt.Has(BlockTableRecord.PaperSpace & n.ToString(Globalization.CultureInfo.InvariantCulture))
+                n += 1
+            End While
+            bt.AssertWriteEnabled()
+            Dim btr As New BlockTableRecord()
+            btr.DxfIn(2, BlockTableRecord.PaperSpace & n.ToString(Globalization.CultureInfo.InvariantCulture))
+            Dim bid = AddObject(btr, bt.ObjectId, 0)
+            bt.RecordIds.Add(bid)
+            Dim dictId = NamedDictionary("ACAD_LAYOUT")
+            Dim dict = DirectCast(dictId.Target, DBDictionary)
+            dict.AssertWriteEnabled()
+            Dim l As New Layout()
+            l.Init(name, dict.Entries().Count, bid)
+            Dim lid = AddObject(l, dictId, 0)
+            dict.AddRead(name, lid)
+            btr.LayoutId = lid
+            Return lid
+        End Function
 
         ''' <summary>Block definitions of the drawing's draw order tables.</summary>
         Friend Function DrawOrderTableOf(ByVal btr As BlockTableRecord) As ObjectId

@@ -728,9 +728,106 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
     End Class
 
+    ''' <summary>A view: centre and size on the view plane, direction from the target, twist.</summary>
     <DxfClass("VIEW", "AcDbViewTableRecord")> Public Class ViewTableRecord
         Inherits SymbolTableRecord
+
+        Private m_center As Geometry.Point2d
+        Private m_height As Double = 1
+        Private m_width As Double = 1
+        Private m_direction As New Geometry.Vector3d(0, 0, 1)
+        Private m_target As Geometry.Point3d
+        Private m_twist As Double
+
         Public Sub New()
+        End Sub
+
+        Public Property CenterPoint As Geometry.Point2d
+            Get
+                Return m_center
+            End Get
+            Set(ByVal value As Geometry.Point2d)
+                AssertWriteEnabled()
+                m_center = value
+            End Set
+        End Property
+
+        Public Property Height As Double
+            Get
+                Return m_height
+            End Get
+            Set(ByVal value As Double)
+                AssertWriteEnabled()
+                m_height = value
+            End Set
+        End Property
+
+        Public Property Width As Double
+            Get
+                Return m_width
+            End Get
+            Set(ByVal value As Double)
+                AssertWriteEnabled()
+                m_width = value
+            End Set
+        End Property
+
+        Public Property ViewDirection As Geometry.Vector3d
+            Get
+                Return m_direction
+            End Get
+            Set(ByVal value As Geometry.Vector3d)
+                AssertWriteEnabled()
+                m_direction = value
+            End Set
+        End Property
+
+        Public Property Target As Geometry.Point3d
+            Get
+                Return m_target
+            End Get
+            Set(ByVal value As Geometry.Point3d)
+                AssertWriteEnabled()
+                m_target = value
+            End Set
+        End Property
+
+        Public Property ViewTwist As Double
+            Get
+                Return m_twist
+            End Get
+            Set(ByVal value As Double)
+                AssertWriteEnabled()
+                m_twist = value
+            End Set
+        End Property
+
+        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+            MyBase.DxfOut(w)
+            w.Write(40, m_height)
+            w.Write(10, m_center)
+            w.Write(41, m_width)
+            w.Write(11, m_direction)
+            w.Write(12, m_target)
+            w.Write(50, m_twist * 180 / Math.PI)
+        End Sub
+
+        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+            Dim v = DxfWriter.ToDouble(value)
+            Select Case code
+                Case 40 : m_height = v
+                Case 41 : m_width = v
+                Case 10 : m_center = New Geometry.Point2d(v, m_center.Y)
+                Case 20 : m_center = New Geometry.Point2d(m_center.X, v)
+                Case 11 : m_direction = New Geometry.Vector3d(v, m_direction.Y, m_direction.Z)
+                Case 21 : m_direction = New Geometry.Vector3d(m_direction.X, v, m_direction.Z)
+                Case 31 : m_direction = New Geometry.Vector3d(m_direction.X, m_direction.Y, v)
+                Case 12 : m_target = New Geometry.Point3d(v, m_target.Y, m_target.Z)
+                Case 22 : m_target = New Geometry.Point3d(m_target.X, v, m_target.Z)
+                Case 32 : m_target = New Geometry.Point3d(m_target.X, m_target.Y, v)
+                Case 50 : m_twist = v * Math.PI / 180
+                Case Else : MyBase.DxfIn(code, value)
+            End Select
         End Sub
     End Class
 

@@ -15,7 +15,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Private ReadOnly m_order As New List(Of DBObject)
         Private ReadOnly m_created As New List(Of DBObject)
         Private ReadOnly m_createdSet As New HashSet(Of DBObject)(RefComparer.Instance)
-        Private ReadOnly m_opened As New List(Of DBObject)
+        Private ReadOnly m_opened As New HashSet(Of DBObject)(RefComparer.Instance)
         Private m_ended As Boolean
 
         Friend Sub New(ByVal db As Database, ByVal stacked As Boolean)
@@ -92,7 +92,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 For Each o In m_created
                     outer.NoteCreated(o)
                 Next
-                outer.m_opened.AddRange(m_opened)
+                outer.m_opened.UnionWith(m_opened)
                 Finish()
             Else
                 CloseOpened()

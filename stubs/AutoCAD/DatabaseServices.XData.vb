@@ -12,6 +12,8 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Real = 40
         Int16 = 70
         XTextString = 3
+        XCoordinate = 10
+        Int32 = 90
         BlockName = 2
         LayoutName = 410
         ExtendedDataAsciiString = 1000

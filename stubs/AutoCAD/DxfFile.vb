@@ -217,7 +217,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Dim nod = db.NamedObjects
             WriteObject(w, nod)
             For Each o In db.AllObjects()
-                If o Is nod OrElse o.IsErased OrElse TypeOf o Is Entity OrElse TypeOf o Is SymbolTable OrElse TypeOf o Is SymbolTableRecord Then Continue For
+                If o Is nod OrElse o.ObjectId.IsEffectivelyErased OrElse TypeOf o Is Entity OrElse TypeOf o Is SymbolTable OrElse TypeOf o Is SymbolTableRecord Then Continue For
                 WriteObject(w, o)
             Next
             w.Write(0, "ENDSEC")
@@ -487,6 +487,17 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             For Each rec In created
                 rec.Obj.DxfInDone()
             Next
+            ' a layer named by an entity but missing in the LAYER table is made, as AutoCAD does
+            For Each rec In created
+                Dim e = TryCast(rec.Obj, Entity)
+                If e IsNot Nothing AndAlso Not String.IsNullOrEmpty(e.Layer) Then db.GetOrAddLayer(e.Layer)
+                ' so are the reg apps of XData (a hand-written file may leave out the APPID table)
+                If rec.Obj.XDataList IsNot Nothing Then
+                    For Each tv In rec.Obj.XDataList
+                        If tv.TypeCode = DxfCode.ExtendedDataRegAppName Then db.GetOrAddRegApp(CStr(tv.Value))
+                    Next
+                End If
+            Next
             ' references to handles that no object in the file has
             db.DropEmptySlots()
 
@@ -583,9 +594,18 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Sub
 
         ''' <summary>Runs a file operation, turning I/O errors into AutoCAD's exceptions.</summary>
-        Friend Function OpenText(ByVal fileName As String) As StreamReader
+        Friend Function OpenText(ByVal fileName As String) As TextReader
             If String.IsNullOrEmpty(fileName) OrElse Not File.Exists(fileName) Then Throw New Exception(ErrorStatus.FileNotFound, "eFileNotFound: " & fileName)
-            Return New StreamReader(fileName, Text.Encoding.UTF8, True)
+            Dim bytes = File.ReadAllBytes(fileName)
+            Dim content As String
+            Try
+                ' UTF-8 (as AutoCAD writes DXF since 2007); a hand-written ANSI file falls back to Latin-1
+                content = New System.Text.UTF8Encoding(False, True).GetString(bytes)
+            Catch ex As System.Text.DecoderFallbackException
+                content = System.Text.Encoding.GetEncoding(28591).GetString(bytes)
+            End Try
+            If content.Length > 0 AndAlso content(0) = ChrW(&HFEFF) Then content = content.Substring(1)
+            Return New StringReader(content)
         End Function
 
     End Module

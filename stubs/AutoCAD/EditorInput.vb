@@ -1,6 +1,6 @@
 ' Stand-in for the AutoCAD .NET API (Autodesk.AutoCAD.EditorInput): only what the plug-in calls, working in memory.
 ' Prompts are answered on the host's command line (Autodesk.AutoCAD.Internal.CommandLine): a point as "x,y[,z]", an
-' entity by its handle (hex, optionally followed by the picked point) or by a point near it, a selection as handles
+' entity by its handle (hex, optionally with the picked point: "2F@10,20") or by a point near it, a selection as handles
 ' separated by spaces or commas or "ALL", a keyword by its name or a unique prefix; an empty line answers None (or the
 ' default), "ESC" or the end of the input cancels.
 Imports System.Globalization
@@ -16,10 +16,8 @@ Namespace Autodesk.AutoCAD.EditorInput
         [Error] = -5001
         Cancel = -5002
         Keyword = -5005
-        Modeless = 5027
         None = 5000
         OK = 5100
-        Other = 5028
     End Enum
 
 #Region "Keywords"
@@ -297,7 +295,6 @@ Namespace Autodesk.AutoCAD.EditorInput
         Public Property AllowDuplicates As Boolean
         Public Property RejectObjectsOnLockedLayers As Boolean
         Public Property RejectPaperspaceViewport As Boolean
-        Public Property SingleOnly As Boolean
     End Class
 
     Public Class PromptOpenFileOptions : Inherits PromptOptions
@@ -306,8 +303,6 @@ Namespace Autodesk.AutoCAD.EditorInput
         End Sub
 
         Public Property DialogCaption As String = ""
-        Public Property Filter As String = ""
-        Public Property InitialFileName As String = ""
     End Class
 
 #End Region
@@ -410,25 +405,11 @@ Namespace Autodesk.AutoCAD.EditorInput
         Public Property AllowNone As Boolean
     End Class
 
-    ''' <summary>An entity picked inside a block reference: Transform maps the block's definition into the drawing.</summary>
+    ''' <summary>An entity picked inside a block reference (or a plain one).</summary>
     Public Class PromptNestedEntityResult : Inherits PromptEntityResult
-        Private ReadOnly m_transform As Matrix3d
-        Private ReadOnly m_containers As ObjectId()
-
-        Friend Sub New(ByVal status As PromptStatus, ByVal text As String, ByVal id As ObjectId, ByVal picked As Point3d, ByVal transform As Matrix3d, ByVal containers As ObjectId())
+        Friend Sub New(ByVal status As PromptStatus, ByVal text As String, ByVal id As ObjectId, ByVal picked As Point3d)
             MyBase.New(status, text, id, picked)
-            m_transform = transform : m_containers = containers
         End Sub
-
-        Public ReadOnly Property Transform As Matrix3d
-            Get
-                Return m_transform
-            End Get
-        End Property
-
-        Public Function GetContainers() As ObjectId()
-            Return CType(m_containers.Clone(), ObjectId())
-        End Function
     End Class
 
     Public Class PromptSelectionResult : Inherits PromptResult
@@ -509,10 +490,6 @@ Namespace Autodesk.AutoCAD.EditorInput
         Public Sub New(ByVal value As TypedValue())
             m_values = value
         End Sub
-
-        Public Function GetFilter() As TypedValue()
-            Return m_values
-        End Function
 
         Friend Function Matches(ByVal tr As Transaction, ByVal id As ObjectId) As Boolean
             Dim ent As DBObject = tr.GetObject(id, OpenMode.ForRead)
@@ -771,9 +748,8 @@ Namespace Autodesk.AutoCAD.EditorInput
             If parameter Is Nothing OrElse parameter.Length = 0 Then Return
             Dim name As String = TryCast(parameter(0), String)
             If name IsNot Nothing AndAlso CommandLine.IsCommand(name) Then
-                For i As Integer = parameter.Length - 1 To 1 Step -1
-                    If Not PauseToken.Equals(parameter(i)) Then CommandLine.FeedFront(InputText(parameter(i)))
-                Next
+                Dim inputs As IEnumerable(Of String) = parameter.Skip(1).Where(Function(p) Not PauseToken.Equals(p)).Select(AddressOf InputText)
+                If inputs.Any() Then CommandLine.PushFront(String.Join(vbLf, inputs) & vbLf)
                 CommandLine.Execute(name)
             ElseIf name IsNot Nothing AndAlso m_foreignCommand = "" AndAlso name.Trim() <> "" Then
                 m_foreignCommand = name
@@ -848,9 +824,10 @@ Namespace Autodesk.AutoCAD.EditorInput
 
 #Region "Reading answers"
 
-        ' Reads one answer: Nothing = cancelled (ESC or end of input).
-        Private Shared Function ReadAnswer(ByVal prompt As String) As String
-            Dim line As String = CommandLine.ReadPromptLine(If(prompt, "").Replace(vbCrLf, vbLf).Replace(vbCr, vbLf))
+        ' Reads one answer: Nothing = cancelled (ESC or end of input). Unless the whole line is asked for, a space ends the
+        ' answer as Enter does on AutoCAD's command line, and the rest answers the next prompt.
+        Private Shared Function ReadAnswer(ByVal prompt As String, Optional ByVal wholeLine As Boolean = False) As String
+            Dim line As String = CommandLine.ReadPromptLine(If(prompt, ""), wholeLine)
             If line Is Nothing Then Return Nothing
             line = line.Trim()
             If line.Equals("ESC", StringComparison.OrdinalIgnoreCase) OrElse line = "^C" OrElse line = ChrW(27) Then
@@ -923,17 +900,9 @@ Namespace Autodesk.AutoCAD.EditorInput
         End Function
 
         Public Function GetString(ByVal options As PromptStringOptions) As PromptResult
-            Dim a As String = ReadAnswer(options.PromptText())
+            Dim a As String = ReadAnswer(options.PromptText(), options.AllowSpaces)
             If a Is Nothing Then Return New PromptResult(PromptStatus.Cancel, "")
             If a = "" AndAlso options.UseDefaultValue Then Return New PromptResult(PromptStatus.OK, options.DefaultValue)
-            If Not options.AllowSpaces Then
-                Dim sp As Integer = a.IndexOf(" "c)
-                If sp >= 0 Then
-                    ' A space ends the answer, as Enter does; the rest answers the next prompt.
-                    CommandLine.FeedFront(a.Substring(sp + 1))
-                    a = a.Substring(0, sp)
-                End If
-            End If
             Dim kw As String = KeywordAnswer(options, a, False)
             If kw IsNot Nothing AndAlso a <> "" Then Return New PromptResult(PromptStatus.Keyword, kw)
             Return New PromptResult(PromptStatus.OK, a)
@@ -1102,10 +1071,9 @@ Namespace Autodesk.AutoCAD.EditorInput
 
         Public Function GetFileNameForOpen(ByVal options As PromptOpenFileOptions) As PromptFileNameResult
             Do
-                Dim a As String = ReadAnswer(options.PromptText())
+                Dim a As String = ReadAnswer(options.PromptText(), True)
                 If a Is Nothing Then Return New PromptFileNameResult(PromptStatus.Cancel, "")
                 a = a.Trim(""""c)
-                If a = "" AndAlso options.InitialFileName <> "" Then a = options.InitialFileName
                 If a = "" Then Return New PromptFileNameResult(PromptStatus.None, "")
                 If IO.File.Exists(a) Then Return New PromptFileNameResult(PromptStatus.OK, IO.Path.GetFullPath(a))
                 CommandLine.Write("Can't find file " & a & "." & vbLf)
@@ -1120,7 +1088,7 @@ Namespace Autodesk.AutoCAD.EditorInput
             Return GetEntity(New PromptEntityOptions(message))
         End Function
 
-        ''' <summary>An entity by its handle ("2F", optionally followed by the picked point "2F 10,20"), or a point: the
+        ''' <summary>An entity by its handle ("2F", optionally with the picked point: "2F@10,20"), or a point: the
         ''' entity of the current space nearest to it.</summary>
         Public Function GetEntity(ByVal options As PromptEntityOptions) As PromptEntityResult
             Do
@@ -1142,7 +1110,7 @@ Namespace Autodesk.AutoCAD.EditorInput
                         Continue Do
                     End If
                 Else
-                    Dim parts As String() = a.Split(New Char() {" "c, "@"c, ";"c}, 2, StringSplitOptions.RemoveEmptyEntries)
+                    Dim parts As String() = a.Split(New Char() {"@"c}, 2, StringSplitOptions.RemoveEmptyEntries)
                     id = IdFromHandle(parts(0))
                     If id.IsNull Then
                         Dim kw As String = KeywordAnswer(options, a, False)
@@ -1182,7 +1150,7 @@ Namespace Autodesk.AutoCAD.EditorInput
             End If
             Dim ids As New List(Of ObjectId)
             Do
-                Dim a As String = ReadAnswer(options.PromptText())
+                Dim a As String = ReadAnswer(options.PromptText(), True)
                 If a Is Nothing Then Return New PromptSelectionResult(PromptStatus.Cancel, Nothing)
                 If a = "" Then Exit Do
                 Dim found As New List(Of ObjectId)
@@ -1206,7 +1174,6 @@ Namespace Autodesk.AutoCAD.EditorInput
                     If options.AllowDuplicates OrElse Not ids.Contains(id) Then ids.Add(id) : added += 1
                 Next
                 CommandLine.Write(found.Count & " found" & If(found.Count <> ok.Count, ", " & (found.Count - ok.Count) & " were filtered out", "") & ", " & ids.Count & " total" & vbLf)
-                If options.SingleOnly AndAlso ids.Count > 0 Then Exit Do
             Loop
             If ids.Count = 0 Then Return New PromptSelectionResult(PromptStatus.Error, Nothing)
             Return Selected(ids)
@@ -1228,9 +1195,9 @@ Namespace Autodesk.AutoCAD.EditorInput
         Public Function GetNestedEntity(ByVal options As PromptNestedEntityOptions) As PromptNestedEntityResult
             Do
                 Dim a As String = ReadAnswer(options.PromptText())
-                If a Is Nothing Then Return New PromptNestedEntityResult(PromptStatus.Cancel, "", ObjectId.Null, Point3d.Origin, Matrix3d.Identity, New ObjectId() {})
+                If a Is Nothing Then Return New PromptNestedEntityResult(PromptStatus.Cancel, "", ObjectId.Null, Point3d.Origin)
                 If a = "" Then
-                    If options.AllowNone Then Return New PromptNestedEntityResult(PromptStatus.None, "", ObjectId.Null, Point3d.Origin, Matrix3d.Identity, New ObjectId() {})
+                    If options.AllowNone Then Return New PromptNestedEntityResult(PromptStatus.None, "", ObjectId.Null, Point3d.Origin)
                     Continue Do
                 End If
                 Dim picked As Point3d
@@ -1244,19 +1211,19 @@ Namespace Autodesk.AutoCAD.EditorInput
                         Dim br As BlockReference = TryCast(tr.GetObject(id, OpenMode.ForRead), BlockReference)
                         If br IsNot Nothing Then
                             Dim inner As ObjectId = NearestIn(tr, br.BlockTableRecord, picked.TransformBy(br.BlockTransform.Inverse()), Double.MaxValue)
-                            If Not inner.IsNull Then Return New PromptNestedEntityResult(PromptStatus.OK, "", inner, picked, br.BlockTransform, New ObjectId() {id})
+                            If Not inner.IsNull Then Return New PromptNestedEntityResult(PromptStatus.OK, "", inner, picked)
                         End If
                     End Using
-                    Return New PromptNestedEntityResult(PromptStatus.OK, "", id, picked, Matrix3d.Identity, New ObjectId() {})
+                    Return New PromptNestedEntityResult(PromptStatus.OK, "", id, picked)
                 End If
-                Dim parts As String() = a.Split(New Char() {" "c, "@"c, ";"c}, 2, StringSplitOptions.RemoveEmptyEntries)
+                Dim parts As String() = a.Split(New Char() {"@"c}, 2, StringSplitOptions.RemoveEmptyEntries)
                 Dim hid As ObjectId = IdFromHandle(parts(0))
                 If hid.IsNull Then
                     CommandLine.Write("*Invalid selection*" & vbLf)
                     Continue Do
                 End If
                 If parts.Length < 2 OrElse Not TryPoint(parts(1).Trim(), m_lastPoint, picked) Then picked = DefaultPickPoint(hid)
-                Return New PromptNestedEntityResult(PromptStatus.OK, "", hid, picked, Matrix3d.Identity, New ObjectId() {})
+                Return New PromptNestedEntityResult(PromptStatus.OK, "", hid, picked)
             Loop
         End Function
 

@@ -4,15 +4,15 @@ Imports System.Globalization
 Namespace Autodesk.AutoCAD.Geometry
 
     Friend Module GeHelper
-        Friend Const Eps As Double = 0.0000000001
+        Friend Const GeEps As Double = 0.0000000001
 
-        ' Number as AutoCAD prints it inside "(x,y,z)": shortest round-trip form, invariant culture.
-        Friend Function Fmt(ByVal v As Double) As String
-            Return v.ToString("R", CultureInfo.InvariantCulture)
+        ' Number as printed inside "(x,y,z)": general format (15 digits), invariant culture.
+        Friend Function GeFmt(ByVal v As Double) As String
+            Return v.ToString(CultureInfo.InvariantCulture)
         End Function
 
         ' Angle brought into [0, 2π).
-        Friend Function Norm2Pi(ByVal a As Double) As Double
+        Friend Function GeNorm2Pi(ByVal a As Double) As Double
             a = a Mod (2 * Math.PI)
             If a < 0 Then a += 2 * Math.PI
             If a >= 2 * Math.PI Then a = 0
@@ -47,8 +47,28 @@ Namespace Autodesk.AutoCAD.Geometry
             Return GetVectorTo(p).Length
         End Function
 
+        Public Shared Operator -(ByVal a As Point2d, ByVal b As Point2d) As Vector2d
+            Return New Vector2d(a.X - b.X, a.Y - b.Y)
+        End Operator
+
+        Public Shared Operator =(ByVal a As Point2d, ByVal b As Point2d) As Boolean
+            Return a.X = b.X AndAlso a.Y = b.Y
+        End Operator
+
+        Public Shared Operator <>(ByVal a As Point2d, ByVal b As Point2d) As Boolean
+            Return Not a = b
+        End Operator
+
+        Public Overrides Function Equals(ByVal obj As Object) As Boolean
+            Return TypeOf obj Is Point2d AndAlso Me = DirectCast(obj, Point2d)
+        End Function
+
+        Public Overrides Function GetHashCode() As Integer
+            Return mX.GetHashCode() Xor (mY.GetHashCode() << 1)
+        End Function
+
         Public Overrides Function ToString() As String
-            Return "(" & Fmt(mX) & "," & Fmt(mY) & ")"
+            Return "(" & GeFmt(mX) & "," & GeFmt(mY) & ")"
         End Function
     End Structure
 
@@ -80,7 +100,7 @@ Namespace Autodesk.AutoCAD.Geometry
         ' Angle to the X axis, counterclockwise, in [0, 2π).
         Public ReadOnly Property Angle As Double
             Get
-                Return Norm2Pi(Math.Atan2(mY, mX))
+                Return GeNorm2Pi(Math.Atan2(mY, mX))
             End Get
         End Property
 
@@ -129,6 +149,11 @@ Namespace Autodesk.AutoCAD.Geometry
             Return New Vector3d(mX, mY, mZ)
         End Function
 
+        ' Same point within the global tolerance (Tolerance.Global.EqualPoint).
+        Public Function IsEqualTo(ByVal p As Point3d) As Boolean
+            Return DistanceTo(p) <= Tolerance.Global.EqualPoint
+        End Function
+
         Public Function TransformBy(ByVal m As Matrix3d) As Point3d
             Return m * Me
         End Function
@@ -162,8 +187,24 @@ Namespace Autodesk.AutoCAD.Geometry
             Return New Point3d(p.X / f, p.Y / f, p.Z / f)
         End Operator
 
+        Public Shared Operator =(ByVal a As Point3d, ByVal b As Point3d) As Boolean
+            Return a.X = b.X AndAlso a.Y = b.Y AndAlso a.Z = b.Z
+        End Operator
+
+        Public Shared Operator <>(ByVal a As Point3d, ByVal b As Point3d) As Boolean
+            Return Not a = b
+        End Operator
+
+        Public Overrides Function Equals(ByVal obj As Object) As Boolean
+            Return TypeOf obj Is Point3d AndAlso Me = DirectCast(obj, Point3d)
+        End Function
+
+        Public Overrides Function GetHashCode() As Integer
+            Return mX.GetHashCode() Xor (mY.GetHashCode() << 1) Xor (mZ.GetHashCode() << 2)
+        End Function
+
         Public Overrides Function ToString() As String
-            Return "(" & Fmt(mX) & "," & Fmt(mY) & "," & Fmt(mZ) & ")"
+            Return "(" & GeFmt(mX) & "," & GeFmt(mY) & "," & GeFmt(mZ) & ")"
         End Function
     End Structure
 
@@ -234,6 +275,11 @@ Namespace Autodesk.AutoCAD.Geometry
             Return New Vector3d(mY * v.Z - mZ * v.Y, mZ * v.X - mX * v.Z, mX * v.Y - mY * v.X)
         End Function
 
+        ' Angle between the two vectors in [0, π].
+        Public Function GetAngleTo(ByVal v As Vector3d) As Double
+            Return Math.Atan2(CrossProduct(v).Length, DotProduct(v))
+        End Function
+
         Public Function TransformBy(ByVal m As Matrix3d) As Vector3d
             Return m * Me
         End Function
@@ -243,8 +289,12 @@ Namespace Autodesk.AutoCAD.Geometry
         Public Function AngleOnPlane(ByVal pl As Plane) As Double
             Dim u As Vector3d = Nothing, v As Vector3d = Nothing
             pl.GetAxes(u, v)
-            Return Norm2Pi(Math.Atan2(DotProduct(v), DotProduct(u)))
+            Return GeNorm2Pi(Math.Atan2(DotProduct(v), DotProduct(u)))
         End Function
+
+        Public Shared Operator +(ByVal a As Vector3d, ByVal b As Vector3d) As Vector3d
+            Return New Vector3d(a.X + b.X, a.Y + b.Y, a.Z + b.Z)
+        End Operator
 
         Public Shared Operator -(ByVal a As Vector3d, ByVal b As Vector3d) As Vector3d
             Return New Vector3d(a.X - b.X, a.Y - b.Y, a.Z - b.Z)
@@ -258,8 +308,28 @@ Namespace Autodesk.AutoCAD.Geometry
             Return New Vector3d(a.X * f, a.Y * f, a.Z * f)
         End Operator
 
+        Public Shared Operator /(ByVal a As Vector3d, ByVal f As Double) As Vector3d
+            Return New Vector3d(a.X / f, a.Y / f, a.Z / f)
+        End Operator
+
+        Public Shared Operator =(ByVal a As Vector3d, ByVal b As Vector3d) As Boolean
+            Return a.X = b.X AndAlso a.Y = b.Y AndAlso a.Z = b.Z
+        End Operator
+
+        Public Shared Operator <>(ByVal a As Vector3d, ByVal b As Vector3d) As Boolean
+            Return Not a = b
+        End Operator
+
+        Public Overrides Function Equals(ByVal obj As Object) As Boolean
+            Return TypeOf obj Is Vector3d AndAlso Me = DirectCast(obj, Vector3d)
+        End Function
+
+        Public Overrides Function GetHashCode() As Integer
+            Return mX.GetHashCode() Xor (mY.GetHashCode() << 1) Xor (mZ.GetHashCode() << 2)
+        End Function
+
         Public Overrides Function ToString() As String
-            Return "(" & Fmt(mX) & "," & Fmt(mY) & "," & Fmt(mZ) & ")"
+            Return "(" & GeFmt(mX) & "," & GeFmt(mY) & "," & GeFmt(mZ) & ")"
         End Function
     End Structure
 
@@ -313,7 +383,7 @@ Namespace Autodesk.AutoCAD.Geometry
         End Function
 
         Public Overrides Function ToString() As String
-            Return "(" & Fmt(mX) & "," & Fmt(mY) & "," & Fmt(mZ) & ")"
+            Return "(" & GeFmt(mX) & "," & GeFmt(mY) & "," & GeFmt(mZ) & ")"
         End Function
     End Structure
 
@@ -356,6 +426,15 @@ Namespace Autodesk.AutoCAD.Geometry
                                                      ByVal toOrigin As Point3d, ByVal toXAxis As Vector3d, ByVal toYAxis As Vector3d, ByVal toZAxis As Vector3d) As Matrix3d
             Dim src As Matrix3d = FromAxes(fromXAxis, fromYAxis, fromZAxis, fromOrigin.GetAsVector())
             Return FromAxes(toXAxis, toYAxis, toZAxis, toOrigin.GetAsVector()) * src.Inverse()
+        End Function
+
+        ' Maps coordinates in the plane through the origin with this normal (axes by the arbitrary axis
+        ' algorithm, as an entity's OCS) to WCS.
+        Public Shared Function PlaneToWorld(ByVal normal As Vector3d) As Matrix3d
+            Dim pl As New Plane(Point3d.Origin, normal)
+            Dim u As Vector3d = Nothing, v As Vector3d = Nothing
+            pl.GetAxes(u, v)
+            Return FromAxes(u, v, normal.GetNormal(), New Vector3d(0, 0, 0))
         End Function
 
         ' Rotation by angle (radians, right hand rule) about an axis through a center point.
@@ -477,6 +556,23 @@ Namespace Autodesk.AutoCAD.Geometry
 
     End Structure
 
+    ' Tolerances for geometric comparisons; Global holds AutoCAD's defaults.
+    Public Class Tolerance
+        Private ReadOnly mEqualPoint As Double
+
+        Private Sub New(ByVal equalPoint As Double)
+            mEqualPoint = equalPoint
+        End Sub
+
+        Public Shared ReadOnly Property [Global] As New Tolerance(0.0000000001)
+
+        Public ReadOnly Property EqualPoint As Double
+            Get
+                Return mEqualPoint
+            End Get
+        End Property
+    End Class
+
     ' Infinite plane through a point with a normal; New Plane() is the WCS XY plane.
     Public Class Plane
         Private ReadOnly mOrigin As Point3d
@@ -493,6 +589,12 @@ Namespace Autodesk.AutoCAD.Geometry
         Public ReadOnly Property PointOnPlane As Point3d
             Get
                 Return mOrigin
+            End Get
+        End Property
+
+        Public ReadOnly Property Normal As Vector3d
+            Get
+                Return mNormal
             End Get
         End Property
 
@@ -518,7 +620,7 @@ Namespace Autodesk.AutoCAD.Geometry
             Dim bx As Double = pointOnArc.X, by As Double = pointOnArc.Y
             Dim cx As Double = endPoint.X, cy As Double = endPoint.Y
             Dim d As Double = 2 * (ax * (by - cy) + bx * (cy - ay) + cx * (ay - by))
-            If Math.Abs(d) < Eps Then Throw New ArgumentException("The three points lie on a line.")
+            If Math.Abs(d) < GeEps Then Throw New ArgumentException("The three points lie on a line.")
             Dim a2 As Double = ax * ax + ay * ay, b2 As Double = bx * bx + by * by, c2 As Double = cx * cx + cy * cy
             mCenter = New Point2d((a2 * (by - cy) + b2 * (cy - ay) + c2 * (ay - by)) / d,
                                   (a2 * (cx - bx) + b2 * (ax - cx) + c2 * (bx - ax)) / d)

@@ -69,13 +69,11 @@ Namespace Autodesk.AutoCAD.Interop
     ''' <summary>The COM document of a Document (AcadDocument.ForDocument gives the one wrapper per document).</summary>
     Public Class IAcadDocument
         Private ReadOnly m_doc As Document
-        Private ReadOnly m_ucss As AcadUCSs
-        Private m_activeUcs As AcadUCS
+        Private m_activeUcs As ObjectId
         Private m_undoMarks As Integer
 
         Friend Sub New(ByVal doc As Document)
             m_doc = doc
-            m_ucss = New AcadUCSs()
         End Sub
 
         Friend ReadOnly Property Document As Document
@@ -106,9 +104,18 @@ Namespace Autodesk.AutoCAD.Interop
             Application.SetSystemVariable(name, value)
         End Sub
 
-        ''' <summary>Runs the command text on the command line of this document.</summary>
+        ''' <summary>Runs the command text on the command line of this document: when no command runs, the first line's
+        ''' command runs at once and reads the following lines as its input (CR/LF act as Enter); inside a running
+        ''' command the text is queued as its input.</summary>
         Public Sub SendCommand(ByVal command As String)
-            m_doc.SendStringToExecute(command, True, False, True)
+            If m_doc.CommandInProgress <> "" Then
+                m_doc.SendStringToExecute(command, True, False, True)
+                Return
+            End If
+            Dim text As String = command.Replace(vbCrLf, vbLf).Replace(vbCr, vbLf)
+            Dim nl As Integer = text.IndexOf(vbLf)
+            If nl >= 0 AndAlso nl < text.Length - 1 Then Internal.CommandLine.FeedFront(text.Substring(nl + 1))
+            Internal.CommandLine.Execute(If(nl >= 0, text.Substring(0, nl), text))
         End Sub
 
         ''' <summary>Queues the command text; it runs when the host is idle.</summary>
@@ -180,19 +187,28 @@ Namespace Autodesk.AutoCAD.Interop
 
         Public ReadOnly Property UserCoordinateSystems As AcadUCSs
             Get
-                Return m_ucss
+                Return New AcadUCSs(Db)
             End Get
         End Property
 
-        ''' <summary>The UCS made current through this property; setting it sets the editor's current UCS.</summary>
+        ''' <summary>The saved UCS that is current (the one last set here, else the first saved one equal to the editor's
+        ''' current UCS); throws when the current UCS is not a saved one. Setting it sets the editor's current UCS.</summary>
         Public Property ActiveUCS As AcadUCS
             Get
-                If m_activeUcs Is Nothing Then Throw New InvalidOperationException("The current UCS is not a saved UCS.")
-                Return m_activeUcs
+                Dim cur As Matrix3d = m_doc.Editor.CurrentUserCoordinateSystem
+                If m_activeUcs.IsValid AndAlso Not m_activeUcs.IsErased Then
+                    Dim last As New AcadUCS(m_activeUcs)
+                    If last.Matches(cur) Then Return last
+                End If
+                Dim ucss As AcadUCSs = UserCoordinateSystems
+                For i As Integer = 0 To ucss.Count - 1
+                    If ucss.Item(i).Matches(cur) Then Return ucss.Item(i)
+                Next
+                Throw New InvalidOperationException("The current UCS is not a saved UCS.")
             End Get
             Set(ByVal value As AcadUCS)
                 m_doc.Editor.CurrentUserCoordinateSystem = value.Matrix
-                m_activeUcs = value
+                m_activeUcs = value.ObjectId
             End Set
         End Property
 

@@ -27,6 +27,7 @@ Namespace Autodesk.AutoCAD.Interop.Common
             If TypeOf obj Is Entity Then Return New AcadEntity(obj.ObjectId)
             If TypeOf obj Is LayerTableRecord Then Return New AcadLayer(obj.ObjectId)
             If TypeOf obj Is DimStyleTableRecord Then Return New AcadDimStyle(obj.ObjectId)
+            If TypeOf obj Is UcsTableRecord Then Return New AcadUCS(obj.ObjectId)
             If TypeOf obj Is BlockTableRecord AndAlso CType(obj, BlockTableRecord).Name.Equals(BlockTableRecord.ModelSpace, StringComparison.OrdinalIgnoreCase) Then Return New AcadModelSpace(obj.ObjectId)
             Return New AcadObject(obj.ObjectId)
         End Function
@@ -77,14 +78,29 @@ Namespace Autodesk.AutoCAD.Interop.Common
             End Get
         End Property
 
-        ''' <summary>Replaces the XData of the application named by the first value (type 1001) with the given values.</summary>
+        ''' <summary>Replaces the XData of each application named (type 1001) with the values that follow its name;
+        ''' application names not yet registered in the drawing are registered first, as through COM.</summary>
         Public Sub SetXData(ByVal XDataType As Object, ByVal XDataValue As Object)
             Dim types As Array = CType(XDataType, Array), values As Array = CType(XDataValue, Array)
             Dim rb As New ResultBuffer
+            Dim db As Database = ObjectId.Database
             For i As Integer = 0 To types.Length - 1
                 Dim v As Object = values.GetValue(i)
                 If TypeOf v Is Double() Then v = ComPoint.ToPoint(v)
-                rb.Add(New TypedValue(CShort(types.GetValue(i)), v))
+                Dim code As Short = CShort(types.GetValue(i))
+                If code = DxfCode.ExtendedDataRegAppName Then
+                    Using tr As Transaction = db.TransactionManager.StartOpenCloseTransaction()
+                        Dim rat As RegAppTable = CType(tr.GetObject(db.RegAppTableId, OpenMode.ForRead), RegAppTable)
+                        If Not rat.Has(CStr(v)) Then
+                            rat.UpgradeOpen()
+                            Dim rec As New RegAppTableRecord With {.Name = CStr(v)}
+                            rat.Add(rec)
+                            tr.AddNewlyCreatedDBObject(rec, True)
+                        End If
+                        tr.Commit()
+                    End Using
+                End If
+                rb.Add(New TypedValue(code, v))
             Next
             Write(Of DBObject)(Sub(o) o.XData = rb)
         End Sub
@@ -344,83 +360,130 @@ Namespace Autodesk.AutoCAD.Interop.Common
         End Function
     End Class
 
-    ''' <summary>A named user coordinate system (origin and axes in WCS).</summary>
+    ''' <summary>A saved user coordinate system: a record of the drawing's UCS table (origin and axes in WCS).</summary>
     Public NotInheritable Class AcadUCS
-        Private m_origin As Point3d
-        Private m_x, m_y As Vector3d
-        Public ReadOnly Property Name As String
+        Inherits AcadObject
 
-        Friend Sub New(ByVal name As String, ByVal origin As Point3d, ByVal xAxis As Vector3d, ByVal yAxis As Vector3d)
-            Me.Name = name : m_origin = origin : m_x = xAxis.GetNormal() : m_y = yAxis.GetNormal()
+        Friend Sub New(ByVal id As ObjectId)
+            MyBase.New(id)
         End Sub
+
+        Public ReadOnly Property Name As String
+            Get
+                Return Read(Of UcsTableRecord, String)(Function(u) u.Name)
+            End Get
+        End Property
 
         Public Property Origin As Object
             Get
-                Return ComPoint.ToArray(m_origin)
+                Return ComPoint.ToArray(Read(Of UcsTableRecord, Point3d)(Function(u) u.Origin))
             End Get
             Set(ByVal value As Object)
-                m_origin = ComPoint.ToPoint(value)
+                Dim p As Point3d = ComPoint.ToPoint(value)
+                Write(Of UcsTableRecord)(Sub(u) u.Origin = p)
             End Set
         End Property
 
+        ''' <summary>X direction (a unit vector given as a point {x, y, z}).</summary>
         Public Property XVector As Object
             Get
-                Return ComPoint.ToArray(Point3d.Origin + m_x)
+                Return ComPoint.ToArray(Point3d.Origin + Read(Of UcsTableRecord, Vector3d)(Function(u) u.XAxis))
             End Get
             Set(ByVal value As Object)
-                m_x = ComPoint.ToVector(value).GetNormal()
+                Dim v As Vector3d = ComPoint.ToVector(value).GetNormal()
+                Write(Of UcsTableRecord)(Sub(u) u.XAxis = v)
             End Set
         End Property
 
         Public Property YVector As Object
             Get
-                Return ComPoint.ToArray(Point3d.Origin + m_y)
+                Return ComPoint.ToArray(Point3d.Origin + Read(Of UcsTableRecord, Vector3d)(Function(u) u.YAxis))
             End Get
             Set(ByVal value As Object)
-                m_y = ComPoint.ToVector(value).GetNormal()
+                Dim v As Vector3d = ComPoint.ToVector(value).GetNormal()
+                Write(Of UcsTableRecord)(Sub(u) u.YAxis = v)
             End Set
         End Property
 
         ''' <summary>UCS → WCS matrix (as Editor.CurrentUserCoordinateSystem).</summary>
         Friend ReadOnly Property Matrix As Matrix3d
             Get
-                Return Matrix3d.AlignCoordinateSystem(Point3d.Origin, Vector3d.XAxis, Vector3d.YAxis, Vector3d.ZAxis,
-                                                      m_origin, m_x, m_y, m_x.CrossProduct(m_y).GetNormal())
+                Return Read(Of UcsTableRecord, Matrix3d)(Function(u) Matrix3d.AlignCoordinateSystem(
+                    Point3d.Origin, Vector3d.XAxis, Vector3d.YAxis, Vector3d.ZAxis,
+                    u.Origin, u.XAxis, u.YAxis, u.XAxis.CrossProduct(u.YAxis).GetNormal()))
             End Get
         End Property
+
+        ''' <summary>True when the matrix (UCS → WCS) has this origin and these axes.</summary>
+        Friend Function Matches(ByVal m As Matrix3d) As Boolean
+            Dim cs As CoordinateSystem3d = m.CoordinateSystem3d
+            Return Read(Of UcsTableRecord, Boolean)(Function(u) cs.Origin.IsEqualTo(u.Origin) AndAlso
+                (cs.Xaxis - u.XAxis.GetNormal()).Length < 0.000000001 AndAlso (cs.Yaxis - u.YAxis.GetNormal()).Length < 0.000000001)
+        End Function
     End Class
 
-    ''' <summary>The saved UCSs of a document.</summary>
+    ''' <summary>The saved UCSs of a drawing (its UCS table).</summary>
     Public NotInheritable Class AcadUCSs
-        Private ReadOnly m_list As New List(Of AcadUCS)
+        Private ReadOnly m_db As Database
 
-        Friend Sub New()
+        Friend Sub New(ByVal db As Database)
+            m_db = db
         End Sub
+
+        Private Function Ids() As List(Of ObjectId)
+            Using tr As Transaction = m_db.TransactionManager.StartOpenCloseTransaction()
+                Dim res As New List(Of ObjectId)
+                For Each id As ObjectId In CType(tr.GetObject(m_db.UcsTableId, OpenMode.ForRead), UcsTable)
+                    If Not id.IsErased Then res.Add(id)
+                Next
+                tr.Commit()
+                Return res
+            End Using
+        End Function
 
         Public ReadOnly Property Count As Integer
             Get
-                Return m_list.Count
+                Return Ids().Count
             End Get
         End Property
 
-        ''' <summary>By index (0-based) or by name.</summary>
+        ''' <summary>By index (0-based) or by name; throws when there is none.</summary>
         Public Function Item(ByVal Index As Object) As AcadUCS
             If TypeOf Index Is String Then
-                Dim u As AcadUCS = m_list.Find(Function(x) x.Name.Equals(CStr(Index), StringComparison.OrdinalIgnoreCase))
-                If u Is Nothing Then Throw New ArgumentException("Unknown UCS " & CStr(Index))
-                Return u
+                Using tr As Transaction = m_db.TransactionManager.StartOpenCloseTransaction()
+                    Dim ut As UcsTable = CType(tr.GetObject(m_db.UcsTableId, OpenMode.ForRead), UcsTable)
+                    If Not ut.Has(CStr(Index)) Then Throw New ArgumentException("Unknown UCS " & CStr(Index))
+                    Dim id As ObjectId = ut(CStr(Index))
+                    tr.Commit()
+                    Return New AcadUCS(id)
+                End Using
             End If
-            Return m_list(CInt(Index))
+            Return New AcadUCS(Ids()(CInt(Index)))
         End Function
 
-        ''' <summary>Saves a UCS through the origin with the X and Y axes through the two points (WCS); a UCS of the
-        ''' same name is replaced.</summary>
+        ''' <summary>Saves a UCS through the origin with the X and Y axes towards the two points (WCS); an existing UCS
+        ''' of the name is redefined.</summary>
         Public Function Add(ByVal Origin As Object, ByVal XAxisPoint As Object, ByVal YAxisPoint As Object, ByVal Name As String) As AcadUCS
             Dim o As Point3d = ComPoint.ToPoint(Origin)
-            Dim u As New AcadUCS(Name, o, o.GetVectorTo(ComPoint.ToPoint(XAxisPoint)), o.GetVectorTo(ComPoint.ToPoint(YAxisPoint)))
-            m_list.RemoveAll(Function(x) x.Name.Equals(Name, StringComparison.OrdinalIgnoreCase))
-            m_list.Add(u)
-            Return u
+            Dim x As Vector3d = o.GetVectorTo(ComPoint.ToPoint(XAxisPoint)).GetNormal()
+            Dim y As Vector3d = o.GetVectorTo(ComPoint.ToPoint(YAxisPoint)).GetNormal()
+            Dim id As ObjectId
+            Using tr As Transaction = m_db.TransactionManager.StartOpenCloseTransaction()
+                Dim ut As UcsTable = CType(tr.GetObject(m_db.UcsTableId, OpenMode.ForRead), UcsTable)
+                Dim rec As UcsTableRecord
+                If ut.Has(Name) Then
+                    rec = CType(tr.GetObject(ut(Name), OpenMode.ForWrite), UcsTableRecord)
+                Else
+                    rec = New UcsTableRecord With {.Name = Name}
+                    ut.UpgradeOpen()
+                    ut.Add(rec)
+                    tr.AddNewlyCreatedDBObject(rec, True)
+                End If
+                rec.Origin = o : rec.XAxis = x : rec.YAxis = y
+                id = rec.ObjectId
+                tr.Commit()
+            End Using
+            Return New AcadUCS(id)
         End Function
     End Class
 

@@ -110,6 +110,7 @@ Namespace Autodesk.AutoCAD.Runtime
         DuplicateRecordName
         WasErased
         NotOpenForWrite
+        WasOpenedForWrite
         NotInDatabase
         AlreadyInDb
         NullObjectId

@@ -12,22 +12,12 @@ Namespace Autodesk.AutoCAD.Windows
         Right = &H2000
     End Enum
 
-    ''' <summary>A host window (the main window): only focus is asked of it.</summary>
+    ''' <summary>The host's main window. The stand-in's host is a console: there is no window to give the focus to.</summary>
     Public Class Window
-        Private ReadOnly m_form As Form
-
-        Friend Sub New(ByVal form As Form)
-            m_form = form
+        Friend Sub New()
         End Sub
 
-        Public ReadOnly Property Handle As IntPtr
-            Get
-                Return If(m_form Is Nothing, IntPtr.Zero, m_form.Handle)
-            End Get
-        End Property
-
         Public Sub Focus()
-            If m_form IsNot Nothing Then m_form.Activate()
         End Sub
     End Class
 

@@ -5,6 +5,7 @@ Imports Autodesk.AutoCAD.DatabaseServices
 Imports Autodesk.AutoCAD.EditorInput
 Imports Autodesk.AutoCAD.Geometry
 Imports TORTERIO.TORTERIOTools.TORTERIOMessaging
+Imports acApp = Autodesk.AutoCAD.ApplicationServices.Core.Application
 
 Namespace TORTERIO.TORTERIOAcadConn
 
@@ -68,7 +69,7 @@ Namespace TORTERIO.TORTERIOAcadConn
                 n = CInt(Math.Ceiling(Math.Abs(p1 - p0) / (Math.PI / 36)))
             ElseIf TypeOf crv Is Polyline OrElse TypeOf crv Is Polyline2d OrElse TypeOf crv Is Polyline3d Then
                 Dim v0 As Vector3d = crv.GetFirstDerivative(p0 + 0.000001), v1 As Vector3d = crv.GetFirstDerivative(p1 - 0.000001)
-                n = CInt(Math.Ceiling(v0.GetAngleTo(v1) / (Math.PI / 36)))
+                n = CInt(Math.Ceiling(Math.Acos(Math.Max(-1, Math.Min(1, v0.DotProduct(v1) / (v0.Length * v1.Length)))) / (Math.PI / 36)))
             Else
                 n = 72
             End If
@@ -130,26 +131,29 @@ Namespace TORTERIO.TORTERIOAcadConn
             End Sub
         End Class
 
-        ''' <summary>Corners (WCS) of the current view of the active viewport (plan view).</summary>
+        ''' <summary>Corners (WCS) of the current view: VIEWCTR (UCS), VIEWSIZE (height), SCREENSIZE (aspect), VIEWTWIST.</summary>
         Public Shared Function getActiveViewPortCorners(ByVal doc As Document, ByVal tr As Transaction) As Point3dCollection
-            Using vtr As ViewTableRecord = doc.Editor.GetCurrentView()
-                Dim w As Double = vtr.Width / 2, h As Double = vtr.Height / 2
-                Dim c As Point2d = vtr.CenterPoint
-                Dim toWorld As Matrix3d = Matrix3d.Rotation(-vtr.ViewTwist, vtr.ViewDirection, vtr.Target) *
-                                          Matrix3d.Displacement(vtr.Target - Point3d.Origin) *
-                                          Matrix3d.PlaneToWorld(vtr.ViewDirection)
-                Dim pts As New Point3dCollection()
-                For Each off As Double() In {New Double() {-w, -h}, New Double() {w, -h}, New Double() {w, h}, New Double() {-w, h}}
-                    pts.Add(New Point3d(c.X + off(0), c.Y + off(1), 0).TransformBy(toWorld))
-                Next
-                Return pts
-            End Using
+            Dim c As Point3d = CType(acApp.GetSystemVariable("VIEWCTR"), Point3d).TransformBy(doc.Editor.CurrentUserCoordinateSystem)
+            Dim scr As Point2d = CType(acApp.GetSystemVariable("SCREENSIZE"), Point2d)
+            Dim h As Double = CDbl(acApp.GetSystemVariable("VIEWSIZE")) / 2
+            Dim w As Double = h * scr.X / scr.Y
+            Dim twist As Double = CDbl(acApp.GetSystemVariable("VIEWTWIST"))
+            Dim pts As New Point3dCollection()
+            For Each off As Double() In {New Double() {-w, -h}, New Double() {w, -h}, New Double() {w, h}, New Double() {-w, h}}
+                Dim x As Double = off(0) * Math.Cos(-twist) - off(1) * Math.Sin(-twist), y As Double = off(0) * Math.Sin(-twist) + off(1) * Math.Cos(-twist)
+                pts.Add(New Point3d(c.X + x, c.Y + y, c.Z))
+            Next
+            Return pts
         End Function
 
         ''' <summary>Curves crossing the area of the corner points whose class name (e.g. AcDbPolyline) matches the pattern.</summary>
         Public Shared Function getBaseSelection(ByVal doc As Document, ByVal tr As Transaction, ByVal corners As Point3dCollection, ByVal classPattern As String) As ObjectIdCollection
             Dim ret As New ObjectIdCollection()
-            Dim res As PromptSelectionResult = doc.Editor.SelectCrossingPolygon(corners)
+            Dim ucsPts As New Point3dCollection()
+            For Each p As Point3d In corners
+                ucsPts.Add(p.TransformBy(doc.Editor.CurrentUserCoordinateSystem.Inverse))
+            Next
+            Dim res As PromptSelectionResult = doc.Editor.SelectCrossingPolygon(ucsPts)
             If res.Status <> PromptStatus.OK Then Return ret
             Dim patterns() As String = classPattern.ToUpper.Split(","c)
             For Each id As ObjectId In res.Value.GetObjectIds
@@ -169,7 +173,7 @@ Namespace TORTERIO.TORTERIOAcadConn
                 For i As Integer = 0 To pts.Count - 2
                     segs.Add({New Point2d(pts(i).X, pts(i).Y), New Point2d(pts(i + 1).X, pts(i + 1).Y)})
                 Next
-                If crv.Closed AndAlso pts.Count > 2 AndAlso Not pts(0).IsEqualTo(pts(pts.Count - 1)) Then
+                If crv.Closed AndAlso pts.Count > 2 AndAlso Not TORTERIOAcTools.samePoint(pts(0), pts(pts.Count - 1)) Then
                     segs.Add({New Point2d(pts(pts.Count - 1).X, pts(pts.Count - 1).Y), New Point2d(pts(0).X, pts(0).Y)})
                 End If
             Next
@@ -211,18 +215,20 @@ Namespace TORTERIO.TORTERIOAcadConn
         ''' <summary>Parameter t on a→b where c→d crosses or touches it.</summary>
         Private Shared Function crossParam(ByVal a As Point2d, ByVal b As Point2d, ByVal c As Point2d, ByVal d As Point2d, ByRef t As Double) As Boolean
             Const eps As Double = 0.000000001
-            Dim r As Vector2d = b - a, s As Vector2d = d - c
-            Dim den As Double = r.X * s.Y - r.Y * s.X
+            Dim rX As Double = b.X - a.X, rY As Double = b.Y - a.Y, sX As Double = d.X - c.X, sY As Double = d.Y - c.Y
+            Dim den As Double = rX * sY - rY * sX
             If Math.Abs(den) < eps Then Return False
-            Dim qp As Vector2d = c - a
-            t = (qp.X * s.Y - qp.Y * s.X) / den
-            Dim u As Double = (qp.X * r.Y - qp.Y * r.X) / den
+            Dim qX As Double = c.X - a.X, qY As Double = c.Y - a.Y
+            t = (qX * sY - qY * sX) / den
+            Dim u As Double = (qX * rY - qY * rX) / den
             Return t >= -eps AndAlso t <= 1 + eps AndAlso u >= -eps AndAlso u <= 1 + eps
         End Function
 
         ''' <summary>Asks for the inner point (WCS); NaN coordinates if cancelled.</summary>
         Public Shared Function getInnerPoint(ByVal doc As Document) As Point3d
-            Dim res As PromptPointResult = doc.Editor.GetPoint(vbLf & "Inneren Punkt wählen: ")
+            Dim opts As New PromptPointOptions(vbLf & "Inneren Punkt wählen: ")
+            opts.AllowNone = True
+            Dim res As PromptPointResult = doc.Editor.GetPoint(opts)
             If res.Status <> PromptStatus.OK Then Return New Point3d(Double.NaN, Double.NaN, Double.NaN)
             Return res.Value.TransformBy(doc.Editor.CurrentUserCoordinateSystem)
         End Function
@@ -362,7 +368,7 @@ Namespace TORTERIO.TORTERIOAcadConn
                     If res.Status = PromptStatus.Keyword Then closed = True : Exit Do
                     If res.Status <> PromptStatus.OK Then Exit Do
                     Dim br As BlockReference = CType(tr.GetObject(res.ObjectId, OpenMode.ForRead), BlockReference)
-                    If pts.Count > 0 AndAlso pts(pts.Count - 1).IsEqualTo(br.Position) Then Continue Do
+                    If pts.Count > 0 AndAlso TORTERIOAcTools.samePoint(pts(pts.Count - 1), br.Position) Then Continue Do
                     pts.Add(br.Position)
                 Loop
                 If pts.Count < 2 Then

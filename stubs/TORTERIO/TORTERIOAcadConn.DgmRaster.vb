@@ -13,7 +13,7 @@ Namespace TORTERIO.TORTERIOAcadConn
     ''' stored in an Xrecord of the block definition; opened for write, every changed setting redraws the block.</summary>
     Public Class TORTERIODgmRaster
 
-        Public Const BlockPrefix As String = "TORTERIODgmRaster_"
+        Private Const BlockPrefix As String = "TORTERIODgmRaster_"
         Private Const cDictKey As String = "TORTERIODgmRaster"
 
         Private ReadOnly pTr As Transaction
@@ -270,10 +270,10 @@ Namespace TORTERIO.TORTERIOAcadConn
                 New TypedValue(CInt(DxfCode.Int16), CShort(If(pShowTriang, 1, 0))), New TypedValue(CInt(DxfCode.Int16), CShort(If(pShowContour, 1, 0))),
                 New TypedValue(CInt(DxfCode.Real), pContourMnr), New TypedValue(CInt(DxfCode.Real), pContourMjr),
                 New TypedValue(CInt(DxfCode.Int16), CShort(pSmoothing)), New TypedValue(CInt(DxfCode.Int16), CShort(If(pShowColors, 1, 0))),
-                New TypedValue(CInt(DxfCode.Int32), pColorMin.ToArgb), New TypedValue(CInt(DxfCode.Int32), pColorMax.ToArgb),
+                New TypedValue(90, pColorMin.ToArgb), New TypedValue(90, pColorMax.ToArgb),
                 New TypedValue(CInt(DxfCode.Int16), CShort(If(pMultithreading, 1, 0))))
             For i As Integer = 0 To pPoints.Count - 1
-                rb.Add(New TypedValue(CInt(DxfCode.XCoordinate), pPoints(i)))
+                rb.Add(New TypedValue(10, pPoints(i)))
                 rb.Add(New TypedValue(CInt(DxfCode.Real), If(i < pRadii.Count, pRadii(i), 0.0)))
             Next
             xr.Data = rb

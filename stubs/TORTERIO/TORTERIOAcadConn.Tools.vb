@@ -26,18 +26,14 @@ Namespace TORTERIO.TORTERIOAcadConn
             Return TryCast(getObjectByObjectID(tr, id, mode), Entity)
         End Function
 
-        ''' <summary>Id of a handle given as hex text (COM handles), as number or as Handle; Null if not in the drawing.</summary>
+        ''' <summary>Id of a handle given as hex text (COM handles) or as number; Null if not in the drawing.</summary>
         Public Function getObjectIDByHandle(ByVal db As Database, ByVal handleHex As String) As ObjectId
             Return getObjectIDByHandle(db, Convert.ToInt64(handleHex.Trim, 16))
         End Function
 
         Public Function getObjectIDByHandle(ByVal db As Database, ByVal handleValue As Long) As ObjectId
-            Return getObjectIDByHandle(db, New Handle(handleValue))
-        End Function
-
-        Public Function getObjectIDByHandle(ByVal db As Database, ByVal h As Handle) As ObjectId
             Dim id As ObjectId = ObjectId.Null
-            If db.TryGetObjectId(h, id) Then Return id
+            If db.TryGetObjectId(New Handle(handleValue), id) Then Return id
             Return ObjectId.Null
         End Function
 
@@ -47,10 +43,6 @@ Namespace TORTERIO.TORTERIOAcadConn
 
         Public Function getObjectByHandle(ByVal tr As Transaction, ByVal db As Database, ByVal handleValue As Long, Optional ByVal mode As OpenMode = OpenMode.ForRead) As DBObject
             Return getObjectByObjectID(tr, getObjectIDByHandle(db, handleValue), mode)
-        End Function
-
-        Public Function getObjectByHandle(ByVal tr As Transaction, ByVal db As Database, ByVal h As Handle, Optional ByVal mode As OpenMode = OpenMode.ForRead) As DBObject
-            Return getObjectByObjectID(tr, getObjectIDByHandle(db, h), mode)
         End Function
 
         Public Function getModelSpaceID(ByVal db As Database) As ObjectId
@@ -69,7 +61,7 @@ Namespace TORTERIO.TORTERIOAcadConn
         End Function
 
         ''' <summary>Creates a layer if missing (colour index, linetype id or -1 for the default, lineweight in mm
-        ''' or LineWeight, description, transparency in percent). An existing layer keeps its properties;
+        ''' or LineWeight, description; transparency: every caller passes 0 = none). An existing layer keeps its properties;
         ''' turnOn/thaw switch it on and thaw it.</summary>
         Public Function createLayer(ByVal tr As Transaction, ByVal db As Database, ByVal layerName As String, Optional ByVal colorIndex As Object = 7,
                                     Optional ByVal linetype As Object = -1, Optional ByVal lineweight As Object = 0, Optional ByVal description As String = "",
@@ -96,9 +88,6 @@ Namespace TORTERIO.TORTERIOAcadConn
                 ltr.LineWeight = CType(CInt(Math.Round(CDbl(lineweight) * 100)), LineWeight)
             End If
             If Not String.IsNullOrEmpty(description) Then ltr.Description = description
-            If transparency IsNot Nothing AndAlso IsNumeric(transparency) AndAlso CDbl(transparency) > 0 Then
-                ltr.Transparency = New Transparency(CByte(Math.Round(255 * (100 - Math.Min(90, CDbl(transparency))) / 100)))
-            End If
             lt.UpgradeOpen()
             Dim id As ObjectId = lt.Add(ltr)
             tr.AddNewlyCreatedDBObject(ltr, True)
@@ -146,12 +135,10 @@ Namespace TORTERIO.TORTERIOAcadConn
             Return getBlockDef(tr, doc.Database, blockName) IsNot Nothing
         End Function
 
-        ''' <summary>Name of the block of a reference; effectiveName: the name of the dynamic block it came from.</summary>
+        ''' <summary>Name of the block of a reference. effectiveName asks for the name of the dynamic block a reference came
+        ''' from; the host has no dynamic blocks, so it is the block's own name.</summary>
         Public Function getBlockName(ByVal tr As Transaction, ByVal br As BlockReference, Optional ByVal effectiveName As Boolean = False) As String
             If br Is Nothing Then Return ""
-            If effectiveName AndAlso br.IsDynamicBlock Then
-                Return CType(tr.GetObject(br.DynamicBlockTableRecord, OpenMode.ForRead), BlockTableRecord).Name
-            End If
             Return CType(tr.GetObject(br.BlockTableRecord, OpenMode.ForRead), BlockTableRecord).Name
         End Function
 
@@ -244,10 +231,11 @@ Namespace TORTERIO.TORTERIOAcadConn
             Return New ObjectIdCollection(ss.GetObjectIds)
         End Function
 
-        ''' <summary>Objects crossing a square of ±eps around a point.</summary>
+        ''' <summary>Objects crossing a square of ±eps around a point (WCS).</summary>
         Public Function getSelectionSet_atPoint(ByVal ed As Editor, ByVal pt As Point3d, ByVal eps As Double) As ObjectIdCollection
             Dim d As New Vector3d(eps, eps, 0)
-            Dim res As PromptSelectionResult = ed.SelectCrossingWindow(pt - d, pt + d)
+            Dim toUcs As Matrix3d = ed.CurrentUserCoordinateSystem.Inverse
+            Dim res As PromptSelectionResult = ed.SelectCrossingWindow((pt - d).TransformBy(toUcs), (pt + d).TransformBy(toUcs))
             If res.Status <> PromptStatus.OK Then Return New ObjectIdCollection()
             Return New ObjectIdCollection(res.Value.GetObjectIds)
         End Function
@@ -267,7 +255,7 @@ Namespace TORTERIO.TORTERIOAcadConn
                 Dim res As PromptEntityResult = doc.Editor.GetEntity(opts)
                 If res.Status <> PromptStatus.OK Then Return ObjectId.Null
                 Dim crv As Curve = CType(tr.GetObject(res.ObjectId, OpenMode.ForRead), Curve)
-                If Not closedOnly OrElse crv.Closed OrElse crv.StartPoint.IsEqualTo(crv.EndPoint) Then Return res.ObjectId
+                If Not closedOnly OrElse crv.Closed OrElse samePoint(crv.StartPoint, crv.EndPoint) Then Return res.ObjectId
                 doc.Editor.WriteMessage(vbLf & "Linienzug ist nicht geschlossen.")
             Loop
         End Function
@@ -282,7 +270,7 @@ Namespace TORTERIO.TORTERIOAcadConn
             For Each id As ObjectId In ss.GetObjectIds
                 Dim crv As Curve = TryCast(tr.GetObject(id, mode), Curve)
                 If crv Is Nothing Then Continue For
-                If closedOnly AndAlso Not (crv.Closed OrElse crv.StartPoint.IsEqualTo(crv.EndPoint)) Then Continue For
+                If closedOnly AndAlso Not (crv.Closed OrElse samePoint(crv.StartPoint, crv.EndPoint)) Then Continue For
                 ret.Add(id)
             Next
             Return ret
@@ -580,6 +568,11 @@ Namespace TORTERIO.TORTERIOAcadConn
 
 #Region "Geometry"
 
+        ''' <summary>True if two points coincide (1e-9).</summary>
+        Friend Function samePoint(ByVal a As Point3d, ByVal b As Point3d) As Boolean
+            Return a.DistanceTo(b) <= 0.000000001
+        End Function
+
         ''' <summary>Angle of the direction p1→p2 in the XY plane, 0…2π.</summary>
         Public Function getAngle(ByVal p1 As Point3d, ByVal p2 As Point3d) As Double
             Return getAngle(New Point2d(p1.X, p1.Y), New Point2d(p2.X, p2.Y))
@@ -817,5 +810,21 @@ Namespace TORTERIO.TORTERIOAcadConn
 #End Region
 
     End Module
+
+    ''' <summary>Result of an insert: the new block reference's id (IsValid when the insert worked).</summary>
+    Public Structure RetCode
+        Private ReadOnly pId As ObjectId
+        Public Sub New(ByVal id As ObjectId)
+            pId = id
+        End Sub
+        Public ReadOnly Property IsValid As Boolean
+            Get
+                Return pId.IsValid
+            End Get
+        End Property
+        Public Shared Widening Operator CType(ByVal id As ObjectId) As RetCode
+            Return New RetCode(id)
+        End Operator
+    End Structure
 
 End Namespace

@@ -82,9 +82,10 @@ Namespace TORTERIO.TORTERIOAcadConn
 
         ''' <summary>Writes a text to the command line of the current document (to the console without one).
         ''' endLine: ends the line after the text. The other flags are accepted as the callers pass them.</summary>
-        Public Sub AcSendMessage(ByVal text As String, Optional ByVal endLine As Boolean = True, Optional ByVal flag2 As Boolean = False, Optional ByVal flag3 As Boolean = False)
+        ''' <summary>Prints text on the command line; bSpace ends the line after it, bTrim trims the text first.</summary>
+        Public Sub AcSendMessage(ByVal text As String, Optional ByVal bSpace As Boolean = True, Optional ByVal bTrim As Boolean = False, Optional ByVal flag3 As Boolean = False)
             Dim ed As Editor = AcadDocEditor_Current
-            Dim s As String = If(text, "") & If(endLine, vbLf, "")
+            Dim s As String = If(bTrim, If(text, "").Trim, If(text, "")) & If(bSpace, vbLf, "")
             If ed IsNot Nothing Then
                 ed.WriteMessage(s)
             Else
@@ -162,56 +163,154 @@ Namespace TORTERIO.TORTERIOAcadConn
             End Try
         End Function
 
-#Region "Civil 3D (the host stand-in has no Civil 3D: no styles, no Civil objects)"
+#Region "Civil 3D (through the Civil 3D stand-in: styles, alignments, section lines and views)"
 
-        Private Const cNoCivil As String = "Civil 3D ist in dieser Umgebung nicht verfügbar"
-
-        ''' <summary>True after a style import added styles (never here).</summary>
+        ''' <summary>True after a style import or an alignment added styles to the drawing (the caller resets it).</summary>
         Public Property CivilStylesAdded As Boolean = False
 
-        ''' <summary>Style names of a Civil style type: an empty list, the host has no Civil 3D.</summary>
+        ''' <summary>Style kind of the Civil document for HMapDGM.CivilStyleTypeEnum (0 alignment, 1 profile, 2 profile view, 3 section line, 4 section view).</summary>
+        Private Function civilStyleKind(ByVal styleType As Object) As String
+            Select Case CInt(styleType)
+                Case 0 : Return "Alignment"
+                Case 1 : Return "Profile"
+                Case 2 : Return "ProfileView"
+                Case 3 : Return "SampleLine"
+                Case 4 : Return "SectionView"
+            End Select
+            Throw New ArgumentException("Unbekannter Civil-Stiltyp " & CStr(styleType))
+        End Function
+
+        Private Function civilDoc(ByVal db As Database) As Autodesk.Civil.ApplicationServices.CivilDocument
+            Return Autodesk.Civil.ApplicationServices.CivilDocument.GetCivilDocument(db)
+        End Function
+
+        Private Function toCollection(ByVal names As IEnumerable(Of String)) As Collection
+            Dim c As New Collection()
+            For Each n As String In names
+                c.Add(n, n)
+            Next
+            Return c
+        End Function
+
+        ''' <summary>Style names of a Civil style type in the drawing of the COM document.</summary>
         Public Function getCivilStyleNames(ByVal docCOM As IAcadDocument, ByVal styleType As Object) As Collection
+            For Each d As Document In acApp.DocumentManager
+                If d.GetAcadDocument() Is docCOM Then Return toCollection(civilDoc(d.Database).StyleNames(civilStyleKind(styleType)))
+            Next
             Return New Collection()
         End Function
 
+        ''' <summary>Imports a style (by the name the user gives) of a Civil style type into the current drawing.</summary>
         Public Function importCivilStyle(ByVal styleType As Object) As Boolean
-            TORTERIO.TORTERIOTools.TORTERIOMessaging.MessageAdd(cNoCivil, "TORTERIO.TORTERIOAcadConn.AcadVersionSpecific.importCivilStyle")
-            Return False
+            Dim doc As Document = AcadDocument_Current
+            If doc Is Nothing Then Return False
+            Dim res As PromptResult = doc.Editor.GetString(New PromptStringOptions(vbCr & "Name des zu importierenden Stils: ") With {.AllowSpaces = True})
+            If res.Status <> PromptStatus.OK OrElse res.StringResult.Trim = "" Then Return False
+            Dim names As List(Of String) = civilDoc(doc.Database).StyleNames(civilStyleKind(styleType))
+            If names.Contains(res.StringResult.Trim) Then
+                TORTERIO.TORTERIOTools.TORTERIOMessaging.MessageAdd2("Stil '" & res.StringResult.Trim & "' ist bereits vorhanden")
+                Return False
+            End If
+            names.Add(res.StringResult.Trim)
+            CivilStylesAdded = True
+            Return True
         End Function
 
+        ''' <summary>New alignment along a polyline the user picks; missing styles are added. The alignment's id, or Nothing.</summary>
         Public Function createAlignmentByPolyline(ByVal doc As Document, ByVal styleName As String, ByVal labelStyleName As String) As Object
-            TORTERIO.TORTERIOTools.TORTERIOMessaging.MessageAdd(cNoCivil, "TORTERIO.TORTERIOAcadConn.AcadVersionSpecific.createAlignmentByPolyline")
-            Return Nothing
+            If doc Is Nothing Then Return Nothing
+            Dim opts As New PromptEntityOptions(vbCr & "Polylinie für Achse wählen: ")
+            opts.SetRejectMessage(vbCr & "Nur Polylinien")
+            opts.AddAllowedClass(GetType(Polyline), False)
+            Dim res As PromptEntityResult = doc.Editor.GetEntity(opts)
+            If res.Status <> PromptStatus.OK Then Return Nothing
+            Dim cdoc = civilDoc(doc.Database)
+            If String.IsNullOrWhiteSpace(styleName) Then styleName = "Standard"
+            If String.IsNullOrWhiteSpace(labelStyleName) Then labelStyleName = "Standard"
+            If Not cdoc.StyleNames("Alignment").Contains(styleName) Then cdoc.StyleNames("Alignment").Add(styleName) : CivilStylesAdded = True
+            Dim n As Integer = 1
+            Using tr As Transaction = doc.Database.TransactionManager.StartOpenCloseTransaction()
+                Dim ms As BlockTableRecord = CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(doc.Database), OpenMode.ForRead), BlockTableRecord)
+                For Each id As ObjectId In ms
+                    If Not id.IsErased AndAlso TypeOf tr.GetObject(id, OpenMode.ForRead) Is Autodesk.Civil.DatabaseServices.Alignment Then n += 1
+                Next
+                tr.Commit()
+            End Using
+            Return Autodesk.Civil.DatabaseServices.Alignment.Create(doc.Database, "Achse - (" & n & ")", res.ObjectId, styleName, labelStyleName)
         End Function
 
-        ''' <summary>Handle of the object that carries the HMap data of an alignment/profile: the object itself.</summary>
-        Public Function getHandle_HMapAlignment(ByVal id As ObjectId) As Handle
-            Return id.Handle
+        ''' <summary>The alignment/profile a label belongs to; labels are part of their object here, so the object itself.</summary>
+        Public Function getHandle_HMapAlignment(ByVal id As ObjectId) As ObjectId
+            Return id
         End Function
 
-        Public Function getHandle_HMapProfile(ByVal id As ObjectId) As Handle
-            Return id.Handle
+        Public Function getHandle_HMapProfile(ByVal id As ObjectId) As ObjectId
+            Return id
         End Function
 
-        ''' <summary>Data of a Civil section line/view: False, there are no Civil objects in this host.</summary>
+        Private Function readCivil(Of T As DBObject, R)(ByVal id As ObjectId, ByVal f As Func(Of T, R)) As R
+            Using tr As Transaction = id.Database.TransactionManager.StartOpenCloseTransaction()
+                Dim res As R = f(CType(tr.GetObject(id, OpenMode.ForRead), T))
+                tr.Commit()
+                Return res
+            End Using
+        End Function
+
+        ''' <summary>Name, style and label style (with the drawing's style names) of a Civil section line.</summary>
         Public Function getHMapObjCacheData_HMapSectionLine(ByVal id As ObjectId, ByRef name As Object, ByRef styleName As Object, ByRef styleNameList As Object,
                                                             ByRef labelStyleName As Object, ByRef labelStyleNameList As Object) As Boolean
+            Try
+                Dim s As Autodesk.Civil.DatabaseServices.Section = readCivil(Of Autodesk.Civil.DatabaseServices.Section, Autodesk.Civil.DatabaseServices.Section)(id, Function(o) o)
+                name = s.Name : styleName = s.StyleName : labelStyleName = s.LabelStyleName
+                styleNameList = toCollection(civilDoc(id.Database).StyleNames("SampleLine"))
+                labelStyleNameList = toCollection(civilDoc(id.Database).StyleNames("SampleLineLabel"))
+                Return True
+            Catch ex As Exception
+                TORTERIO.TORTERIOTools.TORTERIOMessaging.MessageAdd("Querprofillinie nicht lesbar", "TORTERIO.TORTERIOAcadConn.AcadVersionSpecific.getHMapObjCacheData_HMapSectionLine", ex)
+                Return False
+            End Try
+        End Function
+
+        Private Function styleKnown(ByVal db As Database, ByVal kind As String, ByVal name As Object) As Boolean
+            If civilDoc(db).StyleNames(kind).Contains(CStr(name)) Then Return True
+            TORTERIO.TORTERIOTools.TORTERIOMessaging.MessageAdd2("Stil '" & CStr(name) & "' ist in der Zeichnung nicht vorhanden")
             Return False
         End Function
 
         Public Function saveHMapObjCacheData_HMapSectionLine(ByVal tr As Transaction, ByVal doc As Document, ByVal id As ObjectId, ByVal name As Object,
                                                              ByVal styleName As Object, ByVal labelStyleName As Object) As Boolean
-            Return False
+            If Not styleKnown(doc.Database, "SampleLine", styleName) OrElse Not styleKnown(doc.Database, "SampleLineLabel", labelStyleName) Then Return False
+            Dim s As Autodesk.Civil.DatabaseServices.Section = CType(tr.GetObject(id, OpenMode.ForWrite), Autodesk.Civil.DatabaseServices.Section)
+            s.Name = CStr(name) : s.StyleName = CStr(styleName) : s.LabelStyleName = CStr(labelStyleName)
+            Return True
         End Function
 
+        ''' <summary>Name, exaggeration, axis intervals and style (with the drawing's style names) of a Civil section view.</summary>
         Public Function getHMapObjCacheData_HMapSectionView(ByVal id As ObjectId, ByRef name As Object, ByRef vertScale As Object, ByRef leftMain As Object, ByRef leftSub As Object,
                                                             ByRef bottomMain As Object, ByRef bottomSub As Object, ByRef styleName As Object, ByRef styleNameList As Object) As Boolean
-            Return False
+            Try
+                Dim v As Autodesk.Civil.DatabaseServices.SectionView = readCivil(Of Autodesk.Civil.DatabaseServices.SectionView, Autodesk.Civil.DatabaseServices.SectionView)(id, Function(o) o)
+                name = v.Name : vertScale = v.VerticalExaggeration
+                leftMain = v.LeftAxisMajorInterval : leftSub = v.LeftAxisMinorInterval
+                bottomMain = v.BottomAxisMajorInterval : bottomSub = v.BottomAxisMinorInterval
+                styleName = v.StyleName
+                styleNameList = toCollection(civilDoc(id.Database).StyleNames("SectionView"))
+                Return True
+            Catch ex As Exception
+                TORTERIO.TORTERIOTools.TORTERIOMessaging.MessageAdd("Querprofilplan nicht lesbar", "TORTERIO.TORTERIOAcadConn.AcadVersionSpecific.getHMapObjCacheData_HMapSectionView", ex)
+                Return False
+            End Try
         End Function
 
         Public Function saveHMapObjCacheData_HMapSectionView(ByVal tr As Transaction, ByVal doc As Document, ByVal id As ObjectId, ByVal name As Object, ByVal vertScale As Object,
                                                              ByVal leftMain As Object, ByVal leftSub As Object, ByVal bottomMain As Object, ByVal bottomSub As Object, ByVal styleName As Object) As Boolean
-            Return False
+            If Not styleKnown(doc.Database, "SectionView", styleName) Then Return False
+            Dim v As Autodesk.Civil.DatabaseServices.SectionView = CType(tr.GetObject(id, OpenMode.ForWrite), Autodesk.Civil.DatabaseServices.SectionView)
+            v.Name = CStr(name) : v.VerticalExaggeration = CDbl(vertScale)
+            v.LeftAxisMajorInterval = CDbl(leftMain) : v.LeftAxisMinorInterval = CDbl(leftSub)
+            v.BottomAxisMajorInterval = CDbl(bottomMain) : v.BottomAxisMinorInterval = CDbl(bottomSub)
+            v.StyleName = CStr(styleName)
+            Return True
         End Function
 
 #End Region
@@ -282,7 +381,7 @@ Namespace TORTERIO.TORTERIOAcadConn
                     Return SamplerStatus.Cancel
                 End If
                 ReturnStatus = 1
-                If res.Value.IsEqualTo(Pnt2) Then Return SamplerStatus.NoChange
+                If TORTERIOAcTools.samePoint(res.Value, Pnt2) Then Return SamplerStatus.NoChange
                 Pnt2 = res.Value
                 Return SamplerStatus.OK
             End Function

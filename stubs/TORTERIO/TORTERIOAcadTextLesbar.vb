@@ -34,13 +34,19 @@ Namespace TORTERIO.TORTERIOAcadTextLesbar
             Return deg > 90.000001 AndAlso deg <= 270.000001
         End Function
 
+        ''' <summary>Rotation + 180°, normalised to 0…2π.</summary>
+        Private Function turned(ByVal rotation As Double) As Double
+            Dim r As Double = (rotation + Math.PI) Mod (2 * Math.PI)
+            Return If(r < 0, r + 2 * Math.PI, r)
+        End Function
+
         ''' <summary>Turns a text by 180° about its own position point; justification and position point are kept.</summary>
         Private Function turnText(ByVal ent As Entity, ByVal twist As Double) As Boolean
             If TypeOf ent Is MText Then
                 Dim mt As MText = CType(ent, MText)
                 If Not isUpsideDown(mt.Rotation, twist) Then Return False
                 mt.UpgradeOpen()
-                mt.Rotation = mt.Rotation + Math.PI
+                mt.Rotation = turned(mt.Rotation)
                 Return True
             End If
             Dim txt As DBText = TryCast(ent, DBText)
@@ -48,7 +54,7 @@ Namespace TORTERIO.TORTERIOAcadTextLesbar
             txt.UpgradeOpen()
             Dim leftBase As Boolean = txt.HorizontalMode = TextHorizontalMode.TextLeft AndAlso txt.VerticalMode = TextVerticalMode.TextBase
             Dim pos As Autodesk.AutoCAD.Geometry.Point3d = If(leftBase, txt.Position, txt.AlignmentPoint)
-            txt.Rotation = txt.Rotation + Math.PI
+            txt.Rotation = turned(txt.Rotation)
             TORTERIOAcTools.setPositionPoint(txt, pos)
             Return True
         End Function

@@ -1,0 +1,21 @@
+Partial Public Class HMapClassesAG
+
+    Partial Public Class AGProfileCreate
+        Partial Public Class AGProfileDetail
+            ''' <summary>Settings of a new profile, shown in the Autograf palette's grid.</summary>
+            Public Sub New(ByRef PG As PropertyGrid)
+                MyBase.New(PG)
+            End Sub
+        End Class
+    End Class
+
+    Partial Public Class AGDgmCreate01
+        Partial Public Class AGDgmDetail
+            ''' <summary>Settings of a new DGM (its name), shown in the Autograf palette's grid.</summary>
+            Public Sub New(ByRef PG As PropertyGrid)
+                MyBase.New(PG)
+            End Sub
+        End Class
+    End Class
+
+End Class

@@ -1,0 +1,418 @@
+' Stand-in for the AutoCAD .NET API (Autodesk.AutoCAD.DatabaseServices: Entity, Extents3d, entity enums): only what the plug-in calls, working in memory.
+Imports Autodesk.AutoCAD.Colors
+Imports AcColor = Autodesk.AutoCAD.Colors.Color
+Imports Autodesk.AutoCAD.Geometry
+Imports Autodesk.AutoCAD.Runtime
+
+Namespace Autodesk.AutoCAD.DatabaseServices
+
+    Public Enum LineWeight
+        ByLineWeightDefault = -3
+        ByBlock = -2
+        ByLayer = -1
+        LineWeight000 = 0
+        LineWeight005 = 5
+        LineWeight009 = 9
+        LineWeight013 = 13
+        LineWeight015 = 15
+        LineWeight018 = 18
+        LineWeight020 = 20
+        LineWeight025 = 25
+        LineWeight030 = 30
+        LineWeight035 = 35
+        LineWeight040 = 40
+        LineWeight050 = 50
+        LineWeight053 = 53
+        LineWeight060 = 60
+        LineWeight070 = 70
+        LineWeight080 = 80
+        LineWeight090 = 90
+        LineWeight100 = 100
+        LineWeight106 = 106
+        LineWeight120 = 120
+        LineWeight140 = 140
+        LineWeight158 = 158
+        LineWeight200 = 200
+        LineWeight211 = 211
+    End Enum
+
+    Public Enum Intersect
+        OnBothOperands = 0
+        ExtendThis = 1
+        ExtendArgument = 2
+        ExtendBoth = 3
+    End Enum
+
+    ''' <summary>Axis-aligned box. As in AutoCAD, a default (New Extents3d) box is the point (0,0,0).</summary>
+    Public Structure Extents3d
+        Private m_min, m_max As Point3d
+
+        Public Sub New(ByVal min As Point3d, ByVal max As Point3d)
+            m_min = min : m_max = max
+        End Sub
+
+        Public ReadOnly Property MinPoint As Point3d
+            Get
+                Return m_min
+            End Get
+        End Property
+
+        Public ReadOnly Property MaxPoint As Point3d
+            Get
+                Return m_max
+            End Get
+        End Property
+
+        Public Sub AddPoint(ByVal pt As Point3d)
+            m_min = New Point3d(Math.Min(m_min.X, pt.X), Math.Min(m_min.Y, pt.Y), Math.Min(m_min.Z, pt.Z))
+            m_max = New Point3d(Math.Max(m_max.X, pt.X), Math.Max(m_max.Y, pt.Y), Math.Max(m_max.Z, pt.Z))
+        End Sub
+
+        Public Sub AddExtents(ByVal src As Extents3d)
+            AddPoint(src.m_min)
+            AddPoint(src.m_max)
+        End Sub
+
+        Public Overrides Function ToString() As String
+            Return "(" & m_min.ToString() & "," & m_max.ToString() & ")"
+        End Function
+    End Structure
+
+    ''' <summary>Base of all drawable objects: layer, colour, linetype, lineweight, visibility and the geometry hooks.</summary>
+    Public MustInherit Class Entity
+        Inherits DBObject
+
+        Private m_layer As String = "0"
+        Private m_linetype As String = "BYLAYER"
+        Private m_colorIndex As Short = 256
+        Private m_trueColor As Integer = -1
+        Private m_ltScale As Double = 1.0
+        Private m_lineWeight As LineWeight = LineWeight.ByLayer
+        Private m_visible As Boolean = True
+        <NotUndone> Private m_highlighted As Boolean
+
+        Protected Sub New()
+        End Sub
+
+        ''' <summary>Database used to resolve names: the entity's own, else the working database.</summary>
+        Friend ReadOnly Property NameDb As Database
+            Get
+                Return If(Me.Database, HostApplicationServices.WorkingDatabase)
+            End Get
+        End Property
+
+        Public Property Layer As String
+            Get
+                Return m_layer
+            End Get
+            Set(ByVal value As String)
+                Dim db = NameDb
+                If db IsNot Nothing AndAlso Not EntTables.Has(db.LayerTableId, value) Then Throw New Exception(ErrorStatus.KeyNotFound)
+                AssertWriteEnabled()
+                m_layer = EntTables.TableName(If(db?.LayerTableId, ObjectId.Null), value)
+            End Set
+        End Property
+
+        Public Property LayerId As ObjectId
+            Get
+                Dim db = NameDb
+                If db Is Nothing Then Return ObjectId.Null
+                Return EntTables.IdOf(db.LayerTableId, m_layer)
+            End Get
+            Set(ByVal value As ObjectId)
+                Dim r = TryCast(value.Target, SymbolTableRecord)
+                If r Is Nothing Then Throw New Exception(ErrorStatus.InvalidInput)
+                AssertWriteEnabled()
+                m_layer = r.Name
+            End Set
+        End Property
+
+        Public Property Linetype As String
+            Get
+                Return m_linetype
+            End Get
+            Set(ByVal value As String)
+                Dim db = NameDb
+                If db IsNot Nothing AndAlso Not EntTables.Has(db.LinetypeTableId, value) Then Throw New Exception(ErrorStatus.KeyNotFound)
+                AssertWriteEnabled()
+                m_linetype = EntTables.TableName(If(db?.LinetypeTableId, ObjectId.Null), value)
+            End Set
+        End Property
+
+        Public Property LinetypeId As ObjectId
+            Get
+                Dim db = NameDb
+                If db Is Nothing Then Return ObjectId.Null
+                Return EntTables.IdOf(db.LinetypeTableId, m_linetype)
+            End Get
+            Set(ByVal value As ObjectId)
+                Dim r = TryCast(value.Target, SymbolTableRecord)
+                If r Is Nothing Then Throw New Exception(ErrorStatus.InvalidInput)
+                AssertWriteEnabled()
+                m_linetype = r.Name
+            End Set
+        End Property
+
+        Public Property Color As Color
+            Get
+                If m_trueColor >= 0 Then Return AcColor.FromRgb(CByte((m_trueColor >> 16) And 255), CByte((m_trueColor >> 8) And 255), CByte(m_trueColor And 255))
+                If m_colorIndex = 256 Then Return AcColor.FromColorIndex(ColorMethod.ByLayer, 256)
+                If m_colorIndex = 0 Then Return AcColor.FromColorIndex(ColorMethod.ByBlock, 0)
+                Return AcColor.FromColorIndex(ColorMethod.ByAci, m_colorIndex)
+            End Get
+            Set(ByVal value As Color)
+                If value Is Nothing Then Throw New Exception(ErrorStatus.InvalidInput)
+                AssertWriteEnabled()
+                If value.ColorMethod = ColorMethod.ByColor Then
+                    Dim c = value.ColorValue
+                    m_trueColor = (CInt(c.R) << 16) Or (CInt(c.G) << 8) Or c.B
+                    m_colorIndex = NearestAci(c)
+                Else
+                    m_trueColor = -1
+                    m_colorIndex = value.ColorIndex
+                End If
+            End Set
+        End Property
+
+        Public Property ColorIndex As Integer
+            Get
+                Return m_colorIndex
+            End Get
+            Set(ByVal value As Integer)
+                If value < 0 OrElse value > 256 Then Throw New Exception(ErrorStatus.InvalidInput)
+                AssertWriteEnabled()
+                m_colorIndex = CShort(value)
+                m_trueColor = -1
+            End Set
+        End Property
+
+        Private Shared Function NearestAci(ByVal c As System.Drawing.Color) As Short
+            Dim best As Short = 7, bestD As Integer = Integer.MaxValue
+            For i As Short = 1 To 255
+                Dim a = AcColor.FromColorIndex(ColorMethod.ByAci, i).ColorValue
+                Dim d = (CInt(a.R) - c.R) ^ 2 + (CInt(a.G) - c.G) ^ 2 + (CInt(a.B) - c.B) ^ 2
+                If d < bestD Then bestD = CInt(d) : best = i
+            Next
+            Return best
+        End Function
+
+        Public Property LinetypeScale As Double
+            Get
+                Return m_ltScale
+            End Get
+            Set(ByVal value As Double)
+                If value <= 0 Then Throw New Exception(ErrorStatus.InvalidInput)
+                AssertWriteEnabled()
+                m_ltScale = value
+            End Set
+        End Property
+
+        Public Property LineWeight As LineWeight
+            Get
+                Return m_lineWeight
+            End Get
+            Set(ByVal value As LineWeight)
+                AssertWriteEnabled()
+                m_lineWeight = value
+            End Set
+        End Property
+
+        Public Property Visible As Boolean
+            Get
+                Return m_visible
+            End Get
+            Set(ByVal value As Boolean)
+                AssertWriteEnabled()
+                m_visible = value
+            End Set
+        End Property
+
+        ''' <summary>The block table record that owns the entity.</summary>
+        Public ReadOnly Property BlockId As ObjectId
+            Get
+                Return OwnerId
+            End Get
+        End Property
+
+        Public Sub SetDatabaseDefaults()
+            SetDatabaseDefaults(NameDb)
+        End Sub
+
+        ''' <summary>Current layer, colour, linetype, linetype scale and lineweight of the database.</summary>
+        Public Sub SetDatabaseDefaults(ByVal db As Database)
+            If db Is Nothing Then Return
+            AssertWriteEnabled()
+            Dim r = TryCast(db.Clayer.Target, SymbolTableRecord)
+            If r IsNot Nothing Then m_layer = r.Name
+            r = TryCast(db.Celtype.Target, SymbolTableRecord)
+            If r IsNot Nothing Then m_linetype = r.Name
+        End Sub
+
+        ''' <summary>Takes layer, colour, linetype, linetype scale, lineweight and visibility of another entity.</summary>
+        Public Sub SetPropertiesFrom(ByVal entity As Entity)
+            AssertWriteEnabled()
+            m_layer = entity.m_layer
+            m_linetype = entity.m_linetype
+            m_colorIndex = entity.m_colorIndex
+            m_trueColor = entity.m_trueColor
+            m_ltScale = entity.m_ltScale
+            m_lineWeight = entity.m_lineWeight
+            m_visible = entity.m_visible
+        End Sub
+
+        ''' <summary>Asks for a redraw: nothing is shown here.</summary>
+        Public Sub Draw()
+        End Sub
+
+        Public Sub Highlight()
+            m_highlighted = True
+        End Sub
+
+        Public Sub Unhighlight()
+            m_highlighted = False
+        End Sub
+
+        Friend ReadOnly Property IsHighlighted As Boolean
+            Get
+                Return m_highlighted
+            End Get
+        End Property
+
+        ' ---- geometry ----
+
+        Public ReadOnly Property GeometricExtents As Extents3d
+            Get
+                Dim pts = ExtentPoints()
+                If pts Is Nothing OrElse pts.Count = 0 Then Throw New Exception(ErrorStatus.NotApplicable, "eInvalidExtents")
+                Dim e As New Extents3d(pts(0), pts(0))
+                For Each p In pts
+                    e.AddPoint(p)
+                Next
+                Return e
+            End Get
+        End Property
+
+        ''' <summary>Points whose box is the extents (extreme points of arcs included).</summary>
+        Friend Overridable Function ExtentPoints() As List(Of Point3d)
+            Return Nothing
+        End Function
+
+        Public Sub TransformBy(ByVal transform As Matrix3d)
+            AssertWriteEnabled()
+            TransformCore(transform)
+        End Sub
+
+        Friend Overridable Sub TransformCore(ByVal m As Matrix3d)
+            Throw New Exception(ErrorStatus.NotApplicable)
+        End Sub
+
+        Public Function GetTransformedCopy(ByVal transform As Matrix3d) As Entity
+            Dim c = DirectCast(Me.Clone(), Entity)
+            c.TransformCore(transform)
+            Return c
+        End Function
+
+        ''' <summary>Simpler entities making up this one (not in the database).</summary>
+        Public Sub Explode(ByVal entitySet As DBObjectCollection)
+            For Each e In ExplodeCore()
+                entitySet.Add(e)
+            Next
+        End Sub
+
+        Friend Overridable Function ExplodeCore() As List(Of Entity)
+            Throw New Exception(ErrorStatus.NotApplicable)
+        End Function
+
+        Public Overridable Sub GetStretchPoints(ByVal stretchPoints As Point3dCollection)
+        End Sub
+
+        ''' <summary>Segments (lines and arcs) of the entity's outline, used for intersections.</summary>
+        Friend Overridable Function OutlineSegs() As List(Of Seg)
+            Dim r As New List(Of Seg)
+            Try
+                For Each e In ExplodeCore()
+                    r.AddRange(e.OutlineSegs())
+                Next
+            Catch ex As System.Exception
+            End Try
+            Return r
+        End Function
+
+        Public Sub IntersectWith(ByVal entityPointer As Entity, ByVal intersectType As Intersect, ByVal points As Point3dCollection, ByVal thisGraphicSystemMarker As IntPtr, ByVal otherGraphicSystemMarker As IntPtr)
+            IntersectCore(entityPointer, intersectType, Nothing, points)
+        End Sub
+
+        Public Sub IntersectWith(ByVal entityPointer As Entity, ByVal intersectType As Intersect, ByVal points As Point3dCollection, ByVal thisGraphicSystemMarker As Long, ByVal otherGraphicSystemMarker As Long)
+            IntersectCore(entityPointer, intersectType, Nothing, points)
+        End Sub
+
+        ''' <summary>Intersections of both entities projected onto a plane (points on this entity).</summary>
+        Public Sub IntersectWith(ByVal entityPointer As Entity, ByVal intersectType As Intersect, ByVal projectionPlane As Plane, ByVal points As Point3dCollection, ByVal thisGraphicSystemMarker As IntPtr, ByVal otherGraphicSystemMarker As IntPtr)
+            IntersectCore(entityPointer, intersectType, projectionPlane, points)
+        End Sub
+
+        Private Sub IntersectCore(ByVal other As Entity, ByVal kind As Intersect, ByVal pl As Plane, ByVal points As Point3dCollection)
+            If other Is Nothing OrElse points Is Nothing Then Throw New Exception(ErrorStatus.InvalidInput)
+            Dim a = OutlineSegs(), b = other.OutlineSegs()
+            Dim extA = (kind = Intersect.ExtendThis OrElse kind = Intersect.ExtendBoth)
+            Dim extB = (kind = Intersect.ExtendArgument OrElse kind = Intersect.ExtendBoth)
+            For Each p In SegMath.Intersections(a, b, extA, extB, If(pl Is Nothing, Vector3d.ZAxis, pl.Normal), pl Is Nothing)
+                Dim dup = False
+                For Each q In points
+                    If q.DistanceTo(p) < 0.000000001 Then dup = True : Exit For
+                Next
+                If Not dup Then points.Add(p)
+            Next
+        End Sub
+
+        ' ---- DXF ----
+
+        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+            w.Write(100, "AcDbEntity")
+            w.Write(8, m_layer)
+            If Not String.Equals(m_linetype, "BYLAYER", StringComparison.OrdinalIgnoreCase) Then w.Write(6, m_linetype)
+            If m_colorIndex <> 256 OrElse m_trueColor >= 0 Then w.Write(62, CInt(m_colorIndex))
+            If m_trueColor >= 0 Then w.Write(420, m_trueColor)
+            If m_lineWeight <> LineWeight.ByLayer Then w.Write(370, CInt(m_lineWeight))
+            If m_ltScale <> 1.0 Then w.Write(48, m_ltScale)
+            If Not m_visible Then w.Write(60, 1)
+        End Sub
+
+        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+            Select Case code
+                Case 8 : m_layer = value
+                Case 6 : m_linetype = value
+                Case 62 : m_colorIndex = CShort(Math.Abs(DxfWriter.ToInt(value)))
+                Case 420 : m_trueColor = DxfWriter.ToInt(value)
+                Case 370 : m_lineWeight = CType(DxfWriter.ToInt(value), LineWeight)
+                Case 48 : m_ltScale = DxfWriter.ToDouble(value)
+                Case 60 : m_visible = (DxfWriter.ToInt(value) = 0)
+            End Select
+        End Sub
+
+    End Class
+
+    ''' <summary>Name/id look-ups in the symbol tables for entities, which keep names (as DXF does).</summary>
+    Friend Module EntTables
+
+        Friend Function Has(ByVal tableId As ObjectId, ByVal name As String) As Boolean
+            Dim t = TryCast(tableId.Target, SymbolTable)
+            If t Is Nothing OrElse String.IsNullOrEmpty(name) Then Return t Is Nothing
+            Return t.Has(name)
+        End Function
+
+        Friend Function IdOf(ByVal tableId As ObjectId, ByVal name As String) As ObjectId
+            Dim t = TryCast(tableId.Target, SymbolTable)
+            If t Is Nothing OrElse String.IsNullOrEmpty(name) OrElse Not t.Has(name) Then Return ObjectId.Null
+            Return t(name)
+        End Function
+
+        ''' <summary>The name as the table spells it (look-ups ignore case).</summary>
+        Friend Function TableName(ByVal tableId As ObjectId, ByVal name As String) As String
+            Dim r = TryCast(IdOf(tableId, name).Target, SymbolTableRecord)
+            Return If(r Is Nothing, name, r.Name)
+        End Function
+
+    End Module
+
+End Namespace

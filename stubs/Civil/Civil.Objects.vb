@@ -1,0 +1,240 @@
+' Stand-in for Autodesk Civil 3D (.NET API, Autodesk.Civil.ApplicationServices / DatabaseServices: document settings, styles,
+' alignments, profiles, profile views, sample lines, sections, section views): only what the plug-in calls, working in memory.
+' Each object's class name is its COM object name (AeccDbAlignment, AeccDbVAlignment, ...).
+Imports System.Runtime.CompilerServices
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry
+
+Namespace Autodesk.Civil.ApplicationServices
+
+    ''' <summary>Civil data of one drawing: drawing scale and the style names per style kind.</summary>
+    Public NotInheritable Class CivilDocument
+        Private Shared ReadOnly s_docs As New ConditionalWeakTable(Of Database, CivilDocument)
+
+        Public Property DrawingScale As Double = 1000
+        ''' <summary>Style names per kind ("Alignment", "Profile", "ProfileView", "SampleLine", "SectionView"); each starts with "Standard".</summary>
+        Public ReadOnly Property Styles As New Dictionary(Of String, List(Of String))(StringComparer.OrdinalIgnoreCase)
+
+        Private Sub New()
+        End Sub
+
+        Public Shared Function GetCivilDocument(ByVal db As Database) As CivilDocument
+            Return s_docs.GetValue(db, Function(d) New CivilDocument())
+        End Function
+
+        Public Function StyleNames(ByVal kind As String) As List(Of String)
+            Dim l As List(Of String) = Nothing
+            If Not Styles.TryGetValue(kind, l) Then
+                l = New List(Of String) From {"Standard"}
+                Styles(kind) = l
+            End If
+            Return l
+        End Function
+    End Class
+
+End Namespace
+
+Namespace Autodesk.Civil.DatabaseServices
+
+    ''' <summary>Base of the named, styled Civil objects.</summary>
+    Public MustInherit Class Feature
+        Inherits Entity
+
+        Private m_name As String = ""
+        Private m_styleName As String = "Standard"
+
+        Friend Sub New()
+        End Sub
+
+        Protected Sub Changing()
+            If Not ObjectId.IsNull Then Layer = Layer
+        End Sub
+
+        Public Property Name As String
+            Get
+                Return m_name
+            End Get
+            Set(ByVal value As String)
+                Changing()
+                m_name = If(value, "")
+            End Set
+        End Property
+
+        Public Property StyleName As String
+            Get
+                Return m_styleName
+            End Get
+            Set(ByVal value As String)
+                Changing()
+                m_styleName = If(value, "")
+            End Set
+        End Property
+
+        Friend Shared Function AddToModelSpace(ByVal db As Database, ByVal f As Feature) As ObjectId
+            Using tr As Transaction = db.TransactionManager.StartTransaction()
+                Dim ms As BlockTableRecord = CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(db), OpenMode.ForWrite), BlockTableRecord)
+                Dim id As ObjectId = ms.AppendEntity(f)
+                tr.AddNewlyCreatedDBObject(f, True)
+                tr.Commit()
+                Return id
+            End Using
+        End Function
+    End Class
+
+    Public MustInherit Class Alignment
+        Inherits Feature
+
+        Private m_labelSetName As String = "Standard"
+        Private m_vertices As New List(Of Point3d)
+
+        Public Property LabelSetName As String
+            Get
+                Return m_labelSetName
+            End Get
+            Set(ByVal value As String)
+                Changing()
+                m_labelSetName = If(value, "")
+            End Set
+        End Property
+
+        ''' <summary>Plan vertices of the alignment (from the polyline it was made of).</summary>
+        Public ReadOnly Property Vertices As IList(Of Point3d)
+            Get
+                Return m_vertices.AsReadOnly()
+            End Get
+        End Property
+
+        ''' <summary>New alignment along a polyline (its vertices in plan), in model space.</summary>
+        Public Shared Function Create(ByVal db As Database, ByVal name As String, ByVal polylineId As ObjectId, ByVal styleName As String, ByVal labelSetName As String) As ObjectId
+            Dim a As New AeccDbAlignment With {.Name = name, .StyleName = styleName, .LabelSetName = labelSetName}
+            Using tr As Transaction = db.TransactionManager.StartOpenCloseTransaction()
+                Dim crv As Curve = CType(tr.GetObject(polylineId, OpenMode.ForRead), Curve)
+                For i As Integer = 0 To CInt(Math.Round(crv.EndParam))
+                    Dim p As Point3d = crv.GetPointAtParameter(Math.Min(i, crv.EndParam))
+                    a.m_vertices.Add(New Point3d(p.X, p.Y, 0))
+                Next
+                tr.Commit()
+            End Using
+            Return AddToModelSpace(db, a)
+        End Function
+    End Class
+
+    Public NotInheritable Class AeccDbAlignment
+        Inherits Alignment
+    End Class
+
+    ''' <summary>Vertical alignment (Längsschnitt).</summary>
+    Public MustInherit Class Profile
+        Inherits Feature
+    End Class
+
+    Public NotInheritable Class AeccDbVAlignment
+        Inherits Profile
+    End Class
+
+    ''' <summary>Profile view (Höhenplan).</summary>
+    Public MustInherit Class ProfileView
+        Inherits Feature
+    End Class
+
+    Public NotInheritable Class AeccDbGraphProfile
+        Inherits ProfileView
+    End Class
+
+    Public MustInherit Class SampleLine
+        Inherits Feature
+    End Class
+
+    Public NotInheritable Class AeccDbSampleLine
+        Inherits SampleLine
+    End Class
+
+    ''' <summary>Section line of a sample line (Querprofillinie), with its label style.</summary>
+    Public MustInherit Class Section
+        Inherits Feature
+
+        Private m_labelStyleName As String = "Standard"
+
+        Public Property LabelStyleName As String
+            Get
+                Return m_labelStyleName
+            End Get
+            Set(ByVal value As String)
+                Changing()
+                m_labelStyleName = If(value, "")
+            End Set
+        End Property
+    End Class
+
+    Public NotInheritable Class AeccDbSection
+        Inherits Section
+    End Class
+
+    ''' <summary>Section view (Querprofilplan): vertical exaggeration and axis tick intervals.</summary>
+    Public MustInherit Class SectionView
+        Inherits Feature
+
+        Private m_vals As Double() = {1, 1, 0.5, 10, 5}
+
+        Private Function GetV(ByVal i As Integer) As Double
+            Return m_vals(i)
+        End Function
+
+        Private Sub SetV(ByVal i As Integer, ByVal v As Double)
+            Changing()
+            Dim c As Double() = CType(m_vals.Clone(), Double())
+            c(i) = v
+            m_vals = c
+        End Sub
+
+        Public Property VerticalExaggeration As Double
+            Get
+                Return GetV(0)
+            End Get
+            Set(ByVal value As Double)
+                SetV(0, value)
+            End Set
+        End Property
+
+        Public Property LeftAxisMajorInterval As Double
+            Get
+                Return GetV(1)
+            End Get
+            Set(ByVal value As Double)
+                SetV(1, value)
+            End Set
+        End Property
+
+        Public Property LeftAxisMinorInterval As Double
+            Get
+                Return GetV(2)
+            End Get
+            Set(ByVal value As Double)
+                SetV(2, value)
+            End Set
+        End Property
+
+        Public Property BottomAxisMajorInterval As Double
+            Get
+                Return GetV(3)
+            End Get
+            Set(ByVal value As Double)
+                SetV(3, value)
+            End Set
+        End Property
+
+        Public Property BottomAxisMinorInterval As Double
+            Get
+                Return GetV(4)
+            End Get
+            Set(ByVal value As Double)
+                SetV(4, value)
+            End Set
+        End Property
+    End Class
+
+    Public NotInheritable Class AeccDbGraphCrossSection
+        Inherits SectionView
+    End Class
+
+End Namespace
