@@ -217,7 +217,7 @@ Partial Public Class AppGlobal
             If FileName.ToUpper.EndsWith(".DWG") Then
                 ' The block name is the file name without folder or ".DWG"; "C:\Sym\Baum.dwg"
                 ' gives "Baum" and the key "TORTERIOKey_BAUM".
-                ExpBlocknameFromFILENAME = FileName.Substring(FileName.LastIndexOf("\") + 1)
+                ExpBlocknameFromFILENAME = FileName.Substring(FileName.LastIndexOfAny({"\"c, "/"c}) + 1)
                 If ExpBlocknameFromFILENAME.ToUpper.EndsWith(".DWG") Then
                     ExpBlocknameFromFILENAME = ExpBlocknameFromFILENAME.Substring(0, ExpBlocknameFromFILENAME.Length - 4)
                 End If
@@ -237,7 +237,7 @@ Partial Public Class AppGlobal
                     If My.Settings.HMapVerk_UseProgVersion = 1 Then
                         If Not My.Settings.HMapVerk_VZScaleFromMassstab Then
                             'Zeichenmassstab auf Originalmaßstab der Symbole      
-                            If pHMapBlockInfo.BlockFullName.ToUpper Like "*\CARLO\*" Then
+                            If pHMapBlockInfo.BlockFullName.ToUpper Like "*[\/]CARLO[\/]*" Then
                                 If pHMapBlockInfo.BlockName.ToUpper Like "AL_AL_MAST*" Then
                                     ' The configured factor multiplies the plan scale; for
                                     ' example, a factor of 2 at 1:500 gives 2 * 500 / 1000 = 1.

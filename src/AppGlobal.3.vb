@@ -235,7 +235,7 @@ Partial Public Class AppGlobal
       If My.Settings.HMapVerk_UseProgVersion = 1 Then
         'wegen festgelegter Massstäbe in HMap_Verkehr
         If My.Settings.HMapVerk_VZScaleFromMassstab = False Then
-          If BlDef.BlockFullName.ToUpper Like "*\CARLO\*" Then
+          If BlDef.BlockFullName.ToUpper Like "*[\/]CARLO[\/]*" Then
 
             If (BlDef.BlockName.ToUpper) Like ("AL_AL_MAST*") Then
               NewScaling = HMapVerkDB.HMapVerkConfig.ScaleBef * AppGlobal.HMapDWGMassstab / 1000

@@ -39,7 +39,7 @@ Partial Public Class HMapClassesAG
             Dim BDefsToProcess As New SortedList(Of String, String)     'Einträge: Blockname (gross), Dateipfad
 
             'das Prüfverzeichnis ermitteln, pseudo-relativ zum "Hauptpfad"
-            Dim BDefsPath As String = My.Computer.FileSystem.CombinePath(My.Settings.TORTERIOAcadAppsPath, "Symbols\HMap\Autograf")
+            Dim BDefsPath As String = My.Computer.FileSystem.CombinePath(My.Settings.TORTERIOAcadAppsPath, "Symbols/HMap/Autograf")
             'this collection contains the found full-path-files of all BDefs in the above-named path
             Dim foundBDefFiles As ObjectModel.ReadOnlyCollection(Of String) = My.Computer.FileSystem.GetFiles(BDefsPath, FileIO.SearchOption.SearchAllSubDirectories, "*.dwg")
             ' A library folder that does not exist makes GetFiles throw, so that case ends in the

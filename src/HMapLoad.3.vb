@@ -129,6 +129,7 @@ Partial Public Class HMapLoad
                     Next
 
                     Diagnostics.Debug.Print(ppFlFehlerhaft.ToString & " fehlerhafte Flächen aus gesamt " & ppFlaechen.Count.ToString)
+                    myTr.Commit()
 
                 Else
                     'nichts machen - keine Flächen

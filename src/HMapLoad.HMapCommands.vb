@@ -295,10 +295,10 @@ Partial Public Class HMapLoad
                                     ' 100.15.
                                     Dim tolerance As Double = 0.1
                                     Dim qry As String = ""
-                                    qry = "(     (VS_Geom2D_X >= " & (loc.X - tolerance).ToString & ")"
-                                    qry = qry & " AND (VS_Geom2D_Y >= " & (loc.Y - tolerance).ToString & ")"
-                                    qry = qry & " AND (VS_Geom2D_X <= " & (loc.X + tolerance).ToString & ")"
-                                    qry = qry & " AND (VS_Geom2D_Y <= " & (loc.Y + tolerance).ToString & "))"
+                                    qry = "(     (VS_Geom2D_X >= " & (loc.X - tolerance).ToString(Globalization.CultureInfo.InvariantCulture) & ")"
+                                    qry = qry & " AND (VS_Geom2D_Y >= " & (loc.Y - tolerance).ToString(Globalization.CultureInfo.InvariantCulture) & ")"
+                                    qry = qry & " AND (VS_Geom2D_X <= " & (loc.X + tolerance).ToString(Globalization.CultureInfo.InvariantCulture) & ")"
+                                    qry = qry & " AND (VS_Geom2D_Y <= " & (loc.Y + tolerance).ToString(Globalization.CultureInfo.InvariantCulture) & "))"
 
                                     Dim rows As System.Data.DataRow() = rd.Select(qry)
                                     If rows IsNot Nothing AndAlso rows.GetLength(0) > 0 Then

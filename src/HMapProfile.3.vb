@@ -440,7 +440,7 @@ Partial Public Class HMapObjects
 
                 ' the profile line (its vertices are set when the profile is drawn)
                 If String.IsNullOrEmpty(prof.pProfileLayer) Then prof.pProfileLayer = cDefaultLayer
-                Dim layId As ObjectId = createLayer(TrAct, AcadDoc.Database, prof.pProfileLayer, If(Secondary, 1, 7))
+                Dim layId As ObjectId = ensureLayer(TrAct, AcadDoc.Database, prof.pProfileLayer, CShort(If(Secondary, 1, 7)))
                 Dim pl As New Polyline
                 pl.AddVertexAt(0, New Point2d(prof.pInsPnt.X, prof.pInsPnt.Y), 0, 0, 0)
                 pl.AddVertexAt(1, New Point2d(prof.pInsPnt.X + 1, prof.pInsPnt.Y), 0, 0, 0)
@@ -538,7 +538,7 @@ Partial Public Class HMapObjects
             Dim dir As Vector3d = axis.GetFirstDerivative(axis.GetParameterAtPoint(p)).GetNormal
             Dim n As New Vector3d(-dir.Y, dir.X, 0)
             Dim mark As New Line(New Point3d(p.X, p.Y, h) - n * 0.5, New Point3d(p.X, p.Y, h) + n * 0.5)
-            Dim layId As ObjectId = createLayer(TrAct, AcadDoc.Database, If(String.IsNullOrEmpty(pProfileLayer), cDefaultLayer, pProfileLayer), 7)
+            Dim layId As ObjectId = ensureLayer(TrAct, AcadDoc.Database, If(String.IsNullOrEmpty(pProfileLayer), cDefaultLayer, pProfileLayer), 7)
             If layId.IsValid Then mark.LayerId = layId
             Dim ms As BlockTableRecord = getModelSpace(TrAct, AcadDoc.Database, OpenMode.ForWrite)
             Dim id As ObjectId = ms.AppendEntity(mark)
@@ -635,7 +635,18 @@ Partial Public Class HMapObjects
 
         Private Function layerId(ByVal TrAct As Transaction, ByVal Db As Database, ByVal Suffix As String) As ObjectId
             Dim baseName As String = If(String.IsNullOrEmpty(pProfileLayer), cDefaultLayer, pProfileLayer)
-            Return createLayer(TrAct, Db, If(Suffix = "", baseName, baseName & "_" & Suffix), 7)
+            Return ensureLayer(TrAct, Db, If(Suffix = "", baseName, baseName & "_" & Suffix), 7)
+        End Function
+
+        ''' <summary>The layer of this name, created (with the colour) when missing; works for several new layers in one transaction.</summary>
+        Friend Shared Function ensureLayer(ByVal TrAct As Transaction, ByVal Db As Database, ByVal Name As String, ByVal ColorIndex As Short) As ObjectId
+            Dim lt As LayerTable = CType(TrAct.GetObject(Db.LayerTableId, OpenMode.ForRead), LayerTable)
+            If lt.Has(Name) Then Return lt(Name)
+            lt = CType(TrAct.GetObject(Db.LayerTableId, OpenMode.ForWrite), LayerTable)
+            Dim ltr As New LayerTableRecord With {.Name = Name, .Color = Autodesk.AutoCAD.Colors.Color.FromColorIndex(Autodesk.AutoCAD.Colors.ColorMethod.ByAci, ColorIndex)}
+            Dim id As ObjectId = lt.Add(ltr)
+            TrAct.AddNewlyCreatedDBObject(ltr, True)
+            Return id
         End Function
 
         Private Shared Function addEnt(ByVal TrAct As Transaction, ByVal ModSp As BlockTableRecord, ByVal ObjIDs As ObjectIdCollection, ByVal Ent As Entity, ByVal LayID As ObjectId) As ObjectId
@@ -757,7 +768,7 @@ Partial Public Class HMapObjects
             Next
             If Projected IsNot Nothing Then
                 For Each pg As projectedGeomPoints In Projected.Values
-                    If Not isForeignGeom(TrAct, pg.GeomObjID) Then Continue For
+                    If pg Is Nothing OrElse Not isForeignGeom(TrAct, pg.GeomObjID) Then Continue For
                     For Each gp As projectedGeomPoint In pg.GeomPoints.Values
                         HMapProfilePoint.createPntLines(TrAct, AcadDoc, ModSp, Me, lay, ObjIDs, gp)
                     Next
@@ -860,10 +871,14 @@ Partial Public Class HMapObjects
             If changed AndAlso pGeomInsideProfileObjIDs IsNot Nothing Then
                 For Each id As ObjectId In pGeomInsideProfileObjIDs
                     If id.IsErased OrElse Not isForeignGeom(TrAct, id) Then Continue For
-                    Dim ent As Entity = CType(TrAct.GetObject(id, OpenMode.ForWrite), Entity)
-                    Dim ref As Point3d = ent.GeometricExtents.MinPoint
-                    Dim moved As Point3d = projectedGeomPoint.getXYZ(projectedGeomPoint.getStaElev(ref, Me), Me)
-                    ent.TransformBy(Matrix3d.Displacement(New Point3d(moved.X, moved.Y, 0) - New Point3d(ref.X, ref.Y, 0)))
+                    Try
+                        Dim ent As Entity = CType(TrAct.GetObject(id, OpenMode.ForWrite), Entity)
+                        Dim ref As Point3d = ent.GeometricExtents.MinPoint
+                        Dim moved As Point3d = projectedGeomPoint.getXYZ(projectedGeomPoint.getStaElev(ref, Me), Me)
+                        ent.TransformBy(Matrix3d.Displacement(New Point3d(moved.X, moved.Y, 0) - New Point3d(ref.X, ref.Y, 0)))
+                    Catch ex As Exception
+                        TORTERIOMessaging.MessageAdd2("Element &h" & id.Handle.ToString & " im Profil konnte nicht mitgeführt werden", ex)
+                    End Try
                 Next
             End If
             pInsPntPrev = pInsPnt : pScaleAllPrev = pScaleAll : pScaleXPrev = pScaleX : pScaleYPrev = pScaleY : pBaseHeightPrev = pBaseHeight
@@ -882,10 +897,13 @@ Partial Public Class HMapObjects
             Dim bt As BlockTable = CType(TrAct.GetObject(AcadDoc.Database.BlockTableId, OpenMode.ForRead), BlockTable)
             Dim top As Double = Math.Ceiling(AllExtents(3) / pTicsYInterval) * pTicsYInterval
             Dim line As Curve = TryCast(TrAct.GetObject(pProfileLineObjID, OpenMode.ForRead), Curve)
+            Dim crossing As New List(Of Curve)
             For Each id As ObjectId In CType(TrAct.GetObject(ModSp.ObjectId, OpenMode.ForRead), BlockTableRecord)
                 If id.IsErased OrElse id = AchseID Then Continue For
-                Dim crv As Curve = TryCast(TrAct.GetObject(id, OpenMode.ForRead), Curve)
-                If crv Is Nothing OrElse Not crv.Layer Like pSectionPoint_SourceCurveLayer Then Continue For
+                Dim c As Curve = TryCast(TrAct.GetObject(id, OpenMode.ForRead), Curve)
+                If c IsNot Nothing AndAlso c.Layer.ToUpper Like pSectionPoint_SourceCurveLayer.ToUpper Then crossing.Add(c)
+            Next
+            For Each crv As Curve In crossing
                 For Each ip As Point3d In getProjectedIntersectionPoints(axis, crv)
                     Dim sta As Double = axis.GetDistAtPoint(axis.GetClosestPointTo(New Point3d(ip.X, ip.Y, 0), False)) + pStationBaseOffset
                     Dim p0 As Point3d = cad(sta, pBaseHeight), p1 As Point3d = cad(sta, top)

@@ -120,7 +120,7 @@ Public Class HMapSymbols
                                     pBlockNames_GNR = pBlockNames_GNR + pBlockNameListSep + pType2Block.BlockName.ToUpper
                                 End If
                                 ' falls V2 dazuholen!
-                                If (VerkBlkColl IsNot Nothing) AndAlso pType2Block.BlockFullName.ToUpper Like "*\HMAP\CARLO\??\*" Then
+                                If (VerkBlkColl IsNot Nothing) AndAlso pType2Block.BlockFullName.ToUpper Like "*[\/]HMAP[\/]CARLO[\/]??[\/]*" Then
                                     If Not VerkBlkColl.Contains("TORTERIOKey_" + pType2Block.BlockName.ToUpper) Then
                                         VerkBlkColl.Add(pType2Block.BlockFullName, "TORTERIOKey_" + pType2Block.BlockName.ToUpper)
                                     End If

@@ -315,8 +315,9 @@ Namespace HMapVerkDB2
 
         ''' <summary>Setzt das Verweislinien-Attribut auf die Lage des Elternobjekts (ID in Positions) und zeichnet die Linie.</summary>
         Private Shared Sub setLineAtt(ByVal doc As Document, ByVal tr As Transaction, ByVal ms As BlockTableRecord, ByVal br As BlockReference, ByVal TagPattern As String, ByVal Positions As Dictionary(Of String, Point3d), ByVal ParentID As String)
-            Dim att As AttributeReference = TORTERIOAcTools.BlockRefGetAttRefLike(tr, br.AttributeCollection, TagPattern, OpenMode.ForWrite)
+            Dim att As AttributeReference = TORTERIOAcTools.BlockRefGetAttRefLike(tr, br.AttributeCollection, TagPattern, OpenMode.ForRead)
             If att Is Nothing Then Return
+            If Not att.IsWriteEnabled Then att.UpgradeOpen()
             Dim p As Point3d
             If ParentID <> "" AndAlso Positions.TryGetValue(ParentID, p) Then TORTERIOAcTools.setPositionPoint(att, p) Else TORTERIOAcTools.setPositionPoint(att, br.Position)
             att.TextString = "X"

@@ -347,11 +347,16 @@ Namespace HMapVerkDB2
                         For Each id As ObjectId In ids
                             Dim ent As Entity = TryCast(tr.GetObject(id, OpenMode.ForWrite), Entity)
                             If ent Is Nothing OrElse ent.IsErased Then Continue For
-                            If layerID.IsNull Then layerID = ent.LayerId
-                            Dim copy As Entity = ent.GetTransformedCopy(toOrigin)
-                            copy.XData = Nothing
-                            btr.AppendEntity(copy)
-                            tr.AddNewlyCreatedDBObject(copy, True)
+                            ' nur die Darstellung (Rolle SubEnt) kommt in den Block; Grundelemente werden mit gelöscht
+                            If isDisplayEntity(ent) Then
+                                If layerID.IsNull Then layerID = ent.LayerId
+                                Dim copy As Entity = ent.GetTransformedCopy(toOrigin)
+                                btr.AppendEntity(copy)
+                                tr.AddNewlyCreatedDBObject(copy, True)
+                                ' ein Satz nur mit dem App-Namen löscht die XData dieser App
+                                copy.XData = New ResultBuffer(New TypedValue(1001, pGroupID))
+                                copy.XData = New ResultBuffer(New TypedValue(1001, "HMapSig"))
+                            End If
                             ent.Erase(True)
                         Next
                         Dim ms As BlockTableRecord = TORTERIOAcTools.getModelSpace(tr, doc.Database, OpenMode.ForWrite)
@@ -368,6 +373,15 @@ Namespace HMapVerkDB2
                 End Using
             End Using
             Return result
+        End Function
+
+        Private Function isDisplayEntity(ByVal Ent As Entity) As Boolean
+            If Ent.XData Is Nothing Then Return False
+            Dim a As TypedValue() = Ent.XData.AsArray
+            For k As Integer = 0 To a.Length - 2
+                If a(k).TypeCode = 1001 AndAlso CStr(a(k).Value) = pGroupID Then Return CInt(a(k + 1).Value) = HMapObjects.HMapVerkBase.VerkEntityType.SubEnt
+            Next
+            Return False
         End Function
     End Class
 

@@ -14,6 +14,7 @@ Partial Public Class HMapObjects
 
         ''' <summary>Typ aus der Auswahlliste der Flächentypen</summary>
         Public Overrides Function getDefaults() As Boolean
+            If AppGlobal.HMapMainUI Is Nothing Then Return False
             Dim d As HMapVerkTypeDef = HMapVerkTypes.getTypeDefByName("F", AppGlobal.HMapMainUI.COMB_Verkehr_BodenMarkierungen_Flaechen_Typ.Text)
             If d Is Nothing Then Return False
             pVerkTypeDef = d

@@ -76,8 +76,8 @@ Partial Public Class UC_HMapMainUI
             ' The symbol paths are registered only for program version 2 of the traffic database.
             If My.Settings.HMapVerk_UseProgVersion = 2 Then
                 Dim V_SymbolPaths As New Collection ' eigene Objekte
-                V_SymbolPaths.Add(My.Computer.FileSystem.CombinePath(My.Settings.TORTERIOAcadAppsPath, "Symbols\HMap\CARLO\CO"))
-                V_SymbolPaths.Add(My.Computer.FileSystem.CombinePath(My.Settings.TORTERIOAcadAppsPath, "Symbols\HMap\CARLO\SW"))
+                V_SymbolPaths.Add(My.Computer.FileSystem.CombinePath(My.Settings.TORTERIOAcadAppsPath, "Symbols/HMap/CARLO/CO"))
+                V_SymbolPaths.Add(My.Computer.FileSystem.CombinePath(My.Settings.TORTERIOAcadAppsPath, "Symbols/HMap/CARLO/SW"))
                 Try
                     ' A False result and an exception both switch the traffic database off, and
                     ' the check below then disables its controls.

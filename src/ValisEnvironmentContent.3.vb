@@ -33,7 +33,7 @@ Partial Public Class ValisEnvironmentContent
             Me.pContent = New SortedList(Of String, EnvSettingItem)
             ' This is one level above the environment file's folder. getFiles strips the leading
             ' "..\" of each relative value because this base already points there.
-            Dim BaseFolder As String = My.Computer.FileSystem.CombinePath(My.Computer.FileSystem.GetFileInfo(EnvFileName).DirectoryName, "..\")
+            Dim BaseFolder As String = My.Computer.FileSystem.CombinePath(My.Computer.FileSystem.GetFileInfo(EnvFileName).DirectoryName, "..")
             Dim fileContent As String = My.Computer.FileSystem.ReadAllText(EnvFileName)
             ' CR is stripped before splitting on LF, so CRLF and LF files both split cleanly.
             ' Blank lines stay in the array so that lineNr matches the line number in the file.
@@ -143,13 +143,14 @@ Partial Public Class ValisEnvironmentContent
         Dim res As List(Of String) = Nothing
         Try
             Dim searchOpt As FileIO.SearchOption = FileIO.SearchOption.SearchTopLevelOnly
-            Dim searchPath As String = BasePath.Replace("/", "\")
-            Dim relPath As String = FileNameRelative.Replace("/", "\")
-            Dim fileName As String = relPath.Split(New Char() {"\"c}).Last()
+            Dim sep As Char = IO.Path.DirectorySeparatorChar ' "\" (Windows) or "/" (Linux)
+            Dim searchPath As String = BasePath.Replace("/"c, sep).Replace("\"c, sep)
+            Dim relPath As String = FileNameRelative.Replace("/"c, sep).Replace("\"c, sep)
+            Dim fileName As String = relPath.Split(New Char() {sep}).Last()
             Dim relFolder As String = Left(relPath, relPath.Length - fileName.Length)
             ' Example: "../tab/abc" gives fileName "abc" and relFolder "..\tab\", cut to "tab\"
             ' because BasePath is already one level up.
-            If relPath.StartsWith("..\") Then relFolder = Mid(relFolder, 4)
+            If relPath.StartsWith(".." & sep) Then relFolder = Mid(relFolder, 4)
             searchPath = My.Computer.FileSystem.CombinePath(searchPath, relFolder)
             ' Any extension matches, e.g. abc.tat. Extensions containing OLD or ORIG, in any case,
             ' are dropped below.

@@ -215,7 +215,7 @@ Public Class DwgTools
   ''' </summary>
   Public Shared Function getValisSymbolFolder() As String
     If pSymbFolderEvaluated = False Then
-      Dim DirectoryStr As String = My.Computer.FileSystem.CombinePath(My.Settings.TORTERIOAcadAppsPath, "Symbols\HMap\Valis")
+      Dim DirectoryStr As String = My.Computer.FileSystem.CombinePath(My.Settings.TORTERIOAcadAppsPath, IO.Path.Combine("Symbols", "HMap", "Valis"))
       If My.Computer.FileSystem.DirectoryExists(DirectoryStr) = False Then
         Try
           My.Computer.FileSystem.CreateDirectory(DirectoryStr)

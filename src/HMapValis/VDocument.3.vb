@@ -158,11 +158,11 @@ Partial Public Class VDocument
 
             Dim So As DBObject = TrAct.GetObject(ObjId, OpenMode.ForRead)
 
-            ' XData holds the values of all registered applications, so every string starting with
-            ' "ValisTable_" counts, whichever application it belongs to.
+            ' XData holds the values of all registered applications; each application name
+            ' "ValisTable_<table>" names a table whose rows are stored on the entity.
             For Each tv As TypedValue In So.XData.AsArray()
 
-              If tv.TypeCode = DxfCode.ExtendedDataAsciiString Then
+              If tv.TypeCode = DxfCode.ExtendedDataRegAppName Then
 
                 If tv.Value.ToString.StartsWith("ValisTable_") Then
 

@@ -161,7 +161,7 @@ Namespace HMapValis
 
                     If Not TempTable Is Nothing AndAlso TempTable.Rows.Count > 0 Then
                         Dim TempRes As Dictionary(Of String, VDbTableItem)
-                        TempRes = VDbTables.getTables_ObjectGeomOnly(Me.pValisDbID)
+                        TempRes = VDbTables.getTables_ObjectGeomOnly(VApplication.getDbID)
 
                         'ListeTables sortieren nach Geo-Typ
                         Dim TView As New DataView(TempTable)

@@ -669,7 +669,7 @@ Partial Public Class VDocument
     ''' <returns></returns>
     ''' <remarks></remarks>
     Friend Function saveDispRepValuesToEntity(ByRef TrAct As Transaction, ByRef Ent As Entity, ByRef GisEntHandle As Handle, ByRef Row As DataRow) As Boolean
-        saveDataToEnt_isDispRepEnt(TrAct, Ent, GisEntHandle, Row)
+        Return saveDataToEnt_isDispRepEnt(TrAct, Ent, GisEntHandle, Row)
     End Function
 
 #End Region

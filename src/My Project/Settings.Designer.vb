@@ -1724,7 +1724,7 @@ Namespace My
 
         <Global.System.Configuration.UserScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("True")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("False")>  _
         Public Property ModuleUse_Autograf() As Boolean
             Get
                 Return CType(Me("ModuleUse_Autograf"),Boolean)
@@ -1820,7 +1820,7 @@ Namespace My
 
         <Global.System.Configuration.UserScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("./Valis/env/ENVIRONMENT")>  _
         Public Property VALIS_EnvironmentFile() As String
             Get
                 Return CType(Me("VALIS_EnvironmentFile"),String)
@@ -2012,7 +2012,7 @@ Namespace My
 
         <Global.System.Configuration.UserScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("Valis_Vorlage.dwt")>  _
         Public Property VALIS_TemplateFileLast() As String
             Get
                 Return CType(Me("VALIS_TemplateFileLast"),String)
@@ -2024,7 +2024,7 @@ Namespace My
 
         <Global.System.Configuration.UserScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("./Valis/Vorlagen")>  _
         Public Property VALIS_TemplateFolder() As String
             Get
                 Return CType(Me("VALIS_TemplateFolder"),String)

@@ -255,6 +255,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Sub
 
         Friend Overrides Sub DxfInDone()
+            MyBase.DxfInDone()
             m_normal = m_normal.GetNormal()
             m_position = SegMath.OcsToWcs(m_ocsPos.X, m_ocsPos.Y, m_ocsPos.Z, m_normal)
         End Sub

@@ -522,6 +522,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Sub
 
         Friend Overrides Sub DxfInDone()
+            MyBase.DxfInDone()
             m_normal = m_normal.GetNormal()
             m_center = SegMath.OcsToWcs(m_ocsCenter.X, m_ocsCenter.Y, m_ocsCenter.Z, m_normal)
         End Sub
@@ -710,6 +711,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Sub
 
         Friend Overrides Sub DxfInDone()
+            MyBase.DxfInDone()
             m_normal = m_normal.GetNormal()
             m_center = SegMath.OcsToWcs(m_ocsCenter.X, m_ocsCenter.Y, m_ocsCenter.Z, m_normal)
         End Sub
@@ -1044,6 +1046,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Sub
 
         Friend Overrides Sub DxfInDone()
+            MyBase.DxfInDone()
             m_normal = m_normal.GetNormal()
         End Sub
 

@@ -348,6 +348,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Sub
 
         Friend Overrides Sub DxfInDone()
+            MyBase.DxfInDone()
             m_readLoop = -1
             m_normal = m_normal.GetNormal()
         End Sub
@@ -545,6 +546,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Sub
 
         Friend Overrides Sub DxfInDone()
+            MyBase.DxfInDone()
             m_normal = m_normal.GetNormal()
             m_textPos = SegMath.OcsToWcs(m_ocsText.X, m_ocsText.Y, m_ocsText.Z, m_normal)
         End Sub
@@ -1188,6 +1190,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Sub
 
         Friend Overrides Sub DxfInDone()
+            MyBase.DxfInDone()
             m_normal = m_normal.GetNormal()
             m_loop = New List(Of Seg)
             If m_readPts Is Nothing Then Return

@@ -29,14 +29,14 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend Const CharWidth As Double = 0.6
 
         Private m_position, m_alignment As Point3d
-        Private m_height As Double = 2.5
+        Private m_height As Double
         Private m_rotation As Double
         Private m_text As String = ""
         Private m_widthFactor As Double = 1.0
         Private m_oblique As Double
         Private m_hmode As TextHorizontalMode = TextHorizontalMode.TextLeft
         Private m_vmode As TextVerticalMode = TextVerticalMode.TextBase
-        Private m_style As String = "Standard"
+        Private m_style As String ' Nothing = not set: the current text style once in a database
         Private m_normal As Vector3d = Vector3d.ZAxis
         Private m_thickness As Double
         Private m_mirror As Integer
@@ -120,7 +120,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Return If(IsLeftBase, m_position, m_alignment)
             End Get
             Set(ByVal value As Point3d)
-                If IsLeftBase Then Throw New Exception(ErrorStatus.NotApplicable)
                 AssertWriteEnabled()
                 m_alignment = value
                 If m_hmode = TextHorizontalMode.TextAlign OrElse m_hmode = TextHorizontalMode.TextFit Then AdjustAlignedFit()
@@ -236,7 +235,8 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Get
                 Dim db = NameDb
                 If db Is Nothing Then Return ObjectId.Null
-                Return EntTables.IdOf(db.TextStyleTableId, m_style)
+                ResolveDefaults()
+                Return EntTables.IdOf(db.TextStyleTableId, If(m_style, CurrentName(db.Textstyle, "Standard")))
             End Get
             Set(ByVal value As ObjectId)
                 Dim r = TryCast(value.Target, SymbolTableRecord)
@@ -246,14 +246,9 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Set
         End Property
 
-        Friend Property StyleName As String
-            Get
-                Return m_style
-            End Get
-            Set(ByVal value As String)
-                m_style = value
-            End Set
-        End Property
+        Friend Overrides Sub ResolveMoreDefaults(ByVal db As Database)
+            If m_style Is Nothing Then m_style = CurrentName(db.Textstyle, "Standard")
+        End Sub
 
         ''' <summary>Corners of the text box.</summary>
         Friend Overrides Function ExtentPoints() As List(Of Point3d)
@@ -305,7 +300,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             If m_rotation <> 0 Then w.Write(50, m_rotation * 180 / Math.PI)
             If m_widthFactor <> 1 Then w.Write(41, m_widthFactor)
             If m_oblique <> 0 Then w.Write(51, m_oblique * 180 / Math.PI)
-            w.Write(7, m_style)
+            w.Write(7, If(m_style, "Standard"))
             If m_mirror <> 0 Then w.Write(71, m_mirror)
             If m_hmode <> TextHorizontalMode.TextLeft Then w.Write(72, CInt(m_hmode))
             If Not IsLeftBase Then w.Write(11, SegMath.WcsToOcs(m_alignment, m_normal))
@@ -360,6 +355,8 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Sub
 
         Friend Overrides Sub DxfInDone()
+            MyBase.DxfInDone()
+            If m_style Is Nothing Then m_style = "Standard"
             m_normal = m_normal.GetNormal()
             m_position = SegMath.OcsToWcs(m_ocsPos.X, m_ocsPos.Y, m_ocsPos.Z, m_normal)
             m_alignment = SegMath.OcsToWcs(m_ocsAlign.X, m_ocsAlign.Y, m_ocsAlign.Z, m_normal)
@@ -379,12 +376,12 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Inherits Entity
 
         Private m_location As Point3d
-        Private m_height As Double = 2.5
+        Private m_height As Double
         Private m_width As Double
         Private m_rotation As Double
         Private m_contents As String = ""
         Private m_attachment As Integer = 1
-        Private m_style As String = "Standard"
+        Private m_style As String ' Nothing = not set: the current text style once in a database
         Private m_normal As Vector3d = Vector3d.ZAxis
         Private m_lineSpacing As Double = 1.0
 
@@ -464,7 +461,8 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Get
                 Dim db = NameDb
                 If db Is Nothing Then Return ObjectId.Null
-                Return EntTables.IdOf(db.TextStyleTableId, m_style)
+                ResolveDefaults()
+                Return EntTables.IdOf(db.TextStyleTableId, If(m_style, CurrentName(db.Textstyle, "Standard")))
             End Get
             Set(ByVal value As ObjectId)
                 Dim r = TryCast(value.Target, SymbolTableRecord)
@@ -473,6 +471,10 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 m_style = r.Name
             End Set
         End Property
+
+        Friend Overrides Sub ResolveMoreDefaults(ByVal db As Database)
+            If m_style Is Nothing Then m_style = CurrentName(db.Textstyle, "Standard")
+        End Sub
 
         ''' <summary>Lines of plain text: \P breaks lines, {…} groups and \X…; codes are dropped, \\ \{ \} kept as characters.</summary>
         Friend Function PlainLines() As List(Of String)
@@ -549,7 +551,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 s = s.Substring(250)
             End While
             w.Write(1, s)
-            w.Write(7, m_style)
+            w.Write(7, If(m_style, "Standard"))
             If m_normal <> Vector3d.ZAxis Then w.Write(210, m_normal)
             w.Write(11, SegMath.OcsDir(m_rotation, m_normal))
             If m_lineSpacing <> 1 Then w.Write(44, m_lineSpacing)
@@ -577,6 +579,8 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Sub
 
         Friend Overrides Sub DxfInDone()
+            MyBase.DxfInDone()
+            If m_style Is Nothing Then m_style = "Standard"
             m_normal = m_normal.GetNormal()
             If m_xdir.Length > 0 Then
                 m_rotation = SegMath.OcsAngle(m_xdir, m_normal)

@@ -82,8 +82,9 @@ Namespace Autodesk.AutoCAD.DatabaseServices
     Public MustInherit Class Entity
         Inherits DBObject
 
-        Private m_layer As String = "0"
-        Private m_linetype As String = "BYLAYER"
+        ' Nothing = not set: the database's current layer / linetype once the entity is in a database (as AutoCAD does on append)
+        Private m_layer As String
+        Private m_linetype As String
         Private m_colorIndex As Short = 256
         Private m_trueColor As Integer = -1
         Private m_ltScale As Double = 1.0
@@ -101,9 +102,42 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
         End Property
 
+        ''' <summary>Gives properties not set yet the database's current values (AutoCAD does so when the entity is appended).</summary>
+        Friend Sub ResolveDefaults()
+            Dim db = Me.Database
+            If db Is Nothing Then Return
+            If m_layer Is Nothing Then m_layer = CurrentName(db.Clayer, "0")
+            If m_linetype Is Nothing Then m_linetype = CurrentName(db.Celtype, "BYLAYER")
+            ResolveMoreDefaults(db)
+        End Sub
+
+        Friend Overridable Sub ResolveMoreDefaults(ByVal db As Database)
+        End Sub
+
+        Friend Shared Function CurrentName(ByVal recordId As ObjectId, ByVal fallback As String) As String
+            Dim r = TryCast(recordId.Target, SymbolTableRecord)
+            Return If(r Is Nothing, fallback, r.Name)
+        End Function
+
+        Private ReadOnly Property LayerName As String
+            Get
+                ResolveDefaults()
+                If m_layer IsNot Nothing Then Return m_layer
+                Return If(NameDb Is Nothing, "0", CurrentName(NameDb.Clayer, "0"))
+            End Get
+        End Property
+
+        Private ReadOnly Property LinetypeName As String
+            Get
+                ResolveDefaults()
+                If m_linetype IsNot Nothing Then Return m_linetype
+                Return If(NameDb Is Nothing, "BYLAYER", CurrentName(NameDb.Celtype, "BYLAYER"))
+            End Get
+        End Property
+
         Public Property Layer As String
             Get
-                Return m_layer
+                Return LayerName
             End Get
             Set(ByVal value As String)
                 Dim db = NameDb
@@ -117,7 +151,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Get
                 Dim db = NameDb
                 If db Is Nothing Then Return ObjectId.Null
-                Return EntTables.IdOf(db.LayerTableId, m_layer)
+                Return EntTables.IdOf(db.LayerTableId, LayerName)
             End Get
             Set(ByVal value As ObjectId)
                 Dim r = TryCast(value.Target, SymbolTableRecord)
@@ -129,7 +163,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Public Property Linetype As String
             Get
-                Return m_linetype
+                Return LinetypeName
             End Get
             Set(ByVal value As String)
                 Dim db = NameDb
@@ -143,7 +177,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Get
                 Dim db = NameDb
                 If db Is Nothing Then Return ObjectId.Null
-                Return EntTables.IdOf(db.LinetypeTableId, m_linetype)
+                Return EntTables.IdOf(db.LinetypeTableId, LinetypeName)
             End Get
             Set(ByVal value As ObjectId)
                 Dim r = TryCast(value.Target, SymbolTableRecord)
@@ -242,10 +276,9 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public Sub SetDatabaseDefaults(ByVal db As Database)
             If db Is Nothing Then Return
             AssertWriteEnabled()
-            Dim r = TryCast(db.Clayer.Target, SymbolTableRecord)
-            If r IsNot Nothing Then m_layer = r.Name
-            r = TryCast(db.Celtype.Target, SymbolTableRecord)
-            If r IsNot Nothing Then m_linetype = r.Name
+            m_layer = CurrentName(db.Clayer, "0")
+            m_linetype = CurrentName(db.Celtype, "BYLAYER")
+            ResolveMoreDefaults(db)
         End Sub
 
         ''' <summary>Takes layer, colour, linetype, linetype scale, lineweight and visibility of another entity.</summary>
@@ -369,8 +402,8 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             w.Write(100, "AcDbEntity")
-            w.Write(8, m_layer)
-            If Not String.Equals(m_linetype, "BYLAYER", StringComparison.OrdinalIgnoreCase) Then w.Write(6, m_linetype)
+            w.Write(8, LayerName)
+            If Not String.Equals(LinetypeName, "BYLAYER", StringComparison.OrdinalIgnoreCase) Then w.Write(6, LinetypeName)
             If m_colorIndex <> 256 OrElse m_trueColor >= 0 Then w.Write(62, CInt(m_colorIndex))
             If m_trueColor >= 0 Then w.Write(420, m_trueColor)
             If m_lineWeight <> LineWeight.ByLayer Then w.Write(370, CInt(m_lineWeight))
@@ -388,6 +421,13 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Case 48 : m_ltScale = DxfWriter.ToDouble(value)
                 Case 60 : m_visible = (DxfWriter.ToInt(value) = 0)
             End Select
+        End Sub
+
+
+        ''' <summary>Codes a file left out take AutoCAD's DXF defaults (layer 0, linetype BYLAYER).</summary>
+        Friend Overrides Sub DxfInDone()
+            If m_layer Is Nothing Then m_layer = "0"
+            If m_linetype Is Nothing Then m_linetype = "BYLAYER"
         End Sub
 
     End Class

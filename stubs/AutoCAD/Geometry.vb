@@ -113,6 +113,12 @@ Namespace Autodesk.AutoCAD.Geometry
             mX = x : mY = y : mZ = z
         End Sub
 
+        ' From an array {x, y, z}.
+        Public Sub New(ByVal xyz As Double())
+            If xyz Is Nothing OrElse xyz.Length <> 3 Then Throw New ArgumentException("Point3d needs an array of 3 values.")
+            mX = xyz(0) : mY = xyz(1) : mZ = xyz(2)
+        End Sub
+
         Public ReadOnly Property X As Double
             Get
                 Return mX

@@ -128,6 +128,27 @@ Namespace Autodesk.AutoCAD.Interop.Common
         Friend Sub New(ByVal id As ObjectId)
             MyBase.New(id)
         End Sub
+
+        ''' <summary>Offsets a curve by the distance (the sign picks the side, as Curve.GetOffsetCurves does); the new
+        ''' curves go into the same space and come back as an array of COM objects.</summary>
+        Public Function Offset(ByVal Distance As Double) As Object
+            Dim res As New List(Of Object)
+            Using tr As Transaction = ObjectId.Database.TransactionManager.StartOpenCloseTransaction()
+                Dim crv As Curve = TryCast(tr.GetObject(ObjectId, OpenMode.ForRead), Curve)
+                If crv Is Nothing Then Throw New InvalidOperationException("Only curves can be offset.")
+                Dim owner As BlockTableRecord = CType(tr.GetObject(crv.OwnerId, OpenMode.ForWrite), BlockTableRecord)
+                Dim ids As New List(Of ObjectId)
+                For Each o As DBObject In crv.GetOffsetCurves(Distance)
+                    ids.Add(owner.AppendEntity(CType(o, Entity)))
+                    tr.AddNewlyCreatedDBObject(o, True)
+                Next
+                tr.Commit()
+                For Each id As ObjectId In ids
+                    res.Add(New AcadEntity(id))
+                Next
+            End Using
+            Return res.ToArray()
+        End Function
     End Class
 
     Public NotInheritable Class AcadBlockReference

@@ -70,7 +70,7 @@ Namespace TORTERIO.TORTERIOAcadConn
             If lt.Has(layerName) Then
                 Dim ltrOld As LayerTableRecord = CType(tr.GetObject(lt(layerName), OpenMode.ForRead), LayerTableRecord)
                 If (turnOn AndAlso ltrOld.IsOff) OrElse (thaw AndAlso ltrOld.IsFrozen AndAlso ltrOld.ObjectId <> db.Clayer) Then
-                    ltrOld.UpgradeOpen()
+                    If Not ltrOld.IsWriteEnabled Then ltrOld.UpgradeOpen()
                     If turnOn Then ltrOld.IsOff = False
                     If thaw AndAlso ltrOld.ObjectId <> db.Clayer Then ltrOld.IsFrozen = False
                 End If
@@ -88,7 +88,7 @@ Namespace TORTERIO.TORTERIOAcadConn
                 ltr.LineWeight = CType(CInt(Math.Round(CDbl(lineweight) * 100)), LineWeight)
             End If
             If Not String.IsNullOrEmpty(description) Then ltr.Description = description
-            lt.UpgradeOpen()
+            If Not lt.IsWriteEnabled Then lt.UpgradeOpen()
             Dim id As ObjectId = lt.Add(ltr)
             tr.AddNewlyCreatedDBObject(ltr, True)
             Return id
@@ -455,7 +455,7 @@ Namespace TORTERIO.TORTERIOAcadConn
                 If id.IsErased Then Continue For
                 Dim ar As AttributeReference = CType(tr.GetObject(id, OpenMode.ForRead), AttributeReference)
                 If ar.Tag.ToUpper Like tagPattern.ToUpper Then
-                    If mode = OpenMode.ForWrite Then ar.UpgradeOpen()
+                    If mode = OpenMode.ForWrite AndAlso Not ar.IsWriteEnabled Then ar.UpgradeOpen()
                     Return ar
                 End If
             Next
@@ -592,6 +592,10 @@ Namespace TORTERIO.TORTERIOAcadConn
         ''' <summary>Point at a distance and angle (radians, XY plane) from a point; Z kept.</summary>
         Public Function getPolarPoint(ByVal pt As Point3d, ByVal dist As Double, ByVal angle As Double) As Point3d
             Return New Point3d(pt.X + dist * Math.Cos(angle), pt.Y + dist * Math.Sin(angle), pt.Z)
+        End Function
+
+        Public Function getPolarPoint(ByVal pt As Point2d, ByVal dist As Double, ByVal angle As Double) As Point2d
+            Return New Point2d(pt.X + dist * Math.Cos(angle), pt.Y + dist * Math.Sin(angle))
         End Function
 
         ''' <summary>Z of the plane through three points at the X/Y of the target.</summary>

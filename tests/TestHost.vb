@@ -1,0 +1,103 @@
+Imports System.IO
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Internal
+Imports Xunit
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Drives the plug-in as the host program does: the plug-in is loaded once (Initialize with its licence
+''' check, then its commands); a test opens a drawing, types commands and answers at the command line,
+''' and reads the result in the drawing or in what the command line printed.
+''' </summary>
+Public Module TestHost
+
+    Public ReadOnly OutDir As String = Path.GetDirectoryName(GetType(TestHost).Assembly.Location)
+    Public ReadOnly DataDir As String = Path.Combine(OutDir, "TestData")
+    Private s_loadOutput As String
+
+    ''' <summary>What the host printed while loading the plug-in.</summary>
+    Public ReadOnly Property LoadOutput As String
+        Get
+            EnsureLoaded()
+            Return s_loadOutput
+        End Get
+    End Property
+
+    ''' <summary>The plug-in's settings (My.Settings), by name.</summary>
+    Public Property Setting(ByVal name As String) As Object
+        Get
+            Return Settings()(name)
+        End Get
+        Set(value As Object)
+            Settings()(name) = value
+        End Set
+    End Property
+
+    Private Function Settings() As System.Configuration.ApplicationSettingsBase
+        Dim t As Type = GetType(TORTERIO.HMap.AppGlobal).Assembly.GetType("TORTERIO.HMap.My.MySettings")
+        Return CType(t.GetProperty("Default").GetValue(Nothing), System.Configuration.ApplicationSettingsBase)
+    End Function
+
+    Private Sub EnsureLoaded()
+        If s_loadOutput IsNot Nothing Then Return
+        Settings().Reset()
+        Setting("TORTERIOAcadAppsPath") = OutDir & "/"
+        If Application.DocumentManager.MdiActiveDocument Is Nothing Then Application.DocumentManager.Add("")
+        s_loadOutput = Capture(Sub() CommandLine.LoadPlugin(GetType(TORTERIO.HMap.AppGlobal).Assembly))
+    End Sub
+
+    ''' <summary>Opens a drawing of TestData (or an empty one) as the active document.</summary>
+    Public Function Open(Optional ByVal drawing As String = Nothing) As Document
+        EnsureLoaded()
+        If drawing Is Nothing Then Return Application.DocumentManager.Add("")
+        Return CommandLine.OpenDocument(Path.Combine(DataDir, drawing))
+    End Function
+
+    ''' <summary>Types the lines (commands and the answers to their prompts) and returns what was printed.</summary>
+    Public Function Type(ParamArray lines As String()) As String
+        EnsureLoaded()
+        Return Capture(Sub()
+                           CommandLine.ClearInput()
+                           For Each l As String In lines
+                               CommandLine.Feed(l)
+                           Next
+                           CommandLine.EndInput()
+                           CommandLine.Run()
+                           CommandLine.ClearInput()
+                       End Sub)
+    End Function
+
+    Private Function Capture(ByVal action As Action) As String
+        Dim old As TextWriter = Console.Out
+        Dim sw As New StringWriter
+        Console.SetOut(sw)
+        Try
+            action()
+        Finally
+            Console.SetOut(old)
+        End Try
+        Return sw.ToString()
+    End Function
+
+    ''' <summary>Block references of model space with their attributes (tag → text).</summary>
+    Public Function BlockAttributes(ByVal doc As Document) As List(Of Dictionary(Of String, String))
+        Dim result As New List(Of Dictionary(Of String, String))
+        Using tr As Transaction = doc.Database.TransactionManager.StartTransaction()
+            Dim ms As BlockTableRecord = CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(doc.Database), OpenMode.ForRead), BlockTableRecord)
+            For Each id As ObjectId In ms
+                Dim br As BlockReference = TryCast(tr.GetObject(id, OpenMode.ForRead), BlockReference)
+                If br Is Nothing Then Continue For
+                Dim atts As New Dictionary(Of String, String)
+                For Each attId As ObjectId In br.AttributeCollection
+                    Dim att As AttributeReference = CType(tr.GetObject(attId, OpenMode.ForRead), AttributeReference)
+                    atts(att.Tag) = att.TextString
+                Next
+                result.Add(atts)
+            Next
+        End Using
+        Return result
+    End Function
+
+End Module
