@@ -470,7 +470,23 @@ Partial Public Class ValisEnvironmentContent
                 Dim resId As ObjectId = Space.AppendEntity(h)
                 TrAct.AddNewlyCreatedDBObject(h, True)
                 h.SetHatchPattern(HatchPatternType.PreDefined, If(pPattern = "", "SOLID", pPattern))
-                h.AppendLoop(HatchLoopTypes.Outermost, New ObjectIdCollection({Boundary}))
+                Dim bEnt As Entity = CType(TrAct.GetObject(Boundary, OpenMode.ForRead), Entity)
+                If TypeOf bEnt Is Curve Then
+                    h.AppendLoop(HatchLoopTypes.Outermost, New ObjectIdCollection({Boundary}))
+                Else
+                    ' Umrandung ohne Kurve (z.B. Region): Eckpunkte ihrer Randkurven als Polylinien-Schleife
+                    Dim parts As New DBObjectCollection
+                    bEnt.Explode(parts)
+                    Dim pts As New Point2dCollection
+                    Dim bulges As New DoubleCollection
+                    For Each part As DBObject In parts
+                        Dim c As Curve = TryCast(part, Curve)
+                        If c IsNot Nothing Then pts.Add(New Point2d(c.StartPoint.X, c.StartPoint.Y)) : bulges.Add(0.0)
+                        part.Dispose()
+                    Next
+                    If pts.Count < 3 Then Throw New ArgumentException("Flächenumrandung ohne Randkurven")
+                    h.AppendLoop(HatchLoopTypes.Outermost Or HatchLoopTypes.Polyline, pts, bulges)
+                End If
                 h.EvaluateHatch(True)
                 Return resId
             End Function

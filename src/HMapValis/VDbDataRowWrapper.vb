@@ -162,8 +162,8 @@ Public Class VDbDataRowWrapper : Inherits TORTERIO.TORTERIOTools.TORTERIOTypeDes
         Dim X As Double = Val(Row("X"))
         Dim Y As Double = Val(Row("Y"))
         Dim Z As Double = 0
-        ' The Z column is optional, and a missing column gives Z = 0.
-        If Row.Table.Columns.Contains("Z") Then
+        ' The Z column is optional, and a missing column or a NULL value gives Z = 0.
+        If Row.Table.Columns.Contains("Z") AndAlso Not IsDBNull(Row("Z")) Then
             Z = Val(Row("Z"))
         End If
         Return New VGeom.VGeomPoint(X, Y, Z)

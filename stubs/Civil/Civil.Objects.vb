@@ -104,6 +104,34 @@ Namespace Autodesk.Civil.DatabaseServices
             End Get
         End Property
 
+        Public ReadOnly Property Length As Double
+            Get
+                Dim l As Double = 0
+                For i As Integer = 1 To m_vertices.Count - 1
+                    l += m_vertices(i - 1).DistanceTo(m_vertices(i))
+                Next
+                Return l
+            End Get
+        End Property
+
+        ''' <summary>Plan position at a station (from the start) and an offset (positive = right of the direction).</summary>
+        Public Sub PointLocation(ByVal station As Double, ByVal offset As Double, ByRef easting As Double, ByRef northing As Double)
+            If m_vertices.Count < 2 Then Throw New InvalidOperationException("Alignment without geometry")
+            Dim rest As Double = Math.Max(0, station)
+            For i As Integer = 1 To m_vertices.Count - 1
+                Dim a As Point3d = m_vertices(i - 1), b As Point3d = m_vertices(i)
+                Dim len As Double = a.DistanceTo(b)
+                If rest <= len OrElse i = m_vertices.Count - 1 Then
+                    Dim dir As Vector3d = (b - a).GetNormal()
+                    Dim p As Point3d = a + dir * Math.Min(rest, len)
+                    easting = p.X + dir.Y * offset
+                    northing = p.Y - dir.X * offset
+                    Return
+                End If
+                rest -= len
+            Next
+        End Sub
+
         ''' <summary>New alignment along a polyline (its vertices in plan), in model space.</summary>
         Public Shared Function Create(ByVal db As Database, ByVal name As String, ByVal polylineId As ObjectId, ByVal styleName As String, ByVal labelSetName As String) As ObjectId
             Dim a As New AeccDbAlignment With {.Name = name, .StyleName = styleName, .LabelSetName = labelSetName}
@@ -126,6 +154,27 @@ Namespace Autodesk.Civil.DatabaseServices
     ''' <summary>Vertical alignment (Längsschnitt).</summary>
     Public MustInherit Class Profile
         Inherits Feature
+
+        Friend m_alignmentId, m_surfaceId As ObjectId
+        Friend m_stations As Double() = {}
+        Friend m_elevations As Double() = {}
+
+        Public ReadOnly Property AlignmentId As ObjectId
+            Get
+                Return m_alignmentId
+            End Get
+        End Property
+
+        ''' <summary>Elevation at a station, linear between the sampled points.</summary>
+        Public Function ElevationAt(ByVal station As Double) As Double
+            For i As Integer = 1 To m_stations.Length - 1
+                If station <= m_stations(i) Then
+                    Dim u As Double = If(m_stations(i) = m_stations(i - 1), 0, (station - m_stations(i - 1)) / (m_stations(i) - m_stations(i - 1)))
+                    Return m_elevations(i - 1) + (m_elevations(i) - m_elevations(i - 1)) * u
+                End If
+            Next
+            Throw New ArgumentOutOfRangeException(NameOf(station))
+        End Function
     End Class
 
     Public NotInheritable Class AeccDbVAlignment
@@ -135,6 +184,21 @@ Namespace Autodesk.Civil.DatabaseServices
     ''' <summary>Profile view (Höhenplan).</summary>
     Public MustInherit Class ProfileView
         Inherits Feature
+
+        Friend m_alignmentId As ObjectId
+        Friend m_location As Point3d
+
+        Public ReadOnly Property AlignmentId As ObjectId
+            Get
+                Return m_alignmentId
+            End Get
+        End Property
+
+        Public ReadOnly Property Location As Point3d
+            Get
+                Return m_location
+            End Get
+        End Property
     End Class
 
     Public NotInheritable Class AeccDbGraphProfile
@@ -143,6 +207,21 @@ Namespace Autodesk.Civil.DatabaseServices
 
     Public MustInherit Class SampleLine
         Inherits Feature
+
+        Friend m_alignmentId As ObjectId
+        Friend m_station, m_left, m_right As Double
+
+        Public ReadOnly Property AlignmentId As ObjectId
+            Get
+                Return m_alignmentId
+            End Get
+        End Property
+
+        Public ReadOnly Property Station As Double
+            Get
+                Return m_station
+            End Get
+        End Property
     End Class
 
     Public NotInheritable Class AeccDbSampleLine
@@ -154,6 +233,22 @@ Namespace Autodesk.Civil.DatabaseServices
         Inherits Feature
 
         Private m_labelStyleName As String = "Standard"
+        Friend m_sampleLineId, m_surfaceId As ObjectId
+        ''' <summary>Offsets (negative = left) and elevations of the section.</summary>
+        Friend m_offsets As Double() = {}
+        Friend m_elevations As Double() = {}
+
+        Public ReadOnly Property SampleLineId As ObjectId
+            Get
+                Return m_sampleLineId
+            End Get
+        End Property
+
+        Public ReadOnly Property PointCount As Integer
+            Get
+                Return m_offsets.Length
+            End Get
+        End Property
 
         Public Property LabelStyleName As String
             Get
@@ -175,6 +270,14 @@ Namespace Autodesk.Civil.DatabaseServices
         Inherits Feature
 
         Private m_vals As Double() = {1, 1, 0.5, 10, 5}
+        Friend m_sampleLineId As ObjectId
+        Friend m_location As Point3d
+
+        Public ReadOnly Property SampleLineId As ObjectId
+            Get
+                Return m_sampleLineId
+            End Get
+        End Property
 
         Private Function GetV(ByVal i As Integer) As Double
             Return m_vals(i)
