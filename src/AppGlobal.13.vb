@@ -637,6 +637,7 @@ Partial Public Class AppGlobal
                         ElseIf prEntResult.Status = PromptStatus.OK Then
                             Dim objPointEnt As ObjectId = prEntResult.ObjectId
                             Dim ptLoc As Point3d = prEntResult.PickedPoint
+                            If objProfile.ManualPointRemove(objTrans, objAcDoc, ptLoc) AndAlso objProfile.saveCacheData(objTrans, objAcDoc, False, True) Then objTrans.Commit()
                         Else
                             blnDo = False
                         End If

@@ -355,6 +355,9 @@ Partial Public Class HMapObjects
             Return HMapProfile_XDataAppName & "$" & AxisHandle.ToString & "$" & Format(Now, "yyyyMMddHHmmssffff")
         End Function
 
+        ''' <summary>XData application that marks the marker line of a manually added point.</summary>
+        Private Const cManPntAppName As String = "HMapProfManPnt"
+
         Private Shared Sub setKeyXData(ByVal TrAct As Transaction, ByVal ID As ObjectId, ByVal Key As String, ByVal EntType As ProfEntityType, ByVal Count As Short)
             Dim t() As Short = {1001, 1071, 1070}
             Dim v() As Object = {Key, CInt(EntType), Count}
@@ -544,9 +547,32 @@ Partial Public Class HMapObjects
             Dim id As ObjectId = ms.AppendEntity(mark)
             TrAct.AddNewlyCreatedDBObject(mark, True)
             setKeyXData(TrAct, id, Key, ProfEntityType.CuttingCurve, 1)
+            CType(getObjectByObjectID(TrAct, id, OpenMode.ForWrite).AcadObject, Autodesk.AutoCAD.Interop.Common.AcadEntity).SetXData(New Short() {1001, 1000}, New Object() {cManPntAppName, Key})
             If pStations Is Nothing Then pStations = New SortedList(Of Double, HMapProfilePoint)
             Dim pp As New HMapProfilePoint(TrAct, AcadDoc, id, dist, h)
             If Not pStations.ContainsKey(pp.Dist0) Then pStations.Add(pp.Dist0, pp)
+            Return True
+        End Function
+        ''' <summary>Removes the manually added point nearest to a point picked in the diagram (its marker line is erased).</summary>
+        Public Function ManualPointRemove(ByRef TrAct As Transaction, ByRef AcadDoc As Document, ByVal PntCAD As Point3d) As Boolean
+            If pStations Is Nothing Then Return False
+            Dim best As HMapProfilePoint = Nothing, bestD As Double = cTextSize * 2 * pScaleAll
+            For Each p As HMapProfilePoint In pStations.Values
+                If p.PntType <> ProfEntityType.CuttingCurve OrElse Not p.CurveID.IsValid OrElse p.CurveID.IsErased Then Continue For
+                Dim xd As ResultBuffer = TrAct.GetObject(p.CurveID, OpenMode.ForRead).GetXDataForApplication(cManPntAppName)
+                If xd Is Nothing OrElse Not xd.AsArray.Any(Function(tv) tv.TypeCode = 1000 AndAlso CStr(tv.Value) = Key) Then Continue For
+                Dim v As Point3d
+                If p.getVertexCoord(Me, v) AndAlso New Point2d(v.X, v.Y).GetDistanceTo(New Point2d(PntCAD.X, PntCAD.Y)) < bestD Then
+                    best = p
+                    bestD = New Point2d(v.X, v.Y).GetDistanceTo(New Point2d(PntCAD.X, PntCAD.Y))
+                End If
+            Next
+            If best Is Nothing Then
+                TORTERIOMessaging.MessageAdd2("Kein manueller Profilpunkt an dieser Stelle", Nothing, TORTERIOMessaging.MsgTypes.Warning, False, Nothing)
+                Return False
+            End If
+            TrAct.GetObject(best.CurveID, OpenMode.ForWrite).Erase()
+            pStations.Remove(best.Dist0)
             Return True
         End Function
 #End Region

@@ -45,7 +45,10 @@ Public Module TestHost
         Settings().Reset()
         Setting("TORTERIOAcadAppsPath") = OutDir & "/"
         If Application.DocumentManager.MdiActiveDocument Is Nothing Then Application.DocumentManager.Add("")
-        s_loadOutput = Capture(Sub() CommandLine.LoadPlugin(GetType(TORTERIO.HMap.AppGlobal).Assembly))
+        s_loadOutput = Capture(Sub()
+                                   CommandLine.LoadPlugin(GetType(Autodesk.Civil.ApplicationServices.CivilCommands).Assembly)
+                                   CommandLine.LoadPlugin(GetType(TORTERIO.HMap.AppGlobal).Assembly)
+                               End Sub)
     End Sub
 
     ''' <summary>Opens a drawing of TestData (or an empty one) as the active document.</summary>

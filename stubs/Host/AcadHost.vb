@@ -47,6 +47,9 @@ Public Module AcadHost
         Dim reader As New Thread(AddressOf ReadInput) With {.IsBackground = True, .Name = "stdin"}
         reader.Start()
 
+        ' Civil 3D's own commands, as the vertical product loads them before any plug-in.
+        Dim civil As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "CivilStandIn.dll")
+        If File.Exists(civil) Then CommandLine.LoadPlugin(Assembly.LoadFrom(civil))
         Try
             CommandLine.LoadPlugin(Assembly.LoadFrom(plugin))
         Catch ex As Exception
