@@ -143,7 +143,7 @@ Partial Public Class AppGlobal
         Try
             ' The document is locked while block definitions are replaced from the symbol folder.
             Lock = MyAcadDoc.LockDocument
-            Dim symbolDir As String = "C:\WORK\TORTERIOAcadAppsBaseNET\Symbols\HMap\TALTEVEL"
+            Dim symbolDir As String = My.Settings.TORTERIOAcadAppsPath & "Symbols/HMap/TALTEVEL"
             TORTERIOAcadTools_BlockTools.BlockDefUpdate(MyAcadDoc.Database, symbolDir, True, True)
         Catch e As System.Exception
             TORTERIOTools.TORTERIOMessaging.MessageAdd("Unbekannter Fehler aufgetreten", "TORTERIO.HMap.AppGlobal.updateAllBlocks", e, TORTERIOTools.TORTERIOMessaging.MsgTypes.WarningCAD, False, Nothing)

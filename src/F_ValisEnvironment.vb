@@ -4,10 +4,14 @@
 ''' </summary>
 Public Class F_ValisEnvironment
 
+    ''' <summary>Der angezeigte Inhalt (nach "Reset" liest initEnvironment neu ein: dann neu aufbauen).</summary>
+    Private pShownContent As ValisEnvironmentContent = Nothing
+
     ''' <summary>
     ''' Baut den Baum aus dem eingelesenen Inhalt neu auf (Tabellendateien werden dabei gelesen).
     ''' </summary>
     Friend Sub init(ByRef EnvContent As ValisEnvironmentContent)
+        pShownContent = EnvContent
         TREE_Environment.BeginUpdate()
         Try
             TREE_Environment.Nodes.Clear()
@@ -30,6 +34,12 @@ Public Class F_ValisEnvironment
         Finally
             TREE_Environment.EndUpdate()
         End Try
+    End Sub
+
+    Private Sub F_ValisEnvironment_VisibleChanged(sender As Object, e As EventArgs) Handles MyBase.VisibleChanged, MyBase.Activated
+        If Me.Visible AndAlso ValisEnvironmentContent.pValisEnvContent IsNot Nothing AndAlso ValisEnvironmentContent.pValisEnvContent IsNot pShownContent Then
+            init(ValisEnvironmentContent.pValisEnvContent)
+        End If
     End Sub
 
     Private Sub TREE_Environment_AfterSelect(sender As Object, e As TreeViewEventArgs) Handles TREE_Environment.AfterSelect

@@ -728,12 +728,17 @@ Imports Autodesk.Civil
     ''' <summary>
     ''' Property Grid Event: expands the categories of the property grid after the selected objects have changed
     ''' </summary>
+    Private Shared pPGRefreshing As Boolean
     Public Shared Sub PGSelectedObjectsChanged(ByRef PG As PropertyGrid)
+        ' Mono's PropertyGrid.Refresh sets the selected objects again and so raises this event inside Refresh: skip that.
+        If pPGRefreshing Then Return
         ' Any single object, or several objects that are not blocks, get every category
         ' expanded except the general ones. Several blocks get all categories expanded.
         If Not PG.SelectedObject Is Nothing AndAlso (PG.SelectedObjects.Length <= 1 OrElse Not PG.SelectedObject.GetType().Equals(GetType(HMapBlock))) Then
             Try
+                pPGRefreshing = True
                 PG.Refresh()
+                pPGRefreshing = False
                 ' SuspendLayout is paired with ResumeLayout in Finally, so the grid is redrawn
                 ' even when walking the items fails.
                 PG.SuspendLayout()
@@ -759,11 +764,14 @@ Imports Autodesk.Civil
                 End If
             Catch ex As System.Exception
             Finally
+                pPGRefreshing = False
                 PG.ResumeLayout()
             End Try
         ElseIf PG.SelectedObjects.Length > 1 AndAlso PG.SelectedObject.GetType().Equals(GetType(HMapBlock)) Then
             Try
+                pPGRefreshing = True
                 PG.Refresh()
+                pPGRefreshing = False
                 PG.SuspendLayout()
                 PG.CollapseAllGridItems()
                 Dim TopParent As GridItem = PG.SelectedGridItem
@@ -775,6 +783,7 @@ Imports Autodesk.Civil
                 Next
             Catch ex As System.Exception
             Finally
+                pPGRefreshing = False
                 PG.ResumeLayout()
             End Try
         End If

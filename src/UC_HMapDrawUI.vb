@@ -523,7 +523,7 @@ Public Class UC_HMapDrawUI
                 If (pLastDroppedDrawFunc.LayerName.Length = 0) Then
                     LaThere = TORTERIOAcTools.getLayerDef(TrAct, AcadDoc.Database, CType(TORTERIOAcConn.AcadDocCOM.ActiveLayer, Autodesk.AutoCAD.Interop.Common.IAcadLayer).Name)
                 Else
-                    If Not (Control.DGV_LayerReplaces.SelectedRows Is Nothing) Then
+                    If Control.DGV_LayerReplaces.SelectedRows.Count > 0 Then
                         ' Requires a selected row in the layer grid. Its third column
                         ' ("Ersetzung") is the filter that gets combined with the function's layer
                         ' name.

@@ -58,8 +58,17 @@ Partial Public Class UC_HMapMainUI
         If words(words.Length - 1) <> "" Then My.Settings.HMapDim_StyleNameSperrmass = words(words.Length - 1)
     End Sub
 
+    Private pPGSelectionChanging As Boolean
+
     Private Sub PG_HMapMain_SelectedObjectsChanged(sender As Object, e As EventArgs) Handles PG_HMapMain.SelectedObjectsChanged
-        HMapSelection.PGSelectedObjectsChanged(PG_HMapMain)
+        ' Mono's PropertyGrid.Refresh sets the selected objects again, which raises this event once more.
+        If pPGSelectionChanging Then Return
+        pPGSelectionChanging = True
+        Try
+            HMapSelection.PGSelectedObjectsChanged(PG_HMapMain)
+        Finally
+            pPGSelectionChanging = False
+        End Try
     End Sub
 
     ''' <summary>The Civil 3D create command of each button, sent when Civil is available.</summary>

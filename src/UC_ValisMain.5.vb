@@ -316,12 +316,14 @@ Partial Public Class UC_ValisMain
     ''' On every new selection, all categories are collapsed, then every top-level category except
     ''' GLOBAL, MISC and HIDDEN is expanded. The label comparison ignores case.
     ''' </summary>
+    Private pPGRefreshing As Boolean = False ' Refresh of Mono's PropertyGrid raises SelectedObjectsChanged again
     Private Sub PG_02_ObjectProperties__SelectedObjectsChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles PG_02_ObjectProperties.SelectedObjectsChanged
 
-        If Not PG_02_ObjectProperties.SelectedObject Is Nothing Then
+        If Not PG_02_ObjectProperties.SelectedObject Is Nothing AndAlso Not pPGRefreshing Then
 
             Try
 
+                pPGRefreshing = True
                 PG_02_ObjectProperties.Refresh()
 
                 PG_02_ObjectProperties.SuspendLayout()
@@ -352,6 +354,7 @@ Partial Public Class UC_ValisMain
                 ' Any error above is swallowed, but ResumeLayout always runs, so the grid is never
                 ' left with layout suspended.
                 PG_02_ObjectProperties.ResumeLayout()
+                pPGRefreshing = False
 
 
             End Try

@@ -138,6 +138,12 @@ Public Class VDbGisDataRowWrapper : Inherits VDbDataRowWrapper
 
 #Region "Hilfen für die Darstellung"
 
+    ''' <summary>Gültige Maßstabszahl: ohne Angabe (0) der Maßstab der Zeichnung, sonst 1000.</summary>
+    Protected Shared Function validScale(ByVal DwgScale As Double) As Double
+        If DwgScale <= 0 Then DwgScale = TORTERIO.HMap.AppGlobal.getDwgScale()
+        Return If(DwgScale > 0, DwgScale, 1000.0)
+    End Function
+
     ''' <summary>Maßstabszahl als Text (Maßstabscode der Tabellen), z.B. "500".</summary>
     Protected Shared Function scaleCodeStr(ByVal DwgScale As Double) As String
         Return CInt(If(DwgScale > 0, DwgScale, 1000)).ToString(Globalization.CultureInfo.InvariantCulture)
@@ -240,6 +246,7 @@ Public Class VDbGisDataRowWrapper : Inherits VDbDataRowWrapper
         End Property
 
         Public Overrides Function drawDispRepObj(ByRef VDoc As VDocument, ByVal GisEntID As ObjectId, ByRef TrAct As Transaction, ByRef ModSp As BlockTableRecord, ByVal DwgScale As Double) As ObjectIdCollection
+            DwgScale = validScale(DwgScale)
             Dim res As New ObjectIdCollection
             Dim pt As ValisEnvironmentContent.EnvSettingsFileItem_PUNKTTYPENTAB.Item = ValisEnvironmentContent.getPUNKTTYP(MODE.ToString, scaleCodeStr(DwgScale))
             If pt Is Nothing Then Return Nothing ' Punkt ohne Punkttyp: keine Darstellung
@@ -309,6 +316,7 @@ Public Class VDbGisDataRowWrapper : Inherits VDbDataRowWrapper
         End Property
 
         Public Overrides Function drawDispRepObj(ByRef VDoc As VDocument, ByVal GisEntID As ObjectId, ByRef TrAct As Transaction, ByRef ModSp As BlockTableRecord, ByVal DwgScale As Double) As ObjectIdCollection
+            DwgScale = validScale(DwgScale)
             Dim db As Database = getOwnerSpace(TrAct, GisEntID, ModSp).Database
             Dim lin As ValisEnvironmentContent.EnvSettingsFileItem_LINIENTAB.Item = ValisEnvironmentContent.getLINIENDEF(STIL.ToString, scaleCodeStr(DwgScale))
             If lin Is Nothing Then
@@ -366,6 +374,7 @@ Public Class VDbGisDataRowWrapper : Inherits VDbDataRowWrapper
         End Property
 
         Public Overrides Function drawDispRepObj(ByRef VDoc As VDocument, ByVal GisEntID As ObjectId, ByRef TrAct As Transaction, ByRef ModSp As BlockTableRecord, ByVal DwgScale As Double) As ObjectIdCollection
+            DwgScale = validScale(DwgScale)
             Dim sym As ValisEnvironmentContent.EnvSettingsFileItem_SYMBOLTAB.Item = ValisEnvironmentContent.getSYMBOL(CODE, scaleCodeStr(DwgScale))
             If sym Is Nothing Then
                 TORTERIOMessaging.MessageAdd2("Symbol '" & CODE & "' nicht in SYMBOLTABELLE (" & TableName & " ID " & ID.ToString & ")", Nothing, TORTERIOMessaging.MsgTypes.Valis, False, Nothing)
@@ -443,6 +452,7 @@ Public Class VDbGisDataRowWrapper : Inherits VDbDataRowWrapper
         End Property
 
         Public Overrides Function drawDispRepObj(ByRef VDoc As VDocument, ByVal GisEntID As ObjectId, ByRef TrAct As Transaction, ByRef ModSp As BlockTableRecord, ByVal DwgScale As Double) As ObjectIdCollection
+            DwgScale = validScale(DwgScale)
             Dim space As BlockTableRecord = getOwnerSpace(TrAct, GisEntID, ModSp)
             Dim layID As ObjectId = ValisEnvironmentContent.EnvSettingsFileItem_LAYERTAB.createDispRepLayer(space.Database, TrAct, pRow)
             Dim pos As Point3d = CType(TrAct.GetObject(GisEntID, OpenMode.ForRead), BlockReference).Position
@@ -508,6 +518,7 @@ Public Class VDbGisDataRowWrapper : Inherits VDbDataRowWrapper
         End Property
 
         Public Overrides Function drawDispRepObj(ByRef VDoc As VDocument, ByVal GisEntID As ObjectId, ByRef TrAct As Transaction, ByRef ModSp As BlockTableRecord, ByVal DwgScale As Double) As ObjectIdCollection
+            DwgScale = validScale(DwgScale)
             Dim res As New ObjectIdCollection
             Dim space As BlockTableRecord = getOwnerSpace(TrAct, GisEntID, ModSp)
             Dim layID As ObjectId = ValisEnvironmentContent.EnvSettingsFileItem_LAYERTAB.createDispRepLayer(space.Database, TrAct, pRow)
@@ -539,6 +550,7 @@ Public Class VDbGisDataRowWrapper : Inherits VDbDataRowWrapper
         End Sub
 
         Public Overrides Function drawDispRepObj(ByRef VDoc As VDocument, ByVal GisEntID As ObjectId, ByRef TrAct As Transaction, ByRef ModSp As BlockTableRecord, ByVal DwgScale As Double) As ObjectIdCollection
+            DwgScale = validScale(DwgScale)
             Dim fl As ValisEnvironmentContent.EnvSettingsFileItem_FLAECHENTAB.Item = ValisEnvironmentContent.getFLAECHENDEF(LAYER.ToString, scaleCodeStr(DwgScale))
             If fl Is Nothing Then
                 TORTERIOMessaging.MessageAdd2("Keine Flächendefinition für Layer " & LAYER.ToString & " (" & TableName & " ID " & ID.ToString & ")", Nothing, TORTERIOMessaging.MsgTypes.Valis, False, Nothing)

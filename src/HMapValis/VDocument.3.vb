@@ -95,7 +95,7 @@ Partial Public Class VDocument
               Dim xDatas() As TypedValue = pEnt.GetXDataForApplication("ValisDispRep").AsArray()
               ' A helper without this data, or with fewer than three values, raises an exception.
               ' The whole loop then ends and the function returns False.
-              Dim relHandle As Handle = CType(xDatas(2).Value, Handle)
+              Dim relHandle As Handle = New Handle(Convert.ToInt64(xDatas(2).Value.ToString, 16)) ' XData gives the handle back as hex text
 
               ' Handles are compared by value. An empty list erases nothing.
               If GisEntHandles.Contains(relHandle) Then

@@ -189,7 +189,7 @@ Namespace HMapValis
             ' "Table:ID:n", 2 handle. With fewer than three entries the default Handle is
             ' returned.
             If RB IsNot Nothing AndAlso RB.AsArray.GetUpperBound(0) >= 2 Then
-                RetHandle = CType(RB.AsArray(2).Value, AcDb.Handle)
+                RetHandle = New AcDb.Handle(Convert.ToInt64(RB.AsArray(2).Value.ToString, 16)) ' XData gives the handle back as hex text
             End If
 
             Return RetHandle

@@ -1664,7 +1664,7 @@ Namespace My
 
         <Global.System.Configuration.UserScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("<TORTERIOAcadAppsPath>Templates/HMapVorlage.dwg")>  _
         Public Property HMapTemplateFile() As String
             Get
                 Return CType(Me("HMapTemplateFile"),String)

@@ -221,6 +221,8 @@ Namespace Autodesk.AutoCAD.ApplicationServices
                 If value Is m_active Then Return
                 If value IsNot Nothing AndAlso Not m_docs.Contains(value) Then Throw New ArgumentException("eInvalidInput: document is not open")
                 m_active = value
+                ' As in AutoCAD, the working database follows the active document.
+                HostApplicationServices.WorkingDatabase = If(value Is Nothing, Nothing, value.Database)
                 If value IsNot Nothing Then RaiseEvent DocumentActivated(Me, New DocumentCollectionEventArgs(value))
             End Set
         End Property

@@ -76,7 +76,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend Sub New()
         End Sub
 
-        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+        Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             w.Write(70, 0)
             w.Write(300, ScaleName)
             w.Write(140, PaperUnits)
@@ -84,7 +84,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             w.Write(290, PaperUnits = 1 AndAlso DrawingUnits = 1)
         End Sub
 
-        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+        Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
             Select Case code
                 Case 300 : ScaleName = value
                 Case 140 : PaperUnits = DxfWriter.ToDouble(value)

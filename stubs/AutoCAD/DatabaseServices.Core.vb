@@ -13,7 +13,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
     ''' <summary>Marks a persistent class with its DXF name (and AutoCAD class name when it is not "AcDb" + type name).</summary>
     <AttributeUsage(AttributeTargets.Class, Inherited:=False)>
-    Friend NotInheritable Class DxfClassAttribute
+    Public NotInheritable Class DxfClassAttribute
         Inherits Attribute
 
         Public ReadOnly DxfName As String
@@ -492,13 +492,13 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         ' ---- DXF hooks (the core writes 0/5/330/102/XData; each class writes/reads its own codes) ----
 
-        Friend Overridable Sub DxfOut(ByVal w As DxfWriter)
+        Protected Friend Overridable Sub DxfOut(ByVal w As DxfWriter)
         End Sub
 
-        Friend Overridable Sub DxfIn(ByVal code As Integer, ByVal value As String)
+        Protected Friend Overridable Sub DxfIn(ByVal code As Integer, ByVal value As String)
         End Sub
 
-        Friend Overridable Sub DxfInDone()
+        Protected Friend Overridable Sub DxfInDone()
         End Sub
 
         ''' <summary>Objects written right after this one (e.g. ATTRIBs of an INSERT), ended by SEQEND.</summary>
@@ -510,7 +510,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Sub
 
         ''' <summary>For DxfIn: the id of a handle read from the file (objects later in the file resolve too).</summary>
-        Friend Function DxfId(ByVal hexHandle As String) As ObjectId
+        Protected Friend Function DxfId(ByVal hexHandle As String) As ObjectId
             Dim h = Handle.Parse(hexHandle)
             If h = 0 OrElse Me.Database Is Nothing Then Return ObjectId.Null
             Return Me.Database.GetObjectId(True, New Handle(h), 0)

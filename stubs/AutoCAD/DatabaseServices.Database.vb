@@ -447,7 +447,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return GetEnumerator()
         End Function
 
-        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+        Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             For Each e In Entries()
                 w.Write(3, e.Key)
                 w.Write(350, e.Value)
@@ -456,7 +456,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Private m_pendingKey As String
 
-        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+        Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
             Select Case code
                 Case 3 : m_pendingKey = value
                 Case 350, 360
@@ -488,14 +488,14 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Set
         End Property
 
-        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+        Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             w.Write(280, 1)
             For Each tv In m_data
                 WriteTypedValue(w, tv)
             Next
         End Sub
 
-        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+        Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
             If m_reader Is Nothing Then
                 m_reader = New TypedValueReader(Me)
                 If code = 280 Then Return ' cloning flag before the data
@@ -503,7 +503,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             m_reader.Add(code, value)
         End Sub
 
-        Friend Overrides Sub DxfInDone()
+        Protected Friend Overrides Sub DxfInDone()
             If m_reader IsNot Nothing Then m_data = m_reader.Values()
             m_reader = Nothing
         End Sub

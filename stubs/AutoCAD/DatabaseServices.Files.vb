@@ -126,6 +126,14 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             For Each e In DirectCast(srcMs.Target, BlockTableRecord).EntityIds
                 If Not e.IsErased Then btr.EntityIds.Add(cloner.CloneInto(e.Target, id))
             Next
+            ' As AutoCAD's INSERT of a drawing: its named definitions come along too, used or not (records of the same
+            ' name already in this drawing are kept).
+            For Each tid In {sourceDb.LayerTableId, sourceDb.LinetypeTableId, sourceDb.TextStyleTableId, sourceDb.DimStyleTableId, sourceDb.BlockTableId}
+                For Each rid In DirectCast(tid.Target, SymbolTable).RecordIds.ToList()
+                    Dim rec = TryCast(rid.Target, SymbolTableRecord)
+                    If rec IsNot Nothing AndAlso Not rid.IsErased AndAlso Not rec.Name.StartsWith("*") Then cloner.MapRecord(rec, DuplicateRecordCloning.Ignore)
+                Next
+            Next
             cloner.Finish()
             Return id
         End Function

@@ -58,7 +58,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Next
         End Sub
 
-        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+        Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             w.Write(300, m_description)
             w.Write(70, 0)
             w.Write(71, m_selectable)
@@ -67,7 +67,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Next
         End Sub
 
-        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+        Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
             Select Case code
                 Case 300 : m_description = value
                 Case 71 : m_selectable = DxfWriter.ToInt(value) <> 0
@@ -121,14 +121,14 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return full.Where(Function(i) ids.Contains(i)).ToList()
         End Function
 
-        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+        Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             w.Write(330, m_blockId)
             For Each i In m_order
                 w.Write(331, i)
             Next
         End Sub
 
-        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+        Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
             Select Case code
                 Case 330 : m_blockId = DxfId(value)
                 Case 331 : m_order.Add(DxfId(value))
@@ -184,13 +184,13 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             m_media = o.m_media
         End Sub
 
-        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+        Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             w.Write(2, m_device)
             w.Write(4, m_media)
             w.Write(70, If(m_modelType, 1024, 0))
         End Sub
 
-        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+        Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
             Select Case code
                 Case 2 : m_device = value
                 Case 4 : m_media = value
@@ -260,14 +260,14 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             m_blockId = blockId
         End Sub
 
-        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+        Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             MyBase.DxfOut(w)
             w.Write(1, m_name)
             w.Write(71, m_tabOrder)
             w.Write(340, m_blockId)
         End Sub
 
-        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+        Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
             Select Case code
                 Case 1 : m_name = value
                 Case 71 : m_tabOrder = DxfWriter.ToInt(value)

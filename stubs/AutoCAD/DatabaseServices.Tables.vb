@@ -61,7 +61,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return m_ids.Where(Function(i) Not i.IsErased).ToList().GetEnumerator()
         End Function
 
-        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+        Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             w.Write(70, m_ids.Count)
         End Sub
 
@@ -108,12 +108,12 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Set
         End Property
 
-        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+        Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             w.Write(2, m_name)
             w.Write(70, m_flags)
         End Sub
 
-        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+        Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
             Select Case code
                 Case 2 : m_name = value
                 Case 70 : m_flags = DxfWriter.ToInt(value)
@@ -308,13 +308,13 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return r
         End Function
 
-        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+        Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             MyBase.DxfOut(w)
             w.Write(340, m_layoutId)
             w.Write(270, CInt(m_units))
         End Sub
 
-        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+        Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
             Select Case code
                 Case 340 : m_layoutId = DxfId(value)
                 Case 270 : m_units = CType(DxfWriter.ToInt(value), UnitsValue)
@@ -448,7 +448,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Set
         End Property
 
-        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+        Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             MyBase.DxfOut(w)
             w.Write(62, If(m_off, -1, 1) * Math.Max(1, CInt(m_color.ColorIndex)))
             If m_color.ColorMethod = Colors.ColorMethod.ByColor Then w.Write(420, m_color.ColorValue.ToArgb() And &HFFFFFF)
@@ -462,7 +462,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Private m_linetypeName As String
 
-        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+        Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
             Select Case code
                 Case 62
                     Dim i = DxfWriter.ToInt(value)
@@ -480,7 +480,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Select
         End Sub
 
-        Friend Overrides Sub DxfInDone()
+        Protected Friend Overrides Sub DxfInDone()
             If m_linetypeName IsNot Nothing AndAlso Database IsNot Nothing Then
                 m_linetypeId = Database.LinetypeTableInternal.Find(m_linetypeName, False)
             End If
@@ -551,7 +551,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Set
         End Property
 
-        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+        Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             MyBase.DxfOut(w)
             w.Write(40, m_textSize)
             w.Write(41, m_xScale)
@@ -560,7 +560,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             w.Write(4, m_bigFontFileName)
         End Sub
 
-        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+        Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
             Select Case code
                 Case 40 : m_textSize = DxfWriter.ToDouble(value)
                 Case 41 : m_xScale = DxfWriter.ToDouble(value)
@@ -634,7 +634,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             m_dashes(index) = value
         End Sub
 
-        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+        Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             MyBase.DxfOut(w)
             w.Write(3, m_comments)
             w.Write(72, 65)
@@ -645,7 +645,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Next
         End Sub
 
-        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+        Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
             Select Case code
                 Case 3 : m_comments = value
                 Case 40 : m_patternLength = DxfWriter.ToDouble(value)
@@ -703,14 +703,14 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Set
         End Property
 
-        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+        Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             MyBase.DxfOut(w)
             w.Write(10, m_origin)
             w.Write(11, m_xAxis)
             w.Write(12, m_yAxis)
         End Sub
 
-        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+        Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
             Dim v = DxfWriter.ToDouble(value)
             Select Case code
                 Case 10 : m_origin = New Geometry.Point3d(v, m_origin.Y, m_origin.Z)
@@ -802,7 +802,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Set
         End Property
 
-        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+        Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             MyBase.DxfOut(w)
             w.Write(40, m_height)
             w.Write(10, m_center)
@@ -812,7 +812,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             w.Write(50, m_twist * 180 / Math.PI)
         End Sub
 
-        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+        Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
             Dim v = DxfWriter.ToDouble(value)
             Select Case code
                 Case 40 : m_height = v
@@ -856,12 +856,12 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Set
         End Property
 
-        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+        Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             MyBase.DxfOut(w)
             w.Write(40, m_dimscale)
         End Sub
 
-        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+        Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
             If code = 40 Then m_dimscale = DxfWriter.ToDouble(value) Else MyBase.DxfIn(code, value)
         End Sub
 

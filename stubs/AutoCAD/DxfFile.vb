@@ -6,7 +6,7 @@ Imports Autodesk.AutoCAD.Runtime
 Namespace Autodesk.AutoCAD.DatabaseServices
 
     ''' <summary>Writes group code / value pairs. Doubles invariant ("R"), ids as hex handles, points as code, code+10, code+20.</summary>
-    Friend NotInheritable Class DxfWriter
+    Public NotInheritable Class DxfWriter
 
         Private ReadOnly m_out As TextWriter
         ''' <summary>Decimal places of numbers (DXFOUT precision); -1: round-trip ("R").</summary>
@@ -16,7 +16,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             m_out = output
         End Sub
 
-        Friend Sub Write(ByVal code As Integer, ByVal value As Object)
+        Public Sub Write(ByVal code As Integer, ByVal value As Object)
             If TypeOf value Is Geometry.Point3d OrElse TypeOf value Is Geometry.Vector3d Then
                 Dim p As Object = value
                 WritePair(code, Num(CDbl(p.X), Precision))
@@ -58,13 +58,13 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Sub
 
         ''' <summary>Invariant number of a DXF value (for DxfIn).</summary>
-        Friend Shared Function ToDouble(ByVal value As String) As Double
+        Public Shared Function ToDouble(ByVal value As String) As Double
             Dim d As Double
             Double.TryParse(value.Trim(), NumberStyles.Float, CultureInfo.InvariantCulture, d)
             Return d
         End Function
 
-        Friend Shared Function ToInt(ByVal value As String) As Integer
+        Public Shared Function ToInt(ByVal value As String) As Integer
             Dim d As Double
             If Double.TryParse(value.Trim(), NumberStyles.Float, CultureInfo.InvariantCulture, d) Then Return CInt(Math.Round(d))
             Return 0
@@ -92,12 +92,16 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Private ReadOnly s_tableOrder As String() = {"VPORT", "LTYPE", "LAYER", "STYLE", "VIEW", "UCS", "APPID", "DIMSTYLE", "BLOCK_RECORD"}
         Private s_classes As Dictionary(Of String, List(Of Type))
+        Private s_assemblyCount As Integer
 
-        ''' <summary>Persistent classes by DXF name (several classes may share one, told apart by the 100 class name).</summary>
+        ''' <summary>Persistent classes by DXF name (several classes may share one, told apart by the 100 class name): of this
+        ''' assembly and of the loaded ones that build on it (e.g. Civil 3D's objects).</summary>
         Private Function Classes() As Dictionary(Of String, List(Of Type))
-            If s_classes Is Nothing Then
+            Dim loaded = AppDomain.CurrentDomain.GetAssemblies()
+            If s_classes Is Nothing OrElse loaded.Length <> s_assemblyCount Then
+                Dim own = GetType(DBObject).Assembly
                 Dim d As New Dictionary(Of String, List(Of Type))(StringComparer.OrdinalIgnoreCase)
-                For Each t In GetType(DBObject).Assembly.GetTypes()
+                For Each t In loaded.Where(Function(a) a Is own OrElse a.GetReferencedAssemblies().Any(Function(r) r.Name = own.GetName().Name)).SelectMany(AddressOf TypesOf)
                     If t.IsAbstract OrElse Not GetType(DBObject).IsAssignableFrom(t) Then Continue For
                     Dim a = CType(Attribute.GetCustomAttribute(t, GetType(DxfClassAttribute), False), DxfClassAttribute)
                     If a Is Nothing OrElse a.DxfName = "TABLE" Then Continue For
@@ -105,8 +109,17 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                     d(a.DxfName).Add(t)
                 Next
                 s_classes = d
+                s_assemblyCount = loaded.Length
             End If
             Return s_classes
+        End Function
+
+        Private Function TypesOf(ByVal a As Reflection.Assembly) As IEnumerable(Of Type)
+            Try
+                Return a.GetTypes()
+            Catch ex As Reflection.ReflectionTypeLoadException
+                Return ex.Types.Where(Function(t) t IsNot Nothing)
+            End Try
         End Function
 
         Private Function CreateObject(ByVal rec As DxfRecord) As DBObject

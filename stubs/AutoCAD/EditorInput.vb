@@ -1089,15 +1089,14 @@ Namespace Autodesk.AutoCAD.EditorInput
         End Function
 
         ''' <summary>An entity by its handle ("2F", optionally with the picked point: "2F@10,20"), or a point: the
-        ''' entity of the current space nearest to it.</summary>
+        ''' entity of the current space nearest to it. Enter alone: None if allowed, else Error (as AutoCAD's entity pick).</summary>
         Public Function GetEntity(ByVal options As PromptEntityOptions) As PromptEntityResult
             Do
                 Dim a As String = ReadAnswer(options.PromptText())
                 If a Is Nothing Then Return New PromptEntityResult(PromptStatus.Cancel, "", ObjectId.Null, Point3d.Origin)
                 If a = "" Then
                     If options.Keywords.Default <> "" Then Return New PromptEntityResult(PromptStatus.Keyword, options.Keywords.Default, ObjectId.Null, Point3d.Origin)
-                    If options.AllowNone Then Return New PromptEntityResult(PromptStatus.None, "", ObjectId.Null, Point3d.Origin)
-                    Continue Do
+                    Return New PromptEntityResult(If(options.AllowNone, PromptStatus.None, PromptStatus.Error), "", ObjectId.Null, Point3d.Origin)
                 End If
                 Dim picked As Point3d
                 Dim id As ObjectId = ObjectId.Null

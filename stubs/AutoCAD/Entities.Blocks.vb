@@ -142,7 +142,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Function
 
         ''' <summary>Entities of the definition (without attribute definitions) plus the visible attributes.</summary>
-        Friend Overrides Function ExtentPoints() As List(Of Point3d)
+        Protected Friend Overrides Function ExtentPoints() As List(Of Point3d)
             Dim pts As New List(Of Point3d)
             For Each e In ExplodeCore()
                 If TypeOf e Is AttributeDefinition Then Continue For
@@ -225,7 +225,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return r
         End Function
 
-        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+        Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             MyBase.DxfOut(w)
             w.Write(100, "AcDbBlockReference")
             w.Write(2, Name)
@@ -239,7 +239,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Private m_ocsPos As Point3d
 
-        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+        Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
             Dim d = DxfWriter.ToDouble(value)
             Select Case code
                 Case 2 : m_blockName = value : m_blockId = ObjectId.Null
@@ -254,7 +254,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Select
         End Sub
 
-        Friend Overrides Sub DxfInDone()
+        Protected Friend Overrides Sub DxfInDone()
             MyBase.DxfInDone()
             m_normal = m_normal.GetNormal()
             m_position = SegMath.OcsToWcs(m_ocsPos.X, m_ocsPos.Y, m_ocsPos.Z, m_normal)

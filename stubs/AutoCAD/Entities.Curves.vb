@@ -19,7 +19,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return Segs()
         End Function
 
-        Friend Overrides Function ExtentPoints() As List(Of Point3d)
+        Protected Friend Overrides Function ExtentPoints() As List(Of Point3d)
             Dim pts As New List(Of Point3d)
             For Each s In Segs()
                 s.AddExtentPoints(pts)
@@ -370,7 +370,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return l
         End Function
 
-        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+        Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             MyBase.DxfOut(w)
             w.Write(100, "AcDbLine")
             If m_thickness <> 0 Then w.Write(39, m_thickness)
@@ -379,7 +379,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             If m_normal <> Vector3d.ZAxis Then w.Write(210, m_normal)
         End Sub
 
-        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+        Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
             Dim d = DxfWriter.ToDouble(value)
             Select Case code
                 Case 10, 20, 30 : m_start = DxfCoord(m_start, code, d)
@@ -499,7 +499,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return c
         End Function
 
-        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+        Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             MyBase.DxfOut(w)
             w.Write(100, "AcDbCircle")
             If m_thickness <> 0 Then w.Write(39, m_thickness)
@@ -510,7 +510,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Private m_ocsCenter As Point3d
 
-        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+        Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
             Dim d = DxfWriter.ToDouble(value)
             Select Case code
                 Case 10, 20, 30 : m_ocsCenter = DxfCoord(m_ocsCenter, code, d)
@@ -521,7 +521,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Select
         End Sub
 
-        Friend Overrides Sub DxfInDone()
+        Protected Friend Overrides Sub DxfInDone()
             MyBase.DxfInDone()
             m_normal = m_normal.GetNormal()
             m_center = SegMath.OcsToWcs(m_ocsCenter.X, m_ocsCenter.Y, m_ocsCenter.Z, m_normal)
@@ -683,7 +683,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return c
         End Function
 
-        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+        Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             MyBase.DxfOut(w)
             w.Write(100, "AcDbCircle")
             If m_thickness <> 0 Then w.Write(39, m_thickness)
@@ -697,7 +697,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Private m_ocsCenter As Point3d
 
-        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+        Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
             Dim d = DxfWriter.ToDouble(value)
             Select Case code
                 Case 10, 20, 30 : m_ocsCenter = DxfCoord(m_ocsCenter, code, d)
@@ -710,7 +710,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Select
         End Sub
 
-        Friend Overrides Sub DxfInDone()
+        Protected Friend Overrides Sub DxfInDone()
             MyBase.DxfInDone()
             m_normal = m_normal.GetNormal()
             m_center = SegMath.OcsToWcs(m_ocsCenter.X, m_ocsCenter.Y, m_ocsCenter.Z, m_normal)
@@ -767,7 +767,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return Wcs(m_vertices(0))
         End Function
 
-        Friend Overrides Function ExtentPoints() As List(Of Point3d)
+        Protected Friend Overrides Function ExtentPoints() As List(Of Point3d)
             Dim pts = MyBase.ExtentPoints()
             If pts.Count = 0 AndAlso m_vertices.Count > 0 Then pts.Add(Wcs(m_vertices(0)))
             Return pts
@@ -1001,7 +1001,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return r
         End Function
 
-        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+        Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             MyBase.DxfOut(w)
             w.Write(100, "AcDbPolyline")
             w.Write(90, m_vertices.Count)
@@ -1020,7 +1020,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             If m_normal <> Vector3d.ZAxis Then w.Write(210, m_normal)
         End Sub
 
-        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+        Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
             Dim d = DxfWriter.ToDouble(value)
             Dim last = m_vertices.Count - 1
             Select Case code
@@ -1045,7 +1045,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Select
         End Sub
 
-        Friend Overrides Sub DxfInDone()
+        Protected Friend Overrides Sub DxfInDone()
             MyBase.DxfInDone()
             m_normal = m_normal.GetNormal()
         End Sub

@@ -27,7 +27,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Set
         End Property
 
-        Friend Overrides Function ExtentPoints() As List(Of Point3d)
+        Protected Friend Overrides Function ExtentPoints() As List(Of Point3d)
             Return New List(Of Point3d) From {m_position}
         End Function
 
@@ -40,14 +40,14 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             stretchPoints.Add(m_position)
         End Sub
 
-        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+        Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             MyBase.DxfOut(w)
             w.Write(100, "AcDbPoint")
             w.Write(10, m_position)
             If m_normal <> Vector3d.ZAxis Then w.Write(210, m_normal)
         End Sub
 
-        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+        Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
             Dim d = DxfWriter.ToDouble(value)
             Select Case code
                 Case 10, 20, 30 : m_position = DxfCoord(m_position, code, d)
@@ -209,7 +209,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return r
         End Function
 
-        Friend Overrides Function ExtentPoints() As List(Of Point3d)
+        Protected Friend Overrides Function ExtentPoints() As List(Of Point3d)
             Dim pts As New List(Of Point3d)
             For Each s In OutlineSegs()
                 s.AddExtentPoints(pts)
@@ -269,7 +269,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             m_normal = n2
         End Sub
 
-        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+        Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             MyBase.DxfOut(w)
             w.Write(100, "AcDbHatch")
             w.Write(10, New Point3d(0, 0, m_elevation))
@@ -309,7 +309,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         ' reading state: inside a loop's vertices
         <NotUndone> Private m_readLoop As Integer = -1
 
-        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+        Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
             Dim d = DxfWriter.ToDouble(value)
             If m_readLoop >= 0 Then
                 Dim lp = m_loops(m_readLoop)
@@ -347,7 +347,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Select
         End Sub
 
-        Friend Overrides Sub DxfInDone()
+        Protected Friend Overrides Sub DxfInDone()
             MyBase.DxfInDone()
             m_readLoop = -1
             m_normal = m_normal.GetNormal()
@@ -481,7 +481,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Friend MustOverride Function DefinitionPoints() As List(Of Point3d)
 
-        Friend Overrides Function ExtentPoints() As List(Of Point3d)
+        Protected Friend Overrides Function ExtentPoints() As List(Of Point3d)
             Dim pts = DefinitionPoints()
             pts.Add(m_textPos)
             Return pts
@@ -508,7 +508,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Friend MustOverride Sub TransformPoints(ByVal m As Matrix3d)
 
-        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+        Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             MyBase.DxfOut(w)
             w.Write(100, "AcDbDimension")
             w.Write(2, m_blockName)
@@ -529,7 +529,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Private m_ocsText As Point3d
 
-        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+        Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
             Dim d = DxfWriter.ToDouble(value)
             Select Case code
                 Case 2 : m_blockName = value
@@ -545,7 +545,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Select
         End Sub
 
-        Friend Overrides Sub DxfInDone()
+        Protected Friend Overrides Sub DxfInDone()
             MyBase.DxfInDone()
             m_normal = m_normal.GetNormal()
             m_textPos = SegMath.OcsToWcs(m_ocsText.X, m_ocsText.Y, m_ocsText.Z, m_normal)
@@ -648,7 +648,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
         End Property
 
-        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+        Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             MyBase.DxfOut(w)
             w.Write(100, "AcDbAlignedDimension")
             w.Write(13, m_p1)
@@ -657,7 +657,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Private m_def As Point3d
 
-        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+        Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
             Dim d = DxfWriter.ToDouble(value)
             Select Case code
                 Case 10, 20, 30 : m_def = DxfCoord(m_def, code, d)
@@ -667,7 +667,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Select
         End Sub
 
-        Friend Overrides Sub DxfInDone()
+        Protected Friend Overrides Sub DxfInDone()
             MyBase.DxfInDone()
             m_dimLine = m_def
         End Sub
@@ -772,7 +772,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
         End Property
 
-        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+        Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             MyBase.DxfOut(w)
             If m_hRotation <> 0 Then w.Write(51, m_hRotation * 180 / Math.PI)
             w.Write(100, "AcDbOrdinateDimension")
@@ -780,7 +780,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             w.Write(14, m_leaderEnd)
         End Sub
 
-        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+        Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
             Dim d = DxfWriter.ToDouble(value)
             Select Case code
                 Case 10, 20, 30 : m_origin = DxfCoord(m_origin, code, d)
@@ -815,7 +815,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return m_pts(vertexIndex)
         End Function
 
-        Friend Overrides Function ExtentPoints() As List(Of Point3d)
+        Protected Friend Overrides Function ExtentPoints() As List(Of Point3d)
             Return m_pts.ToList()
         End Function
 
@@ -839,7 +839,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Next
         End Sub
 
-        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+        Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             MyBase.DxfOut(w)
             w.Write(100, "AcDbFace")
             For i As Integer = 0 To 3
@@ -852,7 +852,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             w.Write(70, f)
         End Sub
 
-        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+        Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
             Dim d = DxfWriter.ToDouble(value)
             If code >= 10 AndAlso code <= 33 AndAlso (code Mod 10) <= 3 Then
                 Dim i = code Mod 10, axis = code \ 10 - 1
@@ -952,7 +952,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Set
         End Property
 
-        Friend Overrides Function ExtentPoints() As List(Of Point3d)
+        Protected Friend Overrides Function ExtentPoints() As List(Of Point3d)
             Dim d = New Vector3d(m_width / 2, m_height / 2, 0)
             Return New List(Of Point3d) From {m_center - d, m_center + d}
         End Function
@@ -963,7 +963,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             m_width *= f : m_height *= f
         End Sub
 
-        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+        Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             MyBase.DxfOut(w)
             w.Write(100, "AcDbViewport")
             w.Write(10, m_center)
@@ -978,7 +978,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             If m_scaleName <> "" Then w.Write(1, m_scaleName)
         End Sub
 
-        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+        Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
             Dim d = DxfWriter.ToDouble(value)
             Select Case code
                 Case 10, 20, 30 : m_center = DxfCoord(m_center, code, d)
@@ -1021,7 +1021,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Next
         End Sub
 
-        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+        Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             MyBase.DxfOut(w)
             w.Write(100, "AcDbSpline")
             w.Write(70, 8)
@@ -1032,7 +1032,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Next
         End Sub
 
-        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+        Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
             Dim d = DxfWriter.ToDouble(value)
             Select Case code
                 Case 11 : m_fit.Add(New Point3d(d, 0, 0))
@@ -1134,7 +1134,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return New List(Of Seg)(m_loop)
         End Function
 
-        Friend Overrides Function ExtentPoints() As List(Of Point3d)
+        Protected Friend Overrides Function ExtentPoints() As List(Of Point3d)
             Dim pts As New List(Of Point3d)
             For Each s In m_loop
                 s.AddExtentPoints(pts)
@@ -1159,7 +1159,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Function
 
         ' The boundary as vertices with bulges (90 count, 10/20/30 vertex, 42 bulge) instead of the ACIS data of AutoCAD.
-        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+        Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             MyBase.DxfOut(w)
             w.Write(100, "AcDbModelerGeometry")
             w.Write(70, 1)
@@ -1174,7 +1174,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         <NotUndone> Private m_readPts As List(Of Point3d)
         <NotUndone> Private m_readBulges As List(Of Double)
 
-        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+        Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
             Dim d = DxfWriter.ToDouble(value)
             If m_readPts Is Nothing Then m_readPts = New List(Of Point3d) : m_readBulges = New List(Of Double)
             Dim k = m_readPts.Count - 1
@@ -1189,7 +1189,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Select
         End Sub
 
-        Friend Overrides Sub DxfInDone()
+        Protected Friend Overrides Sub DxfInDone()
             MyBase.DxfInDone()
             m_normal = m_normal.GetNormal()
             m_loop = New List(Of Seg)

@@ -51,7 +51,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Set
         End Property
 
-        Friend Overrides Function ExtentPoints() As List(Of Point3d)
+        Protected Friend Overrides Function ExtentPoints() As List(Of Point3d)
             Return New List(Of Point3d) From {m_position}
         End Function
 
@@ -59,7 +59,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             m_position = m_position.TransformBy(m)
         End Sub
 
-        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+        Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             MyBase.DxfOut(w)
             w.Write(100, "AcDbVertex")
             w.Write(100, "AcDb2dVertex")
@@ -70,7 +70,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             w.Write(70, 0)
         End Sub
 
-        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+        Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
             Dim d = DxfWriter.ToDouble(value)
             Select Case code
                 Case 10, 20, 30 : m_position = DxfCoord(m_position, code, d)
@@ -106,7 +106,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Set
         End Property
 
-        Friend Overrides Function ExtentPoints() As List(Of Point3d)
+        Protected Friend Overrides Function ExtentPoints() As List(Of Point3d)
             Return New List(Of Point3d) From {m_position}
         End Function
 
@@ -114,7 +114,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             m_position = m_position.TransformBy(m)
         End Sub
 
-        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+        Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             MyBase.DxfOut(w)
             w.Write(100, "AcDbVertex")
             w.Write(100, "AcDb3dPolylineVertex")
@@ -122,7 +122,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             w.Write(70, 32)
         End Sub
 
-        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+        Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
             Dim d = DxfWriter.ToDouble(value)
             Select Case code
                 Case 10, 20, 30 : m_position = DxfCoord(m_position, code, d)
@@ -391,7 +391,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Set
         End Property
 
-        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+        Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             MyBase.DxfOut(w)
             w.Write(100, "AcDb2dPolyline")
             w.Write(10, New Point3d(0, 0, m_elevation))
@@ -400,7 +400,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             If m_normal <> Vector3d.ZAxis Then w.Write(210, m_normal)
         End Sub
 
-        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+        Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
             Dim d = DxfWriter.ToDouble(value)
             Select Case code
                 Case 30 : m_elevation = d
@@ -483,7 +483,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Next
         End Sub
 
-        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+        Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             MyBase.DxfOut(w)
             w.Write(100, "AcDb3dPolyline")
             w.Write(10, Point3d.Origin)
@@ -491,7 +491,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             If m_type <> Poly3dType.SimplePoly Then w.Write(75, If(m_type = Poly3dType.QuadSplinePoly, 5, 6))
         End Sub
 
-        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+        Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
             Select Case code
                 Case 10, 20, 30, 66
                 Case 70 : m_closed = (DxfWriter.ToInt(value) And 1) <> 0

@@ -251,7 +251,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Sub
 
         ''' <summary>Corners of the text box.</summary>
-        Friend Overrides Function ExtentPoints() As List(Of Point3d)
+        Protected Friend Overrides Function ExtentPoints() As List(Of Point3d)
             Dim xd, yd As Vector3d
             Dirs(xd, yd)
             Dim p = Position
@@ -307,7 +307,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             If m_normal <> Vector3d.ZAxis Then w.Write(210, m_normal)
         End Sub
 
-        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+        Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             MyBase.DxfOut(w)
             WriteTextCodes(w)
             DxfOutTail(w)
@@ -346,7 +346,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             m_vmode = CType(DxfWriter.ToInt(value), TextVerticalMode)
         End Sub
 
-        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+        Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
             If code = 73 Then
                 SetVerticalFromDxf(value)
             ElseIf Not ReadTextCode(code, value) Then
@@ -354,7 +354,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End If
         End Sub
 
-        Friend Overrides Sub DxfInDone()
+        Protected Friend Overrides Sub DxfInDone()
             MyBase.DxfInDone()
             If m_style Is Nothing Then m_style = "Standard"
             m_normal = m_normal.GetNormal()
@@ -505,7 +505,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return lines
         End Function
 
-        Friend Overrides Function ExtentPoints() As List(Of Point3d)
+        Protected Friend Overrides Function ExtentPoints() As List(Of Point3d)
             Dim lines = PlainLines()
             Dim w As Double = 0
             For Each l In lines
@@ -537,7 +537,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             stretchPoints.Add(m_location)
         End Sub
 
-        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+        Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             MyBase.DxfOut(w)
             w.Write(100, "AcDbMText")
             w.Write(10, m_location)
@@ -559,7 +559,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Private m_xdir As Vector3d
 
-        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+        Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
             Dim d = DxfWriter.ToDouble(value)
             Select Case code
                 Case 10, 20, 30 : m_location = DxfCoord(m_location, code, d)
@@ -578,7 +578,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Select
         End Sub
 
-        Friend Overrides Sub DxfInDone()
+        Protected Friend Overrides Sub DxfInDone()
             MyBase.DxfInDone()
             If m_style Is Nothing Then m_style = "Standard"
             m_normal = m_normal.GetNormal()
@@ -689,7 +689,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             If m_isMText Then w.Write(71, 4)
         End Sub
 
-        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+        Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
             Select Case code
                 Case 2 : m_tag = value
                 Case 70
@@ -779,7 +779,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             If VerticalMode <> TextVerticalMode.TextBase Then w.Write(74, CInt(VerticalMode))
         End Sub
 
-        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+        Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
             Select Case code
                 Case 2 : m_tag = value
                 Case 3 : m_prompt = value

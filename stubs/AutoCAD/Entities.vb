@@ -326,7 +326,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Property
 
         ''' <summary>Points whose box is the extents (extreme points of arcs included).</summary>
-        Friend Overridable Function ExtentPoints() As List(Of Point3d)
+        Protected Friend Overridable Function ExtentPoints() As List(Of Point3d)
             Return Nothing
         End Function
 
@@ -400,7 +400,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         ' ---- DXF ----
 
-        Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+        Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             w.Write(100, "AcDbEntity")
             w.Write(8, LayerName)
             If Not String.Equals(LinetypeName, "BYLAYER", StringComparison.OrdinalIgnoreCase) Then w.Write(6, LinetypeName)
@@ -411,7 +411,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             If Not m_visible Then w.Write(60, 1)
         End Sub
 
-        Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+        Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
             Select Case code
                 Case 8 : m_layer = value
                 Case 6 : m_linetype = value
@@ -425,7 +425,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
 
         ''' <summary>Codes a file left out take AutoCAD's DXF defaults (layer 0, linetype BYLAYER).</summary>
-        Friend Overrides Sub DxfInDone()
+        Protected Friend Overrides Sub DxfInDone()
             If m_layer Is Nothing Then m_layer = "0"
             If m_linetype Is Nothing Then m_linetype = "BYLAYER"
         End Sub

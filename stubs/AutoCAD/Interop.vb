@@ -104,18 +104,16 @@ Namespace Autodesk.AutoCAD.Interop
             Application.SetSystemVariable(name, value)
         End Sub
 
-        ''' <summary>Runs the command text on the command line of this document: when no command runs, the first line's
-        ''' command runs at once and reads the following lines as its input (CR/LF act as Enter); inside a running
-        ''' command the text is queued as its input.</summary>
+        ''' <summary>Runs the command text on the command line of this document: when no command runs, its commands run at
+        ''' once, one after the other, each reading the following lines as its input (CR/LF act as Enter); inside a running
+        ''' command the text is queued as its input, except in a session command (it runs at once).</summary>
         Public Sub SendCommand(ByVal command As String)
-            If m_doc.CommandInProgress <> "" Then
+            ' Inside a command of the document the text waits; a session command (application context) runs it at once.
+            If m_doc.CommandInProgress <> "" AndAlso (Internal.CommandLine.CurrentFlags And Runtime.CommandFlags.Session) = 0 Then
                 m_doc.SendStringToExecute(command, True, False, True)
                 Return
             End If
-            Dim text As String = command.Replace(vbCrLf, vbLf).Replace(vbCr, vbLf)
-            Dim nl As Integer = text.IndexOf(vbLf)
-            If nl >= 0 AndAlso nl < text.Length - 1 Then Internal.CommandLine.FeedFront(text.Substring(nl + 1))
-            Internal.CommandLine.Execute(If(nl >= 0, text.Substring(0, nl), text))
+            Internal.CommandLine.ExecuteText(command)
         End Sub
 
         ''' <summary>Queues the command text; it runs when the host is idle.</summary>

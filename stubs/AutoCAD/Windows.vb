@@ -248,6 +248,11 @@ Namespace Autodesk.AutoCAD.Windows
         Public Sub Dispose() Implements IDisposable.Dispose
             If m_disposed Then Return
             m_disposed = True
+            ' The palettes' controls belong to the plug-in (it finalises them after disposing the set): they are
+            ' taken out of the window first, so closing it does not dispose them.
+            For Each page As TabPage In m_tabs.TabPages
+                page.Controls.Clear()
+            Next
             m_form.Close()
             m_form.Dispose()
         End Sub

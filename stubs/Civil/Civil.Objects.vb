@@ -70,6 +70,27 @@ Namespace Autodesk.Civil.DatabaseServices
             End Set
         End Property
 
+        ' Drawing file (DXF): name 1, style 3; each kind adds its own codes.
+        Protected Overrides Sub DxfOut(ByVal w As DxfWriter)
+            MyBase.DxfOut(w)
+            w.Write(1, m_name)
+            w.Write(3, m_styleName)
+        End Sub
+
+        Protected Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+            Select Case code
+                Case 1 : m_name = value
+                Case 3 : m_styleName = value
+                Case Else : MyBase.DxfIn(code, value)
+            End Select
+        End Sub
+
+        ''' <summary>For DxfIn: a list of doubles read one value after another.</summary>
+        Friend Shared Function Append(ByVal values As Double(), ByVal value As String) As Double()
+            Dim r As Double() = values.Concat({DxfWriter.ToDouble(value)}).ToArray()
+            Return r
+        End Function
+
         Friend Shared Function AddToModelSpace(ByVal db As Database, ByVal f As Feature) As ObjectId
             Using tr As Transaction = db.TransactionManager.StartTransaction()
                 Dim ms As BlockTableRecord = CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(db), OpenMode.ForWrite), BlockTableRecord)
@@ -132,6 +153,28 @@ Namespace Autodesk.Civil.DatabaseServices
             Next
         End Sub
 
+        Protected Overrides Function ExtentPoints() As List(Of Point3d)
+            Return m_vertices.ToList()
+        End Function
+
+        Protected Overrides Sub DxfOut(ByVal w As DxfWriter)
+            MyBase.DxfOut(w)
+            w.Write(4, m_labelSetName)
+            For Each p In m_vertices
+                w.Write(10, p)
+            Next
+        End Sub
+
+        Protected Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+            Select Case code
+                Case 4 : m_labelSetName = value
+                Case 10 : m_vertices.Add(New Point3d(DxfWriter.ToDouble(value), 0, 0))
+                Case 20 : m_vertices(m_vertices.Count - 1) = New Point3d(m_vertices(m_vertices.Count - 1).X, DxfWriter.ToDouble(value), 0)
+                Case 30
+                Case Else : MyBase.DxfIn(code, value)
+            End Select
+        End Sub
+
         ''' <summary>New alignment along a polyline (its vertices in plan), in model space.</summary>
         Public Shared Function Create(ByVal db As Database, ByVal name As String, ByVal polylineId As ObjectId, ByVal styleName As String, ByVal labelSetName As String) As ObjectId
             Dim a As New AeccDbAlignment With {.Name = name, .StyleName = styleName, .LabelSetName = labelSetName}
@@ -147,7 +190,7 @@ Namespace Autodesk.Civil.DatabaseServices
         End Function
     End Class
 
-    Public NotInheritable Class AeccDbAlignment
+    <DxfClass("AECC_ALIGNMENT", "AeccDbAlignment")> Public NotInheritable Class AeccDbAlignment
         Inherits Alignment
     End Class
 
@@ -165,6 +208,26 @@ Namespace Autodesk.Civil.DatabaseServices
             End Get
         End Property
 
+        Protected Overrides Sub DxfOut(ByVal w As DxfWriter)
+            MyBase.DxfOut(w)
+            w.Write(340, m_alignmentId)
+            w.Write(341, m_surfaceId)
+            For i As Integer = 0 To m_stations.Length - 1
+                w.Write(40, m_stations(i))
+                w.Write(41, m_elevations(i))
+            Next
+        End Sub
+
+        Protected Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+            Select Case code
+                Case 340 : m_alignmentId = DxfId(value)
+                Case 341 : m_surfaceId = DxfId(value)
+                Case 40 : m_stations = Append(m_stations, value)
+                Case 41 : m_elevations = Append(m_elevations, value)
+                Case Else : MyBase.DxfIn(code, value)
+            End Select
+        End Sub
+
         ''' <summary>Elevation at a station, linear between the sampled points.</summary>
         Public Function ElevationAt(ByVal station As Double) As Double
             For i As Integer = 1 To m_stations.Length - 1
@@ -177,7 +240,7 @@ Namespace Autodesk.Civil.DatabaseServices
         End Function
     End Class
 
-    Public NotInheritable Class AeccDbVAlignment
+    <DxfClass("AECC_PROFILE", "AeccDbVAlignment")> Public NotInheritable Class AeccDbVAlignment
         Inherits Profile
     End Class
 
@@ -199,9 +262,30 @@ Namespace Autodesk.Civil.DatabaseServices
                 Return m_location
             End Get
         End Property
+
+        Protected Overrides Function ExtentPoints() As List(Of Point3d)
+            Return New List(Of Point3d) From {m_location}
+        End Function
+
+        Protected Overrides Sub DxfOut(ByVal w As DxfWriter)
+            MyBase.DxfOut(w)
+            w.Write(340, m_alignmentId)
+            w.Write(10, m_location)
+        End Sub
+
+        Protected Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+            Dim d As Double = DxfWriter.ToDouble(value)
+            Select Case code
+                Case 340 : m_alignmentId = DxfId(value)
+                Case 10 : m_location = New Point3d(d, m_location.Y, m_location.Z)
+                Case 20 : m_location = New Point3d(m_location.X, d, m_location.Z)
+                Case 30 : m_location = New Point3d(m_location.X, m_location.Y, d)
+                Case Else : MyBase.DxfIn(code, value)
+            End Select
+        End Sub
     End Class
 
-    Public NotInheritable Class AeccDbGraphProfile
+    <DxfClass("AECC_PROFILE_VIEW", "AeccDbGraphProfile")> Public NotInheritable Class AeccDbGraphProfile
         Inherits ProfileView
     End Class
 
@@ -222,9 +306,27 @@ Namespace Autodesk.Civil.DatabaseServices
                 Return m_station
             End Get
         End Property
+
+        Protected Overrides Sub DxfOut(ByVal w As DxfWriter)
+            MyBase.DxfOut(w)
+            w.Write(340, m_alignmentId)
+            w.Write(40, m_station)
+            w.Write(41, m_left)
+            w.Write(42, m_right)
+        End Sub
+
+        Protected Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+            Select Case code
+                Case 340 : m_alignmentId = DxfId(value)
+                Case 40 : m_station = DxfWriter.ToDouble(value)
+                Case 41 : m_left = DxfWriter.ToDouble(value)
+                Case 42 : m_right = DxfWriter.ToDouble(value)
+                Case Else : MyBase.DxfIn(code, value)
+            End Select
+        End Sub
     End Class
 
-    Public NotInheritable Class AeccDbSampleLine
+    <DxfClass("AECC_SAMPLE_LINE", "AeccDbSampleLine")> Public NotInheritable Class AeccDbSampleLine
         Inherits SampleLine
     End Class
 
@@ -259,9 +361,31 @@ Namespace Autodesk.Civil.DatabaseServices
                 m_labelStyleName = If(value, "")
             End Set
         End Property
+
+        Protected Overrides Sub DxfOut(ByVal w As DxfWriter)
+            MyBase.DxfOut(w)
+            w.Write(4, m_labelStyleName)
+            w.Write(340, m_sampleLineId)
+            w.Write(341, m_surfaceId)
+            For i As Integer = 0 To m_offsets.Length - 1
+                w.Write(40, m_offsets(i))
+                w.Write(41, m_elevations(i))
+            Next
+        End Sub
+
+        Protected Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+            Select Case code
+                Case 4 : m_labelStyleName = value
+                Case 340 : m_sampleLineId = DxfId(value)
+                Case 341 : m_surfaceId = DxfId(value)
+                Case 40 : m_offsets = Append(m_offsets, value)
+                Case 41 : m_elevations = Append(m_elevations, value)
+                Case Else : MyBase.DxfIn(code, value)
+            End Select
+        End Sub
     End Class
 
-    Public NotInheritable Class AeccDbSection
+    <DxfClass("AECC_SECTION", "AeccDbSection")> Public NotInheritable Class AeccDbSection
         Inherits Section
     End Class
 
@@ -334,9 +458,38 @@ Namespace Autodesk.Civil.DatabaseServices
                 SetV(4, value)
             End Set
         End Property
+
+        Protected Overrides Function ExtentPoints() As List(Of Point3d)
+            Return New List(Of Point3d) From {m_location}
+        End Function
+
+        ' exaggeration and axis intervals 40..44
+        Protected Overrides Sub DxfOut(ByVal w As DxfWriter)
+            MyBase.DxfOut(w)
+            w.Write(340, m_sampleLineId)
+            w.Write(10, m_location)
+            For i As Integer = 0 To 4
+                w.Write(40 + i, m_vals(i))
+            Next
+        End Sub
+
+        Protected Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+            Dim d As Double = DxfWriter.ToDouble(value)
+            Select Case code
+                Case 340 : m_sampleLineId = DxfId(value)
+                Case 10 : m_location = New Point3d(d, m_location.Y, m_location.Z)
+                Case 20 : m_location = New Point3d(m_location.X, d, m_location.Z)
+                Case 30 : m_location = New Point3d(m_location.X, m_location.Y, d)
+                Case 40 To 44
+                    Dim c As Double() = CType(m_vals.Clone(), Double())
+                    c(code - 40) = d
+                    m_vals = c
+                Case Else : MyBase.DxfIn(code, value)
+            End Select
+        End Sub
     End Class
 
-    Public NotInheritable Class AeccDbGraphCrossSection
+    <DxfClass("AECC_SECTION_VIEW", "AeccDbGraphCrossSection")> Public NotInheritable Class AeccDbGraphCrossSection
         Inherits SectionView
     End Class
 

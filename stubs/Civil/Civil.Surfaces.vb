@@ -221,6 +221,67 @@ Namespace Autodesk.Civil.DatabaseServices
             Return New Double() {m_vertices.Min(Function(p) p.Z), m_vertices.Max(Function(p) p.Z)}
         End Function
 
+        ' ---------------- drawing file (DXF: name 1, description 3, points 10, breaklines 92 + 11, boundaries 300/72/93 + 12) ----------------
+
+        Protected Overrides Function ExtentPoints() As List(Of Point3d)
+            Return m_points.Concat(m_breaklines.SelectMany(Function(b) b)).ToList()
+        End Function
+
+        Protected Overrides Sub DxfOut(ByVal w As DxfWriter)
+            MyBase.DxfOut(w)
+            w.Write(1, m_name)
+            w.Write(3, m_description)
+            For Each p In m_points
+                w.Write(10, p)
+            Next
+            For Each bl In m_breaklines
+                w.Write(92, bl.Length)
+                For Each p In bl
+                    w.Write(11, p)
+                Next
+            Next
+            For Each b In m_boundaries
+                w.Write(300, b.Name)
+                w.Write(72, CInt(b.BoundaryType))
+                w.Write(93, b.Vertices.Length)
+                For Each p In b.Vertices
+                    w.Write(12, p)
+                Next
+            Next
+        End Sub
+
+        Protected Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
+            Dim d As Double = DxfWriter.ToDouble(value)
+            Select Case code
+                Case 1 : m_name = value
+                Case 3 : m_description = value
+                Case 10 : m_points.Add(New Point3d(d, 0, 0))
+                Case 20 : m_points(m_points.Count - 1) = New Point3d(m_points(m_points.Count - 1).X, d, 0)
+                Case 30 : m_points(m_points.Count - 1) = New Point3d(m_points(m_points.Count - 1).X, m_points(m_points.Count - 1).Y, d)
+                Case 92 : m_breaklines.Add(New Point3d() {})
+                Case 11, 21, 31
+                    Dim bl As Point3d() = m_breaklines(m_breaklines.Count - 1)
+                    If code = 11 Then
+                        ReDim Preserve bl(bl.Length) : bl(bl.Length - 1) = New Point3d(d, 0, 0)
+                    Else
+                        Dim q As Point3d = bl(bl.Length - 1)
+                        bl(bl.Length - 1) = If(code = 21, New Point3d(q.X, d, 0), New Point3d(q.X, q.Y, d))
+                    End If
+                    m_breaklines(m_breaklines.Count - 1) = bl
+                Case 300 : m_boundaries.Add(New SurfaceBoundary(value, SurfaceBoundaryType.Outer, New Point2d() {}))
+                Case 72, 12, 22
+                    Dim b As SurfaceBoundary = m_boundaries(m_boundaries.Count - 1)
+                    Dim v As Point2d() = b.Vertices
+                    If code = 12 Then
+                        ReDim Preserve v(v.Length) : v(v.Length - 1) = New Point2d(d, 0)
+                    ElseIf code = 22 Then
+                        v(v.Length - 1) = New Point2d(v(v.Length - 1).X, d)
+                    End If
+                    m_boundaries(m_boundaries.Count - 1) = New SurfaceBoundary(b.Name, If(code = 72, CType(DxfWriter.ToInt(value), SurfaceBoundaryType), b.BoundaryType), v)
+                Case Else : MyBase.DxfIn(code, value)
+            End Select
+        End Sub
+
         ' ---------------- triangulation ----------------
 
         Private Function HeightInTriangle(ByVal t As Integer, ByVal x As Double, ByVal y As Double, ByRef z As Double) As Boolean
@@ -351,7 +412,7 @@ Namespace Autodesk.Civil.DatabaseServices
     End Class
 
     ''' <summary>The objects TinSurface.Create makes; the class name is the COM object name.</summary>
-    Public NotInheritable Class AeccDbSurfaceTin
+    <DxfClass("AECC_TIN_SURFACE", "AeccDbSurfaceTin")> Public NotInheritable Class AeccDbSurfaceTin
         Inherits TinSurface
 
         Friend Sub New()

@@ -260,17 +260,16 @@ Namespace TORTERIO.TORTERIOAcadConn
             Loop
         End Function
 
-        ''' <summary>Curves (lines, arcs, polylines…): selectManual = the user picks, else all matching ones;
-        ''' closedOnly: closed curves only. The remaining flags are accepted as the callers pass them.</summary>
+        ''' <summary>Curves (lines, arcs, polylines…) the user picks, open or closed: every caller asks for them (islands
+        ''' and break lines pass flag7, road-marking lines flag8). The remaining flags are accepted as the callers pass them.</summary>
         Public Function selectMultipleCurves(ByVal tr As Transaction, ByVal doc As Document, ByVal prompt As String, ByVal layerFilter As String, ByVal modelSpaceOnly As Boolean,
-                                             ByVal mode As OpenMode, ByVal selectManual As Boolean, ByVal closedOnly As Boolean, ByVal flag9 As Boolean, ByVal flag10 As Boolean) As ObjectIdCollection
+                                             ByVal mode As OpenMode, ByVal flag7 As Boolean, ByVal flag8 As Boolean, ByVal flag9 As Boolean, ByVal flag10 As Boolean) As ObjectIdCollection
             Dim ret As New ObjectIdCollection()
-            Dim ss As SelectionSet = getSelectionSet_ByObjectType(doc.Editor, "LINE,ARC,CIRCLE,ELLIPSE,SPLINE,LWPOLYLINE,POLYLINE", layerFilter, modelSpaceOnly, selectManual, prompt)
+            Dim ss As SelectionSet = getSelectionSet_ByObjectType(doc.Editor, "LINE,ARC,CIRCLE,ELLIPSE,SPLINE,LWPOLYLINE,POLYLINE", layerFilter, modelSpaceOnly, flag7 OrElse flag8, prompt)
             If ss Is Nothing Then Return ret
             For Each id As ObjectId In ss.GetObjectIds
                 Dim crv As Curve = TryCast(tr.GetObject(id, mode), Curve)
                 If crv Is Nothing Then Continue For
-                If closedOnly AndAlso Not (crv.Closed OrElse samePoint(crv.StartPoint, crv.EndPoint)) Then Continue For
                 ret.Add(id)
             Next
             Return ret

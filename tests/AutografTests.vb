@@ -1,0 +1,175 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry
+Imports TORTERIO.HMap
+Imports Xunit
+
+''' <summary>F: the Autograf palette: an action chosen in the combo, its settings in the grid, run by "Start / OK".</summary>
+Public Class AutografTests
+
+    Private Shared Function Palette() As UC_HMapAGMainUI
+        PaletteHost.Ensure()
+        If AppGlobal.HMapAGMainUI Is Nothing Then AppGlobal.HMapAGMainUI = New UC_HMapAGMainUI
+        ShowTab(AppGlobal.HMapAGMainUI)
+        Return AppGlobal.HMapAGMainUI
+    End Function
+
+    ''' <summary>Chooses the action (by its class), edits its settings in the grid and clicks Start; answers the prompts.</summary>
+    Private Shared Function Act(ByVal actionClass As String, ByVal settings As Action(Of Object), ParamArray answers As String()) As String
+        Dim ui = Palette()
+        Dim combo = Ctl(Of ComboBox)(ui, "COMB_Actions")
+        combo.SelectedIndex = combo.Items.Cast(Of Object).ToList().FindIndex(Function(i) i.ToString.EndsWith("(" & actionClass & ")"))
+        If settings IsNot Nothing Then settings(Ctl(Of PropertyGrid)(ui, "PGMain").SelectedObject)
+        Return Click(Ctl(Of Button)(ui, "CMD_Start"), answers)
+    End Function
+
+    <Fact>
+    Public Sub About_ShowsProductAndVersion()
+        Dim shown As String = ""
+        Answering(Sub(f)
+                      shown = f.Text & "|" & String.Join("|", f.Controls.OfType(Of Label).Select(Function(l) l.Text))
+                      f.Close()
+                  End Sub, Function() Act("AGAbout", Nothing))
+        Assert.StartsWith("HMap Programminfo|HMap|Version ", shown)
+    End Sub
+
+    Private Shared Sub InsertPoint(ByVal block As String, ByVal pnr As String, ByVal at As String)
+        Act("AGPunkt", Sub(s)
+                           s.BlockName = block : s.LayerName = "NEUPUNKTE" : s.Point_VorgabePNR = pnr : s.Point_PnrCount = True
+                       End Sub, at)
+    End Sub
+
+    <Fact>
+    Public Sub Punkt_SymbolInsertedWithCountedNumber()
+        Dim doc = TestHost.Open("draw_ag.dxf")
+        KeepSettings(Sub()
+                         InsertPoint("VP", "10", "1,2")
+                         Dim b = Entities(doc).OfType(Of BlockReference).Last()
+                         Assert.Equal({"VP", "NEUPUNKTE", "(1,2,0)"}, {b.Name, b.Layer, b.Position.ToString()})
+                         Assert.Equal("10", TestHost.BlockAttributes(doc).Last()("PNR"))
+                         Assert.Equal("11", TestHost.Setting("AppForm_Point_VorgabePNR"))
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub PointsImport_SwitchesToTheAsciiTab()
+        TestHost.Open("draw_ag.dxf")
+        Act("AGPunktImport", Nothing)
+        Dim page = CType(HMapLoad.HMapAsciiInOut.Parent, TabPage)
+        Assert.Same(page, CType(page.Parent, TabControl).SelectedTab)
+    End Sub
+
+    <Fact>
+    Public Sub InitDwg_ScaleSetAndSymbolsRescaled()
+        Dim doc = TestHost.Open("draw_ag.dxf")
+        Dim old As Double = AppGlobal.HMapDWGMassstab
+        KeepSettings(Sub()
+                         Try
+                             InsertPoint("VP", "10", "1,2")
+                             Act("AGInitDwg", Sub(s) s.DwgDrawingScale = old / 2)
+                             Assert.Equal(old / 2, AppGlobal.HMapDWGMassstab)
+                             Assert.Equal(0.5, Entities(doc).OfType(Of BlockReference).Last().ScaleFactors.X, 9)
+                         Finally
+                             Act("AGInitDwg", Sub(s) s.DwgDrawingScale = old)
+                         End Try
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub BlockRotate_AbsoluteAngle()
+        Dim doc = TestHost.Open("draw_ag.dxf")
+        KeepSettings(Sub()
+                         Act("AGBlockRotate", Sub(s)
+                                                          s.RotType = "Block" : s.RotAngleDeg = 90.0 : s.RotAngleIsRelativ = False
+                                                      End Sub, "1A1", "")
+                         Dim b = Entities(doc).OfType(Of BlockReference).First()
+                         Assert.Equal(Math.PI / 2, b.Rotation, 9)
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub BlockScale_Factor()
+        Dim doc = TestHost.Open("draw_ag.dxf")
+        KeepSettings(Sub()
+                         Act("AGBlockScale", Sub(s)
+                                                         s.ScaleFactor = 2.0 : s.ScaleFactorIsRelativ = False
+                                                     End Sub, "1A1", "")
+                         Assert.Equal(2.0, Entities(doc).OfType(Of BlockReference).First().ScaleFactors.X)
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub PointsManipulate_HeightPlusDelta()
+        Dim doc = TestHost.Open("draw_ag.dxf")
+        KeepSettings(Sub()
+                         Act("AGBlockManip", Sub(s)
+                                                         s.ElevChange = True : s.ElevNew = 1.5 : s.ElevNewIsRelative = True : s.PntNrChange = False
+                                                     End Sub, "1A1", "")
+                         Assert.Equal("6.50", TestHost.BlockAttributes(doc)(0)("HOEHE"))
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub PointsCheck_DuplicatesRenumbered()
+        Dim doc = TestHost.Open("draw_ag.dxf")
+        KeepSettings(Sub()
+                         Answering(Sub(f) Press(f, "OK"), Function() Act("AGPunktCheck", Sub(s)
+                                                                                                     s.ActionType = "Renumber" : s.RenumberPnrStart = "100"
+                                                                                                 End Sub))
+                         Assert.Equal({"1", "101", "102"}, TestHost.BlockAttributes(doc).Select(Function(a) a("PNR")).OrderBy(Function(x) x).ToArray())
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub PointsFilter_SelectsByNumberAndHeight()
+        Dim doc = TestHost.Open("draw_ag.dxf")
+        KeepSettings(Sub()
+                         Act("AGPunktFilter", Sub(s)
+                                                  s.PNRfrom = "2" : s.PNRto = "3" : s.ELEVfrom = 6.5 : s.ELEVto = 10.0 : s.Layerfilter = "PUNKTE" : s.Blockfilter = "V*"
+                                              End Sub)
+                         Dim sel = doc.Editor.SelectImplied()
+                         Assert.Equal({"1A3"}, sel.Value.GetObjectIds().Select(Function(i) i.Handle.ToString).ToArray())
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub PointsList_CoordinateListInExcel()
+        TestHost.Open("draw_ag.dxf")
+        Dim xlsx As String = Path.Combine(TestHost.OutDir, "draw_list.xlsx")
+        KeepSettings(Sub()
+                         Act("AGPunktListe", Sub(s)
+                                                         s.FileName = xlsx : s.FileOverwrite = True : s.FileOpenAfterExport = False : s.CoordRound = 2 : s.ElevRound = 1
+                                                     End Sub, "1A2", "")
+                         Using pkg As New OfficeOpenXml.ExcelPackage(New FileInfo(xlsx))
+                             Dim ws = pkg.Workbook.Worksheets(1)
+                             Dim row As Integer = Enumerable.Range(1, ws.Dimension.End.Row).Single(Function(r) Equals(ws.Cells(r, 5).Value, "VP"))
+                             Assert.Equal({"2", "10", "0", "6"}, Enumerable.Range(1, 4).Select(Function(c) Convert.ToString(ws.Cells(row, c).Value)).ToArray())
+                         End Using
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub TextScale_Factor()
+        Dim doc = TestHost.Open("draw_ag.dxf")
+        KeepSettings(Sub()
+                         Act("AGTextScale", Sub(s)
+                                                        s.ScaleFactor = 2.0 : s.ScaleFactorIsRelativ = True
+                                                    End Sub, "1B1", "1B2", "")
+                         Assert.Equal(2.0, Entities(doc).OfType(Of DBText).Single().Height)
+                         Assert.Equal(4.0, Entities(doc).OfType(Of MText).Single().TextHeight)
+                     End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub TextUnderline_OneLine()
+        Dim doc = TestHost.Open("draw_ag.dxf")
+        KeepSettings(Sub()
+                         Act("AGTextUnderline", Sub(s) s.TextUnderlineDouble = False, "1B1", "")
+                         Dim ln = Entities(doc).OfType(Of Line).Single()
+                         Assert.True(ln.StartPoint.Y < 0 AndAlso ln.Length > 0)
+                     End Sub)
+    End Sub
+
+End Class
