@@ -189,11 +189,11 @@ Partial Public Class AppGlobal
 
                                                             If attDef.IsMTextAttribute Then
                                                                 'Text setzen
-                                                                attDef.UpgradeOpen()
+                                                                If Not attDef.IsWriteEnabled Then attDef.UpgradeOpen()
                                                                 CType(attDef, DBText).TextString = sVal.Trim
                                                                 attDef.UpdateMTextAttribute()
                                                             Else
-                                                                attDef.UpgradeOpen()
+                                                                If Not attDef.IsWriteEnabled Then attDef.UpgradeOpen()
 
                                                                 CType(attDef, DBText).TextString = sVal.Trim
                                                             End If
@@ -256,7 +256,7 @@ Partial Public Class AppGlobal
                                                             sVal = ""
                                                         End If
 
-                                                        attDef.UpgradeOpen()
+                                                        If Not attDef.IsWriteEnabled Then attDef.UpgradeOpen()
                                                         If attDef.IsMTextAttribute Then
                                                             CType(attDef, DBText).TextString = sVal.Trim
                                                             attDef.UpdateMTextAttribute()

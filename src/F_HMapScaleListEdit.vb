@@ -266,7 +266,8 @@ Public Class F_HMapScaleListEdit
     ''' the stored setting into the grid. The flag is reset so the next show starts unsaved.
     ''' </summary>
     Private Sub F_HMapScaleListEdit_FormClosed(sender As Object, e As FormClosedEventArgs) Handles MyBase.FormClosed
-        If pSaveClicked Then
+        ' Mono closes a modal form as soon as OK sets its DialogResult, before OK's Click handler runs.
+        If pSaveClicked OrElse DialogResult = DialogResult.OK Then
             ' Order matters: the grid is read into the active names first, and setDwgScale and
             ' updateAnnoSettings then use exactly those names and the checkbox state.
             ScaleNamesActiveFromDGV()

@@ -566,8 +566,11 @@ Partial Public Class HMapObjects
                 pAttObjID = AttRef.ObjectId
                 pAttTag = If(AttRef.Tag, "")
                 pAttValue = If(AttRef.TextString, "")
-                pAttVisible = AttRef.Visible AndAlso Not AttRef.Invisible
+                ' Invisible is the attribute's own mode (from its definition); Visible is switched by HMap (e.g. HOEHE_Visible).
+                pAttVisible = Not AttRef.Invisible
+                pAttShown = AttRef.Visible AndAlso Not AttRef.Invisible
             End Sub
+            Private pAttShown As Boolean = True
 
             ''' <summary>Tag des Attributs in der Zeichnung.</summary>
             Public ReadOnly Property AcadTagString As String
@@ -585,7 +588,7 @@ Partial Public Class HMapObjects
 
             Friend ReadOnly Property AttVisible As Boolean
                 Get
-                    Return pAttVisible
+                    Return pAttShown
                 End Get
             End Property
 

@@ -244,7 +244,7 @@ Public Class TORTERIOGeomConvert
     ''' </summary>
     Private Shared Function getLayernameFromFilename(ByVal Filename As String) As String
         Dim strLayername As String = Filename.Trim.ToUpper.Replace(".GML", "")
-        If strLayername.Contains("\") Then strLayername = TORTERIO.TORTERIOTools.TORTERIOString.TORTERIO_StringPart(strLayername, -1, "\")
+        If strLayername.Contains(IO.Path.DirectorySeparatorChar) Then strLayername = TORTERIO.TORTERIOTools.TORTERIOString.TORTERIO_StringPart(strLayername, -1, IO.Path.DirectorySeparatorChar)
         For Each ch As Char In {CType("<", Char), CType(">", Char), CType("/", Char), _
                 CType("\", Char), CType("""", Char), CType(":", Char), _
                 CType(";", Char), CType("?", Char), CType("*", Char), _
@@ -690,9 +690,9 @@ Public Class TORTERIOGeomConvert
 
             Dim bmpSnap As Bitmap = view.GetSnapshot(iRect)
             If (Not bmpSnap Is Nothing) Then
-                ' The whole path is upper-cased before ".DWG" is replaced, so "C:\bm\a.dwg" gives
-                ' "C:\BM\A.TIF" in the same folder.
-                bmpSnap.Save(FullFileName.ToUpper.Replace(".DWG", ".TIF"),
+                ' The TIF goes next to the drawing: "C:\bm\a.dwg" gives "C:\bm\a.TIF" (only the extension is
+                ' replaced, so the folder keeps its case on case-sensitive file systems).
+                bmpSnap.Save(IO.Path.ChangeExtension(FullFileName, ".TIF"),
                              Imaging.ImageFormat.Tiff)
             End If
 

@@ -140,7 +140,7 @@ Public Class ValisDbConnect
         connectionCheck = False
         Dim MsgLastID As Long = MSGH.MessagesLastID(MSGH.MsgTypes.All)
 
-        Dim TEST As ValisDbConnect = getDbConnMaster(UserName, Pwd, IP, Port, SID, SIDasSERVICE, False, False, False)
+        Dim TEST As ValisDbConnect = getDbConnMaster(UserName, Pwd, IP, Port, SID, SIDasSERVICE, True, False, False)
         If TEST IsNot Nothing AndAlso TEST.isValid Then
             With TEST
                 Try
@@ -369,6 +369,7 @@ Public Class ValisDbConnect
                     DbConn.OraConnMaster.Close()
                 End If
             End If
+            If (OraConnObj IsNot Nothing AndAlso Not OraConnHadBeenOpen AndAlso OraConnObj.State = ConnectionState.Open) Then OraConnObj.Close()
         End Try
 
     End Function

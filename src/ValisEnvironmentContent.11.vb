@@ -76,9 +76,9 @@ Partial Public Class ValisEnvironmentContent
     End Class
 
     ''' <summary>
-    ''' Liest eine Datei mit Symbolen aus Linienzügen (Punkt- oder Liniensymbole):
-    ''' Kopfzeile VALIS&lt;Version&gt;, dann je Symbol: Schlüssel TAB "Code" TAB Maßstabscode,
-    ''' die Linienzüge (ValisLine) und als Abschluss TAB 0.
+    ''' Liest eine Tabellendatei: Kopfzeile VALIS&lt;Version&gt;, dann die Einträge, die createItem ab einer Zeile
+    ''' liest. Symbole aus Linienzügen (Punkt- oder Liniensymbole): Schlüssel TAB "Code" TAB Maßstabscode,
+    ''' die Linienzüge (ValisLine) und als Abschluss TAB 0; Schriften und Flächen: eine Zeile je Eintrag.
     ''' </summary>
     Private Shared Function readLineSymbolFile(ByRef FileItem As EnvSettingFileItem, ByVal createItem As Func(Of String(), Integer, String, EnvSettingsFileItem_SubItem)) As Boolean
         FileItem.pContentItems = New Dictionary(Of String, EnvSettingsFileItem_SubItem)
@@ -281,18 +281,7 @@ Partial Public Class ValisEnvironmentContent
         Public Overrides Function getContentFromFile(refresh As Boolean) As Boolean
             If Not isValid Then Return False
             If refresh OrElse pContentItems Is Nothing Then
-                pContentItems = New Dictionary(Of String, EnvSettingsFileItem_SubItem)
-                Dim lines() As String = My.Computer.FileSystem.ReadAllText(FileNameAbsolute).Replace(vbCr, "").Split(vbLf.ToCharArray, StringSplitOptions.RemoveEmptyEntries)
-                If lines.Length > 0 AndAlso lines(0).StartsWith("VALIS") Then
-                    pValisVersion = lines(0).Trim
-                    For i As Integer = 1 To lines.GetUpperBound(0)
-                        Dim newItem As New Item(lines(i), pValisVersion, pFileType)
-                        If newItem.IsValid AndAlso Not pContentItems.ContainsKey(newItem.KeyAsStr) Then pContentItems.Add(newItem.KeyAsStr, newItem)
-                    Next
-                Else
-                    TORTERIOMessaging.MessageAdd2("Keine gültige Datei vom Typ '" & FileType & "', beginnt nicht mit VALIS<Version>, Datei: " & FileNameRelative)
-                    isValid = False
-                End If
+                readLineSymbolFile(Me, Function(l, i, v) New Item(l(i), v, pFileType))
             End If
             Return pContentItems IsNot Nothing AndAlso pContentItems.Count > 0
         End Function
@@ -387,18 +376,7 @@ Partial Public Class ValisEnvironmentContent
         Public Overrides Function getContentFromFile(refresh As Boolean) As Boolean
             If Not isValid Then Return False
             If refresh OrElse pContentItems Is Nothing Then
-                pContentItems = New Dictionary(Of String, EnvSettingsFileItem_SubItem)
-                Dim lines() As String = My.Computer.FileSystem.ReadAllText(FileNameAbsolute).Replace(vbCr, "").Split(vbLf.ToCharArray, StringSplitOptions.RemoveEmptyEntries)
-                If lines.Length > 0 AndAlso lines(0).StartsWith("VALIS") Then
-                    pValisVersion = lines(0).Trim
-                    For i As Integer = 1 To lines.GetUpperBound(0)
-                        Dim newItem As New Item(lines(i), pValisVersion, pFileType)
-                        If newItem.IsValid AndAlso Not pContentItems.ContainsKey(newItem.KeyAsStr) Then pContentItems.Add(newItem.KeyAsStr, newItem)
-                    Next
-                Else
-                    TORTERIOMessaging.MessageAdd2("Keine gültige Datei vom Typ '" & FileType & "', beginnt nicht mit VALIS<Version>, Datei: " & FileNameRelative)
-                    isValid = False
-                End If
+                readLineSymbolFile(Me, Function(l, i, v) New Item(l(i), v, pFileType))
             End If
             Return pContentItems IsNot Nothing AndAlso pContentItems.Count > 0
         End Function

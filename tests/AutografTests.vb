@@ -173,3 +173,86 @@ Public Class AutografTests
     End Sub
 
 End Class
+
+''' <summary>B30: parcels labelled with their owners (HMap_GstEigentuemer and its dialog F_Eigentuemer).</summary>
+Public Class OwnerLabelTests
+
+    <Fact>
+    Public Sub GstEigentuemer_LabelBlockWithOwnerAtTheParcelNumber()
+        Dim doc = TestHost.Open("draw_gst.dxf")
+        PaletteHost.Ensure()
+        Dim gst As String = Path.Combine(TestHost.OutDir, "draw_gst.txt"), ez As String = Path.Combine(TestHost.OutDir, "draw_ez.txt")
+        File.WriteAllLines(gst, {"KG;GSTNR;EZ;BA;NU", "45001;12/3;77;G=Garten;"})
+        File.WriteAllLines(ez, {"45001;77;Muster;Max;;;;4020;Hauptstrasse 1"})
+        KeepSettings(Sub()
+                         TestHost.Setting("HMap_GstBeschriftung_FileName_GstToEz") = gst
+                         TestHost.Setting("HMap_GstBeschriftung_FileName_EzToEigentuemer") = ez
+                         TestHost.Setting("HMap_GstBeschriftung_LayerName") = "EIGENTUEMER"
+                         TestHost.Setting("HMap_GstBeschriftung_BlockName") = "ET_LABEL"
+                         TestHost.Setting("HMap_GstBeschriftung_BlockPosRelative") = "2,-3"
+                         Answering(Sub(f) Press(f, "OK"), Function() TestHost.Type("HMap_GstEigentuemer"))
+                         Dim label = Entities(doc).OfType(Of BlockReference).Single(Function(b) b.Name = "ET_LABEL")
+                         Assert.Equal({"EIGENTUEMER", "(102,97,0)"}, {label.Layer, label.Position.ToString()})
+                         Dim atts = TestHost.BlockAttributes(doc).Last()
+                         Assert.Equal({"Muster Max", "EZ 77"}, {atts("EIGENTUEMER"), atts("EZ")})
+                     End Sub)
+    End Sub
+
+End Class
+
+''' <summary>H3-H6: the geometry converters of TORTERIOGeomConvert (no menu in the first commit; called as a form or command would).</summary>
+Public Class GeomConvertTests
+
+    Private Shared Function Folder(ByVal name As String) As String
+        Dim d As String = Path.Combine(TestHost.OutDir, name)
+        If Directory.Exists(d) Then Directory.Delete(d, True)
+        Directory.CreateDirectory(d)
+        Return d
+    End Function
+
+    Private Const Triangle As String = "<?xml version=""1.0""?>" & vbCrLf & "<gml:FeatureCollection xmlns:gml=""http://www.opengis.net/gml"">" &
+        "<gml:Triangle><gml:posList srsDimension=""3"">0 0 1" & vbCrLf & "10 0 2" & vbCrLf & "0 10 3" & vbCrLf & "0 0 1</gml:posList></gml:Triangle>" &
+        "<gml:Triangle><gml:posList srsDimension=""3"">10 0 2" & vbCrLf & "10 10 4" & vbCrLf & "0 10 3" & vbCrLf & "10 0 2</gml:posList></gml:Triangle></gml:FeatureCollection>"
+
+    <Fact>
+    Public Sub GmlToDxf_FacesOnALayerPerFile_ThenPointsFromTheFaces()
+        TestHost.Open()
+        Dim src As String = Folder("draw_gml"), dest As String = Folder("draw_faces")
+        File.WriteAllText(Path.Combine(src, "Gelaende.gml"), Triangle)
+        Dim dxf As String = Path.Combine(dest, "faces.dxf")
+        KeepSettings(Sub()
+                         TestHost.Setting("GMLImport_SourceFolder") = src
+                         TestHost.Setting("GMLImport_DestDxfFile") = dxf
+                         Using f As New F_GmlToDXF
+                             f.Show()
+                             Assert.Contains("Faces imported: 2", Run(AddressOf Ctl(Of Button)(f, "CMD_Start").PerformClick))
+                         End Using
+                     End Sub)
+        Dim faces = Entities(TestHost.Open(dxf)).OfType(Of Face).ToList()
+        Assert.Equal(2, faces.Count)
+        Assert.Equal("GELAENDE", faces(0).Layer.ToUpperInvariant())
+
+        ' H5: the 3DFACE vertices of the drawings of the folder, each point once.
+        File.Copy(dxf, Path.Combine(dest, "faces.DWG"))
+        Run(AddressOf TORTERIOGeomConvert.TORTERIOGeomToPoints_createPointsFromTriangles, Path.Combine(dest, "faces.DWG"))
+        Assert.Equal({"0;0;1", "0;10;3", "10;0;2", "10;10;4"}, File.ReadAllLines(Path.Combine(dest, "PntsFromFaces01.txt")).OrderBy(Function(l) l).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub RoadMarkingDrawings_RenderedToTif()
+        TestHost.Open()
+        Dim bm As String = Folder("draw_bm")
+        File.Copy(Path.Combine(TestHost.DataDir, "draw_ag.dxf"), Path.Combine(bm, "Pfeil.DWG"))
+        Dim old As String = HMapVerkDB2.VerkehrConfig.DirectoryUserBM
+        Try
+            HMapVerkDB2.VerkehrConfig.DirectoryUserBM = bm
+            TORTERIOGeomConvert.TORTERIOGeomToRaster_createImageFromObj()
+        Finally
+            HMapVerkDB2.VerkehrConfig.DirectoryUserBM = old
+        End Try
+        Using img = System.Drawing.Image.FromFile(Path.Combine(bm, "Pfeil.TIF"))
+            Assert.True(img.Width > 0)
+        End Using
+    End Sub
+
+End Class

@@ -81,44 +81,4 @@ Public Class TerrainTests
         Assert.Equal(100 + 0.1 * 5 + 0.2 * 15, tin.FindElevationAtXY(5, 15), 6)
     End Sub
 
-    Private Shared Function Dump(ByVal ents As List(Of Entity)) As String
-        Dim sb As New System.Text.StringBuilder
-        For Each e In ents
-            sb.Append(e.GetType().Name & " " & e.Handle.ToString & " " & e.Layer)
-            If TypeOf e Is Polyline3d Then
-                Using tr = e.Database.TransactionManager.StartTransaction()
-                    For Each vid As ObjectId In CType(e, Polyline3d)
-                        sb.Append(" " & CType(tr.GetObject(vid, OpenMode.ForRead), PolylineVertex3d).Position.ToString)
-                    Next
-                End Using
-            End If
-            If TypeOf e Is DBText Then sb.Append(" '" & CType(e, DBText).TextString & "'")
-            If TypeOf e Is BlockReference Then sb.Append(" " & CType(e, BlockReference).Name)
-            If TypeOf e Is TinSurface Then sb.Append(" pts=" & CType(e, TinSurface).PointCount & " bl=" & CType(e, TinSurface).BreaklineCount & " bd=" & CType(e, TinSurface).Boundaries.Count)
-            sb.AppendLine()
-        Next
-        Return sb.ToString
-    End Function
-
-    <Fact>
-    Public Sub Explore_Dgm()
-        Dim log As New System.Text.StringBuilder
-        WithDgm()
-        log.AppendLine("== B10") : log.AppendLine(TestHost.Type("HMapProjectPolyTo3D", "1A0", "", "Gelaende"))
-        log.AppendLine("== C33") : log.AppendLine(Click("CMD_DGMSurface_CreateIslands", "1A2", ""))
-        log.AppendLine("== C35") : log.AppendLine(Click("CMD_DGMSurface8", "1A1"))
-        log.AppendLine("== C36") : log.AppendLine(Click("CMD_DGMSurface1", "2,5", "18,15"))
-        log.AppendLine("== C34") : log.AppendLine(Click("CMD_DGMSurface6"))
-        log.AppendLine("== C38") : log.AppendLine(Click("CMD_DGMBruchkanteDraw_3D", "3,3,100", "15,3,110", ""))
-        log.AppendLine(Dump(SavedEntities("dgm_explore.dxf")))
-        TestHost.Open("dgm_points.dxf")
-        Ctl(Of ComboBox)("COMB_DGMName").Text = "Raster"
-        log.AppendLine("== B31") : log.AppendLine(Click("CMD_DGMSurface0A", "ALL", ""))
-        log.AppendLine(TestHost.Type("HMap_DgmRaster_CreateTM", "ALL", ""))
-        log.AppendLine(Dump(SavedEntities("dgm_raster.dxf")))
-        log.AppendLine("== C32") : log.AppendLine(Click("CMD_DGMSurface0Adelete", "ALL", ""))
-        log.AppendLine(Dump(SavedEntities("dgm_raster2.dxf")))
-        File.WriteAllText("/tmp/tt/explore.txt", log.ToString)
-    End Sub
-
 End Class

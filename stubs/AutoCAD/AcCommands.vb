@@ -35,18 +35,21 @@ Namespace Autodesk.AutoCAD.Internal
             Return Core.Application.DocumentManager.MdiActiveDocument.Editor
         End Function
 
-        ''' <summary>Adds the entity to model space of the active drawing (current layer and the other defaults).</summary>
+        ''' <summary>Adds the entities to model space of the active drawing (current layer and the other defaults), outside the
+        ''' plug-in's transactions as AutoCAD's own commands do.</summary>
         Private Shared Sub AddToModel(ByVal ents As IEnumerable(Of Entity))
             Dim db As Database = Core.Application.DocumentManager.MdiActiveDocument.Database
-            Using tr As Transaction = db.TransactionManager.StartOpenCloseTransaction()
-                Dim ms As BlockTableRecord = CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(db), OpenMode.ForWrite), BlockTableRecord)
-                For Each e As Entity In ents
-                    e.SetDatabaseDefaults(db)
-                    ms.AppendEntity(e)
-                    tr.AddNewlyCreatedDBObject(e, True)
-                Next
-                tr.Commit()
-            End Using
+            OutsideTransactions(db, Sub()
+                                        Using tr As Transaction = db.TransactionManager.StartTransaction()
+                                            Dim ms As BlockTableRecord = CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(db), OpenMode.ForWrite), BlockTableRecord)
+                                            For Each e As Entity In ents
+                                                e.SetDatabaseDefaults(db)
+                                                ms.AppendEntity(e)
+                                                tr.AddNewlyCreatedDBObject(e, True)
+                                            Next
+                                            tr.Commit()
+                                        End Using
+                                    End Sub)
         End Sub
 
         ''' <summary>Next point; Nothing on an empty answer (or cancel).</summary>

@@ -224,6 +224,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             If Database Is Nothing Then Throw New Exception(ErrorStatus.NotInDatabase)
             AssertWriteEnabled()
             Dim id = Database.AddObject(entity, Me.ObjectId, 0)
+            entity.ResolveDefaults()
             m_entities.Add(id)
             Return id
         End Function

@@ -45,20 +45,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
         End Property
 
-        ''' <summary>Dynamic block data are not kept by the stand-in: no reference is dynamic.</summary>
-        Public ReadOnly Property IsDynamicBlock As Boolean
-            Get
-                Return False
-            End Get
-        End Property
-
-        ''' <summary>The definition the reference was made from (for a reference that is not dynamic: its own).</summary>
-        Public ReadOnly Property DynamicBlockTableRecord As ObjectId
-            Get
-                Return BlockTableRecord
-            End Get
-        End Property
-
         Public ReadOnly Property Name As String
             Get
                 Dim d = Definition

@@ -315,30 +315,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
         End Property
 
-        Public ReadOnly Property Delta As Vector3d
-            Get
-                Return m_end - m_start
-            End Get
-        End Property
-
-        ''' <summary>Angle of the line in the XY plane of its normal's OCS, 0..2π.</summary>
-        Public ReadOnly Property Angle As Double
-            Get
-                Dim a = SegMath.OcsAngle(m_end - m_start, m_normal)
-                Return If(a < 0, a + 2 * Math.PI, a)
-            End Get
-        End Property
-
-        Public Property Normal As Vector3d
-            Get
-                Return m_normal
-            End Get
-            Set(ByVal value As Vector3d)
-                AssertWriteEnabled()
-                m_normal = value.GetNormal()
-            End Set
-        End Property
-
         Friend Overrides Sub TransformCore(ByVal m As Matrix3d)
             m_start = m_start.TransformBy(m)
             m_end = m_end.TransformBy(m)
@@ -445,22 +421,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 AssertWriteEnabled()
                 m_radius = value
             End Set
-        End Property
-
-        Public Property Normal As Vector3d
-            Get
-                Return m_normal
-            End Get
-            Set(ByVal value As Vector3d)
-                AssertWriteEnabled()
-                m_normal = value.GetNormal()
-            End Set
-        End Property
-
-        Public ReadOnly Property Circumference As Double
-            Get
-                Return 2 * Math.PI * m_radius
-            End Get
         End Property
 
         Friend Overrides Sub TransformCore(ByVal m As Matrix3d)
@@ -593,27 +553,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Set
         End Property
 
-        Public Property Radius As Double
-            Get
-                Return m_radius
-            End Get
-            Set(ByVal value As Double)
-                If value <= 0 Then Throw New Exception(ErrorStatus.InvalidInput)
-                AssertWriteEnabled()
-                m_radius = value
-            End Set
-        End Property
-
-        Public Property Normal As Vector3d
-            Get
-                Return m_normal
-            End Get
-            Set(ByVal value As Vector3d)
-                AssertWriteEnabled()
-                m_normal = value.GetNormal()
-            End Set
-        End Property
-
         Public Property StartAngle As Double
             Get
                 Return m_start
@@ -622,28 +561,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 AssertWriteEnabled()
                 m_start = Norm(value)
             End Set
-        End Property
-
-        Public Property EndAngle As Double
-            Get
-                Return m_end
-            End Get
-            Set(ByVal value As Double)
-                AssertWriteEnabled()
-                m_end = Norm(value)
-            End Set
-        End Property
-
-        Public ReadOnly Property TotalAngle As Double
-            Get
-                Return Sweep
-            End Get
-        End Property
-
-        Public ReadOnly Property Length As Double
-            Get
-                Return m_radius * Sweep
-            End Get
         End Property
 
         Friend Overrides Sub TransformCore(ByVal m As Matrix3d)
@@ -806,35 +723,9 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Set
         End Property
 
-        Public Property Elevation As Double
-            Get
-                Return m_elevation
-            End Get
-            Set(ByVal value As Double)
-                AssertWriteEnabled()
-                m_elevation = value
-            End Set
-        End Property
-
-        Public Property Normal As Vector3d
-            Get
-                Return m_normal
-            End Get
-            Set(ByVal value As Vector3d)
-                AssertWriteEnabled()
-                m_normal = value.GetNormal()
-            End Set
-        End Property
-
         Public ReadOnly Property NumberOfVertices As Integer
             Get
                 Return m_vertices.Count
-            End Get
-        End Property
-
-        Public ReadOnly Property Length As Double
-            Get
-                Return SegMath.TotalLength(Segs())
             End Get
         End Property
 
@@ -859,29 +750,11 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return New Point2d(m_vertices(index).X, m_vertices(index).Y)
         End Function
 
-        Public Function GetPoint3dAt(ByVal index As Integer) As Point3d
-            CheckIndex(index)
-            Return Wcs(m_vertices(index))
-        End Function
-
         Public Sub SetPointAt(ByVal index As Integer, ByVal pt As Point2d)
             CheckIndex(index)
             AssertWriteEnabled()
             Dim v = m_vertices(index)
             v.X = pt.X : v.Y = pt.Y
-            m_vertices(index) = v
-        End Sub
-
-        Public Function GetBulgeAt(ByVal index As Integer) As Double
-            CheckIndex(index)
-            Return m_vertices(index).Bulge
-        End Function
-
-        Public Sub SetBulgeAt(ByVal index As Integer, ByVal bulge As Double)
-            CheckIndex(index)
-            AssertWriteEnabled()
-            Dim v = m_vertices(index)
-            v.Bulge = bulge
             m_vertices(index) = v
         End Sub
 

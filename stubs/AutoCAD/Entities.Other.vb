@@ -120,12 +120,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
         End Property
 
-        Public ReadOnly Property PatternType As HatchPatternType
-            Get
-                Return m_patternType
-            End Get
-        End Property
-
         Public ReadOnly Property IsSolidFill As Boolean
             Get
                 Return String.Equals(m_patternName, "SOLID", StringComparison.OrdinalIgnoreCase)
@@ -150,12 +144,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 AssertWriteEnabled()
                 m_associative = value
             End Set
-        End Property
-
-        Public ReadOnly Property NumberOfLoops As Integer
-            Get
-                Return m_loops.Count
-            End Get
         End Property
 
         ''' <summary>Loop from curves given by id (each curve's outline; open curves are closed by a straight line).</summary>
@@ -215,37 +203,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 s.AddExtentPoints(pts)
             Next
             Return pts
-        End Function
-
-        ''' <summary>Area of the fill: outer loops minus the loops inside them (even-odd by nesting).</summary>
-        Public ReadOnly Property Area As Double
-            Get
-                Dim total As Double = 0
-                For Each lp In m_loops
-                    Dim segs As New List(Of Seg)
-                    Dim n = lp.Points.Count
-                    For i As Integer = 0 To n - 1
-                        Dim a = lp.Points(i), b = lp.Points((i + 1) Mod n)
-                        segs.Add(Seg.FromBulge(New Point3d(a.X, a.Y, 0), New Point3d(b.X, b.Y, 0), lp.Bulges(i), Vector3d.ZAxis))
-                    Next
-                    Dim depth = 0
-                    For Each other In m_loops
-                        If Not other.Equals(lp) AndAlso other.Points IsNot lp.Points AndAlso Inside(lp.Points(0), other) Then depth += 1
-                    Next
-                    total += If(depth Mod 2 = 0, 1, -1) * SegMath.Area(segs, Vector3d.ZAxis)
-                Next
-                Return Math.Abs(total)
-            End Get
-        End Property
-
-        Private Shared Function Inside(ByVal p As Point2d, ByVal lp As HatchLoopData) As Boolean
-            Dim c = False
-            Dim n = lp.Points.Count
-            For i As Integer = 0 To n - 1
-                Dim a = lp.Points(i), b = lp.Points((i + 1) Mod n)
-                If (a.Y > p.Y) <> (b.Y > p.Y) AndAlso p.X < (b.X - a.X) * (p.Y - a.Y) / (b.Y - a.Y) + a.X Then c = Not c
-            Next
-            Return c
         End Function
 
         Friend Overrides Sub TransformCore(ByVal m As Matrix3d)
@@ -476,9 +433,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Set
         End Property
 
-        ''' <summary>The measured value (distance or ordinate).</summary>
-        Public MustOverride ReadOnly Property Measurement As Double
-
         Friend MustOverride Function DefinitionPoints() As List(Of Point3d)
 
         Protected Friend Overrides Function ExtentPoints() As List(Of Point3d)
@@ -574,42 +528,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Dim a = DimLineStart(), b = DimLineEnd()
             DefaultTextPosition(a, b)
         End Sub
-
-        Public Property XLine1Point As Point3d
-            Get
-                Return m_p1
-            End Get
-            Set(ByVal value As Point3d)
-                AssertWriteEnabled()
-                m_p1 = value
-            End Set
-        End Property
-
-        Public Property XLine2Point As Point3d
-            Get
-                Return m_p2
-            End Get
-            Set(ByVal value As Point3d)
-                AssertWriteEnabled()
-                m_p2 = value
-            End Set
-        End Property
-
-        Public Property DimLinePoint As Point3d
-            Get
-                Return m_dimLine
-            End Get
-            Set(ByVal value As Point3d)
-                AssertWriteEnabled()
-                m_dimLine = value
-            End Set
-        End Property
-
-        Public Overrides ReadOnly Property Measurement As Double
-            Get
-                Return m_p1.DistanceTo(m_p2)
-            End Get
-        End Property
 
         ''' <summary>Ends of the dimension line: the extension points moved across to the line through DimLinePoint.</summary>
         Private Function Offset() As Vector3d
@@ -741,15 +659,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 AssertWriteEnabled()
                 m_hRotation = value
             End Set
-        End Property
-
-        Public Overrides ReadOnly Property Measurement As Double
-            Get
-                Dim d = m_def - m_origin
-                Dim xd = SegMath.OcsDir(-m_hRotation, Normal)
-                Dim yd = Normal.CrossProduct(xd).GetNormal()
-                Return Math.Abs(d.DotProduct(If(m_usingX, xd, yd)))
-            End Get
         End Property
 
         Friend Overrides Function DefinitionPoints() As List(Of Point3d)
@@ -1117,18 +1026,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Next
             Return r
         End Function
-
-        Public ReadOnly Property Normal As Vector3d
-            Get
-                Return m_normal
-            End Get
-        End Property
-
-        Public ReadOnly Property Area As Double
-            Get
-                Return SegMath.Area(m_loop, m_normal)
-            End Get
-        End Property
 
         Friend Overrides Function OutlineSegs() As List(Of Seg)
             Return New List(Of Seg)(m_loop)

@@ -203,12 +203,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Set
         End Property
 
-        Public ReadOnly Property Length As Double
-            Get
-                Return SegMath.TotalLength(Segs())
-            End Get
-        End Property
-
         ''' <summary>Ids of the vertices (they join the polyline's database on first use).</summary>
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             Dim ids As New List(Of ObjectId)
@@ -222,6 +216,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Friend Overrides Sub TransformCore(ByVal m As Matrix3d)
             For Each v In m_vertices
+                v.AssertWriteEnabled()
                 v.TransformCore(m)
             Next
         End Sub
@@ -355,12 +350,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return r
         End Function
 
-        Public ReadOnly Property PolyType As Poly2dType
-            Get
-                Return m_type
-            End Get
-        End Property
-
         Public Property Elevation As Double
             Get
                 Return m_elevation
@@ -455,12 +444,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             pts.Add(pieces(pieces.Count - 1).P1)
             Return New Polyline3d(Poly3dType.SimplePoly, pts, False)
         End Function
-
-        Public ReadOnly Property PolyType As Poly3dType
-            Get
-                Return m_type
-            End Get
-        End Property
 
         ''' <summary>Vertex positions in order (for the COM wrapper's Coordinates).</summary>
         Friend Function GetVertices() As Point3dCollection

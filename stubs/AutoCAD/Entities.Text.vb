@@ -409,16 +409,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Set
         End Property
 
-        Public Property Width As Double
-            Get
-                Return m_width
-            End Get
-            Set(ByVal value As Double)
-                AssertWriteEnabled()
-                m_width = value
-            End Set
-        End Property
-
         Public Property Rotation As Double
             Get
                 Return m_rotation
@@ -629,12 +619,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Set
         End Property
 
-        Public ReadOnly Property IsConstant As Boolean
-            Get
-                Return m_constant
-            End Get
-        End Property
-
         Public Property IsMTextAttribute As Boolean
             Get
                 Return m_isMText
@@ -732,16 +716,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Set(ByVal value As String)
                 AssertWriteEnabled()
                 m_tag = If(value, "").ToUpperInvariant()
-            End Set
-        End Property
-
-        Public Property Prompt As String
-            Get
-                Return m_prompt
-            End Get
-            Set(ByVal value As String)
-                AssertWriteEnabled()
-                m_prompt = If(value, "")
             End Set
         End Property
 

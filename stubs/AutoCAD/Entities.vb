@@ -316,7 +316,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public ReadOnly Property GeometricExtents As Extents3d
             Get
                 Dim pts = ExtentPoints()
-                If pts Is Nothing OrElse pts.Count = 0 Then Throw New Exception(ErrorStatus.NotApplicable, "eInvalidExtents")
+                If pts Is Nothing OrElse pts.Count = 0 Then Throw New Exception(ErrorStatus.InvalidExtents)
                 Dim e As New Extents3d(pts(0), pts(0))
                 For Each p In pts
                     e.AddPoint(p)
@@ -372,10 +372,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Function
 
         Public Sub IntersectWith(ByVal entityPointer As Entity, ByVal intersectType As Intersect, ByVal points As Point3dCollection, ByVal thisGraphicSystemMarker As IntPtr, ByVal otherGraphicSystemMarker As IntPtr)
-            IntersectCore(entityPointer, intersectType, Nothing, points)
-        End Sub
-
-        Public Sub IntersectWith(ByVal entityPointer As Entity, ByVal intersectType As Intersect, ByVal points As Point3dCollection, ByVal thisGraphicSystemMarker As Long, ByVal otherGraphicSystemMarker As Long)
             IntersectCore(entityPointer, intersectType, Nothing, points)
         End Sub
 

@@ -105,6 +105,7 @@ Namespace Autodesk.AutoCAD.Runtime
     Public Enum ErrorStatus
         OK = 0
         InvalidInput
+        InvalidExtents
         KeyNotFound
         DuplicateKey
         DuplicateRecordName

@@ -1,0 +1,535 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports Autodesk.AutoCAD.ApplicationServices
+Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Internal
+Imports TORTERIO.HMap
+Imports Xunit
+Imports WinApp = System.Windows.Forms.Application
+Imports AcApp = Autodesk.AutoCAD.ApplicationServices.Application
+
+''' <summary>G: the Valis palette (UC_ValisMain) over the sample GIS database (project "Musterprojekt", ID 1), and HMapGis_GetData.</summary>
+Public Class ValisTests
+
+    ''' <summary>The Valis palette, built with the palette set and shown (its Load prepares it: G1).</summary>
+    Private Shared Function Palette() As UC_ValisMain
+        PaletteHost.Ensure()
+        Dim ui = CType(GetType(HMapLoad).GetField("pHMapValisUI", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), UC_ValisMain)
+        PaletteHost.ShowTab(ui)
+        Return ui
+    End Function
+
+    ''' <summary>A control or tool-strip item of the palette by name.</summary>
+    Private Shared Function Ctl(Of T)(ByVal name As String) As T
+        Return CType(GetType(UC_ValisMain).GetProperty(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance).GetValue(Palette()), T)
+    End Function
+
+    ''' <summary>Clicks a palette button or tool-strip item with the answers to its prompts; returns what was printed.</summary>
+    Private Shared Function Click(ByVal name As String, ParamArray answers As String()) As String
+        Dim b = Ctl(Of Object)(name)
+        Dim old As TextWriter = Console.Out
+        Dim sw As New StringWriter
+        Console.SetOut(sw)
+        Try
+            CommandLine.ClearInput()
+            For Each a As String In answers
+                CommandLine.Feed(a)
+            Next
+            CommandLine.EndInput()
+            If TypeOf b Is Button Then CType(b, Button).PerformClick() Else CType(b, ToolStripItem).PerformClick()
+            CommandLine.ClearInput()
+        Finally
+            Console.SetOut(old)
+        End Try
+        Return sw.ToString()
+    End Function
+
+    ''' <summary>Runs the action while a timer closes the message boxes it opens, as a user does; returns their texts.</summary>
+    Private Shared Function MessageBoxes(ByVal action As Action) As List(Of String)
+        Dim seen As New List(Of String)
+        Dim t As New Timer With {.Interval = 100}
+        AddHandler t.Tick, Sub()
+                               For Each f As Form In WinApp.OpenForms.Cast(Of Form).ToList
+                                   If f.Modal AndAlso f.GetType.Name = "MessageBoxForm" Then
+                                       seen.Add(CStr(f.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f)))
+                                       f.Close()
+                                   End If
+                               Next
+                           End Sub
+        t.Start()
+        Try
+            action()
+        Finally
+            t.Stop()
+        End Try
+        Return seen
+    End Function
+
+    ''' <summary>The open window of that form type (closed by the caller), Nothing if none.</summary>
+    Private Shared Function OpenForm(ByVal typeName As String) As Form
+        Return WinApp.OpenForms.Cast(Of Form).LastOrDefault(Function(f) f.GetType.Name = typeName)
+    End Function
+
+    ''' <summary>A new drawing with the sample project queried by window and its display items drawn (G9, G12).</summary>
+    Private Shared Function Queried() As Document
+        Palette()
+        Dim doc = TestHost.Open()
+        Ctl(Of ComboBox)("COMB_02_QueryFunction").SelectedIndex = 1 ' Qry:Fenster (ohne Filter)
+        Click("CMD_02_QueryFunction_Execute", "900,1900", "1200,2200")
+        Click("CMD_DispRepItems_Regen")
+        Return doc
+    End Function
+
+    ''' <summary>Model-space entities on layers starting with the prefix.</summary>
+    Private Shared Function OnLayers(ByVal doc As Document, ByVal prefix As String) As List(Of Entity)
+        Dim result As New List(Of Entity)
+        Using tr = doc.Database.TransactionManager.StartTransaction()
+            Dim ms = CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(doc.Database), OpenMode.ForRead), BlockTableRecord)
+            For Each id As ObjectId In ms
+                Dim e = CType(tr.GetObject(id, OpenMode.ForRead), Entity)
+                If e.Layer.StartsWith(prefix) Then result.Add(e)
+            Next
+        End Using
+        Return result
+    End Function
+
+    Private Shared Function BlockName(ByVal br As BlockReference) As String
+        Using tr = br.Database.TransactionManager.StartTransaction()
+            Return CType(tr.GetObject(br.BlockTableRecord, OpenMode.ForRead), BlockTableRecord).Name
+        End Using
+    End Function
+
+    ''' <summary>The GIS point block at x,y.</summary>
+    Private Shared Function GisPoint(ByVal doc As Document, ByVal x As Double, ByVal y As Double) As BlockReference
+        Return OnLayers(doc, "ValisGisBaseGeom_Point").OfType(Of BlockReference).Single(Function(b) b.Position.X = x AndAlso b.Position.Y = y)
+    End Function
+
+    ''' <summary>HMapGis_GetData on the picked object (nothing preselected); returns the grid's values by property name.</summary>
+    Private Shared Function GetData(ByVal doc As Document, ByVal handle As String) As Dictionary(Of String, String)
+        doc.Editor.SetImpliedSelection(New ObjectId() {})
+        TestHost.Type("HMapGis_GetData", handle, "")
+        Return Grid()
+    End Function
+
+    Private Shared Function Grid() As Dictionary(Of String, String)
+        Dim result As New Dictionary(Of String, String)
+        Dim so As Object = Ctl(Of PropertyGrid)("PG_02_ObjectProperties").SelectedObject
+        If so Is Nothing Then Return result
+        For Each pd As System.ComponentModel.PropertyDescriptor In System.ComponentModel.TypeDescriptor.GetProperties(so)
+            result(pd.Name) = Convert.ToString(pd.GetValue(so), Globalization.CultureInfo.InvariantCulture)
+        Next
+        Return result
+    End Function
+
+    Private Shared Function Items(ByVal combo As String) As List(Of String)
+        Return Ctl(Of ComboBox)(combo).Items.Cast(Of Object).Select(Function(o) o.ToString).ToList
+    End Function
+
+    Private Shared Sub KeyUp(ByVal box As TextBox, ByVal text As String)
+        box.Text = text
+        box.GetType.GetMethod("OnKeyUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(box, {New KeyEventArgs(Keys.A)})
+    End Sub
+
+    ' ---- palette, database, connection ----
+
+    <Fact>
+    Public Sub G1_Load_SelectsTheLastProjectTemplateAndScale()
+        Palette()
+        Assert.Equal("Musterprojekt [1]", Ctl(Of ComboBox)("COMB_01_DbSelect").Text)
+        Assert.Equal("Valis_Vorlage.dwt", Ctl(Of ComboBox)("COMB_02_NewTemplateFile").Text)
+        Assert.Equal(6, Items("COMB_02_QueryFunction").Count)
+        Assert.Equal("1000", Ctl(Of ComboBox)("COMB_ValisMassStab").Text)
+    End Sub
+
+    <Fact>
+    Public Sub G2_FilterWhileTyping_NarrowsTheDatabaseList()
+        Dim box = Ctl(Of TextBox)("TXT_01_DbSelect_Filter")
+        Try
+            KeyUp(box, "xyz")
+            Assert.Empty(Items("COMB_01_DbSelect"))
+            KeyUp(box, "muster")
+            Assert.Equal({"Musterprojekt [1]"}, Items("COMB_01_DbSelect"))
+        Finally
+            KeyUp(box, "")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub G3_SqlDialog_StoresTheEditedStatement()
+        Palette()
+        Dim sql As String = "SELECT ID, NAME FROM V_DATENBANK WHERE ID = 1"
+        Dim t As New Timer With {.Interval = 100}
+        AddHandler t.Tick, Sub()
+                               Dim f = OpenForm("F_SqlStatement")
+                               If f Is Nothing OrElse Not f.Modal Then Return
+                               t.Stop()
+                               f.Controls.Find("TXT_SqlStatement", True)(0).Text = sql
+                               CType(f.Controls.Find("CMD_OK", True)(0), Button).PerformClick()
+                           End Sub
+        t.Start()
+        Try
+            Click("CMD_01_DbSelect_SqlStatement")
+            Assert.Equal(sql, TestHost.Setting("VALIS_SQL_DbTablesQueryUser"))
+            Assert.Equal({"Musterprojekt [1]"}, Items("COMB_01_DbSelect"))
+        Finally
+            t.Stop()
+            TestHost.Setting("VALIS_SQL_DbTablesQueryUser") = TestHost.Setting("VALIS_SQL_DbTablesQueryDefault")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub G4_ProjectChosen_OffersItsGisTablesAsFilters()
+        Ctl(Of ComboBox)("COMB_02_QryFilterTablename").Items.Clear()
+        Click("TS01_CMD_Refresh")
+        Assert.Contains("V_1_PUNKT", Items("COMB_02_QryFilterTablename"))
+        Assert.Contains("V_1_GRENZE", Items("COMB_02_QryFilterTablename"))
+        Assert.Equal(1, TestHost.Setting("VALIS_SQL_DbLastSelectedID"))
+    End Sub
+
+    ''' <summary>Issue 10: "Prüfen USER" over PostgreSQL reports success for the settings' login, failure for a wrong password.</summary>
+    <Fact>
+    Public Sub G5_ConnectionCheck_SucceedsForTheLoginAndFailsForAWrongPassword()
+        Dim pwd = Ctl(Of TextBox)("TXT_UserPwd")
+        Dim ip = Ctl(Of TextBox)("TXT_IP")
+        Dim good As String = pwd.Text, host As String = ip.Text
+        Dim out As String = ""
+        Try
+            Assert.Contains("Connection successful", MessageBoxes(Sub() Click("CMD_04_ConnectionCheck")))
+            pwd.Text = "falsch"
+            Assert.Empty(MessageBoxes(Sub() out = Click("CMD_04_ConnectionCheck")))
+            Assert.Contains("Connection failed", out)
+            Assert.Contains("password authentication failed", out)
+            pwd.Text = good
+            ip.Text = "127.0.0.1" ' first check for a server: the database functions are set up on the new connection
+            Assert.Contains("Connection successful", MessageBoxes(Sub() Click("CMD_04_ConnectionCheck")))
+        Finally
+            pwd.Text = good
+            ip.Text = host
+        End Try
+        Assert.Contains("Connection successful", MessageBoxes(Sub() Click("CMD_04_ConnectionCheck")))
+    End Sub
+
+    ''' <summary>Issue 10: the first commit's getData returns the sample rows, VARRAY columns as arrays, and the geometry window filter.</summary>
+    <Fact>
+    Public Sub Issue10_GetData_ReturnsRowsArraysAndWindowMatches()
+        Palette()
+        Dim lines As DataTable = ValisDbConnect.getData("SELECT ID, PUNKT_ID FROM V_1_GRAFIK ORDER BY ID", False, True, "T_GRAFIK")
+        Assert.Equal({101L, 102L}, lines.Rows.Cast(Of DataRow).Select(Function(r) Convert.ToInt64(r("ID"))))
+        Assert.Equal("1,2,3,4,1", String.Join(",", CType(lines.Rows(0)("PUNKT_ID"), IEnumerable).Cast(Of Object)))
+        Dim window As New List(Of HMapValis.VGeom.VGeomPoint) From {New HMapValis.VGeom.VGeomPoint(990, 1990), New HMapValis.VGeom.VGeomPoint(1045, 2035)}
+        Dim inside As DataTable = ValisDbConnect.getData("SELECT ID FROM V_1_PUNKT WHERE " & ValisDbConnect.getSdoFilterSql("V_1_PUNKT", window) & " ORDER BY ID", True, False, "T_PUNKT")
+        Assert.Equal({1L, 2L, 3L, 4L}, inside.Rows.Cast(Of DataRow).Select(Function(r) Convert.ToInt64(r("ID"))))
+    End Sub
+
+    ' ---- environment, messages, template ----
+
+    <Fact>
+    Public Sub G6_EnvironmentDialog_ShowsTheTableFiles()
+        Palette()
+        Dim f As Form = Nothing
+        Try
+            Ctl(Of CheckBox)("CHK_11_OpenConfigDialog_ForceReset").Checked = True
+            Click("CMD_11_OpenConfigDialog")
+            f = OpenForm("F_ValisEnvironment")
+            Assert.NotNull(f)
+            Dim nodes As New List(Of String)
+            Dim walk As Action(Of TreeNodeCollection) = Nothing
+            walk = Sub(col)
+                       For Each n As TreeNode In col
+                           nodes.Add(n.Text) : walk(n.Nodes)
+                       Next
+                   End Sub
+            walk(CType(f.Controls.Find("TREE_Environment", True)(0), TreeView).Nodes)
+            Assert.Contains(nodes, Function(n) n.Contains("LAYERTABELLE"))
+            Assert.Contains(nodes, Function(n) n.Contains("FONTTABELLE"))
+            Assert.Contains(nodes, Function(n) n.Contains("FLAECHENTABELLE"))
+        Finally
+            Ctl(Of CheckBox)("CHK_11_OpenConfigDialog_ForceReset").Checked = False
+            If f IsNot Nothing Then f.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub G6_NoEnvironmentFileSet_GivesItsMessage()
+        Palette()
+        Dim old As Object = TestHost.Setting("VALIS_EnvironmentFile")
+        Try
+            TestHost.Setting("VALIS_EnvironmentFile") = ""
+            Ctl(Of CheckBox)("CHK_11_OpenConfigDialog_ForceReset").Checked = True
+            Assert.Contains("ENVIRONMENT-Datei existiert nicht oder nicht angegeben", Click("CMD_11_OpenConfigDialog"))
+        Finally
+            TestHost.Setting("VALIS_EnvironmentFile") = old
+            Click("CMD_11_OpenConfigDialog")
+            Ctl(Of CheckBox)("CHK_11_OpenConfigDialog_ForceReset").Checked = False
+            Dim f = OpenForm("F_ValisEnvironment")
+            If f IsNot Nothing Then f.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub G7_ShowMessages_ListsEarlierMessages()
+        Palette()
+        TORTERIO.TORTERIOTools.TORTERIOMessaging.MessageAdd2("Valis-Testmeldung G7")
+        Assert.Contains("Valis-Testmeldung G7", Click("CMD_04_ShowErrMsg"))
+    End Sub
+
+    <Fact>
+    Public Sub G8_NewDrawingFromTemplate_BecomesActiveAndQueryable()
+        Palette()
+        Dim before = TestHost.Open()
+        Click("CMD_02_NewFile_Create")
+        Dim doc = AcApp.DocumentManager.MdiActiveDocument
+        Assert.NotSame(before, doc)
+        Assert.EndsWith(".dwg", doc.Name)
+        Assert.Equal("Musterprojekt [1]", Ctl(Of ComboBox)("COMB_01_DbSelect").Text)
+        Ctl(Of ComboBox)("COMB_02_QueryFunction").SelectedIndex = 1
+        Click("CMD_02_QueryFunction_Execute", "900,1900", "1200,2200")
+        Assert.Equal(8, OnLayers(doc, "ValisGisBaseGeom_Point").Count)
+    End Sub
+
+    ' ---- query, layout, display ----
+
+    <Fact>
+    Public Sub G9_WindowQuery_DrawsTheGisObjectsOnTheirBaseLayers()
+        Palette()
+        Dim doc = TestHost.Open()
+        Ctl(Of ComboBox)("COMB_02_QueryFunction").SelectedIndex = 1
+        Dim out = Click("CMD_02_QueryFunction_Execute", "900,1900", "1200,2200")
+        Assert.Contains("V_1_PUNKT - Abfrage 1: 8", out)
+        Assert.Equal(8, OnLayers(doc, "ValisGisBaseGeom_Point").OfType(Of BlockReference).Count)
+        Assert.Equal(2, OnLayers(doc, "ValisGisBaseGeom_Line").OfType(Of Polyline).Count)
+        Assert.Equal(3, OnLayers(doc, "ValisGisBaseGeom_Besch").Count)
+        Assert.Single(OnLayers(doc, "ValisGisBaseGeom_Flaeche"))
+        Assert.Single(OnLayers(doc, "ValisGisBaseGeom_Hektar"))
+        Assert.Single(OnLayers(doc, "ValisGisBaseGeom_Bemass"))
+    End Sub
+
+    <Fact>
+    Public Sub G9_FilterQuery_DrawsTheObjectWithItsSegments()
+        Palette()
+        Dim doc = TestHost.Open()
+        Ctl(Of ComboBox)("COMB_02_QueryFunction").SelectedIndex = 0 ' Qry:DB gesamt (mit Filter)
+        Ctl(Of ComboBox)("COMB_02_QryFilterTablename").Text = "V_1_GRENZE"
+        Ctl(Of TextBox)("TXT_02_QueryFilter_Value").Text = "ID = 701"
+        Click("CMD_02_QueryFunction_Execute")
+        Assert.Single(OnLayers(doc, "ValisGisBaseGeom_Line"))
+        Assert.NotNull(GisPoint(doc, 1060, 2010))
+    End Sub
+
+    <Fact>
+    Public Sub G9_FilterQueryWithoutFilter_GivesItsMessage()
+        Palette()
+        Dim doc = TestHost.Open()
+        Ctl(Of ComboBox)("COMB_02_QueryFunction").SelectedIndex = 0
+        Ctl(Of TextBox)("TXT_02_QueryFilter_Value").Text = ""
+        Assert.Contains("Keine Filtertabelle bzw. kein Filterkriterium eingegeben", Click("CMD_02_QueryFunction_Execute"))
+        Assert.Empty(OnLayers(doc, "Valis"))
+    End Sub
+
+    <Fact>
+    Public Sub G10_PlotView_BuildsTheProjectLayout()
+        Palette()
+        Dim doc = TestHost.Open()
+        Ctl(Of ComboBox)("COMB_02_QueryFunction").SelectedIndex = 5 ' PlotView
+        Click("CMD_02_QueryFunction_Execute")
+        Assert.Equal("Musterprojekt", LayoutManager.Current.CurrentLayout)
+        Assert.Equal(8, OnLayers(doc, "ValisGisBaseGeom_Point").Count)
+        LayoutManager.Current.CurrentLayout = "Model"
+    End Sub
+
+    <Fact>
+    Public Sub G11_Scale_MirroredToHMapAndGisPointsRescaled()
+        Dim doc = Queried()
+        Dim combo = Ctl(Of ComboBox)("COMB_ValisMassStab")
+        Dim at1000 As Integer = OnLayers(doc, "ValisDispRep").Count
+        Try
+            combo.SelectedItem = "500"
+            Assert.Equal("500", HMapLoad.HMapMainUI.Controls.Find("COMB_DWGProperties_MassStab", True)(0).Text)
+            Assert.Equal(0.5, GisPoint(doc, 1000, 2000).ScaleFactors.X, 6)
+            Assert.NotEmpty(OnLayers(doc, "ValisDispRep"))
+        Finally
+            combo.SelectedItem = "1000"
+        End Try
+        Assert.Equal(1.0, GisPoint(doc, 1000, 2000).ScaleFactors.X, 6)
+        Assert.Equal(at1000, OnLayers(doc, "ValisDispRep").Count)
+    End Sub
+
+    ''' <summary>Issue 11: points, lines, symbols, areas and labels drawn on the layers the environment's LAYERTABELLE names.</summary>
+    <Fact>
+    Public Sub G12_Regen_DrawsTheDisplayOnTheEnvironmentsLayers()
+        Dim doc = Queried()
+        Dim disp = OnLayers(doc, "ValisDispRep")
+        Assert.Equal({"ValisDispRep_Gebaeude_", "ValisDispRep_Grenzen_", "ValisDispRep_Vegetation_"}, disp.Select(Function(e) e.Layer).Distinct.OrderBy(Function(l) l))
+        Dim blocks = disp.OfType(Of BlockReference).Select(Function(b) BlockName(b)).ToList
+        Assert.Equal(2, blocks.Where(Function(n) n.StartsWith("ValisP001")).Count)  ' tree symbols
+        Assert.Contains("ValisHektarMarke", blocks)
+        Assert.Contains("ValisDispRepLabel", blocks)                                   ' labels and point numbers
+        Assert.Equal(2, disp.OfType(Of Polyline).Count)                               ' building and boundary lines
+        Assert.Single(disp.OfType(Of Hatch).Where(Function(h) h.Layer = "ValisDispRep_Gebaeude_")) ' building area
+    End Sub
+
+    <Fact>
+    Public Sub G13_DeleteDisplay_KeepsTheGisObjects()
+        Dim doc = Queried()
+        Click("CMD_DispRepItems_Delete")
+        Assert.Empty(OnLayers(doc, "ValisDispRep"))
+        Assert.Equal(8, OnLayers(doc, "ValisGisBaseGeom_Point").Count)
+    End Sub
+
+    <Fact>
+    Public Sub G14_GisLayersOnOff_FreezesAndThawsTheBaseLayers()
+        Dim doc = Queried()
+        Dim frozen = Function()
+                         Using tr = doc.Database.TransactionManager.StartTransaction()
+                             Dim lt = CType(tr.GetObject(doc.Database.LayerTableId, OpenMode.ForRead), LayerTable)
+                             Return {"ValisGisBaseGeom_Point", "ValisGisBaseGeom_Line", "ValisGisBaseGeom_Flaeche", "ValisDispRep_Grenzen_"}.Select(Function(n) CType(tr.GetObject(lt(n), OpenMode.ForRead), LayerTableRecord).IsFrozen).ToArray
+                         End Using
+                     End Function
+        Click("CMD_GisLayer_OnOff")
+        Assert.Equal({True, True, True, False}, frozen())
+        Click("CMD_GisLayer_OnOff")
+        Assert.Equal({False, False, False, False}, frozen())
+    End Sub
+
+    <Fact>
+    Public Sub G15_RemoveGisData_LeavesAPlainBlock()
+        Dim doc = Queried()
+        Dim pt = GisPoint(doc, 1000, 2000)
+        Assert.Equal("1", GetData(doc, pt.Handle.ToString)("ID"))
+        Click("CMD_GisDataRemoveFromGeom", pt.Handle.ToString, "")
+        Assert.Empty(GetData(doc, pt.Handle.ToString))
+        Assert.Empty(Items("COMB_02_SelectedObjects"))
+    End Sub
+
+    <Fact>
+    Public Sub G16_Background_SwitchesDarkAndLight()
+        Palette()
+        TestHost.Open()
+        Dim display As Object = CType(AcApp.AcadApplication, Object).Preferences.Display
+        Dim first As Long = CLng(display.GraphicsWinModelBackgrndColor)
+        Click("CMD_DisplayBackgroundBW")
+        Dim second As Long = CLng(display.GraphicsWinModelBackgrndColor)
+        Click("CMD_DisplayBackgroundBW")
+        Dim third As Long = CLng(display.GraphicsWinModelBackgrndColor)
+        Assert.Equal(second > 8000000, first <= 8000000)
+        Assert.Equal(third > 8000000, second <= 8000000)
+        Assert.Contains(16645883L, {second, third})
+        Assert.Contains(1579292L, {second, third})
+    End Sub
+
+    ''' <summary>Issue 11: a drawn object picked with HMapGis_GetData shows its database row in the property grid.</summary>
+    <Fact>
+    Public Sub G17_GetData_ShowsTheRowOfThePickedObject()
+        Dim doc = Queried()
+        Dim values = GetData(doc, GisPoint(doc, 1040, 2000).Handle.ToString)
+        Assert.Equal({"V_1_PUNKT (1)"}, Items("COMB_02_SelectedObjects"))
+        Assert.Equal("2", values("ID"))
+        Assert.Equal("1040", values("X"))
+        Assert.Equal("310.4", values("Z"))
+        Assert.Equal("V_1_PUNKT", values("TableName"))
+    End Sub
+
+    <Fact>
+    Public Sub G18_Records_BrowsedAndSelectedInTheDrawing()
+        Dim doc = Queried()
+        doc.Editor.SetImpliedSelection(New ObjectId() {})
+        Click("CMD_02_SelectObjects", "ALL", "")
+        Dim combo = Ctl(Of ComboBox)("COMB_02_SelectedObjects")
+        Assert.Contains("V_1_PUNKT (8)", Items("COMB_02_SelectedObjects"))
+        combo.SelectedItem = "V_1_PUNKT (8)"
+        Assert.Equal(8, doc.Editor.SelectImplied().Value.Count)
+        Dim scroll = Ctl(Of ScrollBar)("SCROLL_02_RecordUpDown")
+        Assert.True(scroll.Enabled)
+        scroll.Value = 2
+        scroll.GetType.GetMethod("OnScroll", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(scroll, {New ScrollEventArgs(ScrollEventType.SmallIncrement, 2)})
+        Dim record = CType(Ctl(Of PropertyGrid)("PG_02_ObjectProperties").SelectedObject, HMapValis.VDbDataRowWrapper)
+        Assert.Equal({record.ObjectID}, doc.Editor.SelectImplied().Value.GetObjectIds())
+    End Sub
+
+    <Fact>
+    Public Sub G19_GridEdit_MovesThePointAndKeepsTheValue()
+        Dim doc = Queried()
+        Dim pt = GisPoint(doc, 1040, 2000)
+        GetData(doc, pt.Handle.ToString)
+        Dim root As GridItem = Ctl(Of PropertyGrid)("PG_02_ObjectProperties").SelectedGridItem
+        While root.Parent IsNot Nothing
+            root = root.Parent
+        End While
+        Dim x As GridItem = root.GridItems.Cast(Of GridItem).SelectMany(Function(c) c.GridItems.Cast(Of GridItem)).Single(Function(g) g.Label = "X")
+        ' the edit as WinForms makes it: value set, then PropertyValueChanged with the old value (Mono's grid passes the new one)
+        Dim pg = Ctl(Of PropertyGrid)("PG_02_ObjectProperties")
+        x.GetType.GetMethod("SetValueCore", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance, Nothing, {GetType(Object), GetType(String).MakeByRefType}, Nothing).Invoke(x, {1050.0, Nothing})
+        GetType(PropertyGrid).GetMethod("OnPropertyValueChanged", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(pg, {New PropertyValueChangedEventArgs(x, 1040.0)})
+        Assert.Equal(1050.0, GisPoint(doc, 1050, 2000).Position.X)
+        Assert.Equal("1050", GetData(doc, pt.Handle.ToString)("X"))
+    End Sub
+
+    <Fact>
+    Public Sub G20_SqlForm_ShowsTheRowsOfTheSelectedRecords()
+        Dim doc = Queried()
+        GetData(doc, GisPoint(doc, 1000, 2000).Handle.ToString)
+        Click("CMD_03_ShowSqlForm")
+        Dim f = OpenForm("F_SqlStatement")
+        Try
+            Assert.Contains("WHERE ID", f.Controls.Find("TXT_SqlStatement", True)(0).Text)
+            Dim dgv = CType(f.Controls.Find("DGV_Result", True)(0), DataGridView)
+            Assert.Equal(1, CType(dgv.DataSource, DataTable).Rows.Count)
+            Assert.Equal(1000.0, Convert.ToDouble(CType(dgv.DataSource, DataTable).Rows(0)("X")))
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
+    ' ---- panels, menus, editing ----
+
+    <Fact>
+    Public Sub G21_Panel_CollapsesAndKeepsItsState()
+        Dim chk = Ctl(Of CheckBox)("CHK_01_PanVisible_DbSelect")
+        Dim pan = Ctl(Of Panel)("PAN_01_DbSelect")
+        Dim was As Boolean = chk.Checked
+        Try
+            chk.Checked = False
+            Dim open As Integer = pan.Height
+            chk.Checked = True
+            Assert.True(pan.Height < open)
+            Assert.Equal(True, TestHost.Setting("VALIS_UI_DbSelect_PanelMinimized"))
+        Finally
+            chk.Checked = was
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub G22_TargetMenus_StoreTheChoice()
+        Try
+            Click("TS01_MSn_PSy")
+            Assert.Equal(1, TestHost.Setting("VALIS_QRY_Geom_ModelSpacePaperSpace"))
+            Click("TS01_GISy_CADy")
+            Assert.Equal(1, TestHost.Setting("VALIS_QRY_Geom_GIS_CAD"))
+        Finally
+            Click("TS01_MSy_PSn")
+            Click("TS01_GISy_CADn")
+        End Try
+        Assert.Equal(0, TestHost.Setting("VALIS_QRY_Geom_ModelSpacePaperSpace"))
+    End Sub
+
+    <Fact>
+    Public Sub G25_DeleteLines_RemovesOnlyLinesAndTheirDisplay()
+        Dim doc = Queried()
+        Dim dispBefore As Integer = OnLayers(doc, "ValisDispRep").Count
+        Assert.Contains("2 Objekt(e) 'V_1_GRAFIK' gelöscht", Click("CMD_EditAndCreate_LineDelete", "ALL", ""))
+        Assert.Empty(OnLayers(doc, "ValisGisBaseGeom_Line"))
+        Assert.Equal(8, OnLayers(doc, "ValisGisBaseGeom_Point").Count)
+        Assert.True(OnLayers(doc, "ValisDispRep").Count < dispBefore)
+    End Sub
+
+    <Fact>
+    Public Sub G26_SelectInDrawing_SelectsTheRecordsObject()
+        Dim doc = Queried()
+        Dim pt = GisPoint(doc, 1040, 2030)
+        GetData(doc, pt.Handle.ToString)
+        doc.Editor.SetImpliedSelection(New ObjectId() {})
+        Click("CMD_03_SelectItemInCAD")
+        Assert.Equal({pt.ObjectId}, doc.Editor.SelectImplied().Value.GetObjectIds())
+    End Sub
+
+End Class
