@@ -348,7 +348,7 @@ Partial Public Class HMapLoad
               If My.Computer.FileSystem.FileExists(sourceFile) = True Then
 
                 'Datei einlesen
-                Dim fileLines() As String = Split(My.Computer.FileSystem.ReadAllText(sourceFile), vbCrLf)
+                Dim fileLines() As String = Split(My.Computer.FileSystem.ReadAllText(sourceFile).Replace(vbCrLf, vbLf), vbLf)
                 ' At least two elements are required, so a single line without a trailing line
                 ' break is also rejected.
                 If fileLines.GetUpperBound(0) > 0 Then

@@ -308,7 +308,7 @@ Partial Public Class HMapClassesAG
                 Else
                     ' sonst über Namen suchen
                     ' sub-directories werden durchsucht
-                    Dim fName As String = System.IO.Path.Combine(My.Application.Info.DirectoryPath, "..\..\Symbols\HMap\")
+                    Dim fName As String = Replace(My.Settings.HMapSymbolDir, "<TORTERIOAcadAppsPath>", My.Settings.TORTERIOAcadAppsPath)
                     ' Without a key entry, the symbol folder and all its subfolders are searched
                     ' for "<name>.dwg". If several files match, the first one returned is used. If
                     ' none matches, the bare name is kept and only gets the extension appended
@@ -454,7 +454,7 @@ Partial Public Class HMapClassesAG
             ' Unlike the menu command, this command never consults the HMapBlockInfos key table.
             ' The name is resolved only by searching the symbol folders; the first match wins, and
             ' with no match the bare name is used.
-            Dim symList As System.Collections.ObjectModel.ReadOnlyCollection(Of String) = My.Computer.FileSystem.GetFiles(System.IO.Path.Combine(My.Application.Info.DirectoryPath, "..\..\Symbols\HMap\"), FileIO.SearchOption.SearchAllSubDirectories, pObjBlockName & ".dwg")
+            Dim symList As System.Collections.ObjectModel.ReadOnlyCollection(Of String) = My.Computer.FileSystem.GetFiles(Replace(My.Settings.HMapSymbolDir, "<TORTERIOAcadAppsPath>", My.Settings.TORTERIOAcadAppsPath), FileIO.SearchOption.SearchAllSubDirectories, pObjBlockName & ".dwg")
 
             If Not symList Is Nothing AndAlso symList.Count > 0 Then
                 fullPath = symList(0)

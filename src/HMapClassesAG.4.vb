@@ -316,10 +316,10 @@ Partial Public Class HMapClassesAG
                 saveAsDefaults(HMapObj)
 
                 Dim BlockName As String = HMapObj.pObjBlockName
-                ' Symbols are looked up two folders above the application folder and searched
+                ' Symbols are looked up in the symbol folder of the settings and searched
                 ' recursively for "<BlockName>.dwg"; the first match replaces the name with its
                 ' full path.
-                Dim SymbDir As String = IO.Path.Combine(My.Application.Info.DirectoryPath, "..\..\Symbols\HMap\")
+                Dim SymbDir As String = Replace(My.Settings.HMapSymbolDir, "<TORTERIOAcadAppsPath>", My.Settings.TORTERIOAcadAppsPath)
                 Dim filesList As System.Collections.ObjectModel.ReadOnlyCollection(Of String) = My.Computer.FileSystem.GetFiles(SymbDir, FileIO.SearchOption.SearchAllSubDirectories, BlockName & ".dwg")
                 Dim filename As String = ""
                 If filesList IsNot Nothing AndAlso filesList.Count > 0 Then

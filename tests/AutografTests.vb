@@ -26,6 +26,20 @@ Public Class AutografTests
     End Function
 
     <Fact>
+    Public Sub SelectedPoint_EditedInTheGrid()
+        Dim doc = TestHost.Open("draw_ag.dxf")
+        Dim pg = Ctl(Of PropertyGrid)(Palette(), "PGMain")
+        Dim id = doc.Database.GetObjectId(False, New Handle(&H1A1), 0)
+        Run(Sub() doc.Editor.SetImpliedSelection({id}))
+        Assert.Equal("1", pg.SelectedObject.PNrFull)
+        ' The grid edit: the new value through the property's descriptor, then the grid's change event.
+        System.ComponentModel.TypeDescriptor.GetProperties(pg.SelectedObject)("PntSymbScale").SetValue(pg.SelectedObject, 2.0)
+        GetType(PropertyGrid).GetMethod("OnPropertyValueChanged", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(pg, {New PropertyValueChangedEventArgs(pg.SelectedGridItem, 1.0)})
+        Assert.Equal(2.0 * AppGlobal.HMapDWGMassstab / 1000, Entities(doc).OfType(Of BlockReference).First().ScaleFactors.X, 9)
+        Run(Sub() doc.Editor.SetImpliedSelection(New ObjectId() {}))
+    End Sub
+
+    <Fact>
     Public Sub About_ShowsProductAndVersion()
         Dim shown As String = ""
         Answering(Sub(f)
@@ -239,6 +253,20 @@ Public Class GeomConvertTests
     End Sub
 
     <Fact>
+    Public Sub GmlFolderToUniquePoints()
+        TestHost.Open()
+        Dim src As String = Folder("draw_gmlpts")
+        File.WriteAllText(Path.Combine(src, "A.GML"), Triangle)
+        ' The folder is chosen in the folder dialog.
+        Answering(Sub(f)
+                      Dim fbd = CType(f.GetType().GetField("owner", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f), FolderBrowserDialog)
+                      fbd.SelectedPath = src
+                      f.DialogResult = DialogResult.OK
+                  End Sub, Function() Run(AddressOf TORTERIOGeomConvert.TORTERIOGeomToPoints_importGML))
+        Assert.Equal({"0;0;1", "0;10;3", "10;0;2", "10;10;4"}, File.ReadAllLines(Path.Combine(src, "PntsFromFaces01.txt")).OrderBy(Function(l) l).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub RoadMarkingDrawings_RenderedToTif()
         TestHost.Open()
         Dim bm As String = Folder("draw_bm")
@@ -253,6 +281,7 @@ Public Class GeomConvertTests
         Using img = System.Drawing.Image.FromFile(Path.Combine(bm, "Pfeil.TIF"))
             Assert.True(img.Width > 0)
         End Using
+        Directory.Delete(bm, True)
     End Sub
 
 End Class

@@ -18,7 +18,8 @@ Public Class TrafficTests
 #Region "Helpers"
 
     ''' <summary>The palette set as a good licence check leaves it (InitializeValues_UserInterface, then what the HMapLoad
-    ''' command does: window shown, document handler installed); the main palette is returned.</summary>
+    ''' command does: window shown, document handler installed), with the main palette "HMap" in front (its tab clicked);
+    ''' the main palette is returned.</summary>
     Private Shared Function MainUI() As UC_HMapMainUI
         If AppGlobal.HMapMainUI Is Nothing Then
             TestHost.Open()
@@ -26,6 +27,8 @@ Public Class TrafficTests
         End If
         Dim frm As Form = AppGlobal.HMapMainUI.FindForm()
         If Not frm.Visible Then frm.Show()
+        Dim page As TabPage = TryCast(AppGlobal.HMapMainUI.Parent, TabPage)
+        If page IsNot Nothing Then CType(page.Parent, TabControl).SelectedTab = page
         If AppGlobal.AcadDocHandler Is Nothing Then AppGlobal.AcadDocHandler = New AcadDocHandler(AcApp.DocumentManager)
         Application.DoEvents()
         Return AppGlobal.HMapMainUI
@@ -179,6 +182,17 @@ Public Class TrafficTests
     End Sub
 
     <Fact>
+    Public Sub B2_VerweisLinieDraw_RedrawsThePickedOnesOnly()
+        MainUI()
+        TestHost.Open("trf_signs.dxf")
+        Click("CMD_Verkehr_VerweisLinieDraw", "41", "")
+        Assert.Null(Obj(Of Line)("49"))
+        Assert.NotNull(Obj(Of Line)("2C"))
+        ' the sign's view marker lies at 0,0: its new line goes there
+        Assert.Contains(Entities().OfType(Of Line), Function(l) Near(l.StartPoint, 102.5, 200) AndAlso Near(l.EndPoint, 0, 0))
+    End Sub
+
+    <Fact>
     Public Sub B3_ScaleVzGlobal_ScalesViewsAndSignsAboutTheirMast()
         TestHost.Open("trf_signs.dxf")
         TestHost.Type("HMapVerkehr_ScaleVzGlobal", "2")
@@ -192,7 +206,7 @@ Public Class TrafficTests
     Public Sub B4_SetDBIDSTR_fromGZFile_AddsTheGZOfEachLine()
         TestHost.Open("trf_signs.dxf")
         Dim gz As String = Path.Combine(TestHost.OutDir, "trf_gz.txt")
-        File.WriteAllText(gz, "1;A-99" & vbCrLf & "4 ;B-7" & vbCrLf & "9;X" & vbCrLf)
+        File.WriteAllText(gz, "1;A-99" & vbCrLf & "4 ;B-7" & vbLf & "9;X" & vbLf)
         Dim out As String = TestHost.Type("HMapVerkehr_SetDBIDSTR_fromGZFile", gz)
         Assert.Equal("GZ:A-12|GZ:A-99", Att("41", "DB_IDSTR").TextString)
         Assert.Equal("GZ:B-7", Att("6E", "DB_IDSTR").TextString)
@@ -268,6 +282,32 @@ Public Class TrafficTests
         Dim signs = Entities().OfType(Of BlockReference).Where(Function(b) b.Name.StartsWith("VT_VZ_") AndAlso b.Name <> "VT_VZ_MASTSICHT").ToList
         Assert.Equal(4, signs.Count)
         Assert.Equal(2, Inserts("AL_AL_Mast_allgemein").Count)
+    End Sub
+
+    <Fact>
+    Public Sub B25_Version1_DrawsOnlySignsSinceTheDate()
+        MainUI()
+        TestHost.Open()
+        Dim cfg = UC_HMapConfig.HMapSettings_VerkehrDBInterface.SharedRef
+        Dim oldInstalled As Boolean = cfg.IsInstalled
+        Dim dateCheck As CheckBox = Ctl(Of CheckBox)("CHK_SkatInt_DBgetVZ_DateCheck")
+        Dim dateText As TextBox = Ctl(Of TextBox)("TXT_SkatInt_DBgetVZ_Date")
+        Dim oldCheck As Boolean = dateCheck.Checked, oldText As String = dateText.Text
+        TestHost.Setting("HMapVerk_UseProgVersion") = 1
+        cfg.IsInstalled = True
+        Try
+            Login()
+            dateCheck.Checked = True
+            dateText.Text = "2024-03-02"
+            Assert.Contains("6 Verkehrsobjekte aus der Datenbank gezeichnet", Click("CMD_SkatInt_DBgetVZ"))
+            Logout()
+        Finally
+            HMapVerkDB2.DBConn.doLogout()
+            TestHost.Setting("HMapVerk_UseProgVersion") = 2
+            cfg.IsInstalled = oldInstalled
+            dateCheck.Checked = oldCheck : dateText.Text = oldText
+        End Try
+        Assert.Equal("4", TestHost.BlockAttributes(AcApp.DocumentManager.MdiActiveDocument).Where(Function(a) a.ContainsKey("DB_ID")).Single()("DB_ID"))
     End Sub
 
     <Fact>
