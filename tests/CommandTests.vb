@@ -53,7 +53,8 @@ Public Class CommandTests
     End Function
 
     Private Shared Function Deg(ByVal rad As Double) As Double
-        Return Math.Round(rad * 180 / Math.PI, 6)
+        Dim d As Double = Math.Round(rad * 180 / Math.PI, 6)
+        Return ((d Mod 360) + 360) Mod 360
     End Function
 
     ' ---- A ----
@@ -208,11 +209,12 @@ Public Class CommandTests
         Try
             Application.SetSystemVariable("VIEWTWIST", Math.PI / 6)
             TestHost.Type("HMapBlRotToVIEW")
-            Assert.Equal(-30, Deg(Obj(Of BlockReference)(doc, "D1").Rotation) - If(Deg(Obj(Of BlockReference)(doc, "D1").Rotation) > 180, 360, 0))
-            Assert.Equal(30, Deg(Obj(Of BlockReference)(doc, "E1").Rotation))
+            Assert.Equal(330, Deg(Obj(Of BlockReference)(doc, "D1").Rotation))
+            Assert.Equal(330, Deg(Obj(Of BlockReference)(doc, "E2").Rotation))
+            ' GNR turns with the view only (rule file), VP with both
             TestHost.Type("HMapBlRotToWCS")
             Assert.Equal(0, Deg(Obj(Of BlockReference)(doc, "D1").Rotation))
-            Assert.Equal(30, Deg(Obj(Of BlockReference)(doc, "E1").Rotation))
+            Assert.Equal(330, Deg(Obj(Of BlockReference)(doc, "E2").Rotation))
         Finally
             Application.SetSystemVariable("VIEWTWIST", 0.0)
         End Try
@@ -325,18 +327,27 @@ Public Class CommandTests
     <Fact>
     Public Sub PointExportToAscii_WritesThePointsOfTheDrawing()
         OpenWithSymbols("cmd_points.dxf")
-        Dim box = HMapLoad.HMapAsciiInOut.Controls.Find("TXT_AsciiFile_Name", True).First()
+        ' The palette set is shown (HMapLoad) and the ASCII tab opened: its formats are read when it first shows.
+        Dim ascii As UC_HMapAsciiInOut = HMapLoad.HMapAsciiInOut
+        Dim form As System.Windows.Forms.Form = HMapLoad.HMapMainUI.FindForm()
+        Dim wasVisible As Boolean = form.Visible
+        form.Show()
+        CType(ascii.Parent.Parent, System.Windows.Forms.TabControl).SelectedTab = CType(ascii.Parent, System.Windows.Forms.TabPage)
+        System.Windows.Forms.Application.DoEvents()
+        CType(ascii.Controls.Find("COMB_AsciiInOut_FileFormat", True).First(), System.Windows.Forms.ComboBox).SelectedIndex = 0
+        Dim box = ascii.Controls.Find("TXT_AsciiFile_Name", True).First()
         Dim file As String = Path.Combine(TestHost.OutDir, "cmd_export.txt")
         Dim old As String = box.Text
         Try
             box.Text = file
-            Assert.Contains("2 Punkte exportiert", TestHost.Type("HMap_PointExportToAscii"))
+            Assert.Contains("3 Punkte exportiert", TestHost.Type("HMap_PointExportToAscii"))
             Dim lines = System.IO.File.ReadAllLines(file)
-            Assert.Equal(2, lines.Length)
-            Assert.Contains("100", lines(0))
-            Assert.Contains("102", lines(1))
+            Assert.Equal(3, lines.Length)
+            Assert.StartsWith("1;10.000;0.000;100.000", lines(0))
+            Assert.StartsWith("2;20.000;0.000;102.000", lines(1))
         Finally
             box.Text = old
+            form.Visible = wasVisible
         End Try
     End Sub
 
@@ -355,6 +366,41 @@ Public Class CommandTests
             End Using
         Finally
             Directory.Delete(folder, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub GstEigentuemer_LabelsTheParcelWithItsOwner()
+        LoadBehindLicence()
+        Dim doc = TestHost.Open("cmd_gst.dxf")
+        TestHost.Type("HMapReinitSymbols")
+        Dim names = {"FileName_GstToEz", "FileName_EzToEigentuemer", "LayerName", "BlockName", "BlockPosRelative"}
+        Dim values = {Path.Combine(TestHost.DataDir, "cmd_gst_gst.txt"), Path.Combine(TestHost.DataDir, "cmd_gst_ez.txt"), "EIGENTUEMER", "GSTLABEL", "0,-2"}
+        Dim old = names.Select(Function(n) TestHost.Setting("HMap_GstBeschriftung_" & n)).ToArray()
+        Dim timer As New System.Windows.Forms.Timer With {.Interval = 200}
+        AddHandler timer.Tick, Sub()
+                                   Dim f = System.Windows.Forms.Application.OpenForms.OfType(Of F_Eigentuemer).FirstOrDefault()
+                                   If f Is Nothing Then Return
+                                   timer.Stop()
+                                   CType(f.Controls.Find("CMD_OK", True).First(), System.Windows.Forms.Button).PerformClick()
+                               End Sub
+        Try
+            For i As Integer = 0 To names.Length - 1
+                TestHost.Setting("HMap_GstBeschriftung_" & names(i)) = values(i)
+            Next
+            timer.Start()
+            TestHost.Type("HMap_GstEigentuemer")
+            Dim label = All(Of BlockReference)(doc).Single(Function(b) BlockName(b) = "GSTLABEL")
+            Assert.Equal(New Point3d(100, 98, 0), label.Position)
+            Assert.Equal("EIGENTUEMER", label.Layer)
+            Dim atts = TestHost.BlockAttributes(doc).Single(Function(a) a.ContainsKey("EZ"))
+            Assert.Equal("Muster Max", atts("NAME").Trim())
+            Assert.Equal("EZ 77", atts("EZ"))
+        Finally
+            timer.Dispose()
+            For i As Integer = 0 To names.Length - 1
+                TestHost.Setting("HMap_GstBeschriftung_" & names(i)) = old(i)
+            Next
         End Try
     End Sub
 

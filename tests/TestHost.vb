@@ -40,8 +40,30 @@ Public Module TestHost
         Return CType(t.GetProperty("Default").GetValue(Nothing), System.Configuration.ApplicationSettingsBase)
     End Function
 
+    Private ReadOnly s_dialogsSeen As New Dictionary(Of System.Windows.Forms.Form, Date)
+    Private s_watchdog As System.Windows.Forms.Timer
+
+    ''' <summary>
+    ''' A modal dialog that is still open after a few seconds (no test answers it) is closed and its text printed,
+    ''' so that the test fails on its output instead of waiting for a click.
+    ''' </summary>
+    Private Sub CloseForgottenDialogs()
+        For Each f As System.Windows.Forms.Form In System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).ToList()
+            If Not f.Modal Then Continue For
+            If Not s_dialogsSeen.ContainsKey(f) Then s_dialogsSeen(f) = Date.Now : Continue For
+            If (Date.Now - s_dialogsSeen(f)).TotalSeconds < 4 Then Continue For
+            Dim msg = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            Console.WriteLine("[Dialog] " & f.Text & " " & If(msg Is Nothing, "", CStr(msg.GetValue(f))))
+            s_dialogsSeen.Remove(f)
+            f.Close()
+        Next
+    End Sub
+
     Private Sub EnsureLoaded()
         If s_loadOutput IsNot Nothing Then Return
+        s_watchdog = New System.Windows.Forms.Timer With {.Interval = 500}
+        AddHandler s_watchdog.Tick, Sub() CloseForgottenDialogs()
+        s_watchdog.Start()
         Settings().Reset()
         Setting("TORTERIOAcadAppsPath") = OutDir & "/"
         If Application.DocumentManager.MdiActiveDocument Is Nothing Then Application.DocumentManager.Add("")

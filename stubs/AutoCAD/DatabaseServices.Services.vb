@@ -3,7 +3,8 @@ Imports Autodesk.AutoCAD.Runtime
 
 Namespace Autodesk.AutoCAD.DatabaseServices
 
-    ''' <summary>The host's services; the stand-in host is plain "AutoCAD".</summary>
+    ''' <summary>The host's services; the stand-in host is plain "AutoCAD", or "AutoCAD Civil 3D" once the Civil 3D
+    ''' stand-in (CivilStandIn, the vertical product's part) is loaded.</summary>
     Public Class HostApplicationServices
         Inherits RXObject
 
@@ -23,6 +24,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Public ReadOnly Property Product As String
             Get
+                If AppDomain.CurrentDomain.GetAssemblies().Any(Function(a) a.GetName().Name = "CivilStandIn") Then Return "AutoCAD Civil 3D"
                 Return "AutoCAD"
             End Get
         End Property
