@@ -211,7 +211,7 @@ Public Class AcadDocHandler
     End Sub
 
     Private Shared Sub pAcadDB_ObjectModified(ByVal sender As Object, ByVal e As ObjectEventArgs)
-        If EnableEvents AndAlso Not pModifiedIDs.Contains(e.DBObject.ObjectId) Then pModifiedIDs.Add(e.DBObject.ObjectId)
+        If EnableEvents AndAlso TypeOf e.DBObject Is Entity AndAlso Not pModifiedIDs.Contains(e.DBObject.ObjectId) Then pModifiedIDs.Add(e.DBObject.ObjectId)
     End Sub
 
     ''' <summary>

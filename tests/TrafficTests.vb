@@ -468,25 +468,18 @@ Public Class TrafficTests
     Public Sub C67_WrongPasswordIsRefused()
         MainUI()
         TestHost.Open()
-        ' the refusal comes as a message box: closed as a user does
-        Dim boxes As Integer = 0
-        Dim t As New Timer With {.Interval = 100}
-        AddHandler t.Tick, Sub()
-                               For Each f As Form In Application.OpenForms.Cast(Of Form).ToList
-                                   If f.Modal AndAlso f.GetType.Name = "MessageBoxForm" Then boxes += 1 : f.Close()
-                               Next
-                           End Sub
         Dim old As Object = TestHost.Setting("VALIS_ORA_LoginPwd")
         TestHost.Setting("VALIS_ORA_LoginPwd") = "falsch"
-        t.Start()
         Try
-            Assert.Contains("Login zur Verkehrsdatenbank fehlgeschlagen", Click("CMD_SkatInt_DBConnect0"))
+            ' the refusal comes as a message box, closed by the test host
+            Dim out As String = Click("CMD_SkatInt_DBConnect0")
+            Assert.Contains("Login zur Verkehrsdatenbank fehlgeschlagen", out)
+            Assert.Contains("Login zu VerkehrDB fehlerhaft, Abbruch", out)
         Finally
-            t.Stop()
             TestHost.Setting("VALIS_ORA_LoginPwd") = old
         End Try
-        Assert.Equal(1, boxes)
         Assert.False(HMapVerkDB2.DBConn.LoginActive)
+        Assert.True(Ctl(Of Button)("CMD_SkatInt_DBConnect0").Enabled)
     End Sub
 
     <Fact>
