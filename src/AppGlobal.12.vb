@@ -27,9 +27,9 @@ Partial Public Class AppGlobal
             TrAct = AcDoc.Database.TransactionManager.StartTransaction
 
             Dim dgmID As ObjectId = ObjectId.Null
-            ' A DGM stored by createBreakLines is reused, so the command can restart without
+            ' A DGM stored by createBreakLines for this drawing is reused, so the command can restart without
             ' asking for the DGM again.
-            If createBreakLines_DwgValues.SelectedDgmID.IsValid Then
+            If createBreakLines_DwgValues.SelectedDgmID.IsValid AndAlso createBreakLines_DwgValues.SelectedDgmID.Database Is AcDoc.Database Then
                 dgmID = createBreakLines_DwgValues.SelectedDgmID
             Else
                 dgmID = HMapDGM.selectDgm(TrAct, AcDoc)
@@ -137,7 +137,7 @@ Partial Public Class AppGlobal
 
             Dim dgmID As ObjectId = ObjectId.Null
             ' Same reuse of the stored DGM as in setDGMBreakLines.
-            If createBreakLines_DwgValues.SelectedDgmID.IsValid Then
+            If createBreakLines_DwgValues.SelectedDgmID.IsValid AndAlso createBreakLines_DwgValues.SelectedDgmID.Database Is AcDoc.Database Then
                 dgmID = createBreakLines_DwgValues.SelectedDgmID
             Else
                 dgmID = HMapDGM.selectDgm(TrAct, AcDoc)

@@ -206,7 +206,7 @@ Partial Public Class HMapObjects
                         Me.pSlaveObjectIDs = New ObjectIdCollection
 
                         'Extents - Bereich des Profils ermitteln
-                        Dim HMapProfExtents As Extents3d
+                        Dim HMapProfExtents As New Extents3d(New Point3d(Double.MaxValue, Double.MaxValue, Double.MaxValue), New Point3d(Double.MinValue, Double.MinValue, Double.MinValue))
                         'Slave-Objekte suchen und abfüllen
                         Dim ss As SelectionSet = getSelectionSet_ByEEDAppName(AcadDoc.Editor, Me.Key)
                         If Not ss Is Nothing AndAlso ss.GetObjectIds.Length > 0 Then

@@ -14,26 +14,27 @@ Public Class PaletteTests
 
 #Region "Helpers"
 
-    ''' <summary>The palette set as a good licence check leaves it: built by InitializeValues_UserInterface, then what
-    ''' the HMapLoad command does (window shown, document handler installed). Returns the main palette.</summary>
-    Private Shared Function MainUI() As UC_HMapMainUI
-        If AppGlobal.HMapMainUI Is Nothing AndAlso TestHost.LoadOutput IsNot Nothing Then HMapLoad.HMapInitialize.InitializeValues_UserInterface()
-        If AppGlobal.HMapMainUI Is Nothing Then
-            Dim sw As New StringWriter, o = Console.Out
-            Console.SetOut(sw)
-            TORTERIO.TORTERIOTools.TORTERIOMessaging.MessagesShow(0, TORTERIO.TORTERIOTools.TORTERIOMessaging.MsgTypes.All, Nothing, False)
-            Console.SetOut(o)
-            Throw New Exception(TestHost.LoadOutput & sw.ToString)
-        End If
-        Dim frm As Form = AppGlobal.HMapMainUI.FindForm()
+    ''' <summary>The palette set as a good licence check leaves it: built by InitializeValues_UserInterface (unless
+    ''' another test built it), then what the HMapLoad command does (window shown, document handler installed).</summary>
+    Private Shared Function Tabs() As TabControl
+        If HMapLoad.HMapMainUI Is Nothing AndAlso TestHost.LoadOutput IsNot Nothing Then HMapLoad.HMapInitialize.InitializeValues_UserInterface()
+        Dim frm As Form = HMapLoad.HMapMainUI.FindForm()
         If Not frm.Visible Then frm.Show()
         If AppGlobal.AcadDocHandler Is Nothing Then AppGlobal.AcadDocHandler = New AcadDocHandler(AcApp.DocumentManager)
         System.Windows.Forms.Application.DoEvents()
-        Return AppGlobal.HMapMainUI
+        Return CType(frm.Controls(0), TabControl)
     End Function
 
-    Private Shared Function Tabs() As TabControl
-        Return CType(MainUI().FindForm().Controls(0), TabControl)
+    Private Shared Function Tab(ByVal name As String) As TabPage
+        Return Tabs().TabPages.Cast(Of TabPage).First(Function(p) p.Text = name)
+    End Function
+
+    ''' <summary>The main palette, its tab in front (a user clicks on it before using its controls).</summary>
+    Private Shared Function MainUI() As UC_HMapMainUI
+        Dim page As TabPage = Tab("HMap")
+        If page.Parent IsNot Nothing Then CType(page.Parent, TabControl).SelectedTab = page
+        System.Windows.Forms.Application.DoEvents()
+        Return HMapLoad.HMapMainUI
     End Function
 
     Private Shared Function Ctl(Of T As Control)(ByVal name As String) As T
@@ -114,6 +115,24 @@ Public Class PaletteTests
         End Try
     End Sub
 
+    ''' <summary>Lengths measured by the dimensions of the active drawing (distance of their definition points 13/14, read
+    ''' from the drawing as saved).</summary>
+    Private Shared Function DimLengths() As List(Of Double)
+        Dim f As String = Path.Combine(TestHost.OutDir, "PaletteDims.dxf")
+        AcApp.DocumentManager.MdiActiveDocument.Database.SaveAs(f, DwgVersion.Current)
+        Dim l As String() = File.ReadAllLines(f).Select(Function(x) x.Trim()).ToArray()
+        Dim result As New List(Of Double), inDim As Boolean, p As New Dictionary(Of String, Double)
+        For i As Integer = 0 To l.Length - 2 Step 2
+            If l(i) = "0" Then
+                If inDim Then result.Add(Math.Round(Math.Sqrt((p("13") - p("14")) ^ 2 + (p("23") - p("24")) ^ 2), 6))
+                inDim = (l(i + 1) = "DIMENSION") : p.Clear()
+            ElseIf inDim AndAlso {"13", "23", "14", "24"}.Contains(l(i)) Then
+                p(l(i)) = Double.Parse(l(i + 1), Globalization.CultureInfo.InvariantCulture)
+            End If
+        Next
+        Return result
+    End Function
+
     Private Shared Function HasXData(ByVal e As Entity, ByVal app As String) As Boolean
         Return e.GetXDataForApplication(app) IsNot Nothing
     End Function
@@ -124,24 +143,25 @@ Public Class PaletteTests
 
     <Fact>
     Public Sub A2_PaletteSetHasItsTabsWithTheirControls()
-        Dim names = Tabs().TabPages.Cast(Of TabPage).Select(Function(p) p.Text).ToArray()
+        ' With ModuleUse_Autograf the Autograf palette comes first.
+        Dim names = Tabs().TabPages.Cast(Of TabPage).Select(Function(p) p.Text).Where(Function(n) n <> "Autograf").ToArray()
         Assert.Equal({"HMap", "HMapDraw", "AsciiInOut", "Valis", "Einstellungen", "DevEnv"}, names)
         For Each p As TabPage In Tabs().TabPages
             Assert.IsAssignableFrom(Of UserControl)(p.Controls(0))
         Next
-        Assert.True(Tabs().TabPages(0).Controls(0).Controls.Count > 0)
+        Assert.Same(HMapLoad.HMapMainUI, Tab("HMap").Controls(0))
+        Assert.True(HMapLoad.HMapMainUI.Controls.Count > 0)
     End Sub
 
     <Fact>
     Public Sub A4_ValisTabSwitchesTheDocumentEventsOff()
         Dim t = Tabs()
         Try
-            t.SelectedIndex = 3
+            t.SelectedTab = Tab("Valis")
             Assert.False(AcadDocHandler.EnableEvents)
-            t.SelectedIndex = 0
+            t.SelectedTab = Tab("HMap")
             Assert.True(AcadDocHandler.EnableEvents)
         Finally
-            t.SelectedIndex = 0
             AcadDocHandler.EnableEvents = True
         End Try
     End Sub
@@ -190,7 +210,7 @@ Public Class PaletteTests
         ReimportTemplate()
         Click("CMD_AcadBem_Sperrmass", "0,0", "4,0", "10,0", "")
         Dim dims = Entities().OfType(Of AlignedDimension).ToList()
-        Assert.Equal({4.0, 6.0}, dims.Select(Function(d) Math.Round(d.Measurement, 6)))
+        Assert.Equal({4.0, 6.0}, DimLengths())
         Assert.All(dims, Sub(d) Assert.StartsWith("HMap_Sperr_01", d.DimensionStyleName))
     End Sub
 
@@ -199,7 +219,7 @@ Public Class PaletteTests
         Open("pal_edges.dxf")
         ReimportTemplate()
         Click("CMD_AcadBem_Polylinie", "A3", "")
-        Assert.Equal({10.0, 10.0}, Entities().OfType(Of AlignedDimension).Select(Function(d) Math.Round(d.Measurement, 6)))
+        Assert.Equal({10.0, 10.0}, DimLengths())
         Dim out As String = Click("CMD_AcadBem_RechtWinkelMass", "0,0", "10,0", "10,5", "")
         Assert.True(Entities().OfType(Of AlignedDimension).Count(Function(d) d.DimensionStyleName = "HMap_Rechtwinkelmass") > 0, out)
     End Sub
@@ -497,7 +517,7 @@ Public Class PaletteTests
 
     <Fact>
     Public Sub H1_H2_SettingsTabWritesTheSettingsAndDevEnvTabExists()
-        Dim grid = CType(Tabs().TabPages(4).Controls(0).Controls.Find("PG_Settings", True)(0), PropertyGrid)
+        Dim grid = CType(Tab("Einstellungen").Controls(0).Controls.Find("PG_Settings", True)(0), PropertyGrid)
         Dim old As Object = TestHost.Setting("HMapVerk_BoundarySegDist")
         Try
             TypeDescriptor.GetProperties(grid.SelectedObject)("HMapVerk_BoundarySegDist").SetValue(grid.SelectedObject, 0.75)
@@ -505,7 +525,7 @@ Public Class PaletteTests
         Finally
             TestHost.Setting("HMapVerk_BoundarySegDist") = old
         End Try
-        Assert.IsType(Of UC_HMapDevEnv)(Tabs().TabPages(5).Controls(0))
+        Assert.IsType(Of UC_HMapDevEnv)(Tab("DevEnv").Controls(0))
     End Sub
 
     <Fact>

@@ -1,6 +1,7 @@
 Imports System.IO
 Imports System.Windows.Forms
 Imports Autodesk.AutoCAD.DatabaseServices
+Imports Autodesk.AutoCAD.Geometry
 Imports Autodesk.AutoCAD.Internal
 Imports Autodesk.Civil.DatabaseServices
 Imports Xunit
@@ -40,7 +41,8 @@ Public Class TerrainTests
                 CommandLine.Feed(a)
             Next
             CommandLine.EndInput()
-            b.PerformClick()
+            ' a hidden button (C49) cannot be clicked; its Click event is raised as the palette would
+            If b.CanSelect Then b.PerformClick() Else GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(b, {EventArgs.Empty})
             CommandLine.Run()
             CommandLine.ClearInput()
         Finally
@@ -93,7 +95,7 @@ Public Class TerrainTests
     <Fact>
     Public Sub B10_PolylineProjectedOntoTheDgm()
         WithDgm()
-        File.WriteAllText("/tmp/tt/b10.txt", TestHost.Type("HMapProjectPolyTo3D", "1A0", "", "Gelaende"))
+        TestHost.Type("HMapProjectPolyTo3D", "1A0", "", "Gelaende")
         Dim pl As Polyline3d = SavedEntities("dgm_b10.dxf").OfType(Of Polyline3d)().Single()
         Dim n As Integer = 0
         Using tr As Transaction = pl.Database.TransactionManager.StartTransaction()
@@ -109,7 +111,7 @@ Public Class TerrainTests
     <Fact>
     Public Sub C33_IslandHidesTheDgm()
         WithDgm()
-        File.WriteAllText("/tmp/tt/c33.txt", Click("CMD_DGMSurface_CreateIslands", "1A2", ""))
+        Click("CMD_DGMSurface_CreateIslands", "1A2", "")
         Dim surf As TinSurface = Tin(SavedEntities("dgm_c33.dxf"))
         Assert.Throws(Of Autodesk.Civil.PointNotOnEntityException)(Function() surf.FindElevationAtXY(7, 7))
         Assert.Equal(Plane(15, 15), surf.FindElevationAtXY(15, 15), 6)
@@ -118,7 +120,7 @@ Public Class TerrainTests
     <Fact>
     Public Sub C35_BorderLimitsTheDgm()
         WithDgm()
-        File.WriteAllText("/tmp/tt/c35.txt", Click("CMD_DGMSurface8", "1A1"))
+        Click("CMD_DGMSurface8", "1A1")
         Dim surf As TinSurface = Tin(SavedEntities("dgm_c35.dxf"))
         Assert.Throws(Of Autodesk.Civil.PointNotOnEntityException)(Function() surf.FindElevationAtXY(15, 15))
         Assert.Equal(Plane(5, 5), surf.FindElevationAtXY(5, 5), 6)
@@ -127,7 +129,7 @@ Public Class TerrainTests
     <Fact>
     Public Sub C36_ContoursLabelledAlongALine()
         WithDgm()
-        File.WriteAllText("/tmp/tt/c36.txt", Click("CMD_DGMSurface1", "2,5", "18,15"))
+        Click("CMD_DGMSurface1", "2,5", "18,15")
         Dim labels = SavedEntities("dgm_c36.dxf").OfType(Of DBText)().Where(Function(t) t.Layer = "HMap_DGM_Hoehenlinien_Text").Select(Function(t) t.TextString).ToList()
         Assert.Equal({"102.0", "103.0", "104.0"}, labels.OrderBy(Function(t) t))
     End Sub
@@ -135,17 +137,26 @@ Public Class TerrainTests
     <Fact>
     Public Sub C34_BreakLinesOfTheirLayersIntoTheDgm()
         WithDgm()
-        File.WriteAllText("/tmp/tt/c34.txt", Click("CMD_DGMSurface6"))
+        Click("CMD_DGMSurface6")
         Assert.Equal(1, Tin(SavedEntities("dgm_c34.dxf")).BreaklineCount)
     End Sub
 
     <Fact>
     Public Sub C37_ContourBreakLinesIntoTheDgm()
         WithDgm()
-        File.WriteAllText("/tmp/tt/c37.txt", Click("CMD_DGMSurface7"))
+        Click("CMD_DGMSurface7")
         Dim surf As TinSurface = Tin(SavedEntities("dgm_c37.dxf"))
         Assert.Equal(1, surf.BreaklineCount)
         Assert.Equal(104, surf.FindElevationAtXY(10, 18), 6)
+    End Sub
+
+    <Fact>
+    Public Sub C38_BreakLineDrawnOnItsLayerAndTheDgmUpdated()
+        WithDgm()
+        Click("CMD_DGMBruchkanteDraw_3D", "3,3,101", "15,3,102.2", "")
+        Dim ents = SavedEntities("dgm_c38.dxf")
+        Assert.Single(ents.OfType(Of Polyline3d)().Where(Function(p) p.Layer = "HMap_DGM_Bruchkanten_3D"))
+        Assert.Equal(2, Tin(ents).BreaklineCount)
     End Sub
 
     <Fact>
@@ -153,10 +164,9 @@ Public Class TerrainTests
         MainUI()
         TestHost.Open("dgm_points.dxf")
         Ctl(Of ComboBox)("COMB_DGMName").Text = "Raster"
-        Dim out As String = Click("CMD_DGMSurface0A", "ALL", "")
+        Click("CMD_DGMSurface0A", "ALL", "")
         Dim raster = SavedEntities("dgm_raster.dxf").OfType(Of BlockReference)().Where(Function(b) b.Name.StartsWith("TORTERIODgmRaster_")).ToList()
-        out &= Click("CMD_DGMSurface0Adelete", "ALL", "")
-        File.WriteAllText("/tmp/tt/b31.txt", out)
+        Click("CMD_DGMSurface0Adelete", "ALL", "")
         Assert.Single(raster)
         Assert.Empty(SavedEntities("dgm_raster2.dxf").OfType(Of BlockReference)().Where(Function(b) b.Name.StartsWith("TORTERIODgmRaster_")))
     End Sub
@@ -169,30 +179,204 @@ Public Class TerrainTests
         Assert.Contains("Kein DGM (Geländemodell) in der Zeichnung vorhanden", out)
     End Sub
 
-    Private Shared Function Dump(ByVal ents As List(Of Entity)) As String
-        Dim sb As New System.Text.StringBuilder
-        For Each e In ents
-            sb.Append(e.GetType().Name & " " & e.Handle.ToString & " " & e.Layer)
-            If TypeOf e Is Polyline Then
-                Dim pl = CType(e, Polyline)
-                For k = 0 To pl.NumberOfVertices - 1
-                    sb.Append(" " & pl.GetPoint2dAt(k).ToString)
-                Next
-            End If
-            If TypeOf e Is DBText Then sb.Append(" '" & CType(e, DBText).TextString & "'")
-            If TypeOf e Is BlockReference Then sb.Append(" " & CType(e, BlockReference).Name)
-            sb.AppendLine()
-        Next
-        Return sb.ToString
+    ''' <summary>The profile lines (layer HMapProfil) of the active drawing.</summary>
+    Private Shared Function ProfileLines() As List(Of Polyline)
+        Dim db As Database = AcApp.DocumentManager.MdiActiveDocument.Database
+        Dim res As New List(Of Polyline)
+        Using tr As Transaction = db.TransactionManager.StartTransaction()
+            For Each id As ObjectId In CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(db), OpenMode.ForRead), BlockTableRecord)
+                Dim pl = TryCast(tr.GetObject(id, OpenMode.ForRead), Polyline)
+                If pl IsNot Nothing AndAlso pl.Layer = "HMapProfil" Then res.Add(pl)
+            Next
+        End Using
+        Return res
+    End Function
+
+    ''' <summary>The drawing with its DGM and a profile of the axis 1A0 (C39) placed at (40,0), scales 10.</summary>
+    Private Shared Function WithProfile() As String
+        WithDgm()
+        Return Click("CMD_AcadProfil_CreationTools1", "1A0", "Gelaende", "40,0")
     End Function
 
     <Fact>
-    Public Sub Explore_Profile()
+    Public Sub C39_ProfileOfTheAxisFromTheDgm()
+        WithProfile()
+        Dim pl As Polyline = ProfileLines().Single()
+        For k As Integer = 0 To pl.NumberOfVertices - 1
+            Dim v = pl.GetPoint2dAt(k)
+            Dim s As Double = (v.X - 40) / 10 / Math.Sqrt(356)
+            Assert.Equal((Plane(2 + 16 * s, 5 + 10 * s) - 100) * 10, v.Y, 6)
+        Next
+        Assert.Equal(40 + Math.Sqrt(356) * 10, pl.GetPoint2dAt(pl.NumberOfVertices - 1).X, 6)
+    End Sub
+
+    <Fact>
+    Public Sub C41_StationValueSetForAPointOfTheAxis()
+        WithProfile()
+        Click("CMD_AcadProfil_CreationTools3", ProfileLines()(0).Handle.ToString, "10,10", "1000")
+        Dim texts = SavedEntities("dgm_c41.dxf").OfType(Of DBText)().Select(Function(t) t.TextString).ToList()
+        Assert.Contains("1+000.00", texts)
+        Assert.DoesNotContain("0+000.00", texts)
+    End Sub
+
+    <Fact>
+    Public Sub C47_ProfileMovedWithItsDiagram()
+        WithProfile()
+        Click("CMD_AcadProfil_CreationToolsA01", ProfileLines()(0).Handle.ToString, "40,0", "40,-100")
+        Dim ents = SavedEntities("dgm_c47.dxf")
+        Assert.True(ents.OfType(Of Polyline)().Single(Function(p) p.Layer = "HMapProfil").GetPoint2dAt(0).GetDistanceTo(New Point2d(40, -88)) < 0.000001)
+        Assert.Equal(New Point2d(5, 5), ents.OfType(Of Polyline)().Single(Function(p) p.Handle.ToString = "1A2").GetPoint2dAt(0))
+    End Sub
+
+    <Fact>
+    Public Sub C40_DerivedProfileFromTheSurveyPoints()
+        WithProfile()
+        Click("CMD_AcadProfil_CreationTools1A", ProfileLines()(0).Handle.ToString, "Punkte", "ALL", "")
+        Dim lines = SavedEntities("dgm_c40.dxf").OfType(Of Polyline)().Where(Function(p) p.Layer = "HMapProfil").ToList()
+        Assert.Equal(2, lines.Count)
+    End Sub
+
+    <Fact>
+    Public Sub C45_ProfileUpdated()
+        WithProfile()
+        Dim out As String = Click("CMD_AcadProfil_CreationTools0", ProfileLines()(0).Handle.ToString)
+        Assert.DoesNotContain("Fehler", out)
+        Assert.Single(ProfileLines())
+    End Sub
+
+    <Fact>
+    Public Sub C50_CrossSectionDiagramPerStation()
         WithDgm()
-        Dim log As New System.Text.StringBuilder
-        log.AppendLine(Click("CMD_AcadProfil_CreationTools1", "1A0", "Gelaende", "40,0"))
-        log.AppendLine(Dump(SavedEntities("dgm_prof.dxf")))
-        File.WriteAllText("/tmp/tt/prof.txt", log.ToString)
+        Click("CMD_AcadCrossSectionView_CreationTools1", "1A0", "0", "18", "5", "3", "3", "0,-50")
+        Dim view As BlockReference = SavedEntities("dgm_c50.dxf").OfType(Of BlockReference)().Single(Function(b) b.Layer = "HMap_Querprofil")
+        Dim titles As New List(Of String)
+        Using tr As Transaction = view.Database.TransactionManager.StartTransaction()
+            For Each id As ObjectId In CType(tr.GetObject(view.BlockTableRecord, OpenMode.ForRead), BlockTableRecord)
+                Dim t = TryCast(tr.GetObject(id, OpenMode.ForRead), DBText)
+                If t IsNot Nothing AndAlso t.TextString.StartsWith("QP-") AndAlso t.TextString.Contains("/") Then titles.Add(t.TextString)
+            Next
+        End Using
+        Assert.Equal({"QP-1 / 0+000.00", "QP-2 / 0+005.00", "QP-3 / 0+010.00", "QP-4 / 0+015.00"}, titles)
+    End Sub
+
+    <Fact>
+    Public Sub C52_StyleCombosRefilledFromTheDrawing()
+        WithDgm()
+        For Each c In {"Alignment", "Profile", "ProfileView", "SectionLine", "SectionView"}
+            Ctl(Of ComboBox)("COMB_HMapCivilObj_" & c & "Style").Items.Clear()
+        Next
+        Click("CMD_HMapCivilObj_UpdateStyles")
+        For Each c In {"Alignment", "Profile", "ProfileView", "SectionLine", "SectionView"}
+            Assert.Contains("Standard", Ctl(Of ComboBox)("COMB_HMapCivilObj_" & c & "Style").Items.Cast(Of Object)().Select(Function(o) o.ToString()))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub C53_C54_CivilAlignmentWithProfileSampleLinesAndViews()
+        WithDgm()
+        Click("CMD_HMapCivilObj_AlignmentCreate", "1A0")
+        Dim h As String = SavedEntities("dgm_c53.dxf").OfType(Of Alignment)().Single().Handle.ToString
+        Click("CMD_HMapCivilObj_ProfileCreate", h)
+        Click("CMD_HMapCivilObj_ProfileViewCreate", h, "100,0")
+        Click("CMD_HMapCivilObj_SampleLineCreate", h, "5", "3", "3")
+        Click("CMD_HMapCivilObj_SectionViewCreate", h, "0,-80")
+        Dim ents = SavedEntities("dgm_c54.dxf")
+        Dim al As Alignment = ents.OfType(Of Alignment)().Single()
+        Assert.Equal(Math.Sqrt(356), al.Length, 6)
+        Dim pr As Profile = ents.OfType(Of Profile)().Single()
+        Assert.Equal(Plane(10, 10), pr.ElevationAt(Math.Sqrt(356) / 2), 6)
+        Assert.Single(ents.OfType(Of ProfileView)())
+        Assert.Equal({0.0, 5, 10, 15}, ents.OfType(Of SampleLine)().Select(Function(s) s.Station).OrderBy(Function(s) s))
+        Assert.Equal(4, ents.OfType(Of Section)().Count())
+        Assert.Equal(4, ents.OfType(Of SectionView)().Count())
+    End Sub
+
+    ''' <summary>Runs an action while the modal dialogs that open (message box, save dialog) are answered by the button of
+    ''' one of these texts.</summary>
+    Private Shared Function AnsweringDialogs(ByVal buttonTexts As String(), ByVal action As Func(Of String)) As String
+        Dim tm As New System.Windows.Forms.Timer With {.Interval = 300}
+        AddHandler tm.Tick, Sub()
+                                For Each f As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal).ToList()
+                                    Dim q As New Queue(Of Control)({f})
+                                    While q.Count > 0
+                                        Dim c = q.Dequeue()
+                                        If TypeOf c Is Button AndAlso buttonTexts.Contains(c.Text.Replace("&", "")) Then CType(c, Button).PerformClick() : Exit While
+                                        For Each cc As Control In c.Controls
+                                            q.Enqueue(cc)
+                                        Next
+                                    End While
+                                Next
+                            End Sub
+        tm.Start()
+        Try
+            Return action()
+        Finally
+            tm.Dispose()
+        End Try
+    End Function
+
+    <Fact>
+    Public Sub C48_ProfileExportedAsStationAndHeight()
+        WithProfile()
+        Dim txt As String = Path.Combine(TestHost.OutDir, "dgm_surface.txt")
+        File.Delete(txt)
+        AnsweringDialogs({"Save", "Speichern"}, Function() Click("CMD_AcadProfil_CreationTools9", ProfileLines()(0).Handle.ToString, ""))
+        Dim rows = File.ReadAllLines(txt).Where(Function(l) l.Length > 1 AndAlso Char.IsDigit(l(0))).Select(Function(l) l.Split(";"c)).ToList()
+        Assert.Equal(New String() {"0.000", "101.200"}, rows.First())
+        Assert.Equal(New String() {"18.868", "104.800"}, rows.Last())
+        Assert.Equal(5, rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub C46_ProfileExplodedIsNoLongerUpdated()
+        WithProfile()
+        AnsweringDialogs({"Yes", "Ja"}, Function() Click("CMD_AcadProfil_CreationTools8", ProfileLines()(0).Handle.ToString, ""))
+        Dim line As Polyline = SavedEntities("dgm_c46.dxf").OfType(Of Polyline)().Single(Function(p) p.Layer = "HMapProfil")
+        Assert.Null(line.XData)
+        Assert.Contains("kein updatebares Profil", Click("CMD_AcadProfil_CreationTools0", line.Handle.ToString))
+    End Sub
+
+    Private Shared Function HpAt(ByVal x As Double, ByVal y As Double) As String
+        Dim db As Database = AcApp.DocumentManager.MdiActiveDocument.Database
+        Using tr As Transaction = db.TransactionManager.StartTransaction()
+            For Each id As ObjectId In CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(db), OpenMode.ForRead), BlockTableRecord)
+                Dim br = TryCast(tr.GetObject(id, OpenMode.ForRead), BlockReference)
+                If br IsNot Nothing AndAlso br.Position.X = x AndAlso br.Position.Y = y Then Return br.Handle.ToString
+            Next
+        End Using
+        Return ""
+    End Function
+
+    <Fact>
+    Public Sub C42_SeveralStationValuesOnTheAxis()
+        WithProfile()
+        Click("CMD_AcadProfil_CreationTools_SetMultipleStations", ProfileLines()(0).Handle.ToString, "10,10", "1000", "18,15", "2000", "")
+        Dim ents = SavedEntities("dgm_c42.dxf")
+        Dim texts = ents.OfType(Of DBText)().Select(Function(t) t.TextString).ToList()
+        Assert.Contains("1000", texts)
+        Assert.Contains("2000", texts)
+        Dim xd = ents.Single(Function(e) e.Handle.ToString = "1A0").GetXDataForApplication("HMapAchsStat").AsArray()
+        Assert.Equal(Math.Sqrt(356) / 2, CDbl(xd(1).Value), 6)
+        Assert.Equal(2000.0, CDbl(xd(4).Value))
+    End Sub
+
+    <Fact>
+    Public Sub C43_SurveyPointAddedToAProfile()
+        WithProfile()
+        Dim hp As String = HpAt(10, 10)
+        Click("CMD_AcadProfil_CreationTools2", ProfileLines()(0).Handle.ToString, hp, "")
+        Dim ents = SavedEntities("dgm_c43.dxf")
+        Assert.NotNull(ents.Single(Function(e) e.Handle.ToString = hp).XData)
+        Assert.Single(ents.OfType(Of Line)().Where(Function(l) l.Layer = "HMapProfil_Punktlinien"))
+    End Sub
+
+    <Fact>
+    Public Sub C49_ManualPointAddedToTheDiagram()
+        WithProfile()
+        Click("CMD_AcadProfil_CreationTools4", ProfileLines()(0).Handle.ToString, "100,20", "")
+        Dim ents = SavedEntities("dgm_c49.dxf")
+        Assert.Contains("102.00", ents.OfType(Of DBText)().Where(Function(t) t.Layer = "HMapProfil_Band").Select(Function(t) t.TextString))
+        Assert.Single(ents.OfType(Of Line)().Where(Function(l) l.Layer = "HMapProfil_Punktlinien"))
     End Sub
 
 End Class

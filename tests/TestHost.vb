@@ -64,7 +64,11 @@ Public Module TestHost
         s_watchdog = New System.Windows.Forms.Timer With {.Interval = 500}
         AddHandler s_watchdog.Tick, Sub() CloseForgottenDialogs()
         s_watchdog.Start()
-        Settings().Reset()
+        ' Every setting to its default (user.config of earlier runs may hold other values).
+        Dim st = Settings()
+        For Each p As System.Configuration.SettingsProperty In st.Properties
+            st(p.Name) = New System.Configuration.SettingsPropertyValue(p).PropertyValue
+        Next
         Setting("TORTERIOAcadAppsPath") = OutDir & "/"
         If Application.DocumentManager.MdiActiveDocument Is Nothing Then Application.DocumentManager.Add("")
         s_loadOutput = Capture(Sub()

@@ -14,6 +14,7 @@ Namespace Autodesk.AutoCAD.Internal
             Register("-LAYER", AddressOf LayerCommand)
             Register("LINE", AddressOf AcLine)
             Register("PLINE", AddressOf AcPline)
+            Register("3DPOLY", AddressOf Ac3DPoly)
             Register("CIRCLE", AddressOf AcCircle)
             Register("ARC", AddressOf AcArc)
         End Sub

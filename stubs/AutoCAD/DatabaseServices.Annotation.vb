@@ -4,8 +4,8 @@ Imports Autodesk.AutoCAD.Runtime
 Namespace Autodesk.AutoCAD.DatabaseServices
 
     Public Enum AnnotativeStates
-        [False] = 0
-        [True] = 1
+        [True] = 0
+        [False] = 1
         NotApplicable = 2
     End Enum
 

@@ -32,6 +32,9 @@ Public Module AcadHost
         CommandLine.EchoInput = Console.IsInputRedirected
         If CommandLine.PumpMessages Then System.Windows.Forms.Application.EnableVisualStyles()
 
+        ' Civil 3D's own commands, as the vertical product loads them before any plug-in and before a drawing (its objects are read with it).
+        Dim civil As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "CivilStandIn.dll")
+        If File.Exists(civil) Then CommandLine.LoadPlugin(Assembly.LoadFrom(civil))
         Try
             If String.IsNullOrEmpty(drawing) Then
                 Application.DocumentManager.Add("")
@@ -47,9 +50,6 @@ Public Module AcadHost
         Dim reader As New Thread(AddressOf ReadInput) With {.IsBackground = True, .Name = "stdin"}
         reader.Start()
 
-        ' Civil 3D's own commands, as the vertical product loads them before any plug-in.
-        Dim civil As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "CivilStandIn.dll")
-        If File.Exists(civil) Then CommandLine.LoadPlugin(Assembly.LoadFrom(civil))
         Try
             CommandLine.LoadPlugin(Assembly.LoadFrom(plugin))
         Catch ex As Exception
