@@ -331,8 +331,10 @@ Public Class CommandTests
         Dim ascii As UC_HMapAsciiInOut = HMapLoad.HMapAsciiInOut
         Dim form As System.Windows.Forms.Form = HMapLoad.HMapMainUI.FindForm()
         Dim wasVisible As Boolean = form.Visible
+        Dim tabs As System.Windows.Forms.TabControl = CType(ascii.Parent.Parent, System.Windows.Forms.TabControl)
+        Dim oldTab As System.Windows.Forms.TabPage = tabs.SelectedTab
         form.Show()
-        CType(ascii.Parent.Parent, System.Windows.Forms.TabControl).SelectedTab = CType(ascii.Parent, System.Windows.Forms.TabPage)
+        tabs.SelectedTab = CType(ascii.Parent, System.Windows.Forms.TabPage)
         System.Windows.Forms.Application.DoEvents()
         CType(ascii.Controls.Find("COMB_AsciiInOut_FileFormat", True).First(), System.Windows.Forms.ComboBox).SelectedIndex = 0
         Dim box = ascii.Controls.Find("TXT_AsciiFile_Name", True).First()
@@ -347,6 +349,7 @@ Public Class CommandTests
             Assert.StartsWith("2;20.000;0.000;102.000", lines(1))
         Finally
             box.Text = old
+            tabs.SelectedTab = oldTab
             form.Visible = wasVisible
         End Try
     End Sub

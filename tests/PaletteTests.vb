@@ -549,6 +549,29 @@ Public Class PaletteTests
         Assert.Contains(Entities().OfType(Of DBPoint), Function(p) p.Position.IsEqualTo(New Autodesk.AutoCAD.Geometry.Point3d(10, 0, 102)))
     End Sub
 
+    <Fact>
+    Public Sub C12_WipeoutSymbolsBroughtToTheFront()
+        Open("pal_draworder.dxf")
+        Dim b = Ctl(Of Button)("CMD_AcadDrawOrder")
+        Dim wasVisible As Boolean = b.Visible
+        b.Visible = True
+        Try
+            Click("CMD_AcadDrawOrder")
+        Finally
+            b.Visible = wasVisible
+        End Try
+        ' the model space's draw order as saved (SORTENTSTABLE, its entities bottom to top): the symbol last
+        Dim f As String = Path.Combine(TestHost.OutDir, "PaletteOrder.dxf")
+        AcApp.DocumentManager.MdiActiveDocument.Database.SaveAs(f, DwgVersion.Current)
+        Dim l As String() = File.ReadAllLines(f).Select(Function(x) x.Trim()).ToArray()
+        Dim order As New List(Of String), i As Integer = Array.IndexOf(l, "SORTENTSTABLE") + 1
+        While l(i) <> "0"
+            If l(i) = "331" Then order.Add(l(i + 1))
+            i += 2
+        End While
+        Assert.Equal("1A1", order.Last())
+    End Sub
+
 #End Region
 
 End Class

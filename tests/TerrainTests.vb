@@ -379,4 +379,72 @@ Public Class TerrainTests
         Assert.Single(ents.OfType(Of Line)().Where(Function(l) l.Layer = "HMapProfil_Punktlinien"))
     End Sub
 
+    <Fact>
+    Public Sub C31_TinFromBlocksWithTheChosenHeightAttribute()
+        MainUI()
+        TestHost.Open("dgm_points.dxf")
+        Ctl(Of ComboBox)("COMB_DGMName").Text = "Attribut"
+        Click("CMD_DGMSurface0B", "z;hoehe", "ALL", "")
+        Dim surf As TinSurface = Tin(SavedEntities("dgm_c31.dxf"))
+        Assert.Equal({"Attribut", "9"}, {surf.Name, surf.PointCount.ToString})
+        Assert.Equal(Plane(5, 15), surf.FindElevationAtXY(5, 15), 6)
+    End Sub
+
+    <Fact>
+    Public Sub B31_RasterDgmTMTakesTheBlocksCircleRadius()
+        MainUI()
+        TestHost.Open("dgm_circles.dxf")
+        Ctl(Of ComboBox)("COMB_DGMName").Text = "TM"
+        TestHost.Type("HMap_DgmRaster_CreateTM", "ALL", "")
+        Dim raster As BlockReference = SavedEntities("dgm_b31tm.dxf").OfType(Of BlockReference)().Single(Function(b) b.Name = "TORTERIODgmRaster_TM")
+        Using tr As Transaction = raster.Database.TransactionManager.StartTransaction()
+            Dim btr = CType(tr.GetObject(raster.BlockTableRecord, OpenMode.ForRead), BlockTableRecord)
+            Dim dict = CType(tr.GetObject(btr.ExtensionDictionary, OpenMode.ForRead), DBDictionary)
+            Dim v = CType(tr.GetObject(dict.GetAt("TORTERIODgmRaster"), OpenMode.ForRead), Xrecord).Data.AsArray()
+            ' after the settings: point, radius (circle radius times the block's scale) for each block
+            Assert.Equal({2.0, 4.0, 2.0}, {CDbl(v(12).Value), CDbl(v(14).Value), CDbl(v(16).Value)})
+            Assert.Equal(102.0, CType(v(13).Value, Point3d).Z)
+        End Using
+    End Sub
+
+    ''' <summary>The profile (HMapProfile) of a profile line, read in its own transaction; edit (if given) changes it
+    ''' as the property grid does, and it is saved.</summary>
+    Private Shared Function Profile(ByVal line As Polyline, Optional ByVal edit As Action(Of HMapObjects.HMapProfile) = Nothing) As HMapObjects.HMapProfile
+        Dim doc = AcApp.DocumentManager.MdiActiveDocument
+        Using tr As Transaction = doc.Database.TransactionManager.StartTransaction()
+            Dim p = HMapObjects.HMapProfile.getProfileFromEnt(tr, doc, tr.GetObject(line.ObjectId, OpenMode.ForRead))
+            If edit IsNot Nothing Then
+                edit(p)
+                Assert.True(p.saveCacheData(tr, doc, True, True))
+                tr.Commit()
+            End If
+            Return p
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub C44_ProfileStyleCopiedToAnotherProfile()
+        WithProfile()
+        Click("CMD_AcadProfil_CreationTools1", "1A0", "Gelaende", "40,-100")
+        Dim lines As List(Of Polyline) = ProfileLines()
+        Profile(lines(0), Sub(p)
+                              p.TicsXInterval = 7 : p.AxisTextXScale = 3
+                          End Sub)
+        Assert.NotEqual(7.0, Profile(lines(1)).TicsXInterval)
+        Click("CMD_AcadProfil_CreationTools6", lines(0).Handle.ToString, lines(1).Handle.ToString, "")
+        Dim target = Profile(ProfileLines().Single(Function(l) l.Handle = lines(1).Handle))
+        Assert.Equal({7.0, 3.0}, {target.TicsXInterval, target.AxisTextXScale})
+    End Sub
+
+    <Fact>
+    Public Sub C51_C52_ImportedStyleShownAfterTheRefill()
+        WithDgm()
+        Dim combo As ComboBox = Ctl(Of ComboBox)("COMB_HMapCivilObj_AlignmentStyle")
+        Click("CMD_HMapCivilObj_AlignmentStyleImport", "Achse Vorlage")
+        Assert.Contains("Achse Vorlage", combo.Items.Cast(Of Object)().Select(Function(o) o.ToString()))
+        combo.Items.Clear()
+        Click("CMD_HMapCivilObj_UpdateStyles")
+        Assert.Contains("Achse Vorlage", combo.Items.Cast(Of Object)().Select(Function(o) o.ToString()))
+    End Sub
+
 End Class

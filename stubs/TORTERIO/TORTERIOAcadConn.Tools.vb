@@ -398,8 +398,9 @@ Namespace TORTERIO.TORTERIOAcadConn
             If highlight Then ent.Highlight() Else ent.Unhighlight()
         End Sub
 
-        ''' <summary>Moves objects to the top or the bottom of the draw order of their space (default: bottom).</summary>
-        Public Sub setObjectDrawOrder(ByVal doc As Document, ByVal spaceId As ObjectId, ByVal ids As ObjectIdCollection, Optional ByVal toTop As Boolean = False, Optional ByVal toBottom As Boolean = True)
+        ''' <summary>Moves objects to the bottom or the top of the draw order of their space (the plug-in's wipeout symbols:
+        ''' False, True = to the top).</summary>
+        Public Sub setObjectDrawOrder(ByVal doc As Document, ByVal spaceId As ObjectId, ByVal ids As ObjectIdCollection, ByVal toBottom As Boolean, ByVal toTop As Boolean)
             If ids Is Nothing OrElse ids.Count = 0 OrElse Not (toTop OrElse toBottom) Then Return
             Using lk As DocumentLock = doc.LockDocument()
                 Using tr As Transaction = doc.TransactionManager.StartTransaction()
@@ -417,7 +418,7 @@ Namespace TORTERIO.TORTERIOAcadConn
                 ownerId = tr.GetObject(id, OpenMode.ForRead).OwnerId
                 tr.Commit()
             End Using
-            setObjectDrawOrder(doc, ownerId, New ObjectIdCollection({id}), False, True)
+            setObjectDrawOrder(doc, ownerId, New ObjectIdCollection({id}), True, False)
         End Sub
 
 #End Region
