@@ -150,7 +150,8 @@ Partial Public Class UC_ValisMain
 
 #Region "Scale Umschalten"
     Private Sub COMB_ValisMassStab_SelectedIndexChanged(sender As Object, e As EventArgs) Handles COMB_ValisMassStab.SelectedIndexChanged
-        If AppGlobal.pAcadDocChangeActive Then Exit Sub
+        ' A drawing made active brings its own scale: that is the last applied scale from now on.
+        If AppGlobal.pAcadDocChangeActive Then tScalePrev = Me.COMB_ValisMassStab.Text : Exit Sub
         ' If the text equals the last applied scale, the refresh is skipped, so repeated events do
         ' not redraw twice.
         If Me.COMB_ValisMassStab.Text = tScalePrev Then Exit Sub

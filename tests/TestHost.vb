@@ -17,6 +17,14 @@ Public Module TestHost
     Public ReadOnly DataDir As String = Path.Combine(OutDir, "TestData")
     Private s_loadOutput As String
 
+    ''' <summary>The settings (user.config) of this run are kept in a new folder of its own next to the dll: test runs at
+    ''' the same time (other copies) or earlier runs would otherwise write, reload or break the same file.</summary>
+    Sub New()
+        Dim dir As String = Path.Combine(OutDir, "UserSettings")
+        If Directory.Exists(dir) Then Directory.Delete(dir, True)
+        Environment.SetEnvironmentVariable("XDG_DATA_HOME", dir)
+    End Sub
+
     ''' <summary>What the host printed while loading the plug-in.</summary>
     Public ReadOnly Property LoadOutput As String
         Get
