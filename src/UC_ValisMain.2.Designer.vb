@@ -7,6 +7,8 @@ Partial Class UC_ValisMain
     Friend WithEvents CMD_01_DbSelect_Refresh As System.Windows.Forms.Button
     Friend WithEvents Label2 As System.Windows.Forms.Label
     Friend WithEvents PAN_03_PlotViewSelect As System.Windows.Forms.Panel
+    Friend WithEvents TREE_03_PlotViews As System.Windows.Forms.TreeView
+    Friend WithEvents CMD_Save_SelectChangedItems As System.Windows.Forms.Button
     Friend WithEvents COMB_01_DbSelect As System.Windows.Forms.ComboBox
     Friend WithEvents CMD_01_DbSelect_SqlStatement As System.Windows.Forms.Button
     Friend WithEvents TT_Main As System.Windows.Forms.ToolTip

@@ -221,6 +221,12 @@ Partial Public Class UC_ValisMain
                             ' was checked.
                             If Not pSelRes Then COMB_02_QryFilterTablename.SelectedIndex = 0
                             COMB_02_QryFilterTablename.ResumeLayout()
+                            TREE_03_PlotViews.Nodes.Clear()
+                            Dim pViewNode As TreeNode = TREE_03_PlotViews.Nodes.Add(COMB_01_DbSelect.Text)
+                            For Each pTableName As String In pVDB_Tables.Keys
+                                pViewNode.Nodes.Add(pTableName)
+                            Next
+                            pViewNode.Expand()
                         End If
                         ' An empty table list keeps the previous combo items and still counts as
                         ' success.

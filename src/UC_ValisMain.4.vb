@@ -192,7 +192,7 @@ Partial Public Class UC_ValisMain
     ''' the whole subtree. The inequality test skips children that already match, so no extra events
     ''' are raised for them.
     ''' </summary>
-    Private Sub TREE_03_PlotViews_AfterCheck(sender As Object, e As TreeViewEventArgs)
+    Private Sub TREE_03_PlotViews_AfterCheck(sender As Object, e As TreeViewEventArgs) Handles TREE_03_PlotViews.AfterCheck
         If (Not e.Node Is Nothing AndAlso e.Node.Nodes.Count > 0) Then
             Dim BoolStatus As Boolean = e.Node.Checked
             For Each oChildNode As TreeNode In e.Node.Nodes

@@ -373,7 +373,7 @@ Partial Public Class UC_ValisMain
     ''' Entities carrying extended data of the app "ValisGisBaseChangedFlag" become the implied
     ''' selection, so the next command can use them.
     ''' </summary>
-    Private Sub CMD_Save_SelectChangedItems_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub CMD_Save_SelectChangedItems_Click(sender As System.Object, e As System.EventArgs) Handles CMD_Save_SelectChangedItems.Click
 
         Dim pMessagesLastIDX As Long = MessagesLastID(MsgTypes.Valis)
         Dim pDoc As Document = TORTERIOAcConn.AcadDocument_Current

@@ -153,6 +153,8 @@ Partial Class UC_ValisMain
         Me.CMD_01_DbSelect_Refresh = New System.Windows.Forms.Button()
         Me.Label2 = New System.Windows.Forms.Label()
         Me.PAN_03_PlotViewSelect = New System.Windows.Forms.Panel()
+        Me.TREE_03_PlotViews = New System.Windows.Forms.TreeView()
+        Me.CMD_Save_SelectChangedItems = New System.Windows.Forms.Button()
         Me.COMB_01_DbSelect = New System.Windows.Forms.ComboBox()
         Me.L_01_DbSelect = New System.Windows.Forms.Label()
         Me.PAN_Dist00 = New System.Windows.Forms.Panel()
@@ -399,6 +401,8 @@ Partial Class UC_ValisMain
         '
         'Panel35
         '
+        Me.Panel35.Controls.Add(Me.TREE_03_PlotViews)
+        Me.Panel35.Controls.Add(Me.CMD_Save_SelectChangedItems)
         Me.Panel35.Controls.Add(Me.TS01_Main)
         Me.Panel35.Controls.Add(Me.Panel48)
         Me.Panel35.Dock = System.Windows.Forms.DockStyle.Fill
@@ -497,6 +501,22 @@ Partial Class UC_ValisMain
         '
         Me.ToolStripSeparator2.Name = "ToolStripSeparator2"
         Me.ToolStripSeparator2.Size = New System.Drawing.Size(35, 6)
+        '
+        'TREE_03_PlotViews
+        '
+        Me.TREE_03_PlotViews.CheckBoxes = True
+        Me.TREE_03_PlotViews.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.TREE_03_PlotViews.Name = "TREE_03_PlotViews"
+        Me.TT_Main.SetToolTip(Me.TREE_03_PlotViews, "PlotView und ihre Tabellen")
+        '
+        'CMD_Save_SelectChangedItems
+        '
+        Me.CMD_Save_SelectChangedItems.Dock = System.Windows.Forms.DockStyle.Bottom
+        Me.CMD_Save_SelectChangedItems.FlatStyle = System.Windows.Forms.FlatStyle.Flat
+        Me.CMD_Save_SelectChangedItems.Name = "CMD_Save_SelectChangedItems"
+        Me.CMD_Save_SelectChangedItems.Size = New System.Drawing.Size(196, 24)
+        Me.CMD_Save_SelectChangedItems.Text = "Geänderte Objekte wählen"
+        Me.TT_Main.SetToolTip(Me.CMD_Save_SelectChangedItems, "Geänderte GIS-Objekte in der Graphik selektieren")
         '
         'Panel48
         '

@@ -513,6 +513,35 @@ Public Class ValisTests
     End Sub
 
     <Fact>
+    Public Sub G23_PlotViewTicked_TicksItsTables()
+        Click("TS01_CMD_Refresh")
+        Dim view = Ctl(Of TreeView)("TREE_03_PlotViews").Nodes(0)
+        Assert.Contains("V_1_PUNKT", view.Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
+        view.Checked = True
+        Assert.True(view.Nodes.Cast(Of TreeNode).All(Function(n) n.Checked))
+        view.Checked = False
+        Assert.True(view.Nodes.Cast(Of TreeNode).All(Function(n) Not n.Checked))
+    End Sub
+
+    <Fact>
+    Public Sub G24_SelectChanged_SelectsOnlyFlaggedObjects()
+        Dim doc = Queried()
+        Dim pt = GisPoint(doc, 1040, 2000)
+        Assert.Contains("No objects modified", Click("CMD_Save_SelectChangedItems"))
+        Using lk = doc.LockDocument(), tr = doc.Database.TransactionManager.StartTransaction()
+            Dim apps = CType(tr.GetObject(doc.Database.RegAppTableId, OpenMode.ForWrite), RegAppTable)
+            Dim app As New RegAppTableRecord With {.Name = "ValisGisBaseChangedFlag"}
+            apps.Add(app)
+            tr.AddNewlyCreatedDBObject(app, True)
+            CType(tr.GetObject(pt.ObjectId, OpenMode.ForWrite), Entity).XData = New ResultBuffer(New TypedValue(1001, "ValisGisBaseChangedFlag"), New TypedValue(1000, "1"))
+            tr.Commit()
+        End Using
+        doc.Editor.SetImpliedSelection(New ObjectId() {})
+        Click("CMD_Save_SelectChangedItems")
+        Assert.Equal({pt.ObjectId}, doc.Editor.SelectImplied().Value.GetObjectIds())
+    End Sub
+
+    <Fact>
     Public Sub G25_DeleteLines_RemovesOnlyLinesAndTheirDisplay()
         Dim doc = Queried()
         Dim dispBefore As Integer = OnLayers(doc, "ValisDispRep").Count
