@@ -251,10 +251,8 @@ Partial Public Class HMapObjects
                     Dim pp1 As projectedGeomPoint = projectedGeomPoint.getStaElev(ln.StartPoint, profile)
                     Dim pp2 As projectedGeomPoint = projectedGeomPoint.getStaElev(ln.EndPoint, profile)
 
-                    ' Both ends are added without a duplicate check. If they project to the
-                    ' same station, SortedList.Add throws ArgumentException.
                     Me.pGeomPoints.Add(pp1.Sta, pp1)
-                    Me.pGeomPoints.Add(pp2.Sta, pp2)
+                    If Me.pGeomPoints.ContainsKey(pp2.Sta) = False Then Me.pGeomPoints.Add(pp2.Sta, pp2)
 
                 ElseIf geomTyp = GetType(Autodesk.AutoCAD.DatabaseServices.DBText).Name Then
                     Dim txt As Autodesk.AutoCAD.DatabaseServices.DBText = geomEnt

@@ -236,12 +236,14 @@ Public Class TerrainTests
         Assert.Equal(2, lines.Count)
     End Sub
 
+    ''' <summary>The derived profile (C40) lies inside the diagram: its vertical lines are projected into the update too.</summary>
     <Fact>
     Public Sub C45_ProfileUpdated()
         WithProfile()
+        Click("CMD_AcadProfil_CreationTools1A", ProfileLines()(0).Handle.ToString, "Punkte", "ALL", "")
         Dim out As String = Click("CMD_AcadProfil_CreationTools0", ProfileLines()(0).Handle.ToString)
         Assert.DoesNotContain("Fehler", out)
-        Assert.Single(ProfileLines())
+        Assert.Equal(2, ProfileLines().Count)
     End Sub
 
     <Fact>
