@@ -447,10 +447,7 @@ Partial Public Class HMapObjects
                 Dim pl As New Polyline
                 pl.AddVertexAt(0, New Point2d(prof.pInsPnt.X, prof.pInsPnt.Y), 0, 0, 0)
                 pl.AddVertexAt(1, New Point2d(prof.pInsPnt.X + 1, prof.pInsPnt.Y), 0, 0, 0)
-                If layId.IsValid Then pl.LayerId = layId
-                Dim ms As BlockTableRecord = getModelSpace(TrAct, AcadDoc.Database, OpenMode.ForWrite)
-                prof.pProfileLineObjID = ms.AppendEntity(pl)
-                TrAct.AddNewlyCreatedDBObject(pl, True)
+                prof.pProfileLineObjID = addEnt(TrAct, getModelSpace(TrAct, AcadDoc.Database, OpenMode.ForWrite), Nothing, pl, layId)
                 prof.pObjID = prof.pProfileLineObjID
                 prof.pAchseObjID = axis.ObjectId
 
@@ -478,16 +475,12 @@ Partial Public Class HMapObjects
             For Each tv As TypedValue In Ent.XData.AsArray
                 If tv.TypeCode <> 1001 OrElse Not CStr(tv.Value) Like HMapProfile_XDataAppName & "$*" Then Continue For
                 Dim key As String = CStr(tv.Value)
-                Dim prof As HMapProfile = New HMapProfile(Ent.ObjectId, key)
-                If prof.getCacheData(TrAct, AcadDoc, True) Then
-                    prof.pObjID = prof.pProfileLineObjID
-                    Return prof
-                End If
-                prof = New HMapProfileSecondary(Ent.ObjectId, key)
-                If prof.getCacheData(TrAct, AcadDoc, True) Then
-                    prof.pObjID = prof.pProfileLineObjID
-                    Return prof
-                End If
+                For Each prof As HMapProfile In {New HMapProfile(Ent.ObjectId, key), New HMapProfileSecondary(Ent.ObjectId, key)}
+                    If prof.getCacheData(TrAct, AcadDoc, True) Then
+                        prof.pObjID = prof.pProfileLineObjID
+                        Return prof
+                    End If
+                Next
             Next
             Return Nothing
         End Function
@@ -541,11 +534,7 @@ Partial Public Class HMapObjects
             Dim dir As Vector3d = axis.GetFirstDerivative(axis.GetParameterAtPoint(p)).GetNormal
             Dim n As New Vector3d(-dir.Y, dir.X, 0)
             Dim mark As New Line(New Point3d(p.X, p.Y, h) - n * 0.5, New Point3d(p.X, p.Y, h) + n * 0.5)
-            Dim layId As ObjectId = ensureLayer(TrAct, AcadDoc.Database, If(String.IsNullOrEmpty(pProfileLayer), cDefaultLayer, pProfileLayer), 7)
-            If layId.IsValid Then mark.LayerId = layId
-            Dim ms As BlockTableRecord = getModelSpace(TrAct, AcadDoc.Database, OpenMode.ForWrite)
-            Dim id As ObjectId = ms.AppendEntity(mark)
-            TrAct.AddNewlyCreatedDBObject(mark, True)
+            Dim id As ObjectId = addEnt(TrAct, getModelSpace(TrAct, AcadDoc.Database, OpenMode.ForWrite), Nothing, mark, layerId(TrAct, AcadDoc.Database, ""))
             setKeyXData(TrAct, id, Key, ProfEntityType.CuttingCurve, 1)
             CType(getObjectByObjectID(TrAct, id, OpenMode.ForWrite).AcadObject, Autodesk.AutoCAD.Interop.Common.AcadEntity).SetXData(New Short() {1001, 1000}, New Object() {cManPntAppName, Key})
             If pStations Is Nothing Then pStations = New SortedList(Of Double, HMapProfilePoint)
@@ -649,6 +638,15 @@ Partial Public Class HMapObjects
             Return pInsPnt.Y - gap - pBandOffset * pScaleAll
         End Function
 
+        ''' <summary>From, From + Interval, ... up to [To]; OnInterval starts at the first multiple of Interval from From on.</summary>
+        Private Shared Iterator Function steps(ByVal From As Double, ByVal [To] As Double, ByVal Interval As Double, Optional ByVal OnInterval As Boolean = True) As IEnumerable(Of Double)
+            Dim v As Double = If(OnInterval, Math.Ceiling(From / Interval) * Interval, From)
+            While v <= [To] + 0.000001
+                Yield v
+                v += Interval
+            End While
+        End Function
+
         Private Function cad(ByVal Sta As Double, ByVal H As Double, Optional ByVal OffY As Double = 0) As Point3d
             Dim p As Point3d
             HMapProfilePoint.getCADCoord(Me, Sta, H, p, OffY)
@@ -739,22 +737,18 @@ Partial Public Class HMapObjects
             Dim lay As ObjectId = layerId(TrAct, AcadDoc.Database, "Achsen")
             Dim len As Double = cTextSize * pScaleAll
             If pTicsXShow AndAlso pTicsXInterval > 0 Then
-                Dim s As Double = Math.Ceiling(AllExtents(0) / pTicsXInterval) * pTicsXInterval
-                While s <= AllExtents(1) + 0.000001
+                For Each s As Double In steps(AllExtents(0), AllExtents(1), pTicsXInterval)
                     Dim p As Point3d = cad(s, pBaseHeight)
                     addEnt(TrAct, ModSp, ObjIDs, New Line(p, p - Vector3d.YAxis * len), lay)
                     addEnt(TrAct, ModSp, ObjIDs, newText(p - Vector3d.YAxis * len * 1.5, fmtSta(s), textSize(pAxisTextXScale), TextHorizontalMode.TextRight, TextVerticalMode.TextVerticalMid, Math.PI / 2), lay)
-                    s += pTicsXInterval
-                End While
+                Next
             End If
             If pTicsYShow AndAlso pTicsYInterval > 0 Then
-                Dim h As Double = pBaseHeight
-                While h <= AllExtents(3) + 0.000001
+                For Each h As Double In steps(pBaseHeight, AllExtents(3), pTicsYInterval, False)
                     Dim p As Point3d = cad(AllExtents(0), h)
                     addEnt(TrAct, ModSp, ObjIDs, New Line(p, p - Vector3d.XAxis * len), lay)
                     addEnt(TrAct, ModSp, ObjIDs, newText(p - Vector3d.XAxis * len * 1.5, fmt(h, "0.00"), textSize(pAxisTextYScale), TextHorizontalMode.TextRight, TextVerticalMode.TextVerticalMid), lay)
-                    h += pTicsYInterval
-                End While
+                Next
             End If
             Return True
         End Function
@@ -765,23 +759,19 @@ Partial Public Class HMapObjects
             Dim top As Double = Math.Ceiling(AllExtents(3) / pTicsYInterval) * pTicsYInterval
             If pPntLineRasterXShow AndAlso pTicsXInterval > 0 Then
                 Dim line As Curve = TryCast(TrAct.GetObject(pProfileLineObjID, OpenMode.ForRead), Curve)
-                Dim s As Double = Math.Ceiling(AllExtents(0) / pTicsXInterval) * pTicsXInterval
-                While s <= AllExtents(1) + 0.000001
+                For Each s As Double In steps(AllExtents(0), AllExtents(1), pTicsXInterval)
                     Dim p0 As Point3d = cad(s, pBaseHeight), p1 As Point3d = cad(s, top)
                     If pPntLineRasterXCUT > 0 AndAlso line IsNot Nothing Then
                         Dim hits As Point3dCollection = getIntersectPoints(New Line(p0, p1), line, Intersect.OnBothOperands, Nothing)
                         If hits.Count > 0 Then p1 = New Point3d(p0.X, hits(0).Y + pPntLineRasterXCUT * pScaleAll, 0)
                     End If
                     addEnt(TrAct, ModSp, ObjIDs, New Line(p0, p1), lay)
-                    s += pTicsXInterval
-                End While
+                Next
             End If
             If pPntLineRasterYShow AndAlso pTicsYInterval > 0 Then
-                Dim h As Double = pBaseHeight + pTicsYInterval
-                While h <= top + 0.000001
+                For Each h As Double In steps(pBaseHeight + pTicsYInterval, top, pTicsYInterval, False)
                     addEnt(TrAct, ModSp, ObjIDs, New Line(cad(AllExtents(0), h), cad(AllExtents(1), h)), lay)
-                    h += pTicsYInterval
-                End While
+                Next
             End If
             Return True
         End Function
@@ -822,12 +812,10 @@ Partial Public Class HMapObjects
             Next
             If Me.GetType.Equals(GetType(HMapProfile)) AndAlso pTicsXInterval > 0 Then
                 Dim ext() As Double = getProfileExtents()
-                Dim s As Double = Math.Ceiling(ext(0) / pTicsXInterval) * pTicsXInterval
-                While s <= ext(1) + 0.000001
+                For Each s As Double In steps(ext(0), ext(1), pTicsXInterval)
                     Dim h As Double = heightAt(s)
                     If Not Double.IsNaN(h) Then label(s, h, textSize(pPntTextScaleDGM))
-                    s += pTicsXInterval
-                End While
+                Next
             End If
             Return True
         End Function

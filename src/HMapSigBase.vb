@@ -123,6 +123,15 @@ Partial Public Class HMapObjects
             Return True
         End Function
 
+        ''' <summary>True for a value &gt; 0; otherwise a hint and False (the property keeps its value).</summary>
+        Protected Shared Function isPositiveValue(ByVal value As Double) As Boolean
+            If value <= 0.0 Then
+                MsgBox("Wert unzulässig, muss > 0.0 sein", vbOKOnly, "HMap-Hinweis")
+                Return False
+            End If
+            Return True
+        End Function
+
         ''' <summary>Block name filter of all signature blocks (see CreateBlockName).</summary>
         Public Shared Function getBlockNamesToSelect() As String
             Return String.Join(",", {HMapSigBoesch_XDataAppName, HMapSigMauer_XDataAppName, HMapSigZaun_XDataAppName, HMapSigTreppe_XDataAppName}.Select(Function(p) p & HMapSig_Sep & "*"))

@@ -42,11 +42,7 @@ Partial Public Class HMapObjects
                 Return pSigDist
             End Get
             Set(value As Double)
-                If value <= 0.0 Then
-                    MsgBox("Wert unzulässig, muss > 0.0 sein", vbOKOnly, "HMap-Hinweis")
-                    Exit Property
-                End If
-                pSigDist = value
+                If isPositiveValue(value) Then pSigDist = value
             End Set
         End Property
 
@@ -59,11 +55,7 @@ Partial Public Class HMapObjects
                 Return pSigLenLong
             End Get
             Set(value As Double)
-                If value <= 0.0 Then
-                    MsgBox("Wert unzulässig, muss > 0.0 sein", vbOKOnly, "HMap-Hinweis")
-                    Exit Property
-                End If
-                pSigLenLong = value
+                If isPositiveValue(value) Then pSigLenLong = value
             End Set
         End Property
 
@@ -76,11 +68,7 @@ Partial Public Class HMapObjects
                 Return pSigLenShort
             End Get
             Set(value As Double)
-                If value <= 0.0 Then
-                    MsgBox("Wert unzulässig, muss > 0.0 sein", vbOKOnly, "HMap-Hinweis")
-                    Exit Property
-                End If
-                pSigLenShort = value
+                If isPositiveValue(value) Then pSigLenShort = value
             End Set
         End Property
 

@@ -31,11 +31,7 @@ Partial Public Class HMapObjects
                 Return pDist
             End Get
             Set(value As Double)
-                If value <= 0.0 Then
-                    MsgBox("Wert unzulässig, muss > 0.0 sein", vbOKOnly, "HMap-Hinweis")
-                    Exit Property
-                End If
-                pDist = value
+                If isPositiveValue(value) Then pDist = value
             End Set
         End Property
 

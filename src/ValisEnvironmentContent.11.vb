@@ -79,8 +79,11 @@ Partial Public Class ValisEnvironmentContent
     ''' Liest eine Tabellendatei: Kopfzeile VALIS&lt;Version&gt;, dann die Einträge, die createItem ab einer Zeile
     ''' liest. Symbole aus Linienzügen (Punkt- oder Liniensymbole): Schlüssel TAB "Code" TAB Maßstabscode,
     ''' die Linienzüge (ValisLine) und als Abschluss TAB 0; Schriften und Flächen: eine Zeile je Eintrag.
+    ''' Gelesen wird nur beim ersten Mal oder mit refresh; Rückgabe: ob Einträge vorhanden sind.
     ''' </summary>
-    Private Shared Function readLineSymbolFile(ByRef FileItem As EnvSettingFileItem, ByVal createItem As Func(Of String(), Integer, String, EnvSettingsFileItem_SubItem)) As Boolean
+    Private Shared Function readLineSymbolFile(ByRef FileItem As EnvSettingFileItem, ByVal refresh As Boolean, ByVal createItem As Func(Of String(), Integer, String, EnvSettingsFileItem_SubItem)) As Boolean
+        If Not FileItem.isValid Then Return False
+        If Not refresh AndAlso FileItem.pContentItems IsNot Nothing Then Return FileItem.pContentItems.Count > 0
         FileItem.pContentItems = New Dictionary(Of String, EnvSettingsFileItem_SubItem)
         Dim lines() As String = My.Computer.FileSystem.ReadAllText(FileItem.FileNameAbsolute).Replace(vbCr, "").Split(vbLf.ToCharArray, StringSplitOptions.RemoveEmptyEntries)
         Dim i As Integer = 0
@@ -161,11 +164,7 @@ Partial Public Class ValisEnvironmentContent
         End Property
 
         Public Overrides Function getContentFromFile(refresh As Boolean) As Boolean
-            If Not isValid Then Return False
-            If refresh OrElse pContentItems Is Nothing Then
-                readLineSymbolFile(Me, Function(l, i, v) New Item(l, i, v, pFileType))
-            End If
-            Return pContentItems IsNot Nothing AndAlso pContentItems.Count > 0
+            Return readLineSymbolFile(Me, refresh, Function(l, i, v) New Item(l, i, v, pFileType))
         End Function
 
         Public Shared Function matchesFiletype(FullFileName As String) As Boolean
@@ -211,11 +210,7 @@ Partial Public Class ValisEnvironmentContent
     Partial Public Class EnvSettingsFileItem_LINIENSYMBOLTAB
 
         Public Overrides Function getContentFromFile(refresh As Boolean) As Boolean
-            If Not isValid Then Return False
-            If refresh OrElse pContentItems Is Nothing Then
-                readLineSymbolFile(Me, Function(l, i, v) New Item(l, i, v, pFileType))
-            End If
-            Return pContentItems IsNot Nothing AndAlso pContentItems.Count > 0
+            Return readLineSymbolFile(Me, refresh, Function(l, i, v) New Item(l, i, v, pFileType))
         End Function
 
         Public Shared Function matchesFiletype(FullFileName As String) As Boolean
@@ -279,11 +274,7 @@ Partial Public Class ValisEnvironmentContent
         End Property
 
         Public Overrides Function getContentFromFile(refresh As Boolean) As Boolean
-            If Not isValid Then Return False
-            If refresh OrElse pContentItems Is Nothing Then
-                readLineSymbolFile(Me, Function(l, i, v) New Item(l(i), v, pFileType))
-            End If
-            Return pContentItems IsNot Nothing AndAlso pContentItems.Count > 0
+            Return readLineSymbolFile(Me, refresh, Function(l, i, v) New Item(l(i), v, pFileType))
         End Function
 
         Public Shared Function matchesFiletype(FullFileName As String) As Boolean
@@ -374,11 +365,7 @@ Partial Public Class ValisEnvironmentContent
         End Property
 
         Public Overrides Function getContentFromFile(refresh As Boolean) As Boolean
-            If Not isValid Then Return False
-            If refresh OrElse pContentItems Is Nothing Then
-                readLineSymbolFile(Me, Function(l, i, v) New Item(l(i), v, pFileType))
-            End If
-            Return pContentItems IsNot Nothing AndAlso pContentItems.Count > 0
+            Return readLineSymbolFile(Me, refresh, Function(l, i, v) New Item(l(i), v, pFileType))
         End Function
 
         Public Shared Function matchesFiletype(FullFileName As String) As Boolean

@@ -1,31 +1,18 @@
-Imports System.Windows.Forms
 Imports Autodesk.AutoCAD.DatabaseServices
-Imports TORTERIO.HMap
 Imports Xunit
 
 ''' <summary>F5, F10: Autograf actions that insert symbols found in the settings' symbol folder, run from the Autograf
 ''' palette (action chosen in the combo, settings in the grid, "Start / OK", the prompts answered).</summary>
 Public Class AutografMoreTests
 
-    Private Shared Function Act(ByVal actionClass As String, ByVal settings As Action(Of Object), ParamArray answers As String()) As String
-        PaletteHost.Ensure()
-        If AppGlobal.HMapAGMainUI Is Nothing Then AppGlobal.HMapAGMainUI = New UC_HMapAGMainUI
-        ShowTab(AppGlobal.HMapAGMainUI)
-        Dim ui = AppGlobal.HMapAGMainUI
-        Dim combo = Ctl(Of ComboBox)(ui, "COMB_Actions")
-        combo.SelectedIndex = combo.Items.Cast(Of Object).ToList().FindIndex(Function(i) i.ToString.EndsWith("(" & actionClass & ")"))
-        If settings IsNot Nothing Then settings(Ctl(Of PropertyGrid)(ui, "PGMain").SelectedObject)
-        Return Click(Ctl(Of Button)(ui, "CMD_Start"), answers)
-    End Function
-
     <Fact>
     Public Sub F5_OrthogonalSurveyPlacesTheSymbolFromAbscissaAndOrdinate()
         Dim doc = TestHost.Open("draw_ag.dxf")
         KeepSettings(Sub()
                          ' baseline (0,0)-(0,10) measured as 20: abscissa 4 / ordinate 2 are (2, 1) in the drawing
-                         Act("AGPunktKlein", Sub(s)
-                                                 s.BlockName = "VP" : s.LayerName = "KLEINPUNKTE"
-                                             End Sub, "0,0", "0,10", "20", "4", "2", "")
+                         AutografTests.Act("AGPunktKlein", Sub(s)
+                                                               s.BlockName = "VP" : s.LayerName = "KLEINPUNKTE"
+                                                           End Sub, "0,0", "0,10", "20", "4", "2", "")
                          Dim b = Entities(doc).OfType(Of BlockReference).Last()
                          Assert.Equal({"VP", "KLEINPUNKTE"}, {b.Name, b.Layer})
                          Assert.True(b.Position.IsEqualTo(New Autodesk.AutoCAD.Geometry.Point3d(-1, 2, 0)), b.Position.ToString())
@@ -36,9 +23,9 @@ Public Class AutografMoreTests
     Public Sub F10_SymbolsAtTheVerticesOfAPickedCurve()
         Dim doc = TestHost.Open("draw_ag.dxf")
         KeepSettings(Sub()
-                         Act("AGBlockAlongCurve", Sub(s)
-                                                      s.BlockName = "VP" : s.LayerName = "KURVENPUNKTE" : s.Point_VorgabePNR = "50"
-                                                  End Sub, "1C1", "")
+                         AutografTests.Act("AGBlockAlongCurve", Sub(s)
+                                                                    s.BlockName = "VP" : s.LayerName = "KURVENPUNKTE" : s.Point_VorgabePNR = "50"
+                                                                End Sub, "1C1", "")
                          Dim placed = Entities(doc).OfType(Of BlockReference).Where(Function(b) b.Layer = "KURVENPUNKTE").Select(Function(b) b.Position.ToString()).ToList()
                          Assert.Equal({"(0,20,0)", "(30,20,0)"}, placed)
                          Assert.Equal({"50", "51"}, TestHost.BlockAttributes(doc).Skip(3).Select(Function(a) a("PNR")).ToArray())

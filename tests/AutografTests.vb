@@ -17,7 +17,7 @@ Public Class AutografTests
     End Function
 
     ''' <summary>Chooses the action (by its class), edits its settings in the grid and clicks Start; answers the prompts.</summary>
-    Private Shared Function Act(ByVal actionClass As String, ByVal settings As Action(Of Object), ParamArray answers As String()) As String
+    Friend Shared Function Act(ByVal actionClass As String, ByVal settings As Action(Of Object), ParamArray answers As String()) As String
         Dim ui = Palette()
         Dim combo = Ctl(Of ComboBox)(ui, "COMB_Actions")
         combo.SelectedIndex = combo.Items.Cast(Of Object).ToList().FindIndex(Function(i) i.ToString.EndsWith("(" & actionClass & ")"))

@@ -35,21 +35,7 @@ Public Class CommandTests
 
     ''' <summary>Model-space entities of a type.</summary>
     Private Shared Function All(Of T As Entity)(ByVal doc As Document) As List(Of T)
-        Dim result As New List(Of T)
-        Using tr As Transaction = doc.Database.TransactionManager.StartTransaction()
-            Dim ms As BlockTableRecord = CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(doc.Database), OpenMode.ForRead), BlockTableRecord)
-            For Each id As ObjectId In ms
-                Dim e As T = TryCast(tr.GetObject(id, OpenMode.ForRead), T)
-                If e IsNot Nothing Then result.Add(e)
-            Next
-        End Using
-        Return result
-    End Function
-
-    Private Shared Function BlockName(ByVal br As BlockReference) As String
-        Using tr As Transaction = br.Database.TransactionManager.StartTransaction()
-            Return CType(tr.GetObject(br.BlockTableRecord, OpenMode.ForRead), BlockTableRecord).Name
-        End Using
+        Return Entities(doc).OfType(Of T).ToList()
     End Function
 
     Private Shared Function Deg(ByVal rad As Double) As Double

@@ -38,7 +38,7 @@ Public Class PaletteTests
     End Function
 
     Private Shared Function Ctl(Of T As Control)(ByVal name As String) As T
-        Return CType(MainUI().Controls.Find(name, True)(0), T)
+        Return PaletteHost.Ctl(Of T)(MainUI(), name)
     End Function
 
     ''' <summary>Opens a drawing of TestData with the palette set up.</summary>
@@ -52,37 +52,12 @@ Public Class PaletteTests
     ''' refuses without a licence, so here it does what it does after a good check, and is put back afterwards.</summary>
     Private Shared Function Click(ByVal button As String, ParamArray answers As String()) As String
         Dim b As Button = Ctl(Of Button)(button)
-        CommandLine.Register("HMapCommand", Sub() AppGlobal.HMapCommandStartFromCommandLine())
-        Dim old As TextWriter = Console.Out
-        Dim sw As New StringWriter
-        Console.SetOut(sw)
-        Try
-            CommandLine.ClearInput()
-            For Each a As String In answers
-                CommandLine.Feed(a)
-            Next
-            CommandLine.EndInput()
-            b.PerformClick()
-            CommandLine.Run()
-            CommandLine.ClearInput()
-        Finally
-            Console.SetOut(old)
-            CommandLine.Register("HMapCommand", Sub() HMapLoad.HMapCommands.HMapCommand())
-        End Try
-        Return sw.ToString()
+        Return TestHost.Licensed(AddressOf b.PerformClick, answers)
     End Function
 
     ''' <summary>Model-space entities of the active drawing (read-only copies of their state).</summary>
     Private Shared Function Entities() As List(Of Entity)
-        Dim db As Database = AcApp.DocumentManager.MdiActiveDocument.Database
-        Dim result As New List(Of Entity)
-        Using tr As Transaction = db.TransactionManager.StartTransaction()
-            Dim ms As BlockTableRecord = CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(db), OpenMode.ForRead), BlockTableRecord)
-            For Each id As ObjectId In ms
-                result.Add(CType(tr.GetObject(id, OpenMode.ForRead), Entity))
-            Next
-        End Using
-        Return result
+        Return PaletteHost.Entities(AcApp.DocumentManager.MdiActiveDocument)
     End Function
 
     Private Shared Function Blocks(ByVal namePart As String) As List(Of BlockReference)
@@ -419,21 +394,7 @@ Public Class PaletteTests
         Ctl(Of ComboBox)("COMB_AcadBlockCodeGroups").SelectedItem = "Vermessungspunkte"
         Ctl(Of ComboBox)("COMB_AcadBlockCodes").SelectedItem = "VP"
         Dim pic = Ctl(Of PictureBox)("PIC_DWGThumbNail_FileName")
-        Dim old As TextWriter = Console.Out
-        Dim sw As New StringWriter
-        Console.SetOut(sw)
-        Try
-            CommandLine.ClearInput()
-            For Each a In {"30,40", "", "", ""}
-                CommandLine.Feed(a)
-            Next
-            CommandLine.EndInput()
-            GetType(Control).GetMethod("OnMouseMove", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(pic, {New MouseEventArgs(MouseButtons.Left, 0, 5, 5, 0)})
-            CommandLine.Run()
-            CommandLine.ClearInput()
-        Finally
-            Console.SetOut(old)
-        End Try
+        TestHost.Answer(Sub() GetType(Control).GetMethod("OnMouseMove", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(pic, {New MouseEventArgs(MouseButtons.Left, 0, 5, 5, 0)}), {"30,40", "", "", ""})
         Dim vp = Assert.Single(Blocks("VP"))
         Assert.Equal(30.0, vp.Position.X, 6)
         Assert.Equal(40.0, vp.Position.Y, 6)

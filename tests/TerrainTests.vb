@@ -22,48 +22,24 @@ Public Class TerrainTests
     End Function
 
     Private Shared Function Ctl(Of T As Control)(ByVal name As String) As T
-        Return CType(MainUI().Controls.Find(name, True)(0), T)
+        Return PaletteHost.Ctl(Of T)(MainUI(), name)
     End Function
 
     ''' <summary>Clicks a palette button and answers its prompts; HMapCommand (refused without a licence) runs the routine
     ''' as after a good check and is put back afterwards.</summary>
     Private Shared Function Click(ByVal button As String, ParamArray answers As String()) As String
         Dim b As Button = Ctl(Of Button)(button)
-        CommandLine.Register("HMapCommand", Sub() AppGlobal.HMapCommandStartFromCommandLine())
-        Dim old As TextWriter = Console.Out
-        Dim sw As New StringWriter
-        Console.SetOut(sw)
-        Try
-            ' the answers come first: a button that runs its routine at once reads them during the click, one that
-            ' starts HMapCommand puts the command in front of them
-            CommandLine.ClearInput()
-            For Each a As String In answers
-                CommandLine.Feed(a)
-            Next
-            CommandLine.EndInput()
-            ' a hidden button (C49) cannot be clicked; its Click event is raised as the palette would
-            If b.CanSelect Then b.PerformClick() Else GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(b, {EventArgs.Empty})
-            CommandLine.Run()
-            CommandLine.ClearInput()
-        Finally
-            Console.SetOut(old)
-            CommandLine.Register("HMapCommand", Sub() HMapLoad.HMapCommands.HMapCommand())
-        End Try
-        Return sw.ToString()
+        ' the answers come first: a button that runs its routine at once reads them during the click, one that
+        ' starts HMapCommand puts the command in front of them; a hidden button (C49) cannot be clicked, its Click
+        ' event is raised as the palette would
+        Return TestHost.Licensed(Sub() If b.CanSelect Then b.PerformClick() Else GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(b, {EventArgs.Empty}), answers)
     End Function
 
     ''' <summary>Saves the active drawing and reads it back; returns its model-space entities.</summary>
     Private Shared Function SavedEntities(ByVal name As String) As List(Of Entity)
         Dim outFile As String = Path.Combine(TestHost.OutDir, name)
         AcApp.DocumentManager.MdiActiveDocument.Database.SaveAs(outFile, DwgVersion.Current)
-        Dim db As Database = TestHost.Open(outFile).Database
-        Dim result As New List(Of Entity)
-        Using tr As Transaction = db.TransactionManager.StartTransaction()
-            For Each id As ObjectId In CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(db), OpenMode.ForRead), BlockTableRecord)
-                result.Add(CType(tr.GetObject(id, OpenMode.ForRead), Entity))
-            Next
-        End Using
-        Return result
+        Return Entities(TestHost.Open(outFile))
     End Function
 
     ''' <summary>The drawing with a TIN "Gelaende" made from its height points (C30), saved and read back.</summary>
@@ -181,15 +157,7 @@ Public Class TerrainTests
 
     ''' <summary>The profile lines (layer HMapProfil) of the active drawing.</summary>
     Private Shared Function ProfileLines() As List(Of Polyline)
-        Dim db As Database = AcApp.DocumentManager.MdiActiveDocument.Database
-        Dim res As New List(Of Polyline)
-        Using tr As Transaction = db.TransactionManager.StartTransaction()
-            For Each id As ObjectId In CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(db), OpenMode.ForRead), BlockTableRecord)
-                Dim pl = TryCast(tr.GetObject(id, OpenMode.ForRead), Polyline)
-                If pl IsNot Nothing AndAlso pl.Layer = "HMapProfil" Then res.Add(pl)
-            Next
-        End Using
-        Return res
+        Return Entities(AcApp.DocumentManager.MdiActiveDocument).OfType(Of Polyline).Where(Function(pl) pl.Layer = "HMapProfil").ToList()
     End Function
 
     ''' <summary>The drawing with its DGM and a profile of the axis 1A0 (C39) placed at (40,0), scales 10.</summary>
@@ -339,14 +307,8 @@ Public Class TerrainTests
     End Sub
 
     Private Shared Function HpAt(ByVal x As Double, ByVal y As Double) As String
-        Dim db As Database = AcApp.DocumentManager.MdiActiveDocument.Database
-        Using tr As Transaction = db.TransactionManager.StartTransaction()
-            For Each id As ObjectId In CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(db), OpenMode.ForRead), BlockTableRecord)
-                Dim br = TryCast(tr.GetObject(id, OpenMode.ForRead), BlockReference)
-                If br IsNot Nothing AndAlso br.Position.X = x AndAlso br.Position.Y = y Then Return br.Handle.ToString
-            Next
-        End Using
-        Return ""
+        Dim br = Entities(AcApp.DocumentManager.MdiActiveDocument).OfType(Of BlockReference).FirstOrDefault(Function(b) b.Position.X = x AndAlso b.Position.Y = y)
+        Return If(br Is Nothing, "", br.Handle.ToString)
     End Function
 
     <Fact>

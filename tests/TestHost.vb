@@ -60,12 +60,17 @@ Public Module TestHost
             If Not f.Modal Then Continue For
             If Not s_dialogsSeen.ContainsKey(f) Then s_dialogsSeen(f) = Date.Now : Continue For
             If (Date.Now - s_dialogsSeen(f)).TotalSeconds < 4 Then Continue For
-            Dim msg = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-            Console.WriteLine("[Dialog] " & f.Text & " " & If(msg Is Nothing, "", CStr(msg.GetValue(f))))
+            Console.WriteLine("[Dialog] " & f.Text & " " & MessageText(f))
             s_dialogsSeen.Remove(f)
             f.Close()
         Next
     End Sub
+
+    ''' <summary>The text of a message box ("" for other dialogs).</summary>
+    Public Function MessageText(ByVal f As System.Windows.Forms.Form) As String
+        Dim msg = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        Return If(msg Is Nothing, "", CStr(msg.GetValue(f)))
+    End Function
 
     Private Sub EnsureLoaded()
         If s_loadOutput IsNot Nothing Then Return
@@ -95,15 +100,34 @@ Public Module TestHost
     ''' <summary>Types the lines (commands and the answers to their prompts) and returns what was printed.</summary>
     Public Function Type(ParamArray lines As String()) As String
         EnsureLoaded()
+        Return Answer(Nothing, lines)
+    End Function
+
+    ''' <summary>Puts the answers on the command line, does the action (a click, a drop; with clickFirst before the
+    ''' answers are put) and runs the command loop (unless run is False); returns what was printed.</summary>
+    Public Function Answer(ByVal action As Action, ByVal answers As String(), Optional ByVal clickFirst As Boolean = False, Optional ByVal run As Boolean = True) As String
         Return Capture(Sub()
                            CommandLine.ClearInput()
-                           For Each l As String In lines
+                           If clickFirst Then action()
+                           For Each l As String In answers
                                CommandLine.Feed(l)
                            Next
                            CommandLine.EndInput()
-                           CommandLine.Run()
+                           If Not clickFirst AndAlso action IsNot Nothing Then action()
+                           If run Then CommandLine.Run()
                            CommandLine.ClearInput()
                        End Sub)
+    End Function
+
+    ''' <summary>Answer with HMapCommand (refused without a licence) running the routine as after a good check; the
+    ''' command is put back afterwards.</summary>
+    Public Function Licensed(ByVal click As Action, ByVal answers As String(), Optional ByVal clickFirst As Boolean = False) As String
+        CommandLine.Register("HMapCommand", Sub() TORTERIO.HMap.AppGlobal.HMapCommandStartFromCommandLine())
+        Try
+            Return Answer(click, answers, clickFirst)
+        Finally
+            CommandLine.Register("HMapCommand", Sub() TORTERIO.HMap.HMapLoad.HMapCommands.HMapCommand())
+        End Try
     End Function
 
     Private Function Capture(ByVal action As Action) As String

@@ -35,7 +35,7 @@ Public Class TrafficTests
     End Function
 
     Private Shared Function Ctl(Of T As Control)(ByVal name As String) As T
-        Return CType(MainUI().Controls.Find(name, True)(0), T)
+        Return PaletteHost.Ctl(Of T)(MainUI(), name)
     End Function
 
     ''' <summary>Clicks a palette button and answers its prompts. The button sends "HMapCommand", which runs only after a
@@ -44,26 +44,12 @@ Public Class TrafficTests
     Private Shared Function Click(ByVal button As String, ParamArray answers As String()) As String
         Dim b As Button = Ctl(Of Button)(button)
         Dim hidden As Boolean = Not b.Visible
-        CommandLine.Register("HMapCommand", Sub() AppGlobal.HMapCommandStartFromCommandLine())
-        Dim old As TextWriter = Console.Out
-        Dim sw As New StringWriter
-        Console.SetOut(sw)
         Try
             b.Visible = True
-            CommandLine.ClearInput()
-            b.PerformClick()
-            For Each a As String In answers
-                CommandLine.Feed(a)
-            Next
-            CommandLine.EndInput()
-            CommandLine.Run()
-            CommandLine.ClearInput()
+            Return TestHost.Licensed(AddressOf b.PerformClick, answers, clickFirst:=True)
         Finally
             If hidden Then b.Visible = False
-            Console.SetOut(old)
-            CommandLine.Register("HMapCommand", Sub() HMapLoad.HMapCommands.HMapCommand())
         End Try
-        Return sw.ToString()
     End Function
 
     Private Shared Sub Login()
@@ -116,15 +102,7 @@ Public Class TrafficTests
 
     ''' <summary>Model-space entities of the active drawing.</summary>
     Private Shared Function Entities() As List(Of Entity)
-        Dim db As Database = AcApp.DocumentManager.MdiActiveDocument.Database
-        Dim result As New List(Of Entity)
-        Using tr As Transaction = db.TransactionManager.StartTransaction()
-            Dim ms As BlockTableRecord = CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(db), OpenMode.ForRead), BlockTableRecord)
-            For Each id As ObjectId In ms
-                result.Add(CType(tr.GetObject(id, OpenMode.ForRead), Entity))
-            Next
-        End Using
-        Return result
+        Return PaletteHost.Entities(AcApp.DocumentManager.MdiActiveDocument)
     End Function
 
     Private Shared Function Inserts(ByVal blockName As String) As List(Of BlockReference)

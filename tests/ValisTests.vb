@@ -27,41 +27,20 @@ Public Class ValisTests
     ''' <summary>Clicks a palette button or tool-strip item with the answers to its prompts; returns what was printed.</summary>
     Private Shared Function Click(ByVal name As String, ParamArray answers As String()) As String
         Dim b = Ctl(Of Object)(name)
-        Dim old As TextWriter = Console.Out
-        Dim sw As New StringWriter
-        Console.SetOut(sw)
-        Try
-            CommandLine.ClearInput()
-            For Each a As String In answers
-                CommandLine.Feed(a)
-            Next
-            CommandLine.EndInput()
-            If TypeOf b Is Button Then CType(b, Button).PerformClick() Else CType(b, ToolStripItem).PerformClick()
-            CommandLine.ClearInput()
-        Finally
-            Console.SetOut(old)
-        End Try
-        Return sw.ToString()
+        Return TestHost.Answer(Sub() If TypeOf b Is Button Then CType(b, Button).PerformClick() Else CType(b, ToolStripItem).PerformClick(), answers, run:=False)
     End Function
 
     ''' <summary>Runs the action while a timer closes the message boxes it opens, as a user does; returns their texts.</summary>
     Private Shared Function MessageBoxes(ByVal action As Action) As List(Of String)
         Dim seen As New List(Of String)
-        Dim t As New Timer With {.Interval = 100}
-        AddHandler t.Tick, Sub()
-                               For Each f As Form In WinApp.OpenForms.Cast(Of Form).ToList
-                                   If f.Modal AndAlso f.GetType.Name = "MessageBoxForm" Then
-                                       seen.Add(CStr(f.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f)))
-                                       f.Close()
-                                   End If
-                               Next
-                           End Sub
-        t.Start()
-        Try
-            action()
-        Finally
-            t.Stop()
-        End Try
+        Answering(Sub(f)
+                      If f.GetType.Name <> "MessageBoxForm" Then Return
+                      seen.Add(TestHost.MessageText(f))
+                      f.Close()
+                  End Sub, Function()
+                               action()
+                               Return ""
+                           End Function)
         Return seen
     End Function
 
@@ -82,21 +61,7 @@ Public Class ValisTests
 
     ''' <summary>Model-space entities on layers starting with the prefix.</summary>
     Private Shared Function OnLayers(ByVal doc As Document, ByVal prefix As String) As List(Of Entity)
-        Dim result As New List(Of Entity)
-        Using tr = doc.Database.TransactionManager.StartTransaction()
-            Dim ms = CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(doc.Database), OpenMode.ForRead), BlockTableRecord)
-            For Each id As ObjectId In ms
-                Dim e = CType(tr.GetObject(id, OpenMode.ForRead), Entity)
-                If e.Layer.StartsWith(prefix) Then result.Add(e)
-            Next
-        End Using
-        Return result
-    End Function
-
-    Private Shared Function BlockName(ByVal br As BlockReference) As String
-        Using tr = br.Database.TransactionManager.StartTransaction()
-            Return CType(tr.GetObject(br.BlockTableRecord, OpenMode.ForRead), BlockTableRecord).Name
-        End Using
+        Return Entities(doc).Where(Function(e) e.Layer.StartsWith(prefix)).ToList()
     End Function
 
     ''' <summary>The GIS point block at x,y.</summary>

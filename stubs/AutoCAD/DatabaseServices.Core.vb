@@ -238,19 +238,19 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Public ReadOnly Property Id As ObjectId
             Get
-                Return New ObjectId(m_slot)
+                Return ObjectId
             End Get
         End Property
 
         Public ReadOnly Property Handle As Handle
             Get
-                Return If(m_slot Is Nothing, New Handle(0), New Handle(m_slot.Handle))
+                Return ObjectId.Handle
             End Get
         End Property
 
         Public ReadOnly Property Database As Database
             Get
-                Return If(m_slot Is Nothing, Nothing, m_slot.Db)
+                Return ObjectId.Database
             End Get
         End Property
 
@@ -341,45 +341,40 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Dim i = 0
                 While i < items.Length
                     Dim app = CStr(items(i).Value)
-                    Dim j = i + 1
-                    While j < items.Length AndAlso items(j).TypeCode <> DxfCode.ExtendedDataRegAppName
-                        j += 1
-                    End While
+                    Dim j = AppEnd(items, i)
                     RemoveXDataApp(list, app)
-                    If j > i + 1 Then
-                        For k = i To j - 1
-                            list.Add(items(k))
-                        Next
-                    End If
+                    If j > i + 1 Then list.AddRange(items.Skip(i).Take(j - i))
                     i = j
                 End While
                 m_xdata = list
             End Set
         End Property
 
-        Private Shared Sub RemoveXDataApp(ByVal list As List(Of TypedValue), ByVal app As String)
-            Dim s = list.FindIndex(Function(t) t.TypeCode = DxfCode.ExtendedDataRegAppName AndAlso String.Equals(CStr(t.Value), app, StringComparison.OrdinalIgnoreCase))
-            If s < 0 Then Return
+        ''' <summary>Index of the 1001 entry of the application in list (-1 when missing).</summary>
+        Private Shared Function AppStart(ByVal list As List(Of TypedValue), ByVal app As String) As Integer
+            Return list.FindIndex(Function(t) t.TypeCode = DxfCode.ExtendedDataRegAppName AndAlso String.Equals(CStr(t.Value), app, StringComparison.OrdinalIgnoreCase))
+        End Function
+
+        ''' <summary>End (exclusive) of the entries of the application whose 1001 entry is at s: the next 1001 entry or the end.</summary>
+        Private Shared Function AppEnd(ByVal list As IList(Of TypedValue), ByVal s As Integer) As Integer
             Dim e = s + 1
             While e < list.Count AndAlso list(e).TypeCode <> DxfCode.ExtendedDataRegAppName
                 e += 1
             End While
-            list.RemoveRange(s, e - s)
+            Return e
+        End Function
+
+        Private Shared Sub RemoveXDataApp(ByVal list As List(Of TypedValue), ByVal app As String)
+            Dim s = AppStart(list, app)
+            If s >= 0 Then list.RemoveRange(s, AppEnd(list, s) - s)
         End Sub
 
         ''' <summary>XData of one application (starting with its 1001 entry), or Nothing.</summary>
         Public Function GetXDataForApplication(ByVal applicationName As String) As ResultBuffer
             If m_xdata Is Nothing Then Return Nothing
-            Dim s = m_xdata.FindIndex(Function(t) t.TypeCode = DxfCode.ExtendedDataRegAppName AndAlso String.Equals(CStr(t.Value), applicationName, StringComparison.OrdinalIgnoreCase))
+            Dim s = AppStart(m_xdata, applicationName)
             If s < 0 Then Return Nothing
-            Dim rb As New ResultBuffer()
-            rb.Add(m_xdata(s))
-            Dim i = s + 1
-            While i < m_xdata.Count AndAlso m_xdata(i).TypeCode <> DxfCode.ExtendedDataRegAppName
-                rb.Add(m_xdata(i))
-                i += 1
-            End While
-            Return rb
+            Return New ResultBuffer(m_xdata.GetRange(s, AppEnd(m_xdata, s) - s).ToArray())
         End Function
 
         Friend Property XDataList As List(Of TypedValue)

@@ -220,10 +220,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         ' ---- default drawing ----
 
-        Friend Function NewTable(Of T As {SymbolTable, New})() As ObjectId
-            Return AddObject(New T(), ObjectId.Null, 0)
-        End Function
-
         Private Sub BuildDefaults()
             EnsureStructure()
             EnsureDefaultRecords()

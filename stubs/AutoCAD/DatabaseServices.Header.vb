@@ -50,8 +50,16 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         ''' for the host to raise Application.SystemVariableChanged, as AutoCAD does.</summary>
         Friend Shared Event HeaderVariableChanged(ByVal db As Database, ByVal name As String)
 
-        Private Sub Changed(ByVal name As String, ByVal oldValue As Object, ByVal newValue As Object)
-            If Not Object.Equals(oldValue, newValue) Then RaiseEvent HeaderVariableChanged(Me, name)
+        Private Sub SetVar(Of T)(ByRef field As T, ByVal value As T, ByVal name As String)
+            Dim old = field
+            field = value
+            If Not Object.Equals(old, value) Then RaiseEvent HeaderVariableChanged(Me, name)
+        End Sub
+
+        ' a variable naming a record (of type T) of this drawing
+        Private Sub SetRecordVar(Of T As SymbolTableRecord)(ByRef field As ObjectId, ByVal value As ObjectId, ByVal name As String)
+            If Not (TypeOf value.Target Is T) OrElse value.Database IsNot Me Then Throw New Exception(ErrorStatus.InvalidInput)
+            SetVar(field, value, name)
         End Sub
 
         ''' <summary>Raised for every object changed in a transaction, when the outermost transaction commits.</summary>
@@ -74,10 +82,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Return m_clayer
             End Get
             Set(ByVal value As ObjectId)
-                If Not (TypeOf value.Target Is LayerTableRecord) OrElse value.Database IsNot Me Then Throw New Exception(ErrorStatus.InvalidInput)
-                Dim old = m_clayer
-                m_clayer = value
-                Changed("CLAYER", old, value)
+                SetRecordVar(Of LayerTableRecord)(m_clayer, value, "CLAYER")
             End Set
         End Property
 
@@ -87,10 +92,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Return m_celtype
             End Get
             Set(ByVal value As ObjectId)
-                If Not (TypeOf value.Target Is LinetypeTableRecord) OrElse value.Database IsNot Me Then Throw New Exception(ErrorStatus.InvalidInput)
-                Dim old = m_celtype
-                m_celtype = value
-                Changed("CELTYPE", old, value)
+                SetRecordVar(Of LinetypeTableRecord)(m_celtype, value, "CELTYPE")
             End Set
         End Property
 
@@ -100,10 +102,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Return m_textstyle
             End Get
             Set(ByVal value As ObjectId)
-                If Not (TypeOf value.Target Is TextStyleTableRecord) OrElse value.Database IsNot Me Then Throw New Exception(ErrorStatus.InvalidInput)
-                Dim old = m_textstyle
-                m_textstyle = value
-                Changed("TEXTSTYLE", old, value)
+                SetRecordVar(Of TextStyleTableRecord)(m_textstyle, value, "TEXTSTYLE")
             End Set
         End Property
 
@@ -119,9 +118,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 If value Is Nothing Then Throw New Exception(ErrorStatus.NullObjectId)
                 Dim coll = ObjectContextManager.GetContextCollection(AnnotationScale.CollectionKey)
                 If Not coll.HasContext(value.Name) Then Throw New Exception(ErrorStatus.KeyNotFound)
-                Dim old = m_cannoscale
-                m_cannoscale = value.Name
-                Changed("CANNOSCALE", old, m_cannoscale)
+                SetVar(m_cannoscale, value.Name, "CANNOSCALE")
             End Set
         End Property
 
@@ -130,9 +127,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Return m_insunits
             End Get
             Set(ByVal value As UnitsValue)
-                Dim old = m_insunits
-                m_insunits = value
-                Changed("INSUNITS", old, value)
+                SetVar(m_insunits, value, "INSUNITS")
             End Set
         End Property
 
@@ -142,9 +137,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
             Set(ByVal value As Double)
                 If value < 0 Then Throw New Exception(ErrorStatus.InvalidInput)
-                Dim old = m_dimscale
-                m_dimscale = value
-                Changed("DIMSCALE", old, value)
+                SetVar(m_dimscale, value, "DIMSCALE")
             End Set
         End Property
 
@@ -153,9 +146,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Return m_angbase
             End Get
             Set(ByVal value As Double)
-                Dim old = m_angbase
-                m_angbase = value
-                Changed("ANGBASE", old, value)
+                SetVar(m_angbase, value, "ANGBASE")
             End Set
         End Property
 

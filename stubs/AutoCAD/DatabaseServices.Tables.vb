@@ -336,9 +336,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Select Case code
                 Case 2 : If Name = "" Then DxfIn(2, value)
                 Case 70 : DxfIn(70, value)
-                Case 10 : m_origin = New Geometry.Point3d(DxfWriter.ToDouble(value), m_origin.Y, m_origin.Z)
-                Case 20 : m_origin = New Geometry.Point3d(m_origin.X, DxfWriter.ToDouble(value), m_origin.Z)
-                Case 30 : m_origin = New Geometry.Point3d(m_origin.X, m_origin.Y, DxfWriter.ToDouble(value))
+                Case 10, 20, 30 : m_origin = DxfCoord(m_origin, code, DxfWriter.ToDouble(value))
                 Case 4 : m_comments = value
             End Select
         End Sub
@@ -714,15 +712,9 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
             Dim v = DxfWriter.ToDouble(value)
             Select Case code
-                Case 10 : m_origin = New Geometry.Point3d(v, m_origin.Y, m_origin.Z)
-                Case 20 : m_origin = New Geometry.Point3d(m_origin.X, v, m_origin.Z)
-                Case 30 : m_origin = New Geometry.Point3d(m_origin.X, m_origin.Y, v)
-                Case 11 : m_xAxis = New Geometry.Vector3d(v, m_xAxis.Y, m_xAxis.Z)
-                Case 21 : m_xAxis = New Geometry.Vector3d(m_xAxis.X, v, m_xAxis.Z)
-                Case 31 : m_xAxis = New Geometry.Vector3d(m_xAxis.X, m_xAxis.Y, v)
-                Case 12 : m_yAxis = New Geometry.Vector3d(v, m_yAxis.Y, m_yAxis.Z)
-                Case 22 : m_yAxis = New Geometry.Vector3d(m_yAxis.X, v, m_yAxis.Z)
-                Case 32 : m_yAxis = New Geometry.Vector3d(m_yAxis.X, m_yAxis.Y, v)
+                Case 10, 20, 30 : m_origin = DxfCoord(m_origin, code, v)
+                Case 11, 21, 31 : m_xAxis = DxfCoord(m_xAxis, code, v)
+                Case 12, 22, 32 : m_yAxis = DxfCoord(m_yAxis, code, v)
                 Case Else : MyBase.DxfIn(code, value)
             End Select
         End Sub
@@ -820,12 +812,8 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Case 41 : m_width = v
                 Case 10 : m_center = New Geometry.Point2d(v, m_center.Y)
                 Case 20 : m_center = New Geometry.Point2d(m_center.X, v)
-                Case 11 : m_direction = New Geometry.Vector3d(v, m_direction.Y, m_direction.Z)
-                Case 21 : m_direction = New Geometry.Vector3d(m_direction.X, v, m_direction.Z)
-                Case 31 : m_direction = New Geometry.Vector3d(m_direction.X, m_direction.Y, v)
-                Case 12 : m_target = New Geometry.Point3d(v, m_target.Y, m_target.Z)
-                Case 22 : m_target = New Geometry.Point3d(m_target.X, v, m_target.Z)
-                Case 32 : m_target = New Geometry.Point3d(m_target.X, m_target.Y, v)
+                Case 11, 21, 31 : m_direction = DxfCoord(m_direction, code, v)
+                Case 12, 22, 32 : m_target = DxfCoord(m_target, code, v)
                 Case 50 : m_twist = v * Math.PI / 180
                 Case Else : MyBase.DxfIn(code, value)
             End Select

@@ -998,15 +998,9 @@ Namespace Autodesk.AutoCAD.EditorInput
                     v = v * Math.PI / 180
                 ElseIf TryPoint(a, m_lastPoint, pt) Then
                     Dim b As Point3d = options.BasePoint
-                    If Not options.UseBasePoint Then
-                        b = pt
-                        Dim a2 As String = ReadAnswer("Specify second point: ")
-                        If a2 Is Nothing Then Return New PromptDoubleResult(PromptStatus.Cancel, "", 0)
-                        If Not TryPoint(a2, b, pt) Then
-                            CommandLine.Write("Invalid point." & vbLf)
-                            Continue Do
-                        End If
-                    End If
+                    Dim st As PromptStatus = SecondPoint(options.UseBasePoint, b, pt)
+                    If st = PromptStatus.Cancel Then Return New PromptDoubleResult(PromptStatus.Cancel, "", 0)
+                    If st <> PromptStatus.OK Then Continue Do
                     v = Math.Atan2(pt.Y - b.Y, pt.X - b.X)
                     If v < 0 Then v += 2 * Math.PI
                 Else
@@ -1025,6 +1019,7 @@ Namespace Autodesk.AutoCAD.EditorInput
 
         Private Function ReadNumber(ByVal options As PromptNumericalOptions, ByVal defaultValue As Double, ByVal distance As Boolean) As PromptDoubleResult
             Dim dist As PromptDistanceOptions = TryCast(options, PromptDistanceOptions)
+            Dim invalid As String = If(distance, "Requires numeric distance or two points.", "Requires a numeric value.") & vbLf
             Do
                 Dim a As String = ReadAnswer(options.PromptText())
                 If a Is Nothing Then Return New PromptDoubleResult(PromptStatus.Cancel, "", 0)
@@ -1032,35 +1027,39 @@ Namespace Autodesk.AutoCAD.EditorInput
                     If options.UseDefaultValue Then Return New PromptDoubleResult(PromptStatus.OK, "", defaultValue)
                     If options.Keywords.Default <> "" Then Return New PromptDoubleResult(PromptStatus.Keyword, options.Keywords.Default, 0)
                     If options.AllowNone Then Return New PromptDoubleResult(PromptStatus.None, "", 0)
-                    CommandLine.Write(If(distance, "Requires numeric distance or two points.", "Requires a numeric value.") & vbLf)
+                    CommandLine.Write(invalid)
                     Continue Do
                 End If
                 Dim v As Double, pt As Point3d
                 If TryNumber(a, v) Then
                 ElseIf distance AndAlso TryPoint(a, m_lastPoint, pt) Then
-                    Dim b As Point3d
-                    If dist IsNot Nothing AndAlso dist.UseBasePoint Then
-                        b = dist.BasePoint
-                    Else
-                        b = pt
-                        Dim a2 As String = ReadAnswer("Specify second point: ")
-                        If a2 Is Nothing Then Return New PromptDoubleResult(PromptStatus.Cancel, "", 0)
-                        If Not TryPoint(a2, b, pt) Then
-                            CommandLine.Write("Invalid point." & vbLf)
-                            Continue Do
-                        End If
-                    End If
+                    Dim b As Point3d = If(dist Is Nothing, pt, dist.BasePoint)
+                    Dim st As PromptStatus = SecondPoint(dist IsNot Nothing AndAlso dist.UseBasePoint, b, pt)
+                    If st = PromptStatus.Cancel Then Return New PromptDoubleResult(PromptStatus.Cancel, "", 0)
+                    If st <> PromptStatus.OK Then Continue Do
                     v = b.DistanceTo(pt)
                 Else
                     Dim kw As String = KeywordAnswer(options, a, options.AllowArbitraryInput)
                     If kw IsNot Nothing Then Return New PromptDoubleResult(PromptStatus.Keyword, kw, 0)
-                    CommandLine.Write(If(distance, "Requires numeric distance or two points.", "Requires a numeric value.") & vbLf)
+                    CommandLine.Write(invalid)
                     Continue Do
                 End If
                 Dim msg As String = CheckLimits(options, v)
                 If msg Is Nothing Then Return New PromptDoubleResult(PromptStatus.OK, "", v)
                 CommandLine.Write(msg & vbLf)
             Loop
+        End Function
+
+        ' A distance or angle given by points: from the base point b to pt, or (without a base point) from pt to a
+        ' second point asked next. OK, Cancel, or Error after an invalid point.
+        Private Function SecondPoint(ByVal useBase As Boolean, ByRef b As Point3d, ByRef pt As Point3d) As PromptStatus
+            If useBase Then Return PromptStatus.OK
+            b = pt
+            Dim a2 As String = ReadAnswer("Specify second point: ")
+            If a2 Is Nothing Then Return PromptStatus.Cancel
+            If TryPoint(a2, b, pt) Then Return PromptStatus.OK
+            CommandLine.Write("Invalid point." & vbLf)
+            Return PromptStatus.Error
         End Function
 
         Private Shared Function CheckLimits(ByVal options As PromptNumericalOptions, ByVal v As Double) As String
@@ -1174,7 +1173,6 @@ Namespace Autodesk.AutoCAD.EditorInput
                 Next
                 CommandLine.Write(found.Count & " found" & If(found.Count <> ok.Count, ", " & (found.Count - ok.Count) & " were filtered out", "") & ", " & ids.Count & " total" & vbLf)
             Loop
-            If ids.Count = 0 Then Return New PromptSelectionResult(PromptStatus.Error, Nothing)
             Return Selected(ids)
         End Function
 
@@ -1184,9 +1182,7 @@ Namespace Autodesk.AutoCAD.EditorInput
         End Function
 
         Public Function SelectAll(ByVal filter As SelectionFilter) As PromptSelectionResult
-            Dim ids As List(Of ObjectId) = Filtered(SpaceEntities(), filter)
-            If ids.Count = 0 Then Return New PromptSelectionResult(PromptStatus.Error, Nothing)
-            Return Selected(ids)
+            Return Selected(Filtered(SpaceEntities(), filter))
         End Function
 
         ''' <summary>An entity by its handle (also one inside a block definition), or a point: the entity nearest to it,
@@ -1250,9 +1246,7 @@ Namespace Autodesk.AutoCAD.EditorInput
                     If e IsNot Nothing AndAlso Crosses(e, poly) Then ids.Add(id)
                 Next
             End Using
-            ids = Filtered(ids, filter)
-            If ids.Count = 0 Then Return New PromptSelectionResult(PromptStatus.Error, Nothing)
-            Return Selected(ids)
+            Return Selected(Filtered(ids, filter))
         End Function
 
         ' A curve crosses when one of its sampled points lies inside or one of its pieces cuts an edge; other entities
@@ -1334,7 +1328,9 @@ Namespace Autodesk.AutoCAD.EditorInput
             SetImpliedSelection(If(selectionSet Is Nothing, New ObjectId() {}, selectionSet.GetObjectIds()))
         End Sub
 
+        ' The selection made (it becomes the previous one); Error when it is empty.
         Private Function Selected(ByVal ids As List(Of ObjectId)) As PromptSelectionResult
+            If ids.Count = 0 Then Return New PromptSelectionResult(PromptStatus.Error, Nothing)
             m_previous = New List(Of ObjectId)(ids)
             Return New PromptSelectionResult(PromptStatus.OK, New SelectionSet(ids))
         End Function

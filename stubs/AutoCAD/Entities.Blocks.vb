@@ -164,8 +164,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Dim sz = If(z2.DotProduct(n2) < 0, -1.0, 1.0)
             m_position = m_position.TransformBy(m)
             m_normal = n2
-            m_rotation = SegMath.OcsAngle(x2, n2)
-            If m_rotation < 0 Then m_rotation += 2 * Math.PI
+            m_rotation = SegMath.OcsAngle2Pi(x2, n2)
             m_scale = New Scale3d(m_scale.X * x2.Length, m_scale.Y * y2.Length, m_scale.Z * z2.Length * sz)
             For Each a In m_attributes
                 a.AssertWriteEnabled()
@@ -202,13 +201,8 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Function
 
         Friend Function AttributeIds() As List(Of ObjectId)
-            Dim db = Database
-            Dim r As New List(Of ObjectId)
-            For Each a In m_attributes
-                If a.Database Is Nothing AndAlso db IsNot Nothing Then db.AddObject(a, Me.ObjectId, 0)
-                If Not a.IsErased Then r.Add(a.ObjectId)
-            Next
-            Return r
+            AddOwned(m_attributes)
+            Return m_attributes.Where(Function(a) Not a.IsErased).Select(Function(a) a.ObjectId).ToList()
         End Function
 
         Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)

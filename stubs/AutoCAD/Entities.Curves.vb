@@ -20,11 +20,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Function
 
         Protected Friend Overrides Function ExtentPoints() As List(Of Point3d)
-            Dim pts As New List(Of Point3d)
-            For Each s In Segs()
-                s.AddExtentPoints(pts)
-            Next
-            Return pts
+            Return SegMath.ExtentPointsOf(Segs())
         End Function
 
         Friend Overridable ReadOnly Property ClosedCore As Boolean
@@ -167,21 +163,19 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return p - dir * ((p - origin).DotProduct(n) / dir.DotProduct(n))
         End Function
 
-        ''' <summary>Entities for the segments: lines and arcs with this curve's properties.</summary>
-        Friend Function SegEntities() As List(Of Entity)
-            Dim r As New List(Of Entity)
-            For Each s In Segs()
-                Dim e As Entity
-                If s.IsArc Then
-                    e = Arc.FromSeg(s)
-                Else
-                    e = New Line(s.P0, s.P1)
-                End If
-                e.SetPropertiesFrom(Me)
-                r.Add(e)
-            Next
-            Return r
-        End Function
+        ''' <summary>A circle or arc stays one in a projection only onto a plane along its normal (else NotApplicable).</summary>
+        Friend Shared Sub CheckArcProjection(ByVal normal As Vector3d, ByVal n As Vector3d, ByVal dir As Vector3d)
+            If Math.Abs(Math.Abs(normal.DotProduct(n.GetNormal())) - 1) > 0.000000001 OrElse Math.Abs(Math.Abs(dir.GetNormal().DotProduct(n.GetNormal())) - 1) > 0.000000001 Then Throw New Exception(ErrorStatus.NotApplicable)
+        End Sub
+
+        ''' <summary>The AcDbCircle codes of circles and arcs.</summary>
+        Friend Shared Sub WriteCircleCodes(ByVal w As DxfWriter, ByVal center As Point3d, ByVal radius As Double, ByVal normal As Vector3d, ByVal thickness As Double)
+            w.Write(100, "AcDbCircle")
+            If thickness <> 0 Then w.Write(39, thickness)
+            w.Write(10, SegMath.WcsToOcs(center, normal))
+            w.Write(40, radius)
+            If normal <> Vector3d.ZAxis Then w.Write(210, normal)
+        End Sub
 
         ''' <summary>Pieces of the curve between the given points (sorted along the curve; closed curves wrap round).</summary>
         Public Function GetSplitCurves(ByVal points As Point3dCollection) As DBObjectCollection
@@ -240,8 +234,9 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return c
         End Function
 
-        ''' <summary>A curve of this kind made of the segments (default: a polyline in this curve's plane).</summary>
+        ''' <summary>A curve of this kind made of the segments (default: an arc for a single arc piece, else a polyline in this curve's plane).</summary>
         Friend Overridable Function FromSegs(ByVal pieces As List(Of Seg)) As Curve
+            If pieces.Count = 1 AndAlso pieces(0).IsArc Then Return Arc.FromSeg(pieces(0))
             Return Polyline.FromSegs(pieces, PlaneNormal)
         End Function
 
@@ -320,10 +315,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             m_end = m_end.TransformBy(m)
             m_normal = m_normal.TransformBy(m).GetNormal()
         End Sub
-
-        Friend Overrides Function ExplodeCore() As List(Of Entity)
-            Throw New Exception(ErrorStatus.NotApplicable)
-        End Function
 
         Friend Overrides Function FromSegs(ByVal pieces As List(Of Seg)) As Curve
             Return New Line(pieces(0).P0, pieces(pieces.Count - 1).P1)
@@ -432,18 +423,9 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             m_normal = If(n2.DotProduct(w.TransformBy(m)) < 0, -n2, n2)
         End Sub
 
-        Friend Overrides Function ExplodeCore() As List(Of Entity)
-            Throw New Exception(ErrorStatus.NotApplicable)
-        End Function
-
         Public Overrides Sub GetStretchPoints(ByVal stretchPoints As Point3dCollection)
             stretchPoints.Add(m_center)
         End Sub
-
-        Friend Overrides Function FromSegs(ByVal pieces As List(Of Seg)) As Curve
-            If pieces.Count = 1 Then Return Arc.FromSeg(pieces(0))
-            Return MyBase.FromSegs(pieces)
-        End Function
 
         Friend Overrides Function OffsetCore(ByVal d As Double) As Curve
             If m_radius + d <= 0 Then Throw New Exception(ErrorStatus.InvalidInput)
@@ -453,7 +435,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Function
 
         Friend Overrides Function ProjectCore(ByVal origin As Point3d, ByVal n As Vector3d, ByVal dir As Vector3d) As Curve
-            If Math.Abs(Math.Abs(m_normal.DotProduct(n.GetNormal())) - 1) > 0.000000001 OrElse Math.Abs(Math.Abs(dir.GetNormal().DotProduct(n.GetNormal())) - 1) > 0.000000001 Then Throw New Exception(ErrorStatus.NotApplicable)
+            CheckArcProjection(m_normal, n, dir)
             Dim c = DirectCast(Me.Clone(), Circle)
             c.m_center = ProjectPoint(m_center, origin, n, dir)
             Return c
@@ -461,11 +443,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             MyBase.DxfOut(w)
-            w.Write(100, "AcDbCircle")
-            If m_thickness <> 0 Then w.Write(39, m_thickness)
-            w.Write(10, SegMath.WcsToOcs(m_center, m_normal))
-            w.Write(40, m_radius)
-            If m_normal <> Vector3d.ZAxis Then w.Write(210, m_normal)
+            WriteCircleCodes(w, m_center, m_radius, m_normal, m_thickness)
         End Sub
 
         Private m_ocsCenter As Point3d
@@ -577,15 +555,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             m_center = a.m_center : m_radius = a.m_radius : m_normal = a.m_normal : m_start = a.m_start : m_end = a.m_end
         End Sub
 
-        Friend Overrides Function ExplodeCore() As List(Of Entity)
-            Throw New Exception(ErrorStatus.NotApplicable)
-        End Function
-
-        Friend Overrides Function FromSegs(ByVal pieces As List(Of Seg)) As Curve
-            If pieces.Count = 1 Then Return FromSeg(pieces(0))
-            Return MyBase.FromSegs(pieces)
-        End Function
-
         Friend Overrides Function OffsetCore(ByVal d As Double) As Curve
             If m_radius + d <= 0 Then Throw New Exception(ErrorStatus.InvalidInput)
             Dim c = DirectCast(Me.Clone(), Arc)
@@ -594,7 +563,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Function
 
         Friend Overrides Function ProjectCore(ByVal origin As Point3d, ByVal n As Vector3d, ByVal dir As Vector3d) As Curve
-            If Math.Abs(Math.Abs(m_normal.DotProduct(n.GetNormal())) - 1) > 0.000000001 OrElse Math.Abs(Math.Abs(dir.GetNormal().DotProduct(n.GetNormal())) - 1) > 0.000000001 Then Throw New Exception(ErrorStatus.NotApplicable)
+            CheckArcProjection(m_normal, n, dir)
             Dim c = DirectCast(Me.Clone(), Arc)
             c.m_center = ProjectPoint(m_center, origin, n, dir)
             Return c
@@ -602,11 +571,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             MyBase.DxfOut(w)
-            w.Write(100, "AcDbCircle")
-            If m_thickness <> 0 Then w.Write(39, m_thickness)
-            w.Write(10, SegMath.WcsToOcs(m_center, m_normal))
-            w.Write(40, m_radius)
-            If m_normal <> Vector3d.ZAxis Then w.Write(210, m_normal)
+            WriteCircleCodes(w, m_center, m_radius, m_normal, m_thickness)
             w.Write(100, "AcDbArc")
             w.Write(50, m_start * 180 / Math.PI)
             w.Write(51, m_end * 180 / Math.PI)
@@ -786,7 +751,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Sub
 
         Friend Overrides Function ExplodeCore() As List(Of Entity)
-            Return SegEntities()
+            Return SegEntities(Segs())
         End Function
 
         Public Overrides Sub GetStretchPoints(ByVal stretchPoints As Point3dCollection)

@@ -162,12 +162,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         ''' <summary>Plane axes of a normal by AutoCAD's arbitrary axis algorithm (OCS): X = u, Y = v, Z = w.</summary>
         Friend Sub Axes(ByVal n As Vector3d, ByRef u As Vector3d, ByRef v As Vector3d, ByRef w As Vector3d)
             w = If(n.Length < 0.000000000001, Vector3d.ZAxis, n.GetNormal())
-            If Math.Abs(w.X) < 1.0 / 64 AndAlso Math.Abs(w.Y) < 1.0 / 64 Then
-                u = Vector3d.YAxis.CrossProduct(w).GetNormal()
-            Else
-                u = Vector3d.ZAxis.CrossProduct(w).GetNormal()
-            End If
-            v = w.CrossProduct(u).GetNormal()
+            Plane.ArbitraryAxes(w, u, v)
         End Sub
 
         ''' <summary>WCS point of an OCS point (x, y, elevation) of normal n, and back.</summary>
@@ -197,6 +192,21 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return u * Math.Cos(angle) + v * Math.Sin(angle)
         End Function
 
+        ''' <summary>OcsAngle brought into [0, 2π] (a negative angle plus 2π).</summary>
+        Friend Function OcsAngle2Pi(ByVal d As Vector3d, ByVal n As Vector3d) As Double
+            Dim a = OcsAngle(d, n)
+            Return If(a < 0, a + 2 * Math.PI, a)
+        End Function
+
+        ''' <summary>Points whose box is the extents of the segments.</summary>
+        Friend Function ExtentPointsOf(ByVal segs As List(Of Seg)) As List(Of Point3d)
+            Dim pts As New List(Of Point3d)
+            For Each s In segs
+                s.AddExtentPoints(pts)
+            Next
+            Return pts
+        End Function
+
         ''' <summary>Point or vector with the coordinate of a DXF code replaced (x0/x1 X, x0+10 Y, x0+20 Z; 210/220/230 too).</summary>
         Friend Function DxfCoord(ByVal p As Point3d, ByVal code As Integer, ByVal d As Double) As Point3d
             Dim axis = (code Mod 100) \ 10 - 1
@@ -204,8 +214,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Function
 
         Friend Function DxfCoord(ByVal v As Vector3d, ByVal code As Integer, ByVal d As Double) As Vector3d
-            Dim axis = (code Mod 100) \ 10 - 1
-            Return New Vector3d(If(axis = 0, d, v.X), If(axis = 1, d, v.Y), If(axis = 2, d, v.Z))
+            Return DxfCoord(New Point3d(v.X, v.Y, v.Z), code, d).GetAsVector()
         End Function
 
         Friend Function TotalLength(ByVal segs As List(Of Seg)) As Double

@@ -88,6 +88,11 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend Points As List(Of Point2d)
         Friend Bulges As List(Of Double)
         Friend Sources As List(Of ObjectId)
+
+        ''' <summary>A loop of the type without vertices yet.</summary>
+        Friend Shared Function Empty(ByVal loopType As Integer) As HatchLoopData
+            Return New HatchLoopData With {.LoopType = loopType, .Points = New List(Of Point2d), .Bulges = New List(Of Double), .Sources = New List(Of ObjectId)}
+        End Function
     End Structure
 
     ''' <summary>Hatch (fill) with boundary loops; loops from curves are taken over as their outlines.</summary>
@@ -149,7 +154,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         ''' <summary>Loop from curves given by id (each curve's outline; open curves are closed by a straight line).</summary>
         Public Sub AppendLoop(ByVal loopType As HatchLoopTypes, ByVal dbObjIds As ObjectIdCollection)
             AssertWriteEnabled()
-            Dim lp As New HatchLoopData With {.LoopType = CInt(loopType), .Points = New List(Of Point2d), .Bulges = New List(Of Double), .Sources = New List(Of ObjectId)}
+            Dim lp = HatchLoopData.Empty(CInt(loopType))
             For Each id As ObjectId In dbObjIds
                 Dim c = TryCast(id.Target, Curve)
                 If c Is Nothing Then Throw New Exception(ErrorStatus.InvalidInput)
@@ -168,7 +173,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         ''' <summary>Loop from vertices and bulges (OCS of the hatch).</summary>
         Public Sub AppendLoop(ByVal loopType As HatchLoopTypes, ByVal vertices As Point2dCollection, ByVal bulges As DoubleCollection)
             AssertWriteEnabled()
-            Dim lp As New HatchLoopData With {.LoopType = CInt(loopType) Or CInt(HatchLoopTypes.Polyline), .Points = New List(Of Point2d), .Bulges = New List(Of Double), .Sources = New List(Of ObjectId)}
+            Dim lp = HatchLoopData.Empty(CInt(loopType) Or CInt(HatchLoopTypes.Polyline))
             For i As Integer = 0 To vertices.Count - 1
                 ' a last vertex repeating the first only closes the loop
                 If i = vertices.Count - 1 AndAlso i > 0 AndAlso vertices(i) = vertices(0) Then Exit For
@@ -198,11 +203,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Function
 
         Protected Friend Overrides Function ExtentPoints() As List(Of Point3d)
-            Dim pts As New List(Of Point3d)
-            For Each s In OutlineSegs()
-                s.AddExtentPoints(pts)
-            Next
-            Return pts
+            Return SegMath.ExtentPointsOf(OutlineSegs())
         End Function
 
         Friend Overrides Sub TransformCore(ByVal m As Matrix3d)
@@ -213,7 +214,8 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             If mirrored Then n2 = -n2
             Dim loops As New List(Of HatchLoopData)
             For Each lp In m_loops
-                Dim nl As New HatchLoopData With {.LoopType = lp.LoopType, .Points = New List(Of Point2d), .Bulges = New List(Of Double), .Sources = New List(Of ObjectId)(lp.Sources)}
+                Dim nl = HatchLoopData.Empty(lp.LoopType)
+                nl.Sources.AddRange(lp.Sources)
                 For i As Integer = 0 To lp.Points.Count - 1
                     Dim o = SegMath.WcsToOcs(SegMath.OcsToWcs(lp.Points(i).X, lp.Points(i).Y, m_elevation, m_normal).TransformBy(m), n2)
                     nl.Points.Add(New Point2d(o.X, o.Y))
@@ -297,7 +299,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Case 52 : m_patternAngle = d * Math.PI / 180
                 Case 41 : m_patternScale = d
                 Case 92
-                    m_loops.Add(New HatchLoopData With {.LoopType = DxfWriter.ToInt(value), .Points = New List(Of Point2d), .Bulges = New List(Of Double), .Sources = New List(Of ObjectId)})
+                    m_loops.Add(HatchLoopData.Empty(DxfWriter.ToInt(value)))
                     m_readLoop = m_loops.Count - 1
                 Case 210, 220, 230 : m_normal = DxfCoord(m_normal, code, d)
                 Case Else : MyBase.DxfIn(code, value)
@@ -336,15 +338,10 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Public Property DimensionStyle As ObjectId
             Get
-                Dim db = NameDb
-                If db Is Nothing Then Return ObjectId.Null
-                Return EntTables.IdOf(db.DimStyleTableId, m_style)
+                Return EntTables.IdOf(If(NameDb?.DimStyleTableId, ObjectId.Null), m_style)
             End Get
             Set(ByVal value As ObjectId)
-                Dim r = TryCast(value.Target, SymbolTableRecord)
-                If r Is Nothing Then Throw New Exception(ErrorStatus.InvalidInput)
-                AssertWriteEnabled()
-                m_style = r.Name
+                m_style = RecordName(value)
             End Set
         End Property
 
@@ -353,10 +350,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Return m_style
             End Get
             Set(ByVal value As String)
-                Dim db = NameDb
-                If db IsNot Nothing AndAlso Not EntTables.Has(db.DimStyleTableId, value) Then Throw New Exception(ErrorStatus.KeyNotFound)
-                AssertWriteEnabled()
-                m_style = EntTables.TableName(If(db?.DimStyleTableId, ObjectId.Null), value)
+                m_style = CheckedName(NameDb?.DimStyleTableId, value)
             End Set
         End Property
 
@@ -764,9 +758,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
             Dim d = DxfWriter.ToDouble(value)
             If code >= 10 AndAlso code <= 33 AndAlso (code Mod 10) <= 3 Then
-                Dim i = code Mod 10, axis = code \ 10 - 1
-                Dim p = m_pts(i)
-                m_pts(i) = New Point3d(If(axis = 0, d, p.X), If(axis = 1, d, p.Y), If(axis = 2, d, p.Z))
+                m_pts(code Mod 10) = DxfCoord(m_pts(code Mod 10), code, d)
             ElseIf code = 70 Then
                 Dim f = DxfWriter.ToInt(value)
                 For i As Integer = 0 To 3
@@ -1032,11 +1024,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Function
 
         Protected Friend Overrides Function ExtentPoints() As List(Of Point3d)
-            Dim pts As New List(Of Point3d)
-            For Each s In m_loop
-                s.AddExtentPoints(pts)
-            Next
-            Return pts
+            Return SegMath.ExtentPointsOf(m_loop)
         End Function
 
         Friend Overrides Sub TransformCore(ByVal m As Matrix3d)
@@ -1046,13 +1034,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Sub
 
         Friend Overrides Function ExplodeCore() As List(Of Entity)
-            Dim r As New List(Of Entity)
-            For Each s In m_loop
-                Dim e As Entity = If(s.IsArc, CType(Arc.FromSeg(s), Entity), New Line(s.P0, s.P1))
-                e.SetPropertiesFrom(Me)
-                r.Add(e)
-            Next
-            Return r
+            Return SegEntities(m_loop)
         End Function
 
         ' The boundary as vertices with bulges (90 count, 10/20/30 vertex, 42 bulge) instead of the ACIS data of AutoCAD.

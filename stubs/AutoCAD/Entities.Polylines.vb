@@ -167,6 +167,14 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return pts
         End Function
 
+        ''' <summary>CurvePoints of the spline types: a B-spline of the vertices (8 pieces per span, as SPLINESEGS 8), no bulges.</summary>
+        Friend Function SplinePoints(ByVal degree As Integer, ByRef bulges As List(Of Double)) As List(Of Point3d)
+            Dim ctrl = m_vertices.Select(Function(v) VertexPoint(v)).ToList()
+            Dim pts = BSpline.Sample(ctrl, degree, m_closed, 8)
+            bulges = pts.Select(Function(p) 0.0).ToList()
+            Return pts
+        End Function
+
         Friend Overrides Function Segs() As List(Of Seg)
             Dim r As New List(Of Seg)
             Dim bulges As List(Of Double) = Nothing
@@ -205,13 +213,8 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         ''' <summary>Ids of the vertices (they join the polyline's database on first use).</summary>
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Dim ids As New List(Of ObjectId)
-            Dim db = Me.Database
-            For Each v In m_vertices
-                If v.Database Is Nothing AndAlso db IsNot Nothing Then db.AddObject(v, Me.ObjectId, 0)
-                ids.Add(v.ObjectId)
-            Next
-            Return ids.GetEnumerator()
+            AddOwned(m_vertices)
+            Return m_vertices.Select(Function(v) v.ObjectId).ToList().GetEnumerator()
         End Function
 
         Friend Overrides Sub TransformCore(ByVal m As Matrix3d)
@@ -222,7 +225,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Sub
 
         Friend Overrides Function ExplodeCore() As List(Of Entity)
-            Return SegEntities()
+            Return SegEntities(Segs())
         End Function
 
         Public Overrides Sub GetStretchPoints(ByVal stretchPoints As Point3dCollection)
@@ -273,10 +276,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Function
 
         Friend Overrides Function DxfSubObjects() As IEnumerable(Of DBObject)
-            Dim db = Me.Database
-            For Each v In m_vertices
-                If v.Database Is Nothing AndAlso db IsNot Nothing Then db.AddObject(v, Me.ObjectId, 0)
-            Next
+            AddOwned(m_vertices)
             Return m_vertices.Cast(Of DBObject)().ToList()
         End Function
 
@@ -329,13 +329,9 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
         End Property
 
-        ''' <summary>Spline types run through a B-spline of the vertices (8 pieces per span, as SPLINESEGS 8).</summary>
         Friend Overrides Function CurvePoints(ByRef bulges As List(Of Double)) As List(Of Point3d)
             If m_type <> Poly2dType.CubicSplinePoly AndAlso m_type <> Poly2dType.QuadSplinePoly Then Return MyBase.CurvePoints(bulges)
-            Dim ctrl = m_vertices.Select(Function(v) VertexPoint(v)).ToList()
-            Dim pts = BSpline.Sample(ctrl, If(m_type = Poly2dType.CubicSplinePoly, 3, 2), m_closed, 8)
-            bulges = pts.Select(Function(p) 0.0).ToList()
-            Return pts
+            Return SplinePoints(If(m_type = Poly2dType.CubicSplinePoly, 3, 2), bulges)
         End Function
 
         Friend Overrides Function FromSegs(ByVal pieces As List(Of Seg)) As Curve
@@ -428,10 +424,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Friend Overrides Function CurvePoints(ByRef bulges As List(Of Double)) As List(Of Point3d)
             If m_type = Poly3dType.SimplePoly Then Return MyBase.CurvePoints(bulges)
-            Dim ctrl = m_vertices.Select(Function(v) VertexPoint(v)).ToList()
-            Dim pts = BSpline.Sample(ctrl, If(m_type = Poly3dType.CubicSplinePoly, 3, 2), m_closed, 8)
-            bulges = pts.Select(Function(p) 0.0).ToList()
-            Return pts
+            Return SplinePoints(If(m_type = Poly3dType.CubicSplinePoly, 3, 2), bulges)
         End Function
 
         Friend Overrides Function FromSegs(ByVal pieces As List(Of Seg)) As Curve

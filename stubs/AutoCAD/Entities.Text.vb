@@ -130,8 +130,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Private Sub AdjustAlignedFit()
             Dim d As Vector3d = m_alignment - m_position
             If d.Length < 0.000000000001 Then Return
-            m_rotation = SegMath.OcsAngle(d, m_normal)
-            If m_rotation < 0 Then m_rotation += 2 * Math.PI
+            m_rotation = SegMath.OcsAngle2Pi(d, m_normal)
             Dim n = PlainLength(m_text)
             If n = 0 Then Return
             If m_hmode = TextHorizontalMode.TextAlign Then
@@ -233,18 +232,20 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Public Property TextStyleId As ObjectId
             Get
-                Dim db = NameDb
-                If db Is Nothing Then Return ObjectId.Null
-                ResolveDefaults()
-                Return EntTables.IdOf(db.TextStyleTableId, If(m_style, CurrentName(db.Textstyle, "Standard")))
+                Return StyleIdOf(Me, m_style)
             End Get
             Set(ByVal value As ObjectId)
-                Dim r = TryCast(value.Target, SymbolTableRecord)
-                If r Is Nothing Then Throw New Exception(ErrorStatus.InvalidInput)
-                AssertWriteEnabled()
-                m_style = r.Name
+                m_style = RecordName(value)
             End Set
         End Property
+
+        ''' <summary>Id of the text style of a text entity (not set: the database's current one); Null without a database.</summary>
+        Friend Shared Function StyleIdOf(ByVal e As Entity, ByVal style As String) As ObjectId
+            Dim db = e.NameDb
+            If db Is Nothing Then Return ObjectId.Null
+            e.ResolveDefaults() ' a style not set yet becomes the current one, as looked up below
+            Return EntTables.IdOf(db.TextStyleTableId, If(style, CurrentName(db.Textstyle, "Standard")))
+        End Function
 
         Friend Overrides Sub ResolveMoreDefaults(ByVal db As Database)
             If m_style Is Nothing Then m_style = CurrentName(db.Textstyle, "Standard")
@@ -280,8 +281,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             m_position = pos.TransformBy(m)
             m_alignment = m_alignment.TransformBy(m)
             m_normal = n2.GetNormal()
-            m_rotation = SegMath.OcsAngle(x2, m_normal)
-            If m_rotation < 0 Then m_rotation += 2 * Math.PI
+            m_rotation = SegMath.OcsAngle2Pi(x2, m_normal)
             Dim hs = y2.Length
             m_height *= hs
             If hs > 0 Then m_widthFactor *= x2.Length / hs
@@ -345,6 +345,27 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend Sub SetVerticalFromDxf(ByVal value As String)
             m_vmode = CType(DxfWriter.ToInt(value), TextVerticalMode)
         End Sub
+
+        ''' <summary>Codes of attributes and attribute definitions: tag, flags (1 invisible, 2 constant), vertical mode.</summary>
+        Friend Sub WriteAttributeCodes(ByVal w As DxfWriter, ByVal tag As String, ByVal invisible As Boolean, ByVal constant As Boolean)
+            w.Write(2, tag)
+            w.Write(70, If(invisible, 1, 0) Or If(constant, 2, 0))
+            If m_vmode <> TextVerticalMode.TextBase Then w.Write(74, CInt(m_vmode))
+        End Sub
+
+        ''' <summary>Reads one of those codes (73 is passed over there); False for other codes.</summary>
+        Friend Function ReadAttributeCode(ByVal code As Integer, ByVal value As String, ByRef tag As String, ByRef invisible As Boolean, ByRef constant As Boolean) As Boolean
+            Select Case code
+                Case 2 : tag = value
+                Case 70
+                    Dim f = DxfWriter.ToInt(value)
+                    invisible = (f And 1) <> 0 : constant = (f And 2) <> 0
+                Case 74 : SetVerticalFromDxf(value)
+                Case 73
+                Case Else : Return False
+            End Select
+            Return True
+        End Function
 
         Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
             If code = 73 Then
@@ -449,16 +470,10 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Public Property TextStyleId As ObjectId
             Get
-                Dim db = NameDb
-                If db Is Nothing Then Return ObjectId.Null
-                ResolveDefaults()
-                Return EntTables.IdOf(db.TextStyleTableId, If(m_style, CurrentName(db.Textstyle, "Standard")))
+                Return DBText.StyleIdOf(Me, m_style)
             End Get
             Set(ByVal value As ObjectId)
-                Dim r = TryCast(value.Target, SymbolTableRecord)
-                If r Is Nothing Then Throw New Exception(ErrorStatus.InvalidInput)
-                AssertWriteEnabled()
-                m_style = r.Name
+                m_style = RecordName(value)
             End Set
         End Property
 
@@ -517,8 +532,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Dim x2 = xd.TransformBy(m), y2 = yd.TransformBy(m)
             m_location = m_location.TransformBy(m)
             m_normal = x2.CrossProduct(y2).GetNormal()
-            m_rotation = SegMath.OcsAngle(x2, m_normal)
-            If m_rotation < 0 Then m_rotation += 2 * Math.PI
+            m_rotation = SegMath.OcsAngle2Pi(x2, m_normal)
             m_height *= y2.Length
             m_width *= x2.Length
         End Sub
@@ -573,8 +587,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             If m_style Is Nothing Then m_style = "Standard"
             m_normal = m_normal.GetNormal()
             If m_xdir.Length > 0 Then
-                m_rotation = SegMath.OcsAngle(m_xdir, m_normal)
-                If m_rotation < 0 Then m_rotation += 2 * Math.PI
+                m_rotation = SegMath.OcsAngle2Pi(m_xdir, m_normal)
             End If
         End Sub
 
@@ -667,23 +680,16 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Friend Overrides Sub DxfOutTail(ByVal w As DxfWriter)
             w.Write(100, "AcDbAttribute")
-            w.Write(2, m_tag)
-            w.Write(70, If(m_invisible, 1, 0) Or If(m_constant, 2, 0))
-            If VerticalMode <> TextVerticalMode.TextBase Then w.Write(74, CInt(VerticalMode))
+            WriteAttributeCodes(w, m_tag, m_invisible, m_constant)
             If m_isMText Then w.Write(71, 4)
         End Sub
 
         Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
-            Select Case code
-                Case 2 : m_tag = value
-                Case 70
-                    Dim f = DxfWriter.ToInt(value)
-                    m_invisible = (f And 1) <> 0 : m_constant = (f And 2) <> 0
-                Case 74 : SetVerticalFromDxf(value)
-                Case 73
-                Case 71 : m_isMText = (DxfWriter.ToInt(value) And 4) <> 0
-                Case Else : MyBase.DxfIn(code, value)
-            End Select
+            If code = 71 Then
+                m_isMText = (DxfWriter.ToInt(value) And 4) <> 0
+            ElseIf Not ReadAttributeCode(code, value, m_tag, m_invisible, m_constant) Then
+                MyBase.DxfIn(code, value)
+            End If
         End Sub
 
     End Class
@@ -748,22 +754,15 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend Overrides Sub DxfOutTail(ByVal w As DxfWriter)
             w.Write(100, "AcDbAttributeDefinition")
             w.Write(3, m_prompt)
-            w.Write(2, m_tag)
-            w.Write(70, If(m_invisible, 1, 0) Or If(m_constant, 2, 0))
-            If VerticalMode <> TextVerticalMode.TextBase Then w.Write(74, CInt(VerticalMode))
+            WriteAttributeCodes(w, m_tag, m_invisible, m_constant)
         End Sub
 
         Protected Friend Overrides Sub DxfIn(ByVal code As Integer, ByVal value As String)
-            Select Case code
-                Case 2 : m_tag = value
-                Case 3 : m_prompt = value
-                Case 70
-                    Dim f = DxfWriter.ToInt(value)
-                    m_invisible = (f And 1) <> 0 : m_constant = (f And 2) <> 0
-                Case 74 : SetVerticalFromDxf(value)
-                Case 73
-                Case Else : MyBase.DxfIn(code, value)
-            End Select
+            If code = 3 Then
+                m_prompt = value
+            ElseIf Not ReadAttributeCode(code, value, m_tag, m_invisible, m_constant) Then
+                MyBase.DxfIn(code, value)
+            End If
         End Sub
 
     End Class

@@ -135,29 +135,37 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
         End Property
 
+        ''' <summary>For a name setter: the name as the table (of the entity's database) spells it; KeyNotFound when missing there.</summary>
+        Friend Function CheckedName(ByVal tableId As ObjectId?, ByVal value As String) As String
+            Dim t = If(tableId, ObjectId.Null)
+            If Not EntTables.Has(t, value) Then Throw New Exception(ErrorStatus.KeyNotFound)
+            AssertWriteEnabled()
+            Return EntTables.TableName(t, value)
+        End Function
+
+        ''' <summary>For an id setter: the name of the symbol table record; InvalidInput when the id is none.</summary>
+        Friend Function RecordName(ByVal value As ObjectId) As String
+            Dim r = TryCast(value.Target, SymbolTableRecord)
+            If r Is Nothing Then Throw New Exception(ErrorStatus.InvalidInput)
+            AssertWriteEnabled()
+            Return r.Name
+        End Function
+
         Public Property Layer As String
             Get
                 Return LayerName
             End Get
             Set(ByVal value As String)
-                Dim db = NameDb
-                If db IsNot Nothing AndAlso Not EntTables.Has(db.LayerTableId, value) Then Throw New Exception(ErrorStatus.KeyNotFound)
-                AssertWriteEnabled()
-                m_layer = EntTables.TableName(If(db?.LayerTableId, ObjectId.Null), value)
+                m_layer = CheckedName(NameDb?.LayerTableId, value)
             End Set
         End Property
 
         Public Property LayerId As ObjectId
             Get
-                Dim db = NameDb
-                If db Is Nothing Then Return ObjectId.Null
-                Return EntTables.IdOf(db.LayerTableId, LayerName)
+                Return EntTables.IdOf(If(NameDb?.LayerTableId, ObjectId.Null), LayerName)
             End Get
             Set(ByVal value As ObjectId)
-                Dim r = TryCast(value.Target, SymbolTableRecord)
-                If r Is Nothing Then Throw New Exception(ErrorStatus.InvalidInput)
-                AssertWriteEnabled()
-                m_layer = r.Name
+                m_layer = RecordName(value)
             End Set
         End Property
 
@@ -166,24 +174,16 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Return LinetypeName
             End Get
             Set(ByVal value As String)
-                Dim db = NameDb
-                If db IsNot Nothing AndAlso Not EntTables.Has(db.LinetypeTableId, value) Then Throw New Exception(ErrorStatus.KeyNotFound)
-                AssertWriteEnabled()
-                m_linetype = EntTables.TableName(If(db?.LinetypeTableId, ObjectId.Null), value)
+                m_linetype = CheckedName(NameDb?.LinetypeTableId, value)
             End Set
         End Property
 
         Public Property LinetypeId As ObjectId
             Get
-                Dim db = NameDb
-                If db Is Nothing Then Return ObjectId.Null
-                Return EntTables.IdOf(db.LinetypeTableId, LinetypeName)
+                Return EntTables.IdOf(If(NameDb?.LinetypeTableId, ObjectId.Null), LinetypeName)
             End Get
             Set(ByVal value As ObjectId)
-                Dim r = TryCast(value.Target, SymbolTableRecord)
-                If r Is Nothing Then Throw New Exception(ErrorStatus.InvalidInput)
-                AssertWriteEnabled()
-                m_linetype = r.Name
+                m_linetype = RecordName(value)
             End Set
         End Property
 
@@ -354,6 +354,25 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Friend Overridable Function ExplodeCore() As List(Of Entity)
             Throw New Exception(ErrorStatus.NotApplicable)
+        End Function
+
+        ''' <summary>Puts owned entities (vertices, attributes) not in a database yet into this entity's (if it has one).</summary>
+        Friend Sub AddOwned(ByVal owned As IEnumerable(Of Entity))
+            Dim db = Me.Database
+            For Each e In owned
+                If e.Database Is Nothing AndAlso db IsNot Nothing Then db.AddObject(e, Me.ObjectId, 0)
+            Next
+        End Sub
+
+        ''' <summary>Entities for segments: lines and arcs with this entity's properties.</summary>
+        Friend Function SegEntities(ByVal segs As List(Of Seg)) As List(Of Entity)
+            Dim r As New List(Of Entity)
+            For Each s In segs
+                Dim e As Entity = If(s.IsArc, CType(Arc.FromSeg(s), Entity), New Line(s.P0, s.P1))
+                e.SetPropertiesFrom(Me)
+                r.Add(e)
+            Next
+            Return r
         End Function
 
         Public Overridable Sub GetStretchPoints(ByVal stretchPoints As Point3dCollection)

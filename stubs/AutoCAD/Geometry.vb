@@ -606,7 +606,11 @@ Namespace Autodesk.AutoCAD.Geometry
 
         ' In-plane axes by AutoCAD's arbitrary axis algorithm (for the WCS XY plane: X and Y).
         Friend Sub GetAxes(ByRef u As Vector3d, ByRef v As Vector3d)
-            Dim n As Vector3d = mNormal
+            ArbitraryAxes(mNormal, u, v)
+        End Sub
+
+        ' The same for a unit normal n (also the OCS axes of the entities).
+        Friend Shared Sub ArbitraryAxes(ByVal n As Vector3d, ByRef u As Vector3d, ByRef v As Vector3d)
             If Math.Abs(n.X) < 1.0 / 64 AndAlso Math.Abs(n.Y) < 1.0 / 64 Then
                 u = Vector3d.YAxis.CrossProduct(n).GetNormal()
             Else

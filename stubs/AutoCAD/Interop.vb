@@ -139,12 +139,7 @@ Namespace Autodesk.AutoCAD.Interop
 
         Public ReadOnly Property ModelSpace As AcadModelSpace
             Get
-                Using tr As Transaction = Db.TransactionManager.StartOpenCloseTransaction()
-                    Dim bt As BlockTable = CType(tr.GetObject(Db.BlockTableId, OpenMode.ForRead), BlockTable)
-                    Dim id As ObjectId = bt(BlockTableRecord.ModelSpace)
-                    tr.Commit()
-                    Return CType(AcadObjectFactory.ForObjectId(id), AcadModelSpace)
-                End Using
+                Return CType(AcadObjectFactory.ForObjectId(SymbolUtilityServices.GetBlockModelSpaceId(Db)), AcadModelSpace)
             End Get
         End Property
 

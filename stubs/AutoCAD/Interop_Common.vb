@@ -39,6 +39,29 @@ Namespace Autodesk.AutoCAD.Interop.Common
                 Return res
             End Using
         End Function
+
+        ''' <summary>Id of the record of the name in a symbol table; throws when there is none.</summary>
+        Friend Function RecordId(ByVal db As Database, ByVal tableId As ObjectId, ByVal name As String, ByVal what As String) As ObjectId
+            Using tr As Transaction = db.TransactionManager.StartOpenCloseTransaction()
+                Dim table As SymbolTable = CType(tr.GetObject(tableId, OpenMode.ForRead), SymbolTable)
+                If Not table.Has(name) Then Throw New ArgumentException("Unknown " & what & " " & name)
+                Dim id As ObjectId = table(name)
+                tr.Commit()
+                Return id
+            End Using
+        End Function
+
+        ''' <summary>Ids of the objects of a block or table that are not erased.</summary>
+        Friend Function LiveIds(ByVal db As Database, ByVal ownerId As ObjectId) As List(Of ObjectId)
+            Using tr As Transaction = db.TransactionManager.StartOpenCloseTransaction()
+                Dim res As New List(Of ObjectId)
+                For Each id As ObjectId In CType(tr.GetObject(ownerId, OpenMode.ForRead), IEnumerable)
+                    If Not id.IsErased Then res.Add(id)
+                Next
+                tr.Commit()
+                Return res
+            End Using
+        End Function
     End Module
 
     ''' <summary>Base of the wrappers: the wrapped object's id and open-close access to it.</summary>
@@ -239,14 +262,7 @@ Namespace Autodesk.AutoCAD.Interop.Common
                 Return Read(Of Dimension, String)(Function(d) d.DimensionStyleName)
             End Get
             Set(ByVal value As String)
-                Write(Of Dimension)(Sub(d)
-                                        Using tr As Transaction = d.Database.TransactionManager.StartOpenCloseTransaction()
-                                            Dim dst As DimStyleTable = CType(tr.GetObject(d.Database.DimStyleTableId, OpenMode.ForRead), DimStyleTable)
-                                            If Not dst.Has(value) Then Throw New ArgumentException("Unknown dimension style " & value)
-                                            d.DimensionStyle = dst(value)
-                                            tr.Commit()
-                                        End Using
-                                    End Sub)
+                Write(Of Dimension)(Sub(d) d.DimensionStyle = RecordId(d.Database, d.Database.DimStyleTableId, value, "dimension style"))
             End Set
         End Property
 
@@ -269,13 +285,7 @@ Namespace Autodesk.AutoCAD.Interop.Common
         End Sub
 
         Private Function EntityIds() As List(Of ObjectId)
-            Return Read(Of BlockTableRecord, List(Of ObjectId))(Function(btr)
-                                                                    Dim res As New List(Of ObjectId)
-                                                                    For Each id As ObjectId In btr
-                                                                        If Not id.IsErased Then res.Add(id)
-                                                                    Next
-                                                                    Return res
-                                                                End Function)
+            Return LiveIds(ObjectId.Database, ObjectId)
         End Function
 
         Public ReadOnly Property Count As Integer
@@ -336,13 +346,7 @@ Namespace Autodesk.AutoCAD.Interop.Common
 
         ''' <summary>The layer of the name; throws when there is none.</summary>
         Public Function Item(ByVal Index As Object) As AcadLayer
-            Using tr As Transaction = m_db.TransactionManager.StartOpenCloseTransaction()
-                Dim lt As LayerTable = CType(tr.GetObject(m_db.LayerTableId, OpenMode.ForRead), LayerTable)
-                If Not lt.Has(CStr(Index)) Then Throw New ArgumentException("Unknown layer " & CStr(Index))
-                Dim id As ObjectId = lt(CStr(Index))
-                tr.Commit()
-                Return New AcadLayer(id)
-            End Using
+            Return New AcadLayer(RecordId(m_db, m_db.LayerTableId, CStr(Index), "layer"))
         End Function
     End Class
 
@@ -371,13 +375,7 @@ Namespace Autodesk.AutoCAD.Interop.Common
 
         ''' <summary>The dimension style of the name; throws when there is none.</summary>
         Public Function Item(ByVal Index As Object) As AcadDimStyle
-            Using tr As Transaction = m_db.TransactionManager.StartOpenCloseTransaction()
-                Dim dst As DimStyleTable = CType(tr.GetObject(m_db.DimStyleTableId, OpenMode.ForRead), DimStyleTable)
-                If Not dst.Has(CStr(Index)) Then Throw New ArgumentException("Unknown dimension style " & CStr(Index))
-                Dim id As ObjectId = dst(CStr(Index))
-                tr.Commit()
-                Return New AcadDimStyle(id)
-            End Using
+            Return New AcadDimStyle(RecordId(m_db, m_db.DimStyleTableId, CStr(Index), "dimension style"))
         End Function
     End Class
 
@@ -452,14 +450,7 @@ Namespace Autodesk.AutoCAD.Interop.Common
         End Sub
 
         Private Function Ids() As List(Of ObjectId)
-            Using tr As Transaction = m_db.TransactionManager.StartOpenCloseTransaction()
-                Dim res As New List(Of ObjectId)
-                For Each id As ObjectId In CType(tr.GetObject(m_db.UcsTableId, OpenMode.ForRead), UcsTable)
-                    If Not id.IsErased Then res.Add(id)
-                Next
-                tr.Commit()
-                Return res
-            End Using
+            Return LiveIds(m_db, m_db.UcsTableId)
         End Function
 
         Public ReadOnly Property Count As Integer
@@ -470,15 +461,7 @@ Namespace Autodesk.AutoCAD.Interop.Common
 
         ''' <summary>By index (0-based) or by name; throws when there is none.</summary>
         Public Function Item(ByVal Index As Object) As AcadUCS
-            If TypeOf Index Is String Then
-                Using tr As Transaction = m_db.TransactionManager.StartOpenCloseTransaction()
-                    Dim ut As UcsTable = CType(tr.GetObject(m_db.UcsTableId, OpenMode.ForRead), UcsTable)
-                    If Not ut.Has(CStr(Index)) Then Throw New ArgumentException("Unknown UCS " & CStr(Index))
-                    Dim id As ObjectId = ut(CStr(Index))
-                    tr.Commit()
-                    Return New AcadUCS(id)
-                End Using
-            End If
+            If TypeOf Index Is String Then Return New AcadUCS(RecordId(m_db, m_db.UcsTableId, CStr(Index), "UCS"))
             Return New AcadUCS(Ids()(CInt(Index)))
         End Function
 

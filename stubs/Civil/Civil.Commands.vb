@@ -34,13 +34,6 @@ Namespace Autodesk.Civil.ApplicationServices
             Return ids
         End Function
 
-        Private Shared Function Append(ByVal tr As Transaction, ByVal db As Database, ByVal f As Feature) As ObjectId
-            Dim ms As BlockTableRecord = CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(db), OpenMode.ForWrite), BlockTableRecord)
-            Dim id As ObjectId = ms.AppendEntity(f)
-            tr.AddNewlyCreatedDBObject(f, True)
-            Return id
-        End Function
-
         ''' <summary>The only surface of the drawing, else the one picked.</summary>
         Private Shared Function SurfaceId(ByVal tr As Transaction, ByVal db As Database) As ObjectId
             Dim all As List(Of ObjectId) = AllOf(Of TinSurface)(tr, db)
@@ -80,7 +73,7 @@ Namespace Autodesk.Civil.ApplicationServices
                 Dim pr As New AeccDbVAlignment With {.Name = al.Name & " - " & surf.Name}
                 pr.m_alignmentId = alId : pr.m_surfaceId = sid
                 pr.m_stations = sta.ToArray() : pr.m_elevations = elev.ToArray()
-                Append(tr, d.Database, pr)
+                Feature.AddToModelSpace(tr, d.Database, pr)
                 tr.Commit()
                 d.Editor.WriteMessage(vbLf & "Längsschnitt '" & pr.Name & "' erstellt (" & sta.Count & " Punkte)")
             End Using
@@ -98,7 +91,7 @@ Namespace Autodesk.Civil.ApplicationServices
                 Dim n As Integer = AllOf(Of ProfileView)(tr, d.Database).Count + 1
                 Dim pv As New AeccDbGraphProfile With {.Name = "Höhenplan - (" & n & ")"}
                 pv.m_alignmentId = alId : pv.m_location = pr.Value
-                Append(tr, d.Database, pv)
+                Feature.AddToModelSpace(tr, d.Database, pv)
                 tr.Commit()
             End Using
         End Sub
@@ -126,7 +119,7 @@ Namespace Autodesk.Civil.ApplicationServices
                     n += 1
                     Dim sl As New AeccDbSampleLine With {.Name = "QP-" & n}
                     sl.m_alignmentId = alId : sl.m_station = sta : sl.m_left = vals(1) : sl.m_right = vals(2)
-                    Dim slId As ObjectId = Append(tr, d.Database, sl)
+                    Dim slId As ObjectId = Feature.AddToModelSpace(tr, d.Database, sl)
                     Dim lx, ly, rx, ry As Double
                     al.PointLocation(sta, -vals(1), lx, ly)
                     al.PointLocation(sta, vals(2), rx, ry)
@@ -139,7 +132,7 @@ Namespace Autodesk.Civil.ApplicationServices
                         Dim sec As New AeccDbSection With {.Name = sl.Name & " - " & surf.Name}
                         sec.m_sampleLineId = slId : sec.m_surfaceId = sid
                         sec.m_offsets = offs.ToArray() : sec.m_elevations = elev.ToArray()
-                        Append(tr, d.Database, sec)
+                        Feature.AddToModelSpace(tr, d.Database, sec)
                     Next
                     sta += vals(0)
                 End While
@@ -164,7 +157,7 @@ Namespace Autodesk.Civil.ApplicationServices
                     Dim sv As New AeccDbGraphCrossSection With {.Name = sl.Name}
                     sv.m_sampleLineId = slId
                     sv.m_location = pr.Value + New Vector3d((sl.m_left + sl.m_right + 10) * n, 0, 0)
-                    Append(tr, d.Database, sv)
+                    Feature.AddToModelSpace(tr, d.Database, sv)
                     n += 1
                 Next
                 tr.Commit()

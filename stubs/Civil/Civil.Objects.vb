@@ -91,11 +91,17 @@ Namespace Autodesk.Civil.DatabaseServices
             Return r
         End Function
 
-        Friend Shared Function AddToModelSpace(ByVal db As Database, ByVal f As Feature) As ObjectId
+        ''' <summary>Adds a feature or surface to model space; returns its id.</summary>
+        Friend Shared Function AddToModelSpace(ByVal tr As Transaction, ByVal db As Database, ByVal e As Entity) As ObjectId
+            Dim ms As BlockTableRecord = CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(db), OpenMode.ForWrite), BlockTableRecord)
+            Dim id As ObjectId = ms.AppendEntity(e)
+            tr.AddNewlyCreatedDBObject(e, True)
+            Return id
+        End Function
+
+        Friend Shared Function AddToModelSpace(ByVal db As Database, ByVal e As Entity) As ObjectId
             Using tr As Transaction = db.TransactionManager.StartTransaction()
-                Dim ms As BlockTableRecord = CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(db), OpenMode.ForWrite), BlockTableRecord)
-                Dim id As ObjectId = ms.AppendEntity(f)
-                tr.AddNewlyCreatedDBObject(f, True)
+                Dim id As ObjectId = AddToModelSpace(tr, db, e)
                 tr.Commit()
                 Return id
             End Using

@@ -56,14 +56,7 @@ Namespace Autodesk.Civil.DatabaseServices
 
         ''' <summary>New empty TIN surface in the model space of db; returns its id.</summary>
         Public Shared Function Create(ByVal db As Database, ByVal name As String) As ObjectId
-            Dim s As New AeccDbSurfaceTin With {.m_name = If(name, "")}
-            Using tr As Transaction = db.TransactionManager.StartTransaction()
-                Dim ms As BlockTableRecord = CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(db), OpenMode.ForWrite), BlockTableRecord)
-                Dim id As ObjectId = ms.AppendEntity(s)
-                tr.AddNewlyCreatedDBObject(s, True)
-                tr.Commit()
-                Return id
-            End Using
+            Return Feature.AddToModelSpace(db, New AeccDbSurfaceTin With {.m_name = If(name, "")})
         End Function
 
         ''' <summary>Keeps the state for undo before a change (an entity's own layer set again does that).</summary>

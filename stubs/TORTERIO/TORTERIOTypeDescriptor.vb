@@ -6,8 +6,91 @@ Imports System.ComponentModel
 
 Namespace TORTERIO.TORTERIOTools.TORTERIOTypeDescriptor
 
-    Public Class TORTERIOTypeDesc
+    ''' <summary>What TORTERIOTypeDesc and TORTERIOTypeDescArray answer alike: all but the properties as
+    ''' TypeDescriptor gives them for the object itself.</summary>
+    Public MustInherit Class TORTERIOTypeDescBase
         Implements ICustomTypeDescriptor
+
+        Public Function GetProperties() As PropertyDescriptorCollection Implements ICustomTypeDescriptor.GetProperties
+            Return GetProperties(Nothing)
+        End Function
+        Public MustOverride Function GetProperties(attributes As Attribute()) As PropertyDescriptorCollection Implements ICustomTypeDescriptor.GetProperties
+
+        Public Function GetAttributes() As AttributeCollection Implements ICustomTypeDescriptor.GetAttributes
+            Return TypeDescriptor.GetAttributes(Me, True)
+        End Function
+        Public Function GetClassName() As String Implements ICustomTypeDescriptor.GetClassName
+            Return TypeDescriptor.GetClassName(Me, True)
+        End Function
+        Public Function GetComponentName() As String Implements ICustomTypeDescriptor.GetComponentName
+            Return TypeDescriptor.GetComponentName(Me, True)
+        End Function
+        Public Function GetConverter() As TypeConverter Implements ICustomTypeDescriptor.GetConverter
+            Return TypeDescriptor.GetConverter(Me, True)
+        End Function
+        Public Overridable Function GetDefaultEvent() As EventDescriptor Implements ICustomTypeDescriptor.GetDefaultEvent
+            Return TypeDescriptor.GetDefaultEvent(Me, True)
+        End Function
+        Public Overridable Function GetDefaultProperty() As PropertyDescriptor Implements ICustomTypeDescriptor.GetDefaultProperty
+            Return TypeDescriptor.GetDefaultProperty(Me, True)
+        End Function
+        Public Function GetEditor(editorBaseType As Type) As Object Implements ICustomTypeDescriptor.GetEditor
+            Return TypeDescriptor.GetEditor(Me, editorBaseType, True)
+        End Function
+        Public Overridable Function GetEvents() As EventDescriptorCollection Implements ICustomTypeDescriptor.GetEvents
+            Return TypeDescriptor.GetEvents(Me, True)
+        End Function
+        Public Overridable Function GetEvents(attributes As Attribute()) As EventDescriptorCollection Implements ICustomTypeDescriptor.GetEvents
+            Return TypeDescriptor.GetEvents(Me, attributes, True)
+        End Function
+        Public Function GetPropertyOwner(pd As PropertyDescriptor) As Object Implements ICustomTypeDescriptor.GetPropertyOwner
+            Return Me
+        End Function
+
+    End Class
+
+    ''' <summary>A row of either grid: fixed type and read-only state; the value is never reset nor serialized.</summary>
+    Public MustInherit Class TORTERIOTypeDescRow
+        Inherits PropertyDescriptor
+
+        Private ReadOnly pType As Type
+        Private ReadOnly pReadOnly As Boolean
+
+        Protected Sub New(Name As String, Attributes As Attribute(), PropertyType As Type, IsReadOnly As Boolean)
+            MyBase.New(Name, Attributes)
+            pType = PropertyType
+            pReadOnly = IsReadOnly
+        End Sub
+        ''' <summary>A row like First (name, attributes, type).</summary>
+        Protected Sub New(First As PropertyDescriptor, IsReadOnly As Boolean)
+            MyBase.New(First)
+            pType = First.PropertyType
+            pReadOnly = IsReadOnly
+        End Sub
+
+        Public Overrides ReadOnly Property IsReadOnly As Boolean
+            Get
+                Return pReadOnly
+            End Get
+        End Property
+        Public Overrides ReadOnly Property PropertyType As Type
+            Get
+                Return pType
+            End Get
+        End Property
+        Public Overrides Function CanResetValue(component As Object) As Boolean
+            Return False
+        End Function
+        Public Overrides Sub ResetValue(component As Object)
+        End Sub
+        Public Overrides Function ShouldSerializeValue(component As Object) As Boolean
+            Return False
+        End Function
+
+    End Class
+
+    Public Class TORTERIOTypeDesc
+        Inherits TORTERIOTypeDescBase
 
         Private ReadOnly pParentClassType As Type
         Private ReadOnly pDynProps As New List(Of TORTERIOTypeDescProperty)
@@ -45,11 +128,7 @@ Namespace TORTERIO.TORTERIOTools.TORTERIOTypeDescriptor
         End Function
 
         ''' <summary>All rows: the class properties, then the added ones (TORTERIOTypeDescProperty).</summary>
-        Public Function GetProperties() As PropertyDescriptorCollection Implements ICustomTypeDescriptor.GetProperties
-            Return GetProperties(Nothing)
-        End Function
-
-        Public Function GetProperties(attributes As Attribute()) As PropertyDescriptorCollection Implements ICustomTypeDescriptor.GetProperties
+        Public Overrides Function GetProperties(attributes As Attribute()) As PropertyDescriptorCollection
             Dim list As New List(Of PropertyDescriptor)
             For Each pd As PropertyDescriptor In ReflectedProperties(attributes)
                 If Not pDynProps.Any(Function(d) String.Equals(d.Name, pd.Name, StringComparison.OrdinalIgnoreCase)) Then list.Add(pd)
@@ -60,63 +139,17 @@ Namespace TORTERIO.TORTERIOTools.TORTERIOTypeDescriptor
             Return New PropertyDescriptorCollection(list.ToArray)
         End Function
 
-        Public Function GetAttributes() As AttributeCollection Implements ICustomTypeDescriptor.GetAttributes
-            Return TypeDescriptor.GetAttributes(Me, True)
-        End Function
-        Public Function GetClassName() As String Implements ICustomTypeDescriptor.GetClassName
-            Return TypeDescriptor.GetClassName(Me, True)
-        End Function
-        Public Function GetComponentName() As String Implements ICustomTypeDescriptor.GetComponentName
-            Return TypeDescriptor.GetComponentName(Me, True)
-        End Function
-        Public Function GetConverter() As TypeConverter Implements ICustomTypeDescriptor.GetConverter
-            Return TypeDescriptor.GetConverter(Me, True)
-        End Function
-        Public Function GetDefaultEvent() As EventDescriptor Implements ICustomTypeDescriptor.GetDefaultEvent
-            Return TypeDescriptor.GetDefaultEvent(Me, True)
-        End Function
-        Public Function GetDefaultProperty() As PropertyDescriptor Implements ICustomTypeDescriptor.GetDefaultProperty
-            Return TypeDescriptor.GetDefaultProperty(Me, True)
-        End Function
-        Public Function GetEditor(editorBaseType As Type) As Object Implements ICustomTypeDescriptor.GetEditor
-            Return TypeDescriptor.GetEditor(Me, editorBaseType, True)
-        End Function
-        Public Function GetEvents() As EventDescriptorCollection Implements ICustomTypeDescriptor.GetEvents
-            Return TypeDescriptor.GetEvents(Me, True)
-        End Function
-        Public Function GetEvents(attributes As Attribute()) As EventDescriptorCollection Implements ICustomTypeDescriptor.GetEvents
-            Return TypeDescriptor.GetEvents(Me, attributes, True)
-        End Function
-        Public Function GetPropertyOwner(pd As PropertyDescriptor) As Object Implements ICustomTypeDescriptor.GetPropertyOwner
-            Return Me
-        End Function
-
         ''' <summary>A row added with AddProperty; its value is kept in the TORTERIOTypeDesc it belongs to.</summary>
         Public Class TORTERIOTypeDescProperty
-            Inherits PropertyDescriptor
-
-            Private ReadOnly pType As Type
-            Private ReadOnly pReadOnly As Boolean
+            Inherits TORTERIOTypeDescRow
 
             Public Sub New(Name As String, PropertyType As Type, IsReadOnly As Boolean, Attributes As Attribute())
-                MyBase.New(Name, Attributes)
-                pType = PropertyType
-                pReadOnly = IsReadOnly
+                MyBase.New(Name, Attributes, PropertyType, IsReadOnly)
             End Sub
 
             Public Overrides ReadOnly Property ComponentType As Type
                 Get
                     Return GetType(TORTERIOTypeDesc)
-                End Get
-            End Property
-            Public Overrides ReadOnly Property IsReadOnly As Boolean
-                Get
-                    Return pReadOnly
-                End Get
-            End Property
-            Public Overrides ReadOnly Property PropertyType As Type
-                Get
-                    Return pType
                 End Get
             End Property
 
@@ -128,25 +161,17 @@ Namespace TORTERIO.TORTERIOTools.TORTERIOTypeDescriptor
             End Function
             Public Overrides Sub SetValue(component As Object, value As Object)
                 Dim o = TryCast(component, TORTERIOTypeDesc)
-                If o Is Nothing OrElse pReadOnly Then Return
+                If o Is Nothing OrElse IsReadOnly Then Return
                 o.pDynValues(Name) = value
                 OnValueChanged(component, EventArgs.Empty)
             End Sub
-            Public Overrides Function CanResetValue(component As Object) As Boolean
-                Return False
-            End Function
-            Public Overrides Sub ResetValue(component As Object)
-            End Sub
-            Public Overrides Function ShouldSerializeValue(component As Object) As Boolean
-                Return False
-            End Function
         End Class
 
     End Class
 
     ''' <summary>Several TORTERIOTypeDesc shown together in one PropertyGrid.</summary>
     Public Class TORTERIOTypeDescArray
-        Implements ICustomTypeDescriptor
+        Inherits TORTERIOTypeDescBase
 
         ''' <summary>Shown for a property whose value differs between the objects.</summary>
         Public Const VariiesString As String = "*verschieden*"
@@ -167,11 +192,7 @@ Namespace TORTERIO.TORTERIOTools.TORTERIOTypeDescriptor
             Return New TORTERIOTypeDescArray(If(Items, New TORTERIOTypeDesc() {}))
         End Function
 
-        Public Function GetProperties() As PropertyDescriptorCollection Implements ICustomTypeDescriptor.GetProperties
-            Return GetProperties(Nothing)
-        End Function
-
-        Public Function GetProperties(attributes As Attribute()) As PropertyDescriptorCollection Implements ICustomTypeDescriptor.GetProperties
+        Public Overrides Function GetProperties(attributes As Attribute()) As PropertyDescriptorCollection
             Dim list As New List(Of PropertyDescriptor)
             If pItems.Length = 0 Then Return New PropertyDescriptorCollection(list.ToArray)
             Dim perItem = pItems.Select(Function(it) it.GetProperties(attributes)).ToArray
@@ -189,30 +210,18 @@ Namespace TORTERIO.TORTERIOTools.TORTERIOTypeDescriptor
 
         ''' <summary>One row for the same property of every item: common value or VariiesString; set = set on all.</summary>
         Private Class CommonProperty
-            Inherits PropertyDescriptor
+            Inherits TORTERIOTypeDescRow
 
-            Private ReadOnly pFirst As PropertyDescriptor
             Private ReadOnly pParts As PropertyDescriptor()
 
             Public Sub New(First As PropertyDescriptor, Parts As PropertyDescriptor())
-                MyBase.New(First)
-                pFirst = First
+                MyBase.New(First, Parts.Any(Function(p) p.IsReadOnly))
                 pParts = Parts
             End Sub
 
             Public Overrides ReadOnly Property ComponentType As Type
                 Get
                     Return GetType(TORTERIOTypeDescArray)
-                End Get
-            End Property
-            Public Overrides ReadOnly Property IsReadOnly As Boolean
-                Get
-                    Return pParts.Any(Function(p) p.IsReadOnly)
-                End Get
-            End Property
-            Public Overrides ReadOnly Property PropertyType As Type
-                Get
-                    Return pFirst.PropertyType
                 End Get
             End Property
 
@@ -232,45 +241,19 @@ Namespace TORTERIO.TORTERIOTools.TORTERIOTypeDescriptor
                 Next
                 OnValueChanged(component, EventArgs.Empty)
             End Sub
-            Public Overrides Function CanResetValue(component As Object) As Boolean
-                Return False
-            End Function
-            Public Overrides Sub ResetValue(component As Object)
-            End Sub
-            Public Overrides Function ShouldSerializeValue(component As Object) As Boolean
-                Return False
-            End Function
         End Class
 
-        Public Function GetAttributes() As AttributeCollection Implements ICustomTypeDescriptor.GetAttributes
-            Return TypeDescriptor.GetAttributes(Me, True)
-        End Function
-        Public Function GetClassName() As String Implements ICustomTypeDescriptor.GetClassName
-            Return TypeDescriptor.GetClassName(Me, True)
-        End Function
-        Public Function GetComponentName() As String Implements ICustomTypeDescriptor.GetComponentName
-            Return TypeDescriptor.GetComponentName(Me, True)
-        End Function
-        Public Function GetConverter() As TypeConverter Implements ICustomTypeDescriptor.GetConverter
-            Return TypeDescriptor.GetConverter(Me, True)
-        End Function
-        Public Function GetDefaultEvent() As EventDescriptor Implements ICustomTypeDescriptor.GetDefaultEvent
+        Public Overrides Function GetDefaultEvent() As EventDescriptor
             Return Nothing
         End Function
-        Public Function GetDefaultProperty() As PropertyDescriptor Implements ICustomTypeDescriptor.GetDefaultProperty
+        Public Overrides Function GetDefaultProperty() As PropertyDescriptor
             Return Nothing
         End Function
-        Public Function GetEditor(editorBaseType As Type) As Object Implements ICustomTypeDescriptor.GetEditor
-            Return TypeDescriptor.GetEditor(Me, editorBaseType, True)
-        End Function
-        Public Function GetEvents() As EventDescriptorCollection Implements ICustomTypeDescriptor.GetEvents
+        Public Overrides Function GetEvents() As EventDescriptorCollection
             Return EventDescriptorCollection.Empty
         End Function
-        Public Function GetEvents(attributes As Attribute()) As EventDescriptorCollection Implements ICustomTypeDescriptor.GetEvents
+        Public Overrides Function GetEvents(attributes As Attribute()) As EventDescriptorCollection
             Return EventDescriptorCollection.Empty
-        End Function
-        Public Function GetPropertyOwner(pd As PropertyDescriptor) As Object Implements ICustomTypeDescriptor.GetPropertyOwner
-            Return Me
         End Function
 
     End Class
