@@ -51,12 +51,7 @@ Partial Public Class AppGlobal
                 Next
             End If
             ' the application name must be registered before its XData can be set
-            Dim rat As RegAppTable = CType(Achse.Database.TransactionManager.TopTransaction.GetObject(Achse.Database.RegAppTableId, OpenMode.ForWrite), RegAppTable)
-            If Not rat.Has(HMapAchsStat_XDataAppName) Then
-                Dim rar As New RegAppTableRecord With {.Name = HMapAchsStat_XDataAppName}
-                rat.Add(rar)
-                Achse.Database.TransactionManager.TopTransaction.AddNewlyCreatedDBObject(rar, True)
-            End If
+            HMapValis.VDocument.registerEEDAppNames_ValisDataIndividuell(Achse.Database, Achse.Database.TransactionManager.TopTransaction, HMapAchsStat_XDataAppName)
             objAcThing.XData = objRbNew
 
             If Not objTrans Is Nothing Then

@@ -464,14 +464,7 @@ Partial Public Class HMapObjects
 
         ''' <summary>Schreibt die Eigenschaften als XDaten "HMapPoint" (Aufbau wie ISHXData).</summary>
         Private Sub writeXData(ByRef TrAct As Transaction, ByVal br As BlockReference)
-            Dim db As Database = br.Database
-            Dim rat As RegAppTable = CType(TrAct.GetObject(db.RegAppTableId, OpenMode.ForRead), RegAppTable)
-            If Not rat.Has(HMapPoint_XDataAppName) Then
-                rat.UpgradeOpen()
-                Dim rar As New RegAppTableRecord With {.Name = HMapPoint_XDataAppName}
-                rat.Add(rar)
-                TrAct.AddNewlyCreatedDBObject(rar, True)
-            End If
+            HMapValis.VDocument.registerEEDAppNames_ValisDataIndividuell(br.Database, TrAct, HMapPoint_XDataAppName)
 
             Dim tvs As New List(Of TypedValue) From {New TypedValue(DxfCode.ExtendedDataRegAppName, HMapPoint_XDataAppName)}
             For i As Integer = 1 To pXDSlotProps.GetUpperBound(0)

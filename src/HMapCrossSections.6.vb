@@ -3,7 +3,6 @@ Imports Autodesk.AutoCAD.Geometry
 
 Partial Public Class HMapObjects
     Partial Public Class HMapCrossSections
-        Inherits HMapObjectBase
 
         ''' <summary>Insertion point of the block holding the sections and diagrams.</summary>
         Protected Friend pInsPnt As Point3d

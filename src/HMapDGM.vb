@@ -282,7 +282,7 @@ Public Class HMapDGM
             Const interval As Double = 1.0
             Dim scale As Double = Autodesk.Civil.ApplicationServices.CivilDocument.GetCivilDocument(AcadDoc.Database).DrawingScale
             Dim ms As BlockTableRecord = TORTERIOAcTools.getModelSpace(TrAct, AcadDoc.Database, OpenMode.ForWrite)
-            Dim layId As ObjectId = HMapObjects.HMapProfile.ensureLayer(TrAct, AcadDoc.Database, "HMap_DGM_Hoehenlinien_Text", 7)
+            Dim layId As ObjectId = TORTERIOAcTools.createLayer(TrAct, AcadDoc.Database, "HMap_DGM_Hoehenlinien_Text")
             Dim n As Integer = 0
             For i As Integer = 0 To samples.Count - 2
                 Dim a As Point3d = samples(i), b As Point3d = samples(i + 1)

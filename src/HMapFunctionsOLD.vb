@@ -12,8 +12,8 @@ Public Class HMapFunctionsOLD
     ''' arc centres, points, block and text positions) to a raster. Raster 0 takes the drawing's
     ''' SNAP distance (SNAPUNIT). Returns the ids of the objects that were moved.
     ''' </summary>
-    Public Shared Function rasterGeom(ByRef TrAct As Transaction, ByRef AcadDoc As Document, ByVal Raster As Double) As Microsoft.VisualBasic.Collection
-        Dim changed As New Microsoft.VisualBasic.Collection
+    Public Shared Function rasterGeom(ByRef TrAct As Transaction, ByRef AcadDoc As Document, ByVal Raster As Double) As Collection
+        Dim changed As New Collection
         If Raster <= 0 Then Raster = CType(Autodesk.AutoCAD.ApplicationServices.Core.Application.GetSystemVariable("SNAPUNIT"), Point2d).X
         If Raster <= 0 Then Return changed
         Dim r As Func(Of Double, Double) = Function(v) Math.Round(v / Raster) * Raster

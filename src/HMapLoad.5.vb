@@ -29,15 +29,13 @@ Partial Public Class HMapLoad
         Friend Shared Sub HMapPointAlongCurveInternal(ByVal BlockFile As String, ByVal LayerName As String, ByVal Pnr As String)
             Dim msgID As Long = MessagesLastID(MsgTypes.All)
             Dim AcadDoc As Document = Nothing
-            Dim Tr As Transaction = Nothing
             Dim InsertPnts As New List(Of Point3d)
 
             Try
                 AcadDoc = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument
                 ' The vertices are collected first; the inserts run as commands afterwards, with no
                 ' transaction open.
-                Using DocLock As DocumentLock = AcadDoc.LockDocument()
-                    Tr = AcadDoc.Database.TransactionManager.StartTransaction()
+                Using DocLock As DocumentLock = AcadDoc.LockDocument(), Tr As Transaction = AcadDoc.Database.TransactionManager.StartTransaction()
                     Dim SelectedIDs As ObjectIdCollection = TORTERIOAcTools.selectMultipleCurves(AcadDoc, "Linienzüge selektieren: ", "*", True, False, False, True, False, False)
                     If SelectedIDs IsNot Nothing Then
                         For Each idAct As ObjectId In SelectedIDs
@@ -51,7 +49,6 @@ Partial Public Class HMapLoad
                             Next
                         Next
                     End If
-                    Tr.Dispose() : Tr = Nothing
                 End Using
 
                 If InsertPnts.Count = 0 Then
@@ -66,8 +63,6 @@ Partial Public Class HMapLoad
                 End If
             Catch ex As System.Exception
                 MessageAdd2("Unbekannter Fehler", ex, MsgTypes.All, False, Nothing)
-            Finally
-                If Tr IsNot Nothing Then Tr.Dispose() : Tr = Nothing
             End Try
 
             If MessagesLastID(MsgTypes.All) > msgID Then MessagesShow(msgID, MsgTypes.All, Nothing, False, False, False)

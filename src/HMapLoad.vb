@@ -338,7 +338,7 @@ Partial Public Class HMapLoad
         End Sub
         Public Shared Sub InitializeValues_SupportPath(ByVal TORTERIOAcadAppsPath As String)
 
-            Dim AcadSupportPath As String = My.Computer.FileSystem.CombinePath(TORTERIOAcadAppsPath, IO.Path.Combine("TORTERIOOoC", "AcadSupport"))
+            Dim AcadSupportPath As String = My.Computer.FileSystem.CombinePath(TORTERIOAcadAppsPath, "TORTERIOOoC/AcadSupport")
 
             If My.Computer.FileSystem.DirectoryExists(AcadSupportPath) Then
                 Try

@@ -153,17 +153,6 @@ Partial Public Class HMapObjects
             Return ObjIDs IsNot Nothing AndAlso pObjID.IsValid AndAlso ObjIDs.Contains(pObjID)
         End Function
 
-        ''' <summary>Finds the entities of model space that carry XData of the application AppName.</summary>
-        Protected Shared Function getEntitiesByAppName(ByRef TrAct As Transaction, ByVal Db As Database, ByVal AppName As String) As ObjectIdCollection
-            Dim ids As New ObjectIdCollection
-            Dim ms As BlockTableRecord = CType(TrAct.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(Db), OpenMode.ForRead), BlockTableRecord)
-            For Each id As ObjectId In ms
-                Dim ent As Entity = TryCast(TrAct.GetObject(id, OpenMode.ForRead), Entity)
-                If ent IsNot Nothing AndAlso ent.GetXDataForApplication(AppName) IsNot Nothing Then ids.Add(id)
-            Next
-            Return ids
-        End Function
-
         ''' <summary>Removes the XData of one application from an entity.</summary>
         Protected Shared Function removeXData(ByRef TrAct As Transaction, ByVal ObjID As ObjectId, ByVal AppName As String) As Boolean
             If Not ObjID.IsValid OrElse ObjID.IsErased OrElse String.IsNullOrEmpty(AppName) Then Return False

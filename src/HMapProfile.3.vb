@@ -9,7 +9,6 @@ Imports TORTERIO.TORTERIOTools
 
 Partial Public Class HMapObjects
     Partial Public Class HMapProfile
-        Inherits HMapObjectBase
 
 #Region "      DECLARATIONS"
         ''' <summary>Kind of a profile entity, written as XData 1071 after the profile key (numbers = HMapConstants.HMapObjectBase_ItemIdent).</summary>
@@ -443,7 +442,7 @@ Partial Public Class HMapObjects
 
                 ' the profile line (its vertices are set when the profile is drawn)
                 If String.IsNullOrEmpty(prof.pProfileLayer) Then prof.pProfileLayer = cDefaultLayer
-                Dim layId As ObjectId = ensureLayer(TrAct, AcadDoc.Database, prof.pProfileLayer, CShort(If(Secondary, 1, 7)))
+                Dim layId As ObjectId = createLayer(TrAct, AcadDoc.Database, prof.pProfileLayer, If(Secondary, 1, 7))
                 Dim pl As New Polyline
                 pl.AddVertexAt(0, New Point2d(prof.pInsPnt.X, prof.pInsPnt.Y), 0, 0, 0)
                 pl.AddVertexAt(1, New Point2d(prof.pInsPnt.X + 1, prof.pInsPnt.Y), 0, 0, 0)
@@ -659,18 +658,7 @@ Partial Public Class HMapObjects
 
         Private Function layerId(ByVal TrAct As Transaction, ByVal Db As Database, ByVal Suffix As String) As ObjectId
             Dim baseName As String = If(String.IsNullOrEmpty(pProfileLayer), cDefaultLayer, pProfileLayer)
-            Return ensureLayer(TrAct, Db, If(Suffix = "", baseName, baseName & "_" & Suffix), 7)
-        End Function
-
-        ''' <summary>The layer of this name, created (with the colour) when missing; works for several new layers in one transaction.</summary>
-        Friend Shared Function ensureLayer(ByVal TrAct As Transaction, ByVal Db As Database, ByVal Name As String, ByVal ColorIndex As Short) As ObjectId
-            Dim lt As LayerTable = CType(TrAct.GetObject(Db.LayerTableId, OpenMode.ForRead), LayerTable)
-            If lt.Has(Name) Then Return lt(Name)
-            lt = CType(TrAct.GetObject(Db.LayerTableId, OpenMode.ForWrite), LayerTable)
-            Dim ltr As New LayerTableRecord With {.Name = Name, .Color = Autodesk.AutoCAD.Colors.Color.FromColorIndex(Autodesk.AutoCAD.Colors.ColorMethod.ByAci, ColorIndex)}
-            Dim id As ObjectId = lt.Add(ltr)
-            TrAct.AddNewlyCreatedDBObject(ltr, True)
-            Return id
+            Return createLayer(TrAct, Db, If(Suffix = "", baseName, baseName & "_" & Suffix))
         End Function
 
         Private Shared Function addEnt(ByVal TrAct As Transaction, ByVal ModSp As BlockTableRecord, ByVal ObjIDs As ObjectIdCollection, ByVal Ent As Entity, ByVal LayID As ObjectId) As ObjectId

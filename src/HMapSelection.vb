@@ -725,10 +725,10 @@ Imports Autodesk.Civil
             AppGlobal.HMapMainUI.PG_HMapMain.SelectedObjects = AppGlobal.HMapAGMainUI.SelectedObjects
         End If
     End Sub
+    Private Shared pPGRefreshing As Boolean
     ''' <summary>
     ''' Property Grid Event: expands the categories of the property grid after the selected objects have changed
     ''' </summary>
-    Private Shared pPGRefreshing As Boolean
     Public Shared Sub PGSelectedObjectsChanged(ByRef PG As PropertyGrid)
         ' Mono's PropertyGrid.Refresh sets the selected objects again and so raises this event inside Refresh: skip that.
         If pPGRefreshing Then Return
@@ -738,7 +738,6 @@ Imports Autodesk.Civil
             Try
                 pPGRefreshing = True
                 PG.Refresh()
-                pPGRefreshing = False
                 ' SuspendLayout is paired with ResumeLayout in Finally, so the grid is redrawn
                 ' even when walking the items fails.
                 PG.SuspendLayout()
@@ -771,7 +770,6 @@ Imports Autodesk.Civil
             Try
                 pPGRefreshing = True
                 PG.Refresh()
-                pPGRefreshing = False
                 PG.SuspendLayout()
                 PG.CollapseAllGridItems()
                 Dim TopParent As GridItem = PG.SelectedGridItem

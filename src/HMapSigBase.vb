@@ -61,7 +61,7 @@ Partial Public Class HMapObjects
             pBorderObjID2 = ObjectId.Null
             pSigLines = New ObjectIdCollection
             If String.IsNullOrEmpty(Key) Then Return False
-            For Each id As ObjectId In getEntitiesByAppName(TrAct, AcadDoc.Database, Key)
+            For Each id As ObjectId In TORTERIOAcTools.getSelectionObjIDs_ByEEDAppName(AcadDoc.Editor, Key)
                 Dim rb As ResultBuffer = TrAct.GetObject(id, OpenMode.ForRead).GetXDataForApplication(Key)
                 For Each tv As TypedValue In rb
                     If tv.TypeCode = DxfCode.ExtendedDataInteger32 Then

@@ -10,7 +10,6 @@ Partial Public Class HMapObjects
         Public Enum VerkEntityType
             SubEnt = 8193
             LineObj = 8448
-            Description = 8449
             LineObj2 = 8450
             LineObj3 = 8451
             LineObj4 = 8452
@@ -52,7 +51,6 @@ Partial Public Class HMapObjects
             Public Desc As String = ""
             Public ALayerName0 As String = "0"
             Public AColor As Short = 7
-            Public LineWidth As Double = 0.12
             Public DashLen As Double = 0
             Public GapLen As Double = 0
             Public Offsets As Double() = {0.0}
@@ -76,7 +74,6 @@ Partial Public Class HMapObjects
                 d.Desc = f(3).Trim
                 d.ALayerName0 = If(f(4).Trim = "", "0", f(4).Trim)
                 d.AColor = CShort(num(f(5)))
-                d.LineWidth = num(f(6))
                 d.DashLen = num(f(7))
                 d.GapLen = num(f(8))
                 d.Offsets = f(9).Split("|"c).Where(Function(s) s.Trim <> "").Select(Function(s) num(s)).ToArray

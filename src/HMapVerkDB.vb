@@ -50,10 +50,6 @@ Namespace HMapVerkDB
         ''' <summary>Funktionen der Schnittstelle</summary>
         Public Enum FeatureCodeEnum
             VZQuery = 1
-            VZSave = 2
-            VZDelete = 3
-            BmSave = 4
-            BmDelete = 5
         End Enum
 
         Private Shared pSymbPaths As String() = {}
@@ -166,7 +162,7 @@ Namespace HMapVerkDB
                             GrpRef = insertOnExtents(AcadDoc, TrAct, ModSp, BlockName, minP, maxP, Margin, VzRef.LayerId, AttValues)
                             If GrpRef Is Nothing Then Return Nothing
                         End If
-                        HMapVerkDB2.VerkehrObjFunctions.registerApp(TrAct, AcadDoc.Database, XDataApp_Group)
+                        HMapValis.VDocument.registerEEDAppNames_ValisDataIndividuell(AcadDoc.Database, TrAct, XDataApp_Group)
                         Dim rb As New ResultBuffer(New TypedValue(1001, XDataApp_Group))
                         For Each h As String In members
                             rb.Add(New TypedValue(1000, h))

@@ -55,13 +55,7 @@ Namespace HMapVerkDB2
                     cmd.ExecuteScalar()
                 End Using
                 pLastFailedLogin = Nothing
-                If VerkehrConfig.SymbolFiles.Count = 0 Then
-                    Dim c As New Collection
-                    For Each sub1 As String In {"CO", "SW"}
-                        c.Add(IO.Path.Combine(AppsPath, "Symbols", "HMap", "CARLO", sub1))
-                    Next
-                    VerkehrObjFunctions.init(c, FileIO.SearchOption.SearchAllSubDirectories)
-                End If
+                HMapVerkDB.HMapVerkDBMain.InititalizeValues(AppsPath, SymbolDir, 0)
                 TORTERIOAcConn.AcSendMessage(vbLf & "Verkehrsdatenbank verbunden (" & pConn.DataSource & "/" & pConn.Database & ")", True, False, True)
                 Return True
             Catch ex As System.Exception

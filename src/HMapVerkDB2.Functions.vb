@@ -161,7 +161,7 @@ Namespace HMapVerkDB2
                 deleteVerweisLinien(TrAct, ModSp, BlRef.Handle, tag)
                 Dim p2 As Point3d = AttRef.Position
                 If p2.DistanceTo(BlRef.Position) < 0.000001 Then Return True
-                registerApp(TrAct, AcadDoc.Database, XDataApp_VerweisLinie)
+                HMapValis.VDocument.registerEEDAppNames_ValisDataIndividuell(AcadDoc.Database, TrAct, XDataApp_VerweisLinie)
                 If Not ModSp.IsWriteEnabled Then ModSp.UpgradeOpen()
                 Dim ln As New Line(BlRef.Position, p2)
                 ln.SetDatabaseDefaults()
@@ -196,16 +196,6 @@ Namespace HMapVerkDB2
                     End If
                 Next
             Next
-        End Sub
-
-        Friend Shared Sub registerApp(ByVal TrAct As Transaction, ByVal Db As Database, ByVal AppName As String)
-            Dim rat As RegAppTable = TrAct.GetObject(Db.RegAppTableId, OpenMode.ForRead)
-            If rat.Has(AppName) Then Return
-            rat.UpgradeOpen()
-            Dim r As New RegAppTableRecord
-            r.Name = AppName
-            rat.Add(r)
-            TrAct.AddNewlyCreatedDBObject(r, True)
         End Sub
 
 #End Region

@@ -115,9 +115,6 @@ Namespace HMapVerkDB2
             If pAtts.TryGetValue(Tag, v) Then Return If(v, "").Trim
             Return ""
         End Function
-        Public Function HasAtt(ByVal Tag As String) As Boolean
-            Return pAtts.ContainsKey(Tag)
-        End Function
         ''' <summary>Lage des ersten Attributs, dessen Tag (groß) dem Like-Muster entspricht</summary>
         Public Function AttPositionLike(ByVal TagPattern As String, ByRef Pos As Point3d) As Boolean
             For Each kv In pAttPos
@@ -129,16 +126,6 @@ Namespace HMapVerkDB2
             Return False
         End Function
 
-        Public ReadOnly Property MastID As String
-            Get
-                Return AttValue("MAST_ID")
-            End Get
-        End Property
-        Public ReadOnly Property SichtID As String
-            Get
-                Return AttValue("MASTSICHT_ID")
-            End Get
-        End Property
         ''' <summary>ID in der Datenbank: MAST_ID beim Mast, MASTSICHT_ID bei der Betrachtung, DB_ID beim VZ</summary>
         Public Overridable ReadOnly Property ID As String
             Get
@@ -208,7 +195,7 @@ Namespace HMapVerkDB2
             Dim id As String = AttValue(IdTag)
             If id <> "" Then
                 Dim founds() As VerkehrObj_Base = Objs.getVerkehrObject_ByID(GetType(T), id, False)
-                If founds IsNot Nothing AndAlso founds.Length = 1 Then Return DirectCast(founds(0), T)
+                If founds.Length = 1 Then Return DirectCast(founds(0), T)
             End If
             If ByIDOnly Then Return Nothing
             Dim linePos As Point3d
@@ -233,7 +220,7 @@ Namespace HMapVerkDB2
         End Sub
         Public Overrides ReadOnly Property ID As String
             Get
-                Return MastID
+                Return AttValue("MAST_ID")
             End Get
         End Property
     End Class
@@ -246,7 +233,7 @@ Namespace HMapVerkDB2
         End Sub
         Public Overrides ReadOnly Property ID As String
             Get
-                Return SichtID
+                Return AttValue("MASTSICHT_ID")
             End Get
         End Property
         ''' <summary>Mast der Betrachtung (nach MAST_ID; ohne eindeutige ID nach der Verweislinie, wenn ByIDOnly = False)</summary>

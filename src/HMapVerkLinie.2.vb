@@ -45,12 +45,10 @@ Partial Public Class HMapObjects
                 If d + Dash < len Then pts.Add(c.GetPointAtDist(d + Dash))
                 d += Dash + Gap
             Loop
-            Dim i As Integer = 0
             For Each piece As Curve In c.GetSplitCurves(pts)
                 ' die Stücke wechseln zwischen Strich und Lücke; das erste Stück beginnt mit einem Strich
                 Dim startDist As Double = c.GetDistAtPoint(piece.StartPoint)
                 If (startDist Mod (Dash + Gap)) < Dash - 0.000001 OrElse Math.Abs((startDist Mod (Dash + Gap)) - (Dash + Gap)) < 0.000001 Then res.Add(piece)
-                i += 1
             Next
             Return res
         End Function

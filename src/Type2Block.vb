@@ -3,7 +3,7 @@
 ''' Der Blockname ist der Dateiname. Die cfg-Datei besteht aus Zeilen "SCHLÜSSEL=Wert" (Groß/Klein egal);
 ''' Leerzeilen und Zeilen mit "#" oder "'" am Anfang sind Kommentare:
 '''   GROUP=Vermessungspunkte        Gruppe in der Symbolauswahl (Vorgabe: Name des Ordners)
-'''   PNR=1, HOEHE=1, WIPEOUT=0, ASCIIOUT=1, AUTOSCALE=1, GNR=0, DKMNUTZUNG=0   Merkmale (1/0, ja/nein, true/false)
+'''   PNR=1, HOEHE=1, WIPEOUT=0, ASCIIOUT=1, AUTOSCALE=1, GNR=0, DKMNUTZUNG=0   Merkmale (1/0)
 '''   SCALETOPLANSCALE=1             Symbolgröße folgt dem Planmaßstab (0 = nein)
 '''   AUTOROTATE=0, AUTOROTATEANGLE=0   Drehart (AutoRotateTypes) und Zusatzwinkel in Grad (die AutoRotate-Datei überschreibt)
 '''   PROPERTY=HOEHE|0.00            Eigenschaft: NAME[|Format[|INT/DBL/DATE/STR]]; eine Zeile je Eigenschaft
@@ -30,9 +30,9 @@ Public Class Type2Block
     Public Property AutoRotate As Integer
     Public Property AutoRotateAngleRad As Double
     ''' <summary>Eigenschaften (Type2BlockProperties), Schlüssel "TORTERIOKey_" + Name.</summary>
-    Public Property Properties As New Microsoft.VisualBasic.Collection
+    Public Property Properties As New Collection
     ''' <summary>Attributvorlagen (Type2BlockAttributes), Schlüssel "TORTERIOKey_" + Attributname.</summary>
-    Public Property Attributes As New Microsoft.VisualBasic.Collection
+    Public Property Attributes As New Collection
 
     ''' <summary>
     ''' Liest die Symbolbeschreibung &lt;Block&gt;.cfg; die Zeichnung ist &lt;Block&gt;.DWG daneben.
@@ -56,13 +56,13 @@ Public Class Type2Block
                 Dim sVal As String = s.Substring(s.IndexOf("=") + 1).Trim
                 Select Case sKey
                     Case "GROUP" : If sVal.Length > 0 Then ret.GroupName = sVal
-                    Case "PNR" : ret.IncludesPNR = isTrue(sVal)
-                    Case "HOEHE" : ret.IncludesHOEHE = isTrue(sVal)
-                    Case "WIPEOUT" : ret.IncludesWIPEOUT = isTrue(sVal)
-                    Case "ASCIIOUT" : ret.IncludesASCIIOUT = isTrue(sVal)
-                    Case "AUTOSCALE" : ret.IncludesAUTOSCALE = isTrue(sVal)
-                    Case "GNR" : ret.IncludesGNR = isTrue(sVal)
-                    Case "DKMNUTZUNG" : ret.IsDkmNutzung = isTrue(sVal)
+                    Case "PNR" : ret.IncludesPNR = Val(sVal) <> 0
+                    Case "HOEHE" : ret.IncludesHOEHE = Val(sVal) <> 0
+                    Case "WIPEOUT" : ret.IncludesWIPEOUT = Val(sVal) <> 0
+                    Case "ASCIIOUT" : ret.IncludesASCIIOUT = Val(sVal) <> 0
+                    Case "AUTOSCALE" : ret.IncludesAUTOSCALE = Val(sVal) <> 0
+                    Case "GNR" : ret.IncludesGNR = Val(sVal) <> 0
+                    Case "DKMNUTZUNG" : ret.IsDkmNutzung = Val(sVal) <> 0
                     Case "SCALETOPLANSCALE" : ret.ScaleToPlanscale = CInt(Val(sVal))
                     Case "AUTOROTATE" : ret.AutoRotate = CInt(Val(sVal))
                     Case "AUTOROTATEANGLE" : ret.AutoRotateAngleRad = Val(sVal.Replace(",", ".")) * Math.PI / 180
@@ -95,13 +95,6 @@ Public Class Type2Block
     Public Function getAttribute(ByVal AttName As String) As Type2BlockAttributes
         If String.IsNullOrEmpty(AttName) OrElse Not Attributes.Contains("TORTERIOKey_" & AttName.ToUpper) Then Return Nothing
         Return CType(Attributes("TORTERIOKey_" & AttName.ToUpper), Type2BlockAttributes)
-    End Function
-
-    Private Shared Function isTrue(ByVal s As String) As Boolean
-        Select Case s.Trim.ToUpper
-            Case "1", "J", "JA", "Y", "YES", "TRUE", "WAHR" : Return True
-            Case Else : Return Val(s) <> 0
-        End Select
     End Function
 
 End Class
@@ -181,9 +174,6 @@ End Class
 Public Class Type2BlockGroups
 
     Public Property GroupName As String = ""
-    Public Property BlockNameList As New Microsoft.VisualBasic.Collection
-
-    Public Sub New()
-    End Sub
+    Public Property BlockNameList As New Collection
 
 End Class

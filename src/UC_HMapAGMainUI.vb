@@ -64,17 +64,8 @@ Public Class UC_HMapAGMainUI
         If pShowsSelection Then HMapSelection.PGPropertyValueChanged(PGMain)
     End Sub
 
-    Private pPGSelectionChanging As Boolean
-
     Private Sub PGMain_SelectedObjectsChanged(sender As Object, e As EventArgs) Handles PGMain.SelectedObjectsChanged
-        ' Mono's PropertyGrid.Refresh sets the selected objects again, which raises this event once more.
-        If pPGSelectionChanging Then Return
-        pPGSelectionChanging = True
-        Try
-            HMapSelection.PGSelectedObjectsChanged(PGMain)
-        Finally
-            pPGSelectionChanging = False
-        End Try
+        HMapSelection.PGSelectedObjectsChanged(PGMain)
     End Sub
 
     ''' <summary>The drawing selection to show; Nothing shows the chosen action's settings again.</summary>

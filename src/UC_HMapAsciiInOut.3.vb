@@ -30,7 +30,7 @@ Partial Public Class UC_HMapAsciiInOut
     End Property
     ' Point fields of the column pairs above (X, Y, Z are the coordinates).
     Private Shared ReadOnly pColumnCodes As String() = {"PNR", "X", "Y", "Z", "POINTDESC", "CODE", "KGNR", "VHW", "INDEX", "LCODE", "DATUM", "LAYER"}
-    Private Const LayerSource_Default As Integer = 0, LayerSource_Field As Integer = 1, LayerSource_File As Integer = 2, LayerSource_CodeList As Integer = 3
+    Private Const LayerSource_Field As Integer = 1, LayerSource_File As Integer = 2, LayerSource_CodeList As Integer = 3
 
 #Region "Handlers"
     Private Sub CMD_AsciiFile_Select_Click(sender As Object, e As EventArgs) Handles CMD_AsciiFile_Select.Click

@@ -3,7 +3,6 @@ Imports TORTERIO.TORTERIOTools.TORTERIOMessaging
 ' Handlers of palette controls that had none in the first commit; each starts what the program
 ' already has for the control.
 Partial Public Class UC_HMapMainUI
-    Inherits System.Windows.Forms.UserControl
 
     ''' <summary>
     ''' True while setScaleComboContent refills the scale combo, so the TextChanged handler does not
@@ -58,17 +57,8 @@ Partial Public Class UC_HMapMainUI
         If words(words.Length - 1) <> "" Then My.Settings.HMapDim_StyleNameSperrmass = words(words.Length - 1)
     End Sub
 
-    Private pPGSelectionChanging As Boolean
-
     Private Sub PG_HMapMain_SelectedObjectsChanged(sender As Object, e As EventArgs) Handles PG_HMapMain.SelectedObjectsChanged
-        ' Mono's PropertyGrid.Refresh sets the selected objects again, which raises this event once more.
-        If pPGSelectionChanging Then Return
-        pPGSelectionChanging = True
-        Try
-            HMapSelection.PGSelectedObjectsChanged(PG_HMapMain)
-        Finally
-            pPGSelectionChanging = False
-        End Try
+        HMapSelection.PGSelectedObjectsChanged(PG_HMapMain)
     End Sub
 
     ''' <summary>The Civil 3D create command of each button, sent when Civil is available.</summary>

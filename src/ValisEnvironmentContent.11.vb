@@ -435,23 +435,18 @@ Partial Public Class ValisEnvironmentContent
                 Dim resId As ObjectId = Space.AppendEntity(h)
                 TrAct.AddNewlyCreatedDBObject(h, True)
                 h.SetHatchPattern(HatchPatternType.PreDefined, If(pPattern = "", "SOLID", pPattern))
-                Dim bEnt As Entity = CType(TrAct.GetObject(Boundary, OpenMode.ForRead), Entity)
-                If TypeOf bEnt Is Curve Then
-                    h.AppendLoop(HatchLoopTypes.Outermost, New ObjectIdCollection({Boundary}))
-                Else
-                    ' Umrandung ohne Kurve (z.B. Region): Eckpunkte ihrer Randkurven als Polylinien-Schleife
-                    Dim parts As New DBObjectCollection
-                    bEnt.Explode(parts)
-                    Dim pts As New Point2dCollection
-                    Dim bulges As New DoubleCollection
-                    For Each part As DBObject In parts
-                        Dim c As Curve = TryCast(part, Curve)
-                        If c IsNot Nothing Then pts.Add(New Point2d(c.StartPoint.X, c.StartPoint.Y)) : bulges.Add(0.0)
-                        part.Dispose()
-                    Next
-                    If pts.Count < 3 Then Throw New ArgumentException("Flächenumrandung ohne Randkurven")
-                    h.AppendLoop(HatchLoopTypes.Outermost Or HatchLoopTypes.Polyline, pts, bulges)
-                End If
+                ' Umrandung (die Region der GIS-Fläche): Eckpunkte ihrer Randkurven als Polylinien-Schleife
+                Dim parts As New DBObjectCollection
+                CType(TrAct.GetObject(Boundary, OpenMode.ForRead), Entity).Explode(parts)
+                Dim pts As New Point2dCollection
+                Dim bulges As New DoubleCollection
+                For Each part As DBObject In parts
+                    Dim c As Curve = TryCast(part, Curve)
+                    If c IsNot Nothing Then pts.Add(New Point2d(c.StartPoint.X, c.StartPoint.Y)) : bulges.Add(0.0)
+                    part.Dispose()
+                Next
+                If pts.Count < 3 Then Throw New ArgumentException("Flächenumrandung ohne Randkurven")
+                h.AppendLoop(HatchLoopTypes.Outermost Or HatchLoopTypes.Polyline, pts, bulges)
                 h.EvaluateHatch(True)
                 Return resId
             End Function
@@ -610,8 +605,6 @@ Partial Public Class ValisEnvironmentContent
             Friend pBreite As Double = 0
             Friend pHoehe As Double = 0
             Friend pMaßstabsZahl As Double = 1000
-            Friend pModelX As Double = 0
-            Friend pModelY As Double = 0
             Friend pLayerSettings As New List(Of Long)
 
             Friend Sub New(ByVal LineStr As String)
@@ -620,7 +613,6 @@ Partial Public Class ValisEnvironmentContent
                 pAusschnittName = cols(0).Trim.Replace("""", "")
                 pX = Val(cols(1)) : pY = Val(cols(2)) : pBreite = Val(cols(3)) : pHoehe = Val(cols(4))
                 If Val(cols(5)) > 0 Then pMaßstabsZahl = Val(cols(5))
-                If cols.GetUpperBound(0) >= 7 Then pModelX = Val(cols(6)) : pModelY = Val(cols(7))
                 For k As Integer = 8 To cols.GetUpperBound(0)
                     pLayerSettings.Add(CLng(Val(cols(k))))
                 Next

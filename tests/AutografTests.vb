@@ -1,8 +1,6 @@
 Imports System.IO
 Imports System.Windows.Forms
-Imports Autodesk.AutoCAD.ApplicationServices
 Imports Autodesk.AutoCAD.DatabaseServices
-Imports Autodesk.AutoCAD.Geometry
 Imports TORTERIO.HMap
 Imports Xunit
 
@@ -11,7 +9,6 @@ Public Class AutografTests
 
     Private Shared Function Palette() As UC_HMapAGMainUI
         PaletteHost.Ensure()
-        If AppGlobal.HMapAGMainUI Is Nothing Then AppGlobal.HMapAGMainUI = New UC_HMapAGMainUI
         ShowTab(AppGlobal.HMapAGMainUI)
         Return AppGlobal.HMapAGMainUI
     End Function

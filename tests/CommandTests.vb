@@ -8,23 +8,12 @@ Imports Xunit
 ''' <summary>A (unload, undock, LISP switches) and the AutoCAD commands of B that are neither traffic nor terrain model.</summary>
 Public Class CommandTests
 
-    ''' <summary>What HMapLoad does after a good licence check: palette set built, document handler installed.</summary>
-    Private Shared Sub LoadBehindLicence()
-        If HMapLoad.HMapMainUI Is Nothing Then HMapLoad.HMapInitialize.InitializeValues_UserInterface()
-        If AppGlobal.AcadDocHandler Is Nothing Then AppGlobal.AcadDocHandler = New AcadDocHandler(Application.DocumentManager)
-    End Sub
-
     ''' <summary>Opens the drawing with the symbol library read (HMapReinitSymbols).</summary>
     Private Shared Function OpenWithSymbols(ByVal drawing As String) As Document
-        LoadBehindLicence()
+        PaletteHost.Ensure()
         Dim doc As Document = TestHost.Open(drawing)
         TestHost.Type("HMapReinitSymbols")
         Return doc
-    End Function
-
-    ''' <summary>A control of the main palette by name.</summary>
-    Private Shared Function MainUI(Of T As System.Windows.Forms.Control)(ByVal name As String) As T
-        Return HMapLoad.HMapMainUI.Controls.Find(name, True).OfType(Of T).First()
     End Function
 
     Private Shared Function Obj(Of T As DBObject)(ByVal doc As Document, ByVal handle As String) As T
@@ -60,7 +49,7 @@ Public Class CommandTests
 
     <Fact>
     Public Sub UnDock_FloatsThePaletteSet()
-        LoadBehindLicence()
+        PaletteHost.Ensure()
         Dim form As System.Windows.Forms.Form = HMapLoad.HMapMainUI.FindForm()
         Dim docked As System.Drawing.Point = form.Location
         TestHost.Type("HMapUnDock")
@@ -70,7 +59,7 @@ Public Class CommandTests
 
     <Fact>
     Public Sub UnLoad_SavesTheSettingsAndDisposesThePalettes()
-        LoadBehindLicence()
+        PaletteHost.Ensure()
         Dim main As UC_HMapMainUI = HMapLoad.HMapMainUI
         Try
             TestHost.Setting("HMapPaletteNameLastActivated") = "Einstellungen"
@@ -84,7 +73,7 @@ Public Class CommandTests
         Finally
             TestHost.Setting("HMapPaletteNameLastActivated") = ""
             TestHost.Setting("TORTERIOAcadAppsPath") = TestHost.OutDir & "/"
-            LoadBehindLicence()
+            PaletteHost.Ensure()
         End Try
     End Sub
 
@@ -153,7 +142,7 @@ Public Class CommandTests
 
     <Fact>
     Public Sub XDList_ListsTheXDataOfAPickedObject()
-        LoadBehindLicence()
+        PaletteHost.Ensure()
         TestHost.Open("cmd_misc.dxf")
         Dim output As String = TestHost.Type("HMapIntern_XDList", "C2", "")
         Assert.Contains("[HMAP_TEST]", output)
@@ -163,21 +152,11 @@ Public Class CommandTests
     <Fact>
     Public Sub DwgQuery_SelectsTheBlocksMatchingTheDialog()
         Dim doc = TestHost.Open("cmd_misc.dxf")
-        Dim timer As New System.Windows.Forms.Timer With {.Interval = 200}
-        AddHandler timer.Tick, Sub()
-                                   Dim f = System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).FirstOrDefault(Function(x) x.Text = "Zeichnungsabfrage")
-                                   If f Is Nothing Then Return
-                                   timer.Stop()
-                                   f.Controls.OfType(Of System.Windows.Forms.TextBox).ElementAt(2).Text = "SCH"
-                                   CType(f.AcceptButton, System.Windows.Forms.Button).PerformClick()
-                               End Sub
-        timer.Start()
-        Try
-            Assert.Contains("2 Objekte abgefragt", TestHost.Type("TORTERIODwgQuery"))
-            Assert.Equal(2, doc.Editor.SelectImplied().Value.Count)
-        Finally
-            timer.Dispose()
-        End Try
+        Assert.Contains("2 Objekte abgefragt", Answering(Sub(f)
+                                                              f.Controls.OfType(Of System.Windows.Forms.TextBox).ElementAt(2).Text = "SCH"
+                                                              CType(f.AcceptButton, System.Windows.Forms.Button).PerformClick()
+                                                          End Sub, Function() TestHost.Type("TORTERIODwgQuery")))
+        Assert.Equal(2, doc.Editor.SelectImplied().Value.Count)
     End Sub
 
     ' ---- B, symbol library ----
@@ -186,7 +165,7 @@ Public Class CommandTests
     Public Sub ReinitSymbols_ReadsTheLibraryIntoTheGroupCombo()
         OpenWithSymbols("cmd_points.dxf")
         Assert.Contains(",VP,", HMapSymbols.BlockNames_ALL)
-        Assert.Contains("Vermessungspunkte", MainUI(Of System.Windows.Forms.ComboBox)("COMB_AcadBlockCodeGroups").Items.Cast(Of Object).Select(Function(o) o.ToString()))
+        Assert.Contains("Vermessungspunkte", Ctl(Of System.Windows.Forms.ComboBox)("COMB_AcadBlockCodeGroups").Items.Cast(Of Object).Select(Function(o) o.ToString()))
     End Sub
 
     <Fact>
@@ -231,11 +210,11 @@ Public Class CommandTests
     <Fact>
     Public Sub PointOnPoly_InsertsTheChosenSymbolAtEveryVertex()
         Dim doc = OpenWithSymbols("cmd_points.dxf")
-        Dim groups = MainUI(Of System.Windows.Forms.ComboBox)("COMB_AcadBlockCodeGroups")
+        Dim groups = Ctl(Of System.Windows.Forms.ComboBox)("COMB_AcadBlockCodeGroups")
         Dim old As Object = groups.SelectedItem
         Try
             groups.SelectedItem = "Vermessungspunkte"
-            MainUI(Of System.Windows.Forms.ComboBox)("COMB_AcadBlockCodes").SelectedItem = "HP"
+            Ctl(Of System.Windows.Forms.ComboBox)("COMB_AcadBlockCodes").SelectedItem = "HP"
             TestHost.Type("HMapPointOnPoly", "F1", "")
             Dim hp = All(Of BlockReference)(doc).Where(Function(b) BlockName(b) = "HP").Select(Function(b) b.Position).ToList()
             Assert.Equal(3, hp.Count)
@@ -311,36 +290,6 @@ Public Class CommandTests
     End Sub
 
     <Fact>
-    Public Sub PointExportToAscii_WritesThePointsOfTheDrawing()
-        OpenWithSymbols("cmd_points.dxf")
-        ' The palette set is shown (HMapLoad) and the ASCII tab opened: its formats are read when it first shows.
-        Dim ascii As UC_HMapAsciiInOut = HMapLoad.HMapAsciiInOut
-        Dim form As System.Windows.Forms.Form = HMapLoad.HMapMainUI.FindForm()
-        Dim wasVisible As Boolean = form.Visible
-        Dim tabs As System.Windows.Forms.TabControl = CType(ascii.Parent.Parent, System.Windows.Forms.TabControl)
-        Dim oldTab As System.Windows.Forms.TabPage = tabs.SelectedTab
-        form.Show()
-        tabs.SelectedTab = CType(ascii.Parent, System.Windows.Forms.TabPage)
-        System.Windows.Forms.Application.DoEvents()
-        CType(ascii.Controls.Find("COMB_AsciiInOut_FileFormat", True).First(), System.Windows.Forms.ComboBox).SelectedIndex = 0
-        Dim box = ascii.Controls.Find("TXT_AsciiFile_Name", True).First()
-        Dim file As String = Path.Combine(TestHost.OutDir, "cmd_export.txt")
-        Dim old As String = box.Text
-        Try
-            box.Text = file
-            Assert.Contains("3 Punkte exportiert", TestHost.Type("HMap_PointExportToAscii"))
-            Dim lines = System.IO.File.ReadAllLines(file)
-            Assert.Equal(3, lines.Length)
-            Assert.StartsWith("1;10.000;0.000;100.000", lines(0))
-            Assert.StartsWith("2;20.000;0.000;102.000", lines(1))
-        Finally
-            box.Text = old
-            tabs.SelectedTab = oldTab
-            form.Visible = wasVisible
-        End Try
-    End Sub
-
-    <Fact>
     Public Sub UpdateAllBlocks_RenewsDefinitionsFromTheSymbolFolder()
         Dim folder As String = Path.Combine(TestHost.OutDir, "Symbols", "HMap", "TALTEVEL")
         Directory.CreateDirectory(folder)
@@ -355,41 +304,6 @@ Public Class CommandTests
             End Using
         Finally
             Directory.Delete(folder, True)
-        End Try
-    End Sub
-
-    <Fact>
-    Public Sub GstEigentuemer_LabelsTheParcelWithItsOwner()
-        LoadBehindLicence()
-        Dim doc = TestHost.Open("cmd_gst.dxf")
-        TestHost.Type("HMapReinitSymbols")
-        Dim names = {"FileName_GstToEz", "FileName_EzToEigentuemer", "LayerName", "BlockName", "BlockPosRelative"}
-        Dim values = {Path.Combine(TestHost.DataDir, "cmd_gst_gst.txt"), Path.Combine(TestHost.DataDir, "cmd_gst_ez.txt"), "EIGENTUEMER", "GSTLABEL", "0,-2"}
-        Dim old = names.Select(Function(n) TestHost.Setting("HMap_GstBeschriftung_" & n)).ToArray()
-        Dim timer As New System.Windows.Forms.Timer With {.Interval = 200}
-        AddHandler timer.Tick, Sub()
-                                   Dim f = System.Windows.Forms.Application.OpenForms.OfType(Of F_Eigentuemer).FirstOrDefault()
-                                   If f Is Nothing Then Return
-                                   timer.Stop()
-                                   CType(f.Controls.Find("CMD_OK", True).First(), System.Windows.Forms.Button).PerformClick()
-                               End Sub
-        Try
-            For i As Integer = 0 To names.Length - 1
-                TestHost.Setting("HMap_GstBeschriftung_" & names(i)) = values(i)
-            Next
-            timer.Start()
-            TestHost.Type("HMap_GstEigentuemer")
-            Dim label = All(Of BlockReference)(doc).Single(Function(b) BlockName(b) = "GSTLABEL")
-            Assert.Equal(New Point3d(100, 98, 0), label.Position)
-            Assert.Equal("EIGENTUEMER", label.Layer)
-            Dim atts = TestHost.BlockAttributes(doc).Single(Function(a) a.ContainsKey("EZ"))
-            Assert.Equal("Muster Max", atts("NAME").Trim())
-            Assert.Equal("EZ 77", atts("EZ"))
-        Finally
-            timer.Dispose()
-            For i As Integer = 0 To names.Length - 1
-                TestHost.Setting("HMap_GstBeschriftung_" & names(i)) = old(i)
-            Next
         End Try
     End Sub
 

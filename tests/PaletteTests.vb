@@ -14,31 +14,14 @@ Public Class PaletteTests
 
 #Region "Helpers"
 
-    ''' <summary>The palette set as a good licence check leaves it: built by InitializeValues_UserInterface (unless
-    ''' another test built it), then what the HMapLoad command does (window shown, document handler installed).</summary>
+    ''' <summary>The palette set as a good licence check leaves it (PaletteHost.Ensure).</summary>
     Private Shared Function Tabs() As TabControl
-        If HMapLoad.HMapMainUI Is Nothing AndAlso TestHost.LoadOutput IsNot Nothing Then HMapLoad.HMapInitialize.InitializeValues_UserInterface()
-        Dim frm As Form = HMapLoad.HMapMainUI.FindForm()
-        If Not frm.Visible Then frm.Show()
-        If AppGlobal.AcadDocHandler Is Nothing Then AppGlobal.AcadDocHandler = New AcadDocHandler(AcApp.DocumentManager)
-        System.Windows.Forms.Application.DoEvents()
-        Return CType(frm.Controls(0), TabControl)
+        PaletteHost.Ensure()
+        Return CType(HMapLoad.HMapMainUI.FindForm().Controls(0), TabControl)
     End Function
 
     Private Shared Function Tab(ByVal name As String) As TabPage
         Return Tabs().TabPages.Cast(Of TabPage).First(Function(p) p.Text = name)
-    End Function
-
-    ''' <summary>The main palette, its tab in front (a user clicks on it before using its controls).</summary>
-    Private Shared Function MainUI() As UC_HMapMainUI
-        Dim page As TabPage = Tab("HMap")
-        If page.Parent IsNot Nothing Then CType(page.Parent, TabControl).SelectedTab = page
-        System.Windows.Forms.Application.DoEvents()
-        Return HMapLoad.HMapMainUI
-    End Function
-
-    Private Shared Function Ctl(Of T As Control)(ByVal name As String) As T
-        Return PaletteHost.Ctl(Of T)(MainUI(), name)
     End Function
 
     ''' <summary>Opens a drawing of TestData with the palette set up.</summary>
@@ -53,11 +36,6 @@ Public Class PaletteTests
     Private Shared Function Click(ByVal button As String, ParamArray answers As String()) As String
         Dim b As Button = Ctl(Of Button)(button)
         Return TestHost.Licensed(AddressOf b.PerformClick, answers)
-    End Function
-
-    ''' <summary>Model-space entities of the active drawing (read-only copies of their state).</summary>
-    Private Shared Function Entities() As List(Of Entity)
-        Return PaletteHost.Entities(AcApp.DocumentManager.MdiActiveDocument)
     End Function
 
     Private Shared Function Blocks(ByVal namePart As String) As List(Of BlockReference)
@@ -440,21 +418,14 @@ Public Class PaletteTests
     ''' <summary>Opens the scale-list dialog from the palette; while it is shown, the scaling switch is set, all scales
     ''' ticked and OK pressed.</summary>
     Private Shared Sub ScaleListDialog(ByVal scalingOn As Boolean)
-        Dim timer As New Timer With {.Interval = 100}
-        AddHandler timer.Tick, Sub()
-                                   Dim f = System.Windows.Forms.Application.OpenForms.OfType(Of F_HMapScaleListEdit).FirstOrDefault()
-                                   If f Is Nothing OrElse Not f.Visible Then Return
-                                   timer.Stop()
-                                   CType(f.Controls.Find("CHK_HMapScalingActiv", True)(0), CheckBox).Checked = scalingOn
-                                   If scalingOn Then CType(f.Controls.Find("CMD_CheckAll", True)(0), Button).PerformClick()
-                                   CType(f.Controls.Find("CMD_OK", True)(0), Button).PerformClick()
-                               End Sub
-        timer.Start()
-        Try
-            Ctl(Of Button)("CMD_DWGProperties_ScaleListEdit").PerformClick()
-        Finally
-            timer.Dispose()
-        End Try
+        Answering(Sub(f)
+                      CType(f.Controls.Find("CHK_HMapScalingActiv", True)(0), CheckBox).Checked = scalingOn
+                      If scalingOn Then CType(f.Controls.Find("CMD_CheckAll", True)(0), Button).PerformClick()
+                      CType(f.Controls.Find("CMD_OK", True)(0), Button).PerformClick()
+                  End Sub, Function()
+                               Ctl(Of Button)("CMD_DWGProperties_ScaleListEdit").PerformClick()
+                               Return ""
+                           End Function)
     End Sub
 
     <Fact>

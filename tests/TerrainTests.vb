@@ -2,7 +2,6 @@ Imports System.IO
 Imports System.Windows.Forms
 Imports Autodesk.AutoCAD.DatabaseServices
 Imports Autodesk.AutoCAD.Geometry
-Imports Autodesk.AutoCAD.Internal
 Imports Autodesk.Civil.DatabaseServices
 Imports Xunit
 Imports TORTERIO.HMap
@@ -11,19 +10,6 @@ Imports AcApp = Autodesk.AutoCAD.ApplicationServices.Core.Application
 ''' <summary>B10, B31, C30-C54: terrain model (DGM), profiles, cross sections and Civil objects, driven from the main
 ''' palette's buttons (as after a good licence check) and the commands, with the results read in the saved drawing.</summary>
 Public Class TerrainTests
-
-    Private Shared Function MainUI() As UC_HMapMainUI
-        If AppGlobal.HMapMainUI Is Nothing AndAlso TestHost.LoadOutput IsNot Nothing Then HMapLoad.HMapInitialize.InitializeValues_UserInterface()
-        Dim frm As Form = AppGlobal.HMapMainUI.FindForm()
-        If Not frm.Visible Then frm.Show()
-        If AppGlobal.AcadDocHandler Is Nothing Then AppGlobal.AcadDocHandler = New AcadDocHandler(AcApp.DocumentManager)
-        System.Windows.Forms.Application.DoEvents()
-        Return AppGlobal.HMapMainUI
-    End Function
-
-    Private Shared Function Ctl(Of T As Control)(ByVal name As String) As T
-        Return PaletteHost.Ctl(Of T)(MainUI(), name)
-    End Function
 
     ''' <summary>Clicks a palette button and answers its prompts; HMapCommand (refused without a licence) runs the routine
     ''' as after a good check and is put back afterwards.</summary>
@@ -196,17 +182,9 @@ Public Class TerrainTests
         Assert.Equal(New Point2d(5, 5), ents.OfType(Of Polyline)().Single(Function(p) p.Handle.ToString = "1A2").GetPoint2dAt(0))
     End Sub
 
-    <Fact>
-    Public Sub C40_DerivedProfileFromTheSurveyPoints()
-        WithProfile()
-        Click("CMD_AcadProfil_CreationTools1A", ProfileLines()(0).Handle.ToString, "Punkte", "ALL", "")
-        Dim lines = SavedEntities("dgm_c40.dxf").OfType(Of Polyline)().Where(Function(p) p.Layer = "HMapProfil").ToList()
-        Assert.Equal(2, lines.Count)
-    End Sub
-
     ''' <summary>The derived profile (C40) lies inside the diagram: its vertical lines are projected into the update too.</summary>
     <Fact>
-    Public Sub C45_ProfileUpdated()
+    Public Sub C40_C45_DerivedProfileThenProfileUpdated()
         WithProfile()
         Click("CMD_AcadProfil_CreationTools1A", ProfileLines()(0).Handle.ToString, "Punkte", "ALL", "")
         Dim out As String = Click("CMD_AcadProfil_CreationTools0", ProfileLines()(0).Handle.ToString)
@@ -230,18 +208,6 @@ Public Class TerrainTests
     End Sub
 
     <Fact>
-    Public Sub C52_StyleCombosRefilledFromTheDrawing()
-        WithDgm()
-        For Each c In {"Alignment", "Profile", "ProfileView", "SectionLine", "SectionView"}
-            Ctl(Of ComboBox)("COMB_HMapCivilObj_" & c & "Style").Items.Clear()
-        Next
-        Click("CMD_HMapCivilObj_UpdateStyles")
-        For Each c In {"Alignment", "Profile", "ProfileView", "SectionLine", "SectionView"}
-            Assert.Contains("Standard", Ctl(Of ComboBox)("COMB_HMapCivilObj_" & c & "Style").Items.Cast(Of Object)().Select(Function(o) o.ToString()))
-        Next
-    End Sub
-
-    <Fact>
     Public Sub C53_C54_CivilAlignmentWithProfileSampleLinesAndViews()
         WithDgm()
         Click("CMD_HMapCivilObj_AlignmentCreate", "1A0")
@@ -261,36 +227,12 @@ Public Class TerrainTests
         Assert.Equal(4, ents.OfType(Of SectionView)().Count())
     End Sub
 
-    ''' <summary>Runs an action while the modal dialogs that open (message box, save dialog) are answered by the button of
-    ''' one of these texts.</summary>
-    Private Shared Function AnsweringDialogs(ByVal buttonTexts As String(), ByVal action As Func(Of String)) As String
-        Dim tm As New System.Windows.Forms.Timer With {.Interval = 300}
-        AddHandler tm.Tick, Sub()
-                                For Each f As Form In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal).ToList()
-                                    Dim q As New Queue(Of Control)({f})
-                                    While q.Count > 0
-                                        Dim c = q.Dequeue()
-                                        If TypeOf c Is Button AndAlso buttonTexts.Contains(c.Text.Replace("&", "")) Then CType(c, Button).PerformClick() : Exit While
-                                        For Each cc As Control In c.Controls
-                                            q.Enqueue(cc)
-                                        Next
-                                    End While
-                                Next
-                            End Sub
-        tm.Start()
-        Try
-            Return action()
-        Finally
-            tm.Dispose()
-        End Try
-    End Function
-
     <Fact>
     Public Sub C48_ProfileExportedAsStationAndHeight()
         WithProfile()
         Dim txt As String = Path.Combine(TestHost.OutDir, "dgm_surface.txt")
         File.Delete(txt)
-        AnsweringDialogs({"Save", "Speichern"}, Function() Click("CMD_AcadProfil_CreationTools9", ProfileLines()(0).Handle.ToString, ""))
+        Answering(Sub(f) Press(f, "Save"), Function() Click("CMD_AcadProfil_CreationTools9", ProfileLines()(0).Handle.ToString, ""))
         Dim rows = File.ReadAllLines(txt).Where(Function(l) l.Length > 1 AndAlso Char.IsDigit(l(0))).Select(Function(l) l.Split(";"c)).ToList()
         Assert.Equal(New String() {"0.000", "101.200"}, rows.First())
         Assert.Equal(New String() {"18.868", "104.800"}, rows.Last())
@@ -300,7 +242,7 @@ Public Class TerrainTests
     <Fact>
     Public Sub C46_ProfileExplodedIsNoLongerUpdated()
         WithProfile()
-        AnsweringDialogs({"Yes", "Ja"}, Function() Click("CMD_AcadProfil_CreationTools8", ProfileLines()(0).Handle.ToString, ""))
+        Answering(Sub(f) Press(f, "Yes"), Function() Click("CMD_AcadProfil_CreationTools8", ProfileLines()(0).Handle.ToString, ""))
         Dim line As Polyline = SavedEntities("dgm_c46.dxf").OfType(Of Polyline)().Single(Function(p) p.Layer = "HMapProfil")
         Assert.Null(line.XData)
         Assert.Contains("kein updatebares Profil", Click("CMD_AcadProfil_CreationTools0", line.Handle.ToString))
@@ -403,12 +345,14 @@ Public Class TerrainTests
     <Fact>
     Public Sub C51_C52_ImportedStyleShownAfterTheRefill()
         WithDgm()
-        Dim combo As ComboBox = Ctl(Of ComboBox)("COMB_HMapCivilObj_AlignmentStyle")
+        Dim styles = {"Alignment", "Profile", "ProfileView", "SectionLine", "SectionView"}.Select(Function(c) Ctl(Of ComboBox)("COMB_HMapCivilObj_" & c & "Style")).ToList()
+        Dim names As Func(Of ComboBox, IEnumerable(Of String)) = Function(c) c.Items.Cast(Of Object)().Select(Function(o) o.ToString())
         Click("CMD_HMapCivilObj_AlignmentStyleImport", "Achse Vorlage")
-        Assert.Contains("Achse Vorlage", combo.Items.Cast(Of Object)().Select(Function(o) o.ToString()))
-        combo.Items.Clear()
+        Assert.Contains("Achse Vorlage", names(styles(0)))
+        styles.ForEach(Sub(c) c.Items.Clear())
         Click("CMD_HMapCivilObj_UpdateStyles")
-        Assert.Contains("Achse Vorlage", combo.Items.Cast(Of Object)().Select(Function(o) o.ToString()))
+        Assert.Contains("Achse Vorlage", names(styles(0)))
+        Assert.All(styles, Sub(c) Assert.Contains("Standard", names(c)))
     End Sub
 
 End Class

@@ -2,9 +2,6 @@ Imports System.IO
 Imports Autodesk.AutoCAD.ApplicationServices
 Imports Autodesk.AutoCAD.DatabaseServices
 Imports Autodesk.AutoCAD.Internal
-Imports Xunit
-
-<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
 ''' Drives the plug-in as the host program does: the plug-in is loaded once (Initialize with its licence
@@ -119,14 +116,18 @@ Public Module TestHost
                        End Sub)
     End Function
 
-    ''' <summary>Answer with HMapCommand (refused without a licence) running the routine as after a good check; the
-    ''' command is put back afterwards.</summary>
+    ''' <summary>Answer with HMapCommand (refused without a licence) running the routine as after a good check, with the
+    ''' flags of its CommandMethod; the command is put back afterwards.</summary>
     Public Function Licensed(ByVal click As Action, ByVal answers As String(), Optional ByVal clickFirst As Boolean = False) As String
-        CommandLine.Register("HMapCommand", Sub() TORTERIO.HMap.AppGlobal.HMapCommandStartFromCommandLine())
+        Dim commands = CType(GetType(CommandLine).GetField("s_commands", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), System.Collections.IDictionary)
+        Dim own As Object = commands("HMapCommand")
+        Dim good As Object = own.GetType().GetMethod("MemberwiseClone", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(own, Nothing)
+        good.GetType().GetField("Action").SetValue(good, New Action(Sub() TORTERIO.HMap.AppGlobal.HMapCommandStartFromCommandLine()))
+        commands("HMapCommand") = good
         Try
             Return Answer(click, answers, clickFirst)
         Finally
-            CommandLine.Register("HMapCommand", Sub() TORTERIO.HMap.HMapLoad.HMapCommands.HMapCommand())
+            commands("HMapCommand") = own
         End Try
     End Function
 

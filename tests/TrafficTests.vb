@@ -2,7 +2,6 @@ Imports System.IO
 Imports System.Windows.Forms
 Imports Autodesk.AutoCAD.DatabaseServices
 Imports Autodesk.AutoCAD.Geometry
-Imports Autodesk.AutoCAD.Internal
 Imports Xunit
 Imports TORTERIO.HMap
 Imports AcApp = Autodesk.AutoCAD.ApplicationServices.Core.Application
@@ -16,27 +15,6 @@ Imports AcApp = Autodesk.AutoCAD.ApplicationServices.Core.Application
 Public Class TrafficTests
 
 #Region "Helpers"
-
-    ''' <summary>The palette set as a good licence check leaves it (InitializeValues_UserInterface, then what the HMapLoad
-    ''' command does: window shown, document handler installed), with the main palette "HMap" in front (its tab clicked);
-    ''' the main palette is returned.</summary>
-    Private Shared Function MainUI() As UC_HMapMainUI
-        If AppGlobal.HMapMainUI Is Nothing Then
-            TestHost.Open()
-            HMapLoad.HMapInitialize.InitializeValues_UserInterface()
-        End If
-        Dim frm As Form = AppGlobal.HMapMainUI.FindForm()
-        If Not frm.Visible Then frm.Show()
-        Dim page As TabPage = TryCast(AppGlobal.HMapMainUI.Parent, TabPage)
-        If page IsNot Nothing Then CType(page.Parent, TabControl).SelectedTab = page
-        If AppGlobal.AcadDocHandler Is Nothing Then AppGlobal.AcadDocHandler = New AcadDocHandler(AcApp.DocumentManager)
-        Application.DoEvents()
-        Return AppGlobal.HMapMainUI
-    End Function
-
-    Private Shared Function Ctl(Of T As Control)(ByVal name As String) As T
-        Return PaletteHost.Ctl(Of T)(MainUI(), name)
-    End Function
 
     ''' <summary>Clicks a palette button and answers its prompts. The button sends "HMapCommand", which runs only after a
     ''' good licence check, so it is run as then (AppGlobal.HMapCommandStartFromCommandLine) and put back afterwards.
@@ -98,11 +76,6 @@ Public Class TrafficTests
             Next
         End Using
         Return Nothing
-    End Function
-
-    ''' <summary>Model-space entities of the active drawing.</summary>
-    Private Shared Function Entities() As List(Of Entity)
-        Return PaletteHost.Entities(AcApp.DocumentManager.MdiActiveDocument)
     End Function
 
     Private Shared Function Inserts(ByVal blockName As String) As List(Of BlockReference)
@@ -421,6 +394,7 @@ Public Class TrafficTests
         Try
             Assert.Contains("3 Verkehrsobjekte mit falschem Layer gewählt", Click("CMD_VZNotLayerMatching"))
             Assert.Equal({"27", "2D", "32"}, Implied.Select(Function(id) id.Handle.ToString).OrderBy(Function(s) s))
+            AcApp.DocumentManager.MdiActiveDocument.Editor.SetImpliedSelection(New ObjectId() {}) ' Esc: the mast is picked alone
             Assert.Contains("6 Elemente gewählt", Click("CMD_SkatInt_VZSelect", "1E", ""))
         Finally
             Logout()

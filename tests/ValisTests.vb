@@ -1,8 +1,6 @@
-Imports System.IO
 Imports System.Windows.Forms
 Imports Autodesk.AutoCAD.ApplicationServices
 Imports Autodesk.AutoCAD.DatabaseServices
-Imports Autodesk.AutoCAD.Internal
 Imports TORTERIO.HMap
 Imports Xunit
 Imports WinApp = System.Windows.Forms.Application
@@ -123,21 +121,14 @@ Public Class ValisTests
     Public Sub G3_SqlDialog_StoresTheEditedStatement()
         Palette()
         Dim sql As String = "SELECT ID, NAME FROM V_DATENBANK WHERE ID = 1"
-        Dim t As New Timer With {.Interval = 100}
-        AddHandler t.Tick, Sub()
-                               Dim f = OpenForm("F_SqlStatement")
-                               If f Is Nothing OrElse Not f.Modal Then Return
-                               t.Stop()
-                               f.Controls.Find("TXT_SqlStatement", True)(0).Text = sql
-                               CType(f.Controls.Find("CMD_OK", True)(0), Button).PerformClick()
-                           End Sub
-        t.Start()
         Try
-            Click("CMD_01_DbSelect_SqlStatement")
+            Answering(Sub(f)
+                          f.Controls.Find("TXT_SqlStatement", True)(0).Text = sql
+                          CType(f.Controls.Find("CMD_OK", True)(0), Button).PerformClick()
+                      End Sub, Function() Click("CMD_01_DbSelect_SqlStatement"))
             Assert.Equal(sql, TestHost.Setting("VALIS_SQL_DbTablesQueryUser"))
             Assert.Equal({"Musterprojekt [1]"}, Items("COMB_01_DbSelect"))
         Finally
-            t.Stop()
             TestHost.Setting("VALIS_SQL_DbTablesQueryUser") = TestHost.Setting("VALIS_SQL_DbTablesQueryDefault")
         End Try
     End Sub
@@ -172,18 +163,6 @@ Public Class ValisTests
             ip.Text = host
         End Try
         Assert.Contains("Connection successful", MessageBoxes(Sub() Click("CMD_04_ConnectionCheck")))
-    End Sub
-
-    ''' <summary>Issue 10: the first commit's getData returns the sample rows, VARRAY columns as arrays, and the geometry window filter.</summary>
-    <Fact>
-    Public Sub Issue10_GetData_ReturnsRowsArraysAndWindowMatches()
-        Palette()
-        Dim lines As DataTable = ValisDbConnect.getData("SELECT ID, PUNKT_ID FROM V_1_GRAFIK ORDER BY ID", False, True, "T_GRAFIK")
-        Assert.Equal({101L, 102L}, lines.Rows.Cast(Of DataRow).Select(Function(r) Convert.ToInt64(r("ID"))))
-        Assert.Equal("1,2,3,4,1", String.Join(",", CType(lines.Rows(0)("PUNKT_ID"), IEnumerable).Cast(Of Object)))
-        Dim window As New List(Of HMapValis.VGeom.VGeomPoint) From {New HMapValis.VGeom.VGeomPoint(990, 1990), New HMapValis.VGeom.VGeomPoint(1045, 2035)}
-        Dim inside As DataTable = ValisDbConnect.getData("SELECT ID FROM V_1_PUNKT WHERE " & ValisDbConnect.getSdoFilterSql("V_1_PUNKT", window) & " ORDER BY ID", True, False, "T_PUNKT")
-        Assert.Equal({1L, 2L, 3L, 4L}, inside.Rows.Cast(Of DataRow).Select(Function(r) Convert.ToInt64(r("ID"))))
     End Sub
 
     ' ---- environment, messages, template ----

@@ -1,7 +1,7 @@
 -- Oracle compatibility part of the Valis schema for PostgreSQL (load first, as the owner of the database).
 -- The plug-in's SQL is Oracle SQL and stays as written; what PostgreSQL cannot take as written is given here:
--- Oracle's types (NUMBER, VARRAY_LONG, SDO_GEOMETRY and its arrays) with their constructors, the spatial operators
--- the code and typed filters use, the data dictionary views with Oracle's column names (upper-case names, as
+-- Oracle's types (NUMBER, VARRAY_LONG, SDO_GEOMETRY and its arrays) with their constructors, the spatial operator
+-- the code uses, the data dictionary views with Oracle's column names (upper-case names, as
 -- Oracle stores unquoted names), DUAL, NVL and TRUNC(date). The rest (ROWNUM, TABLE(..) COLUMN_VALUE, PL/SQL
 -- functions, :name binds, array binding, SYSDATE) is rewritten by the Oracle client replacement (stubs/Oracle).
 -- Spatial tests use PostgreSQL's built-in geometric types (no PostGIS needed).
@@ -82,12 +82,6 @@ CREATE FUNCTION sdo_anyinteract(geom sdo_geometry, win sdo_geometry) RETURNS var
                                  OR (p.seg IS NOT NULL AND p.seg ?# w)
                                  OR (p.poly IS NOT NULL AND p.poly && polygon(w)))
                 THEN 'TRUE' ELSE 'FALSE' END
-$$;
-
--- SDO_FILTER(geometry, window) = 'TRUE' when the bounding rectangles overlap (Oracle's primary filter).
-CREATE FUNCTION sdo_filter(geom sdo_geometry, win sdo_geometry) RETURNS varchar
-    LANGUAGE sql IMMUTABLE AS $$
-    SELECT CASE WHEN sdo_mbr(geom) && sdo_mbr(win) THEN 'TRUE' ELSE 'FALSE' END
 $$;
 
 -- ---- Functions and DUAL ----------------------------------------------------------------------------------------

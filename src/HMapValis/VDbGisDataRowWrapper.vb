@@ -65,11 +65,6 @@ Public Class VDbGisDataRowWrapper : Inherits VDbDataRowWrapper
         pValues(ColName) = Value
     End Sub
 
-    ''' <summary>Lage des Objekts (Spalten X, Y, Z).</summary>
-    Protected Function getPos() As Point3d
-        Return New Point3d(getDbl("X"), getDbl("Y"), getDbl("Z"))
-    End Function
-
 #End Region
 
 #Region "Properties"
@@ -118,7 +113,7 @@ Public Class VDbGisDataRowWrapper : Inherits VDbDataRowWrapper
         If pRow IsNot Nothing AndAlso pRow.Table.Columns.Contains("X") AndAlso pRow.Table.Columns.Contains("Y") Then
             Dim br As BlockReference = TryCast(TrAct.GetObject(GisEntID, OpenMode.ForWrite), BlockReference)
             If br IsNot Nothing Then
-                Dim newPos As Point3d = getPos()
+                Dim newPos As New Point3d(getDbl("X"), getDbl("Y"), getDbl("Z"))
                 If Not br.Position.IsEqualTo(newPos) Then br.TransformBy(Matrix3d.Displacement(br.Position.GetVectorTo(newPos)))
             End If
         End If
@@ -144,9 +139,9 @@ Public Class VDbGisDataRowWrapper : Inherits VDbDataRowWrapper
         Return If(DwgScale > 0, DwgScale, 1000.0)
     End Function
 
-    ''' <summary>Maßstabszahl als Text (Maßstabscode der Tabellen), z.B. "500".</summary>
+    ''' <summary>Maßstabszahl (aus validScale) als Text (Maßstabscode der Tabellen), z.B. "500".</summary>
     Protected Shared Function scaleCodeStr(ByVal DwgScale As Double) As String
-        Return CInt(If(DwgScale > 0, DwgScale, 1000)).ToString(Globalization.CultureInfo.InvariantCulture)
+        Return CInt(DwgScale).ToString(Globalization.CultureInfo.InvariantCulture)
     End Function
 
     ''' <summary>Bereich (Modell- oder Papierbereich), in dem das GIS-Objekt liegt.</summary>

@@ -36,8 +36,8 @@ Namespace Autodesk.AutoCAD.Internal
                 Dim a As String = ReadLine(vbLf & "Specify insertion point or [Scale/Rotate]: ", False)
                 If a Is Nothing OrElse a.Trim() = "" Then Return
                 Select Case a.Trim().TrimStart("_"c).ToUpperInvariant()
-                    Case "S", "SCALE" : scale = Num(ReadLine("Specify scale factor for XYZ axes: ", False))
-                    Case "R", "ROTATE"
+                    Case "S" : scale = Num(ReadLine("Specify scale factor for XYZ axes: ", False))
+                    Case "R"
                         rot = Num(ReadLine("Specify rotation angle: ", False))
                         If CInt(Core.Application.GetSystemVariable("AUNITS")) <> 3 Then rot = rot * Math.PI / 180
                     Case "NONE"
@@ -101,20 +101,18 @@ Namespace Autodesk.AutoCAD.Internal
         Private Shared Sub LayerCommand()
             Dim db As Database = Core.Application.DocumentManager.MdiActiveDocument.Database
             Do
-                Dim a As String = ReadLine(vbLf & "Enter an option [Make/Set]: ", False)
+                Dim a As String = ReadLine(vbLf & "Enter an option [Make]: ", False)
                 If a Is Nothing OrElse a.Trim() = "" Then Return
-                Dim opt As String = a.Trim().TrimStart("_"c).ToUpperInvariant()
-                If opt <> "M" AndAlso opt <> "MAKE" AndAlso opt <> "S" AndAlso opt <> "SET" Then Continue Do
+                If a.Trim().TrimStart("_"c).ToUpperInvariant() <> "MAKE" Then Continue Do
                 Dim name As String = ReadLine("Enter name for new layer: ")
-                If Not String.IsNullOrWhiteSpace(name) Then OutsideTransactions(db, Sub() MakeLayer(db, name.Trim(), opt.StartsWith("M")))
+                If Not String.IsNullOrWhiteSpace(name) Then OutsideTransactions(db, Sub() MakeLayer(db, name.Trim()))
             Loop
         End Sub
 
-        Private Shared Sub MakeLayer(ByVal db As Database, ByVal name As String, ByVal create As Boolean)
+        Private Shared Sub MakeLayer(ByVal db As Database, ByVal name As String)
             Using tr As Transaction = db.TransactionManager.StartTransaction()
                 Dim lt As LayerTable = CType(tr.GetObject(db.LayerTableId, OpenMode.ForRead), LayerTable)
                 If Not lt.Has(name) Then
-                    If Not create Then Return
                     lt.UpgradeOpen()
                     Dim ltr As New LayerTableRecord With {.Name = name}
                     lt.Add(ltr)

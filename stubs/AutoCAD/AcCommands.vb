@@ -13,13 +13,11 @@ Namespace Autodesk.AutoCAD.Internal
         ''' <summary>Runs the command text at once, as AutoCAD's SendCommand does: its commands one after the other, each
         ''' reading its input from the lines of the text that follow it (CR/LF act as Enter).</summary>
         Friend Shared Sub ExecuteText(ByVal text As String)
-            Dim lines As String() = text.Replace(vbCrLf, vbLf).Replace(vbCr, vbLf).Split(ControlChars.Lf)
-            Dim count As Integer = If(lines.Length > 1 AndAlso lines(lines.Length - 1) = "", lines.Length - 1, lines.Length)
             Dim before As Integer
             SyncLock s_lock
                 before = s_front.Count
-                s_front.InsertRange(0, lines.Take(count))
             End SyncLock
+            PushFront(text)
             Do
                 Dim line As String
                 SyncLock s_lock

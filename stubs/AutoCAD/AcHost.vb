@@ -1,7 +1,6 @@
 ' Host side of the AutoCAD stand-in (not AutoCAD API): the command line that the host program (stubs/Host) and the tests
 ' drive: an input queue, the registered commands and LISP functions, and running a command by name.
 Imports System.Reflection
-Imports System.Text.RegularExpressions
 Imports System.Threading
 Imports Autodesk.AutoCAD.ApplicationServices
 Imports Autodesk.AutoCAD.DatabaseServices
@@ -276,42 +275,17 @@ Namespace Autodesk.AutoCAD.Internal
             End Try
         End Sub
 
-        ''' <summary>"(Name arg…)": numbers, "strings", nil and T are handed over in a ResultBuffer; the result is printed.</summary>
+        ''' <summary>"(Name)": the plug-in's LISP functions take no arguments (they get Nothing); the result is printed.</summary>
         Private Shared Sub CallLisp(ByVal text As String)
-            Dim tokens As New List(Of String)
-            Dim m As MatchCollection = Regex.Matches(text.Trim().TrimStart("("c).TrimEnd(")"c), """((?:[^""\\]|\\.)*)""|[^\s""]+")
-            For Each x As Match In m
-                tokens.Add(x.Value)
-            Next
-            If tokens.Count = 0 Then Return
+            Dim name As String = text.Trim().TrimStart("("c).Trim().Split(" "c, ControlChars.Tab, ")"c)(0)
+            If name = "" Then Return
             Dim fn As MethodInfo = Nothing
-            If Not s_lisp.TryGetValue(tokens(0), fn) Then
-                Write(vbLf & "; error: no function definition: " & tokens(0).ToUpperInvariant() & vbLf)
+            If Not s_lisp.TryGetValue(name, fn) Then
+                Write(vbLf & "; error: no function definition: " & name.ToUpperInvariant() & vbLf)
                 Return
             End If
-            Dim args As ResultBuffer = Nothing
-            If tokens.Count > 1 Then
-                args = New ResultBuffer()
-                For Each tok As String In tokens.Skip(1)
-                    Dim d As Double, i As Integer
-                    If tok.StartsWith("""") Then
-                        args.Add(New TypedValue(LispDataType.Text, Regex.Unescape(tok.Substring(1, tok.Length - 2))))
-                    ElseIf tok.Equals("nil", StringComparison.OrdinalIgnoreCase) Then
-                        args.Add(New TypedValue(LispDataType.Nil))
-                    ElseIf tok.Equals("T", StringComparison.OrdinalIgnoreCase) Then
-                        args.Add(New TypedValue(LispDataType.T_atom))
-                    ElseIf Integer.TryParse(tok, Globalization.NumberStyles.Integer, Globalization.CultureInfo.InvariantCulture, i) Then
-                        args.Add(If(i >= Short.MinValue AndAlso i <= Short.MaxValue, New TypedValue(LispDataType.Int16, CShort(i)), New TypedValue(LispDataType.Int32, i)))
-                    ElseIf Double.TryParse(tok, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, d) Then
-                        args.Add(New TypedValue(LispDataType.Double, d))
-                    Else
-                        Write(vbLf & "; error: bad argument: " & tok & vbLf)
-                        Return
-                    End If
-                Next
-            End If
             Try
-                Dim result As Object = fn.Invoke(Target(fn), If(fn.GetParameters().Length = 0, Nothing, New Object() {args}))
+                Dim result As Object = fn.Invoke(Target(fn), If(fn.GetParameters().Length = 0, Nothing, New Object() {Nothing}))
                 Write(vbLf & LispText(result) & vbLf)
             Catch ex As System.Exception
                 Write(vbLf & "; error: " & Unwrap(ex).Message & vbLf)
@@ -338,17 +312,10 @@ Namespace Autodesk.AutoCAD.Internal
             If TypeOf value Is ResultBuffer Then
                 Dim parts As New List(Of String)
                 For Each tv As TypedValue In CType(value, ResultBuffer)
-                    Select Case tv.TypeCode
-                        Case LispDataType.Nil : parts.Add("nil")
-                        Case LispDataType.T_atom : parts.Add("T")
-                        Case LispDataType.Text : parts.Add("""" & CStr(tv.Value) & """")
-                        Case Else : parts.Add(Convert.ToString(tv.Value, Globalization.CultureInfo.InvariantCulture))
-                    End Select
+                    parts.Add(If(tv.TypeCode = LispDataType.Nil, "nil", Convert.ToString(tv.Value, Globalization.CultureInfo.InvariantCulture)))
                 Next
                 Return If(parts.Count = 1, parts(0), "(" & String.Join(" ", parts) & ")")
             End If
-            If TypeOf value Is String Then Return """" & CStr(value) & """"
-            If TypeOf value Is Boolean Then Return If(CBool(value), "T", "nil")
             Return Convert.ToString(value, Globalization.CultureInfo.InvariantCulture)
         End Function
 

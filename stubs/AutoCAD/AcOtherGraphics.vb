@@ -7,25 +7,13 @@ Imports Autodesk.AutoCAD.Geometry
 
 Namespace Autodesk.AutoCAD
 
-    ''' <summary>One shared instance per string.</summary>
+    ''' <summary>A kernel requirement's name (the stand-in's kernel has no requirements to check).</summary>
     Public NotInheritable Class UniqueString
-        Private Shared ReadOnly s_all As New Dictionary(Of String, UniqueString)
-        Private ReadOnly m_value As String
-
-        Private Sub New(ByVal value As String)
-            m_value = value
+        Private Sub New()
         End Sub
 
         Public Shared Function Intern(ByVal value As String) As UniqueString
-            SyncLock s_all
-                Dim u As UniqueString = Nothing
-                If Not s_all.TryGetValue(value, u) Then u = New UniqueString(value) : s_all(value) = u
-                Return u
-            End SyncLock
-        End Function
-
-        Public Overrides Function ToString() As String
-            Return m_value
+            Return New UniqueString()
         End Function
     End Class
 
@@ -41,15 +29,11 @@ End Namespace
 Namespace Autodesk.AutoCAD.GraphicsSystem
 
     Public Enum RendererType
-        [Default] = 0
         Software = 1
     End Enum
 
     Public Class KernelDescriptor
-        Friend ReadOnly Requirements As New List(Of UniqueString)
-
         Public Sub addRequirement(ByVal requirement As UniqueString)
-            Requirements.Add(requirement)
         End Sub
     End Class
 
@@ -163,13 +147,7 @@ Namespace Autodesk.AutoCAD.GraphicsSystem
         Private Shared Sub Draw(ByVal g As Graphics, ByVal o As DBObject, ByVal toPx As Func(Of Point3d, PointF), ByVal scale As Double, ByVal p As Pen, ByVal b As Brush, ByVal depth As Integer)
             Try
                 If TypeOf o Is Curve Then
-                    Dim c As Curve = CType(o, Curve)
-                    Dim n As Integer = If(TypeOf o Is Line, 1, 64)
-                    Dim pts As New List(Of PointF)
-                    For i As Integer = 0 To n
-                        pts.Add(toPx(c.GetPointAtParameter(c.StartParam + (c.EndParam - c.StartParam) * i / n)))
-                    Next
-                    g.DrawLines(p, pts.ToArray())
+                    g.DrawLines(p, EditorInput.Editor.CurvePoints(CType(o, Curve)).Select(toPx).ToArray())
                 ElseIf TypeOf o Is DBText Then
                     Dim t As DBText = CType(o, DBText)
                     Dim size As Single = CSng(Math.Max(1, t.Height * scale))

@@ -15,7 +15,7 @@ Namespace Autodesk.AutoCAD.ApplicationServices.Core
         ' Session-wide system variables (those kept in a drawing are read through the document, see GetSystemVariable).
         Private Shared ReadOnly s_vars As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase) From {
             {"OSMODE", 4133}, {"VIEWTWIST", 0.0}, {"CVPORT", 2}, {"SNAPUNIT", New Geometry.Point2d(10, 10)},
-            {"TILEMODE", 1}, {"CTAB", "Model"}, {"ACADVER", "24.0s (LMS Tech)"}, {"FILEDIA", 0}, {"ATTREQ", 1}, {"ATTDIA", 0},
+            {"TILEMODE", 1}, {"CTAB", "Model"}, {"FILEDIA", 0}, {"ATTREQ", 1}, {"ATTDIA", 0},
             {"AUNITS", 0}, {"ANGDIR", 0}, {"LIGHTINGUNITS", 2},
             {"VIEWCTR", New Geometry.Point3d(0, 0, 0)}, {"VIEWSIZE", 1000.0}, {"SCREENSIZE", New Geometry.Point2d(1600, 900)}}
 
@@ -52,13 +52,6 @@ Namespace Autodesk.AutoCAD.ApplicationServices.Core
         Public Shared Function GetSystemVariable(ByVal name As String) As Object
             Dim doc As Document = s_docs.MdiActiveDocument
             Select Case name.ToUpperInvariant()
-                Case "DWGNAME"
-                    Return If(doc Is Nothing, "", IO.Path.GetFileName(doc.Name))
-                Case "DWGPREFIX"
-                    If doc Is Nothing Then Return ""
-                    Dim dir As String = IO.Path.GetDirectoryName(doc.Name)
-                    If String.IsNullOrEmpty(dir) Then dir = Environment.CurrentDirectory
-                    Return dir & IO.Path.DirectorySeparatorChar
                 Case "CLAYER"
                     If doc Is Nothing Then Return "0"
                     Using tr As Transaction = doc.Database.TransactionManager.StartOpenCloseTransaction()
@@ -71,10 +64,8 @@ Namespace Autodesk.AutoCAD.ApplicationServices.Core
                 Case "INSUNITS"
                     If doc Is Nothing Then Exit Select
                     Return CInt(doc.Database.Insunits)
-                Case "UCSXDIR", "UCSYDIR", "UCSORG"
-                    Dim cs As Geometry.CoordinateSystem3d = If(doc Is Nothing, Geometry.Matrix3d.Identity, doc.Editor.CurrentUserCoordinateSystem).CoordinateSystem3d
-                    If name.ToUpperInvariant() = "UCSORG" Then Return cs.Origin
-                    Dim v As Geometry.Vector3d = If(name.ToUpperInvariant() = "UCSXDIR", cs.Xaxis, cs.Yaxis)
+                Case "UCSXDIR"
+                    Dim v As Geometry.Vector3d = If(doc Is Nothing, Geometry.Matrix3d.Identity, doc.Editor.CurrentUserCoordinateSystem).CoordinateSystem3d.Xaxis
                     Return New Geometry.Point3d(v.X, v.Y, v.Z)
             End Select
             Dim value As Object = Nothing
@@ -104,8 +95,6 @@ Namespace Autodesk.AutoCAD.ApplicationServices.Core
                 Case "INSUNITS"
                     If doc Is Nothing Then Exit Select
                     doc.Database.Insunits = CType(CInt(value), UnitsValue)
-                Case "DWGNAME", "DWGPREFIX", "ACADVER", "UCSXDIR", "UCSYDIR", "UCSORG"
-                    Throw New ArgumentException("eInvalidInput: " & name & " is read-only")
                 Case Else
                     If Not s_vars.ContainsKey(name) Then Throw New ArgumentException("eInvalidInput: unknown system variable " & name)
                     Dim old As Object = s_vars(name)
@@ -113,7 +102,7 @@ Namespace Autodesk.AutoCAD.ApplicationServices.Core
                     If old IsNot Nothing AndAlso value IsNot Nothing AndAlso TypeOf old Is IConvertible Then value = Convert.ChangeType(value, old.GetType(), Globalization.CultureInfo.InvariantCulture)
                     s_vars(name) = value
             End Select
-            RaiseEvent SystemVariableChanged(Nothing, New SystemVariableChangedEventArgs(name.ToUpperInvariant(), True))
+            RaiseEvent SystemVariableChanged(Nothing, New SystemVariableChangedEventArgs(name.ToUpperInvariant()))
         End Sub
 
         ''' <summary>Raised by the host when it shuts down.</summary>
@@ -150,17 +139,12 @@ Namespace Autodesk.AutoCAD.ApplicationServices
             If doc Is Nothing OrElse target Is Nothing Then Return System.Windows.Forms.DragDropEffects.None
             Dim obj As System.Windows.Forms.IDataObject = If(TryCast(data, System.Windows.Forms.IDataObject), New System.Windows.Forms.DataObject(data))
             Dim res As PromptPointResult = doc.Editor.GetPoint(New PromptPointOptions(vbLf & "Drop point: "))
-            If res.Status <> PromptStatus.OK Then
-                target.OnDragLeave()
-                Return System.Windows.Forms.DragDropEffects.None
-            End If
+            If res.Status <> PromptStatus.OK Then Return System.Windows.Forms.DragDropEffects.None
             ' The view is centred on the drop point, so the pixel in the middle of the drawing area is exactly that point.
             SetSystemVariable("VIEWCTR", res.Value.TransformBy(doc.Editor.CurrentUserCoordinateSystem))
             Dim scr As System.Drawing.Point = doc.Editor.PointToScreen(res.Value.TransformBy(doc.Editor.CurrentUserCoordinateSystem))
             Dim effect As System.Windows.Forms.DragDropEffects = If((allowedEffects And System.Windows.Forms.DragDropEffects.Copy) <> 0, System.Windows.Forms.DragDropEffects.Copy, allowedEffects)
             Dim e As New System.Windows.Forms.DragEventArgs(obj, 0, scr.X, scr.Y, allowedEffects, effect)
-            target.OnDragEnter(e)
-            target.OnDragOver(e)
             target.OnDrop(e)
             Return e.Effect
         End Function
@@ -170,7 +154,7 @@ Namespace Autodesk.AutoCAD.ApplicationServices
     Public Class SystemVariableChangedEventArgs : Inherits EventArgs
         Private ReadOnly m_name As String
 
-        Public Sub New(ByVal name As String, ByVal changed As Boolean)
+        Public Sub New(ByVal name As String)
             m_name = name
         End Sub
 
@@ -227,12 +211,6 @@ Namespace Autodesk.AutoCAD.ApplicationServices
             End Set
         End Property
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return m_docs.Count
-            End Get
-        End Property
-
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             Return m_docs.ToArray().GetEnumerator()
         End Function
@@ -264,24 +242,18 @@ Namespace Autodesk.AutoCAD.ApplicationServices
             Return doc
         End Function
 
-        ''' <summary>Closes a document: BeginDocumentClose (may veto), CloseWillStart, DocumentToBeDestroyed.</summary>
-        Friend Function Close(ByVal doc As Document) As Boolean
-            If Not doc.RaiseBeginClose() Then Return False
+        ''' <summary>Closes a document: BeginDocumentClose, CloseWillStart, DocumentToBeDestroyed.</summary>
+        Friend Sub Close(ByVal doc As Document)
+            doc.RaiseBeginClose()
             RaiseEvent DocumentToBeDestroyed(Me, New DocumentCollectionEventArgs(doc))
             m_docs.Remove(doc)
             doc.MarkDisposed()
             If m_active Is doc Then MdiActiveDocument = If(m_docs.Count > 0, m_docs(m_docs.Count - 1), Nothing)
-            Return True
-        End Function
+        End Sub
 
     End Class
 
     Public Class DocumentBeginCloseEventArgs : Inherits EventArgs
-        Friend IsVetoed As Boolean
-
-        Public Sub Veto()
-            IsVetoed = True
-        End Sub
     End Class
 
     Public Delegate Sub DocumentBeginCloseEventHandler(ByVal sender As Object, ByVal e As DocumentBeginCloseEventArgs)
@@ -302,15 +274,6 @@ Namespace Autodesk.AutoCAD.ApplicationServices
 
     Public Delegate Sub CommandEventHandler(ByVal sender As Object, ByVal e As CommandEventArgs)
 
-    Public Enum DocumentLockMode
-        NotLocked = 0
-        AutoWrite = 1
-        ProtectedAutoWrite = 2
-        Read = 4
-        Write = 8
-        ExclusiveWrite = 20
-    End Enum
-
     ''' <summary>One drawing with its database and editor.</summary>
     Public NotInheritable Class Document
         Private ReadOnly m_db As Database
@@ -318,7 +281,6 @@ Namespace Autodesk.AutoCAD.ApplicationServices
         Private m_editor As Editor
         Private ReadOnly m_userData As New Hashtable
         Private m_disposed As Boolean
-        Friend LockCount As Integer
         Friend CommandName As String = ""
 
         Public Event BeginDocumentClose As DocumentBeginCloseEventHandler
@@ -398,11 +360,7 @@ Namespace Autodesk.AutoCAD.ApplicationServices
         End Property
 
         Public Function LockDocument() As DocumentLock
-            Return New DocumentLock(Me)
-        End Function
-
-        Public Function LockDocument(ByVal lockMode As DocumentLockMode, ByVal globalCommandName As String, ByVal localCommandName As String, ByVal promptIfFails As Boolean) As DocumentLock
-            Return New DocumentLock(Me)
+            Return New DocumentLock()
         End Function
 
         ''' <summary>Queues the text on the command line: it is read after the running command (or prompt) asks for input.
@@ -424,13 +382,10 @@ Namespace Autodesk.AutoCAD.ApplicationServices
             RaiseEvent ImpliedSelectionChanged(Me, EventArgs.Empty)
         End Sub
 
-        Friend Function RaiseBeginClose() As Boolean
-            Dim e As New DocumentBeginCloseEventArgs
-            RaiseEvent BeginDocumentClose(Me, e)
-            If e.IsVetoed Then Return False
+        Friend Sub RaiseBeginClose()
+            RaiseEvent BeginDocumentClose(Me, New DocumentBeginCloseEventArgs)
             RaiseEvent CloseWillStart(Me, EventArgs.Empty)
-            Return True
-        End Function
+        End Sub
 
         Friend Sub MarkDisposed()
             m_disposed = True
@@ -451,21 +406,14 @@ Namespace Autodesk.AutoCAD.ApplicationServices
         End Sub
     End Class
 
-    ''' <summary>Held while a plug-in changes a document from outside a command (Dispose releases it).</summary>
+    ''' <summary>Held while a plug-in changes a document from outside a command (the stand-in has nothing to lock).</summary>
     Public NotInheritable Class DocumentLock
         Implements IDisposable
 
-        Private m_doc As Document
-
-        Friend Sub New(ByVal doc As Document)
-            m_doc = doc
-            doc.LockCount += 1
+        Friend Sub New()
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose
-            If m_doc Is Nothing Then Return
-            m_doc.LockCount -= 1
-            m_doc = Nothing
         End Sub
     End Class
 

@@ -39,18 +39,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
         End Property
 
-        Public ReadOnly Property PaperUnits As Double
-            Get
-                Return m_scale.PaperUnits
-            End Get
-        End Property
-
-        Public ReadOnly Property DrawingUnits As Double
-            Get
-                Return m_scale.DrawingUnits
-            End Get
-        End Property
-
         Public Overrides Function Equals(ByVal obj As Object) As Boolean
             Dim o = TryCast(obj, AnnotationScale)
             Return o IsNot Nothing AndAlso o.m_scale Is m_scale
@@ -103,12 +91,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend Sub New(ByVal db As Database)
             m_db = db
         End Sub
-
-        Public ReadOnly Property Name As String
-            Get
-                Return AnnotationScale.CollectionKey
-            End Get
-        End Property
 
         Friend Function Scales() As List(Of AnnotationScale)
             Dim dict = DirectCast(m_db.ScaleListId.Target, DBDictionary)

@@ -8,7 +8,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
     Public Enum OpenMode
         ForRead = 0
         ForWrite = 1
-        ForNotify = 2
     End Enum
 
     ''' <summary>Marks a persistent class with its DXF name (and AutoCAD class name when it is not "AcDb" + type name).</summary>
@@ -170,22 +169,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
         End Property
 
-        ''' <summary>Opens the object in the database's top transaction (or directly when none is active).</summary>
-        Public Function GetObject(ByVal mode As OpenMode) As DBObject
-            Return GetObject(mode, False, False)
-        End Function
-
-        Public Function GetObject(ByVal mode As OpenMode, ByVal openErased As Boolean) As DBObject
-            Return GetObject(mode, openErased, False)
-        End Function
-
-        Public Function GetObject(ByVal mode As OpenMode, ByVal openErased As Boolean, ByVal forceOpenOnLockedLayer As Boolean) As DBObject
-            If m_slot Is Nothing Then Throw New Exception(ErrorStatus.NullObjectId)
-            Dim top = m_slot.Db.TransactionManager.TopTransaction
-            If top IsNot Nothing Then Return top.GetObject(Me, mode, openErased, forceOpenOnLockedLayer)
-            Return Transaction.OpenObject(Nothing, Me, mode, openErased)
-        End Function
-
         Public Overloads Function Equals(ByVal other As ObjectId) As Boolean Implements IEquatable(Of ObjectId).Equals
             Return m_slot Is other.m_slot
         End Function
@@ -264,12 +247,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             m_ownerId = owner
         End Sub
 
-        Public ReadOnly Property IsNewObject As Boolean
-            Get
-                Return m_slot Is Nothing
-            End Get
-        End Property
-
         Public ReadOnly Property IsErased As Boolean
             Get
                 Return m_erased
@@ -279,12 +256,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public ReadOnly Property IsWriteEnabled As Boolean
             Get
                 Return m_slot Is Nothing OrElse m_openMode <> OpenMode.ForRead
-            End Get
-        End Property
-
-        Public ReadOnly Property IsReadEnabled As Boolean
-            Get
-                Return True
             End Get
         End Property
 
@@ -303,10 +274,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             If m_slot IsNot Nothing AndAlso m_openMode = OpenMode.ForWrite Then Throw New Exception(ErrorStatus.WasOpenedForWrite)
             m_openMode = OpenMode.ForWrite
             AssertWriteEnabled()
-        End Sub
-
-        Public Sub DowngradeOpen()
-            m_openMode = OpenMode.ForRead
         End Sub
 
         ''' <summary>Called before every change: the top transaction keeps a copy to restore on Abort.</summary>

@@ -15,13 +15,12 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Friend m_blockTableId, m_layerTableId, m_textStyleTableId, m_dimStyleTableId, m_linetypeTableId As ObjectId
         Friend m_regAppTableId, m_ucsTableId, m_viewTableId, m_viewportTableId, m_namedObjectsId As ObjectId
 
-        Public Sub New()
-            Me.New(True, False)
-        End Sub
-
         Public Sub New(ByVal buildDefaultDrawing As Boolean, ByVal noDocument As Boolean)
             m_tm = New TransactionManager(Me)
-            If buildDefaultDrawing Then BuildDefaults()
+            If buildDefaultDrawing Then
+                EnsureStructure()
+                EnsureDefaultRecords()
+            End If
         End Sub
 
         Public ReadOnly Property TransactionManager As TransactionManager
@@ -192,38 +191,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
         End Property
 
-        Public ReadOnly Property ByBlockLinetype As ObjectId
-            Get
-                Return LinetypeTableInternal.Find("ByBlock", False)
-            End Get
-        End Property
-
-        ''' <summary>Layer by name, made (color 7, Continuous) when missing — used for entities read from a file.</summary>
-        Friend Function GetOrAddLayer(ByVal name As String) As ObjectId
-            Dim lt = LayerTableInternal
-            Dim id = lt.Find(name, False)
-            If Not id.IsNull Then Return id
-            Dim r As New LayerTableRecord()
-            r.Name = name
-            id = AddObject(r, lt.ObjectId, 0)
-            lt.RecordIds.Add(id)
-            Return id
-        End Function
-
-        Friend Sub GetOrAddRegApp(ByVal name As String)
-            Dim t = RegAppTableInternal
-            If String.IsNullOrEmpty(name) OrElse Not t.Find(name, False).IsNull Then Return
-            Dim r As New RegAppTableRecord()
-            r.DxfIn(2, name)
-            t.RecordIds.Add(AddObject(r, t.ObjectId, 0))
-        End Sub
-
         ' ---- default drawing ----
-
-        Private Sub BuildDefaults()
-            EnsureStructure()
-            EnsureDefaultRecords()
-        End Sub
 
         ''' <summary>Tables and named objects dictionary (made when missing, e.g. after reading a hand-written file).</summary>
         Friend Sub EnsureStructure()
@@ -239,7 +207,8 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             If m_namedObjectsId.IsNull Then m_namedObjectsId = AddObject(New DBDictionary(), ObjectId.Null, 0)
         End Sub
 
-        Private Function AddRecord(ByVal table As ObjectId, ByVal r As SymbolTableRecord, ByVal name As String) As ObjectId
+        ''' <summary>The table's record of that name; r, named so, is added when there is none.</summary>
+        Friend Function AddRecord(ByVal table As ObjectId, ByVal r As SymbolTableRecord, ByVal name As String) As ObjectId
             Dim t = DirectCast(table.Target, SymbolTable)
             Dim id = t.Find(name, False)
             If Not id.IsNull Then Return id
@@ -352,10 +321,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return IndexOfKey(entryName) >= 0
         End Function
 
-        Public Function Contains(ByVal id As ObjectId) As Boolean
-            Return m_ids.Contains(id) AndAlso Not id.IsErased
-        End Function
-
         Public Function GetAt(ByVal entryName As String) As ObjectId
             Dim i = IndexOfKey(entryName)
             If i < 0 Then Throw New Exception(ErrorStatus.KeyNotFound)
@@ -406,14 +371,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             m_ids.RemoveAt(i)
             Return id
         End Function
-
-        Public Sub Remove(ByVal id As ObjectId)
-            Dim i = m_ids.IndexOf(id)
-            If i < 0 Then Throw New Exception(ErrorStatus.KeyNotFound)
-            AssertWriteEnabled()
-            m_keys.RemoveAt(i)
-            m_ids.RemoveAt(i)
-        End Sub
 
         Public Function NameAt(ByVal id As ObjectId) As String
             Dim i = m_ids.IndexOf(id)
@@ -487,7 +444,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
             w.Write(280, 1)
             For Each tv In m_data
-                WriteTypedValue(w, tv)
+                w.Write(tv.TypeCode, tv.Value)
             Next
         End Sub
 
@@ -504,27 +461,13 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             m_reader = Nothing
         End Sub
 
-        ''' <summary>Writes one typed value (points as 3 codes).</summary>
-        Friend Shared Sub WriteTypedValue(ByVal w As DxfWriter, ByVal tv As TypedValue)
-            w.Write(tv.TypeCode, tv.Value)
-        End Sub
-
         ''' <summary>Value of a group code as AutoCAD types it (strings, doubles, shorts, ints, handles).</summary>
         Friend Shared Function ReadTypedValue(ByVal code As Integer, ByVal value As String) As TypedValue
-            Select Case DxfValueKind(code)
-                Case "d" : Return New TypedValue(code, DxfWriter.ToDouble(value))
-                Case "s" : Return New TypedValue(code, CShort(DxfWriter.ToInt(value)))
-                Case "i" : Return New TypedValue(code, DxfWriter.ToInt(value))
-                Case Else : Return New TypedValue(code, value)
-            End Select
-        End Function
-
-        Friend Shared Function DxfValueKind(ByVal code As Integer) As String
             Select Case code
-                Case 10 To 59, 110 To 149, 210 To 239, 460 To 469, 1010 To 1059 : Return "d"
-                Case 60 To 79, 170 To 179, 270 To 289, 370 To 389, 400 To 409, 1060 To 1070 : Return "s"
-                Case 90 To 99, 420 To 429, 440 To 459, 1071 : Return "i"
-                Case Else : Return "t"
+                Case 10 To 59, 110 To 149, 210 To 239, 460 To 469, 1010 To 1059 : Return New TypedValue(code, DxfWriter.ToDouble(value))
+                Case 60 To 79, 170 To 179, 270 To 289, 370 To 389, 400 To 409, 1060 To 1070 : Return New TypedValue(code, CShort(DxfWriter.ToInt(value)))
+                Case 90 To 99, 420 To 429, 440 To 459, 1071 : Return New TypedValue(code, DxfWriter.ToInt(value))
+                Case Else : Return New TypedValue(code, value)
             End Select
         End Function
 

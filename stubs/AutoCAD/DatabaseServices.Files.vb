@@ -7,9 +7,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
     Partial Public Class Database
 
-        Friend ReadOnly PendingEntities As New List(Of DBObject)
-        Private m_insbase As Geometry.Point3d
-
         Friend Sub ReserveHandles(ByVal maxUsed As Long)
             If maxUsed >= m_nextHandle Then m_nextHandle = maxUsed + 1
         End Sub
@@ -38,7 +35,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             m_namedObjectsId = ObjectId.Null
             m_clayer = ObjectId.Null : m_celtype = ObjectId.Null : m_textstyle = ObjectId.Null
             m_cannoscale = "1:1" : m_insunits = UnitsValue.Millimeters : m_dimscale = 1 : m_angbase = 0
-            m_insbase = New Geometry.Point3d(0, 0, 0)
             m_currentLayout = "Model"
         End Sub
 
@@ -99,7 +95,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         ' ---- cloning between databases ----
 
         ''' <summary>Makes (or redefines) block blockName from the model space of sourceDb, with the layers, linetypes,
-        ''' styles and blocks its entities use (existing ones of this drawing are kept). Origin: the source's INSBASE.</summary>
+        ''' styles and blocks its entities use (existing ones of this drawing are kept). Origin: 0,0,0 (the stand-in keeps no INSBASE).</summary>
         Public Function Insert(ByVal blockName As String, ByVal sourceDb As Database, ByVal preserveSourceDatabase As Boolean) As ObjectId
             If sourceDb Is Nothing Then Throw New Exception(ErrorStatus.NullObjectId)
             SymbolUtilityServices.ValidateSymbolName(blockName, False)
@@ -116,11 +112,11 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 btr = DirectCast(id.Target, BlockTableRecord)
                 btr.AssertWriteEnabled()
                 For Each e In btr.EntityIds.ToList()
-                    If e.Target IsNot Nothing AndAlso Not e.IsErased Then e.Target.AssertWriteEnabled() : e.Target.Erase()
+                    If e.Target IsNot Nothing AndAlso Not e.IsErased Then e.Target.Erase()
                 Next
             End If
-            btr.Origin = sourceDb.m_insbase
-            Dim cloner As New Cloner(sourceDb, Me, New IdMapping(), DuplicateRecordCloning.Ignore)
+            btr.Origin = Geometry.Point3d.Origin
+            Dim cloner As New Cloner(sourceDb, Me, New IdMapping())
             Dim srcMs = SymbolUtilityServices.GetBlockModelSpaceId(sourceDb)
             cloner.Mapping.Map(srcMs) = id
             For Each e In DirectCast(srcMs.Target, BlockTableRecord).EntityIds
@@ -145,7 +141,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Dim dest = id.Database
             If dest Is Nothing Then Throw New Exception(ErrorStatus.NullObjectId)
             Dim src = identifiers(0).Database
-            Dim cloner As New Cloner(src, dest, If(mapping, New IdMapping()), cloning)
+            Dim cloner As New Cloner(src, dest, If(mapping, New IdMapping()))
             Dim owner = id.Target
             For Each sid As ObjectId In identifiers
                 Dim o = sid.Target
@@ -258,14 +254,12 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Private ReadOnly m_src As Database
         Private ReadOnly m_dest As Database
         Friend ReadOnly Mapping As IdMapping
-        Private ReadOnly m_cloning As DuplicateRecordCloning
         Private ReadOnly m_clones As New List(Of DBObject)
 
-        Friend Sub New(ByVal src As Database, ByVal dest As Database, ByVal mapping As IdMapping, ByVal cloning As DuplicateRecordCloning)
+        Friend Sub New(ByVal src As Database, ByVal dest As Database, ByVal mapping As IdMapping)
             m_src = src
             m_dest = dest
             Me.Mapping = mapping
-            m_cloning = cloning
         End Sub
 
         ''' <summary>Clone of o (not yet linked into its owner's list) owned by ownerId of the destination.</summary>
@@ -317,7 +311,9 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Dim existing As ObjectId
             If Mapping.Map.TryGetValue(o.ObjectId, existing) Then Return existing
             Dim rec = DirectCast(o, SymbolTableRecord)
-            Dim destTable = DestTableFor(rec)
+            Dim tableId = DestTableFor(rec.OwnerId.Target)
+            If tableId.IsNull Then Throw New Exception(ErrorStatus.WrongObjectType)
+            Dim destTable = DirectCast(tableId.Target, SymbolTable)
             Dim found = destTable.Find(rec.Name, False)
             If Not found.IsNull AndAlso cloning <> DuplicateRecordCloning.Replace Then
                 Mapping.Map(o.ObjectId) = found
@@ -330,7 +326,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 old.AssertWriteEnabled()
                 If TypeOf old Is BlockTableRecord Then
                     For Each e In DirectCast(old, BlockTableRecord).EntityIds
-                        If e.Target IsNot Nothing AndAlso Not e.IsErased Then e.Target.AssertWriteEnabled() : e.Target.Erase()
+                        If e.Target IsNot Nothing AndAlso Not e.IsErased Then e.Target.Erase()
                     Next
                     DirectCast(old, BlockTableRecord).EntityIds.Clear()
                     Mapping.Map(o.ObjectId) = found
@@ -346,15 +342,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return id
         End Function
 
-        Private Function DestTableFor(ByVal rec As SymbolTableRecord) As SymbolTable
-            Dim srcTable = rec.OwnerId.Target
-            For Each tid In {m_dest.BlockTableId, m_dest.LayerTableId, m_dest.TextStyleTableId, m_dest.DimStyleTableId, m_dest.LinetypeTableId,
-                             m_dest.RegAppTableId, m_dest.UcsTableId, m_dest.ViewTableId, m_dest.ViewportTableId}
-                If tid.Target IsNot Nothing AndAlso srcTable IsNot Nothing AndAlso tid.Target.GetType() Is srcTable.GetType() Then Return DirectCast(tid.Target, SymbolTable)
-            Next
-            Throw New Exception(ErrorStatus.WrongObjectType)
-        End Function
-
         Private Function MapId(ByVal id As ObjectId, ByVal cloneOwner As DBObject) As ObjectId
             If id.IsNull OrElse id.Database IsNot m_src Then Return id
             Dim mapped As ObjectId
@@ -362,7 +349,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Dim t = id.Target
             If t Is Nothing Then Return ObjectId.Null
             If TypeOf t Is SymbolTableRecord Then Return MapRecord(t, DuplicateRecordCloning.Ignore)
-            If TypeOf t Is SymbolTable Then Return DestTableFor2(t)
+            If TypeOf t Is SymbolTable Then Return DestTableFor(t)
             If t.ObjectId = m_src.NamedObjectsDictionaryId Then Return m_dest.NamedObjectsDictionaryId
             ' owned by the object being copied (attributes, extension dictionary, dictionary entries): copied along
             If t.OwnerId = cloneOwner.ObjectId OrElse Mapping.Map.ContainsKey(t.OwnerId) Then
@@ -373,10 +360,11 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return ObjectId.Null
         End Function
 
-        Private Function DestTableFor2(ByVal table As DBObject) As ObjectId
+        ''' <summary>The destination's table of the same kind as table (Null when there is none).</summary>
+        Private Function DestTableFor(ByVal table As DBObject) As ObjectId
             For Each tid In {m_dest.BlockTableId, m_dest.LayerTableId, m_dest.TextStyleTableId, m_dest.DimStyleTableId, m_dest.LinetypeTableId,
                              m_dest.RegAppTableId, m_dest.UcsTableId, m_dest.ViewTableId, m_dest.ViewportTableId}
-                If tid.Target IsNot Nothing AndAlso tid.Target.GetType() Is table.GetType() Then Return tid
+                If table IsNot Nothing AndAlso tid.Target IsNot Nothing AndAlso tid.Target.GetType() Is table.GetType() Then Return tid
             Next
             Return ObjectId.Null
         End Function

@@ -44,22 +44,11 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Private m_angbase As Double
         Private m_ucsxdir As New Geometry.Vector3d(1, 0, 0)
         Private m_filename As String = ""
-        Private m_undoRecording As Boolean = True
-
-        ''' <summary>A header variable set through its property changed (name as the system variable, e.g. "CANNOSCALE");
-        ''' for the host to raise Application.SystemVariableChanged, as AutoCAD does.</summary>
-        Friend Shared Event HeaderVariableChanged(ByVal db As Database, ByVal name As String)
-
-        Private Sub SetVar(Of T)(ByRef field As T, ByVal value As T, ByVal name As String)
-            Dim old = field
-            field = value
-            If Not Object.Equals(old, value) Then RaiseEvent HeaderVariableChanged(Me, name)
-        End Sub
 
         ' a variable naming a record (of type T) of this drawing
-        Private Sub SetRecordVar(Of T As SymbolTableRecord)(ByRef field As ObjectId, ByVal value As ObjectId, ByVal name As String)
+        Private Sub SetRecordVar(Of T As SymbolTableRecord)(ByRef field As ObjectId, ByVal value As ObjectId)
             If Not (TypeOf value.Target Is T) OrElse value.Database IsNot Me Then Throw New Exception(ErrorStatus.InvalidInput)
-            SetVar(field, value, name)
+            field = value
         End Sub
 
         ''' <summary>Raised for every object changed in a transaction, when the outermost transaction commits.</summary>
@@ -82,7 +71,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Return m_clayer
             End Get
             Set(ByVal value As ObjectId)
-                SetRecordVar(Of LayerTableRecord)(m_clayer, value, "CLAYER")
+                SetRecordVar(Of LayerTableRecord)(m_clayer, value)
             End Set
         End Property
 
@@ -92,7 +81,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Return m_celtype
             End Get
             Set(ByVal value As ObjectId)
-                SetRecordVar(Of LinetypeTableRecord)(m_celtype, value, "CELTYPE")
+                SetRecordVar(Of LinetypeTableRecord)(m_celtype, value)
             End Set
         End Property
 
@@ -102,7 +91,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Return m_textstyle
             End Get
             Set(ByVal value As ObjectId)
-                SetRecordVar(Of TextStyleTableRecord)(m_textstyle, value, "TEXTSTYLE")
+                SetRecordVar(Of TextStyleTableRecord)(m_textstyle, value)
             End Set
         End Property
 
@@ -118,7 +107,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 If value Is Nothing Then Throw New Exception(ErrorStatus.NullObjectId)
                 Dim coll = ObjectContextManager.GetContextCollection(AnnotationScale.CollectionKey)
                 If Not coll.HasContext(value.Name) Then Throw New Exception(ErrorStatus.KeyNotFound)
-                SetVar(m_cannoscale, value.Name, "CANNOSCALE")
+                m_cannoscale = value.Name
             End Set
         End Property
 
@@ -127,7 +116,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Return m_insunits
             End Get
             Set(ByVal value As UnitsValue)
-                SetVar(m_insunits, value, "INSUNITS")
+                m_insunits = value
             End Set
         End Property
 
@@ -137,7 +126,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
             Set(ByVal value As Double)
                 If value < 0 Then Throw New Exception(ErrorStatus.InvalidInput)
-                SetVar(m_dimscale, value, "DIMSCALE")
+                m_dimscale = value
             End Set
         End Property
 
@@ -146,7 +135,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Return m_angbase
             End Get
             Set(ByVal value As Double)
-                SetVar(m_angbase, value, "ANGBASE")
+                m_angbase = value
             End Set
         End Property
 
@@ -184,9 +173,8 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return id
         End Function
 
-        ''' <summary>Undo recording switch (kept; the stand-in's undo is the transactions').</summary>
+        ''' <summary>Undo recording switch: nothing to switch, the stand-in's undo is the transactions'.</summary>
         Public Sub DisableUndoRecording(ByVal disable As Boolean)
-            m_undoRecording = Not disable
         End Sub
 
         ' ---- HEADER section ----

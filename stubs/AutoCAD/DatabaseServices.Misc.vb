@@ -5,24 +5,17 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
     Public Enum FileOpenMode
         OpenForReadAndReadShare = 1
-        OpenForReadAndWriteNoShare = 2
         OpenForReadAndAllShare = 3
-        OpenTryForReadShare = 4
     End Enum
 
     Public Enum DwgVersion
-        AC1032 = 33
         Current = 33
         Newest = 33
     End Enum
 
     Public Enum DuplicateRecordCloning
-        NotApplicable = 0
         Ignore = 1
         Replace = 2
-        XrefMangleName = 3
-        MangleName = 4
-        Merge = 5
     End Enum
 
     ''' <summary>Source id → clone id of one cloning operation.</summary>
@@ -157,18 +150,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
         End Property
 
-        Public ReadOnly Property PlotConfigurationName As String
-            Get
-                Return m_device
-            End Get
-        End Property
-
-        Public ReadOnly Property CanonicalMediaName As String
-            Get
-                Return m_media
-            End Get
-        End Property
-
         Friend Sub SetDevice(ByVal device As String, ByVal media As String)
             AssertWriteEnabled()
             m_device = device
@@ -232,12 +213,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Public ReadOnly Property LayoutName As String
             Get
                 Return m_name
-            End Get
-        End Property
-
-        Public ReadOnly Property TabOrder As Integer
-            Get
-                Return m_tabOrder
             End Get
         End Property
 

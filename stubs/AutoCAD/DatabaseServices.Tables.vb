@@ -29,10 +29,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return Not Find(key, False).IsNull
         End Function
 
-        Public Function Has(ByVal id As ObjectId) As Boolean
-            Return m_ids.Contains(id) AndAlso Not id.IsErased
-        End Function
-
         Default Public ReadOnly Property Item(ByVal key As String) As ObjectId
             Get
                 Dim id = Find(key, False)
@@ -89,13 +85,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 AssertWriteEnabled()
                 m_name = value
             End Set
-        End Property
-
-        ''' <summary>From an external reference ("xref|name").</summary>
-        Public ReadOnly Property IsDependent As Boolean
-            Get
-                Return m_name.Contains("|")
-            End Get
         End Property
 
         Friend Property Flags As Integer
@@ -273,18 +262,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Set
         End Property
 
-        Public ReadOnly Property IsAnonymous As Boolean
-            Get
-                Return Name.StartsWith("*") AndAlso Not IsLayout
-            End Get
-        End Property
-
-        Public ReadOnly Property IsFromExternalReference As Boolean
-            Get
-                Return (Flags And 4) <> 0
-            End Get
-        End Property
-
         Public ReadOnly Property HasAttributeDefinitions As Boolean
             Get
                 For Each eid In m_entities
@@ -408,15 +385,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Set
         End Property
 
-        Public Property IsLocked As Boolean
-            Get
-                Return (Flags And 4) <> 0
-            End Get
-            Set(ByVal value As Boolean)
-                Flags = If(value, Flags Or 4, Flags And Not 4)
-            End Set
-        End Property
-
         Public Property IsOff As Boolean
             Get
                 Return m_off
@@ -510,26 +478,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Set
         End Property
 
-        Public Property BigFontFileName As String
-            Get
-                Return m_bigFontFileName
-            End Get
-            Set(ByVal value As String)
-                AssertWriteEnabled()
-                m_bigFontFileName = value
-            End Set
-        End Property
-
-        Public Property TextSize As Double
-            Get
-                Return m_textSize
-            End Get
-            Set(ByVal value As Double)
-                AssertWriteEnabled()
-                m_textSize = value
-            End Set
-        End Property
-
         Public Property XScale As Double
             Get
                 Return m_xScale
@@ -537,16 +485,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Set(ByVal value As Double)
                 AssertWriteEnabled()
                 m_xScale = value
-            End Set
-        End Property
-
-        Public Property ObliquingAngle As Double
-            Get
-                Return m_obliquingAngle
-            End Get
-            Set(ByVal value As Double)
-                AssertWriteEnabled()
-                m_obliquingAngle = value
             End Set
         End Property
 
@@ -623,10 +561,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 If m_dashes.Count > value Then m_dashes.RemoveRange(value, m_dashes.Count - value)
             End Set
         End Property
-
-        Public Function DashLengthAt(ByVal index As Integer) As Double
-            Return m_dashes(index)
-        End Function
 
         Public Sub SetDashLengthAt(ByVal index As Integer, ByVal value As Double)
             AssertWriteEnabled()
@@ -772,26 +706,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Set(ByVal value As Geometry.Vector3d)
                 AssertWriteEnabled()
                 m_direction = value
-            End Set
-        End Property
-
-        Public Property Target As Geometry.Point3d
-            Get
-                Return m_target
-            End Get
-            Set(ByVal value As Geometry.Point3d)
-                AssertWriteEnabled()
-                m_target = value
-            End Set
-        End Property
-
-        Public Property ViewTwist As Double
-            Get
-                Return m_twist
-            End Get
-            Set(ByVal value As Double)
-                AssertWriteEnabled()
-                m_twist = value
             End Set
         End Property
 

@@ -40,19 +40,14 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Public Overridable Function GetObject(ByVal id As ObjectId, ByVal mode As OpenMode, ByVal openErased As Boolean, ByVal forceOpenOnLockedLayer As Boolean) As DBObject
             If m_ended Then Throw New Exception(ErrorStatus.NoActiveTransactions)
-            Return OpenObject(Me, id, mode, openErased)
-        End Function
-
-        Friend Shared Function OpenObject(ByVal tr As Transaction, ByVal id As ObjectId, ByVal mode As OpenMode, ByVal openErased As Boolean) As DBObject
             If id.IsNull Then Throw New Exception(ErrorStatus.NullObjectId)
             Dim o = id.Target
-            If o Is Nothing Then Throw New Exception(ErrorStatus.WasErased)
-            If o.IsErased AndAlso Not openErased Then Throw New Exception(ErrorStatus.WasErased)
-            If tr IsNot Nothing Then tr.m_opened.Add(o)
+            If o Is Nothing OrElse (o.IsErased AndAlso Not openErased) Then Throw New Exception(ErrorStatus.WasErased)
+            m_opened.Add(o)
             If mode = OpenMode.ForWrite Then
                 o.m_openMode = OpenMode.ForWrite
-                If tr IsNot Nothing Then tr.Snapshot(o)
-            ElseIf o.m_openMode <> OpenMode.ForWrite OrElse tr Is Nothing Then
+                Snapshot(o)
+            ElseIf o.m_openMode <> OpenMode.ForWrite Then
                 o.m_openMode = OpenMode.ForRead
             End If
             Return o
@@ -191,18 +186,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Return m_db.Transactions.Count
             End Get
         End Property
-
-        Public Function GetObject(ByVal id As ObjectId, ByVal mode As OpenMode) As DBObject
-            Return id.GetObject(mode, False, False)
-        End Function
-
-        Public Function GetObject(ByVal id As ObjectId, ByVal mode As OpenMode, ByVal openErased As Boolean) As DBObject
-            Return id.GetObject(mode, openErased, False)
-        End Function
-
-        Public Function GetObject(ByVal id As ObjectId, ByVal mode As OpenMode, ByVal openErased As Boolean, ByVal forceOpenOnLockedLayer As Boolean) As DBObject
-            Return id.GetObject(mode, openErased, forceOpenOnLockedLayer)
-        End Function
 
         Public Sub AddNewlyCreatedDBObject(ByVal obj As DBObject, ByVal add As Boolean)
             Dim top = TopTransaction

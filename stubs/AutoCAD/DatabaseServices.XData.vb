@@ -1,34 +1,21 @@
 ' Stand-in for the AutoCAD .NET API (Autodesk.AutoCAD.DatabaseServices: TypedValue, ResultBuffer, DxfCode): only what the plug-in calls, working in memory.
-Imports System.Globalization
 Imports Autodesk.AutoCAD.Runtime
 
 Namespace Autodesk.AutoCAD.DatabaseServices
 
     Public Enum DxfCode
-        Invalid = -9999
         Start = 0
         Text = 1
         LayerName = 8
         Real = 40
         Int16 = 70
         XTextString = 3
-        XCoordinate = 10
-        Int32 = 90
         BlockName = 2
         LayoutName = 410
         ExtendedDataAsciiString = 1000
         ExtendedDataRegAppName = 1001
-        ExtendedDataControlString = 1002
-        ExtendedDataLayerName = 1003
-        ExtendedDataBinaryChunk = 1004
         ExtendedDataHandle = 1005
-        ExtendedDataXCoordinate = 1010
-        ExtendedDataWorldXCoordinate = 1011
-        ExtendedDataWorldXDisp = 1012
-        ExtendedDataWorldXDir = 1013
         ExtendedDataReal = 1040
-        ExtendedDataDist = 1041
-        ExtendedDataScale = 1042
         ExtendedDataInteger16 = 1070
         ExtendedDataInteger32 = 1071
     End Enum
@@ -57,10 +44,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Return m_value
             End Get
         End Property
-
-        Public Overrides Function ToString() As String
-            Return "(" & m_typeCode.ToString(CultureInfo.InvariantCulture) & "," & Convert.ToString(m_value, CultureInfo.InvariantCulture) & ")"
-        End Function
     End Structure
 
     Public NotInheritable Class ResultBuffer
@@ -86,10 +69,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
             Return m_items.ToArray().GetEnumerator()
-        End Function
-
-        Public Overrides Function ToString() As String
-            Return "(" & String.Join(",", m_items.Select(Function(t) t.ToString())) & ")"
         End Function
     End Class
 

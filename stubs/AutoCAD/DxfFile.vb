@@ -358,6 +358,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             db.ReserveHandles(maxHandle)
 
             Dim created As New List(Of DxfRecord)
+            Dim pending As New List(Of DBObject)
             Dim tableName As String = Nothing
             Dim table As SymbolTable = Nothing
             Dim block As BlockTableRecord = Nothing
@@ -459,7 +460,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                         block.AddRead(id)
                     Else
                         Dim ob = TryCast(owner.Target, BlockTableRecord)
-                        If ob IsNot Nothing Then ob.AddRead(id) Else db.PendingEntities.Add(o)
+                        If ob IsNot Nothing Then ob.AddRead(id) Else pending.Add(o)
                     End If
                 ElseIf rec.Section = "OBJECTS" AndAlso TypeOf o Is DBDictionary AndAlso Not nodSeen AndAlso ownerH = 0 Then
                     db.m_namedObjectsId = id
@@ -476,7 +477,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Next
 
             ' entities whose owner block came later in the file
-            For Each o In db.PendingEntities
+            For Each o In pending
                 Dim ob = TryCast(o.OwnerId.Target, BlockTableRecord)
                 If ob Is Nothing Then
                     Dim ms = SymbolUtilityServices.GetBlockModelSpaceIdOrNull(db)
@@ -485,7 +486,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 End If
                 If ob IsNot Nothing Then ob.AddRead(o.ObjectId)
             Next
-            db.PendingEntities.Clear()
 
             db.EnsureStructure()
             db.EnsureDefaultRecords()
@@ -503,11 +503,11 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             ' a layer named by an entity but missing in the LAYER table is made, as AutoCAD does
             For Each rec In created
                 Dim e = TryCast(rec.Obj, Entity)
-                If e IsNot Nothing AndAlso Not String.IsNullOrEmpty(e.Layer) Then db.GetOrAddLayer(e.Layer)
+                If e IsNot Nothing AndAlso Not String.IsNullOrEmpty(e.Layer) Then db.AddRecord(db.LayerTableId, New LayerTableRecord(), e.Layer)
                 ' so are the reg apps of XData (a hand-written file may leave out the APPID table)
                 If rec.Obj.XDataList IsNot Nothing Then
                     For Each tv In rec.Obj.XDataList
-                        If tv.TypeCode = DxfCode.ExtendedDataRegAppName Then db.GetOrAddRegApp(CStr(tv.Value))
+                        If tv.TypeCode = DxfCode.ExtendedDataRegAppName AndAlso CStr(tv.Value) <> "" Then db.AddRecord(db.RegAppTableId, New RegAppTableRecord(), CStr(tv.Value))
                     Next
                 End If
             Next

@@ -22,83 +22,31 @@ Namespace Autodesk.AutoCAD.EditorInput
 
 #Region "Keywords"
 
-    Public Class Keyword
-        Private ReadOnly m_global, m_local, m_display As String
-
-        Friend Sub New(ByVal globalName As String, ByVal localName As String, ByVal displayName As String)
-            m_global = globalName : m_local = localName : m_display = displayName
-        End Sub
-
-        Public ReadOnly Property GlobalName As String
-            Get
-                Return m_global
-            End Get
-        End Property
-
-        Public ReadOnly Property LocalName As String
-            Get
-                Return m_local
-            End Get
-        End Property
-
-        Public ReadOnly Property DisplayName As String
-            Get
-                Return m_display
-            End Get
-        End Property
-    End Class
-
     Public Class KeywordCollection
-        Implements IEnumerable
-
-        Private ReadOnly m_items As New List(Of Keyword)
+        Private ReadOnly m_items As New List(Of String)
 
         ''' <summary>Global name of the keyword an empty answer gives ("" when none).</summary>
         Public Property [Default] As String = ""
 
         Public Sub Add(ByVal globalName As String)
-            Add(globalName, globalName, globalName)
+            m_items.Add(globalName)
         End Sub
-
-        Public Sub Add(ByVal globalName As String, ByVal localName As String)
-            Add(globalName, localName, localName)
-        End Sub
-
-        Public Sub Add(ByVal globalName As String, ByVal localName As String, ByVal displayName As String)
-            m_items.Add(New Keyword(globalName, localName, displayName))
-        End Sub
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return m_items.Count
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(ByVal index As Integer) As Keyword
-            Get
-                Return m_items(index)
-            End Get
-        End Property
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return m_items.GetEnumerator()
-        End Function
 
         ''' <summary>" [A/B/C] &lt;Default&gt;" as AutoCAD appends it to a prompt.</summary>
         Friend Function DisplayString() As String
             If m_items.Count = 0 Then Return ""
-            Dim s As String = " [" & String.Join("/", m_items.Select(Function(k) k.DisplayName)) & "]"
+            Dim s As String = " [" & String.Join("/", m_items) & "]"
             If [Default] <> "" Then s &= " <" & [Default] & ">"
             Return s
         End Function
 
-        ''' <summary>The keyword an answer names: its global, local or display name, or a unique prefix of one
-        ''' (case-insensitive). Nothing when none or more than one fits.</summary>
-        Friend Function Find(ByVal text As String) As Keyword
+        ''' <summary>The keyword an answer names, or of which it is a unique prefix (case-insensitive). Nothing when none
+        ''' or more than one fits.</summary>
+        Friend Function Find(ByVal text As String) As String
             If m_items.Count = 0 OrElse text = "" Then Return Nothing
-            Dim exact = m_items.FirstOrDefault(Function(k) k.GlobalName.Equals(text, StringComparison.OrdinalIgnoreCase) OrElse k.LocalName.Equals(text, StringComparison.OrdinalIgnoreCase) OrElse k.DisplayName.Equals(text, StringComparison.OrdinalIgnoreCase))
+            Dim exact As String = m_items.FirstOrDefault(Function(k) k.Equals(text, StringComparison.OrdinalIgnoreCase))
             If exact IsNot Nothing Then Return exact
-            Dim hits = m_items.Where(Function(k) k.LocalName.StartsWith(text, StringComparison.OrdinalIgnoreCase) OrElse k.GlobalName.StartsWith(text, StringComparison.OrdinalIgnoreCase)).ToList()
+            Dim hits = m_items.Where(Function(k) k.StartsWith(text, StringComparison.OrdinalIgnoreCase)).ToList()
             Return If(hits.Count = 1, hits(0), Nothing)
         End Function
     End Class
@@ -151,12 +99,6 @@ Namespace Autodesk.AutoCAD.EditorInput
         End Sub
 
         Public Property AllowSpaces As Boolean
-        Public Property DefaultValue As String = ""
-        Public Property UseDefaultValue As Boolean
-
-        Friend Overrides Function DefaultText() As String
-            Return If(UseDefaultValue AndAlso DefaultValue <> "", DefaultValue, Nothing)
-        End Function
     End Class
 
     Public Class PromptKeywordOptions : Inherits PromptOptions
@@ -165,7 +107,6 @@ Namespace Autodesk.AutoCAD.EditorInput
             AppendKeywordsToMessage = True
         End Sub
 
-        Public Property AllowNone As Boolean
         Public Property AllowArbitraryInput As Boolean
     End Class
 
@@ -175,7 +116,6 @@ Namespace Autodesk.AutoCAD.EditorInput
         End Sub
 
         Public Property AllowNone As Boolean
-        Public Property AllowArbitraryInput As Boolean
         Public Property BasePoint As Point3d
         Public Property UseBasePoint As Boolean
         Public Property UseDashedLine As Boolean
@@ -213,19 +153,6 @@ Namespace Autodesk.AutoCAD.EditorInput
 
         Public Property BasePoint As Point3d
         Public Property UseBasePoint As Boolean
-        Public Property UseDashedLine As Boolean
-    End Class
-
-    Public Class PromptIntegerOptions : Inherits PromptNumericalOptions
-        Public Sub New(ByVal message As String)
-            MyBase.New(message)
-        End Sub
-
-        Public Property DefaultValue As Integer
-
-        Friend Overrides Function DefaultText() As String
-            Return If(UseDefaultValue, DefaultValue.ToString(CultureInfo.InvariantCulture), Nothing)
-        End Function
     End Class
 
     Public Class PromptAngleOptions : Inherits PromptOptions
@@ -233,8 +160,6 @@ Namespace Autodesk.AutoCAD.EditorInput
             MyBase.New(message)
         End Sub
 
-        Public Property AllowNone As Boolean
-        Public Property AllowZero As Boolean = True
         Public Property BasePoint As Point3d
         Public Property UseBasePoint As Boolean
         Public Property DefaultValue As Double
@@ -401,8 +326,6 @@ Namespace Autodesk.AutoCAD.EditorInput
         Public Sub New(ByVal message As String)
             MyBase.New(message)
         End Sub
-
-        Public Property AllowNone As Boolean
     End Class
 
     ''' <summary>An entity picked inside a block reference (or a plain one).</summary>
@@ -482,8 +405,8 @@ Namespace Autodesk.AutoCAD.EditorInput
 
 #Region "SelectionFilter"
 
-    ''' <summary>DXF filter list: object type (0), block name (2), layer (8), layout (410), XData application (1001), with
-    ''' AutoCAD wildcards and comma lists; -4 "&lt;OR" … "OR&gt;", "&lt;AND", "&lt;NOT" group conditions.</summary>
+    ''' <summary>DXF filter list, every condition must hold: object type (0), block name (2), layer (8), layout (410),
+    ''' XData application (1001), with AutoCAD wildcards and comma lists.</summary>
     Public NotInheritable Class SelectionFilter
         Private ReadOnly m_values As TypedValue()
 
@@ -493,35 +416,7 @@ Namespace Autodesk.AutoCAD.EditorInput
 
         Friend Function Matches(ByVal tr As Transaction, ByVal id As ObjectId) As Boolean
             Dim ent As DBObject = tr.GetObject(id, OpenMode.ForRead)
-            Dim pos As Integer = 0
-            Return EvalList(ent, pos, "AND", Nothing)
-        End Function
-
-        ' Evaluates conditions from pos until the closing operator (or the end); op is AND, OR, NOT or XOR.
-        Private Function EvalList(ByVal o As DBObject, ByRef pos As Integer, ByVal op As String, ByVal closing As String) As Boolean
-            Dim results As New List(Of Boolean)
-            While pos < m_values.Length
-                Dim tv As TypedValue = m_values(pos)
-                pos += 1
-                If tv.TypeCode = -4 Then
-                    Dim s As String = CStr(tv.Value).Trim().ToUpperInvariant()
-                    If s.StartsWith("<") Then
-                        results.Add(EvalList(o, pos, s.Substring(1), s.Substring(1) & ">"))
-                    ElseIf s = closing Then
-                        Exit While
-                    Else
-                        Throw New ArgumentException("eInvalidInput: filter operator " & s)
-                    End If
-                Else
-                    results.Add(Test(o, tv))
-                End If
-            End While
-            Select Case op
-                Case "OR" : Return results.Any(Function(b) b)
-                Case "NOT" : Return Not results.All(Function(b) b)
-                Case "XOR" : Return results.Where(Function(b) b).Count() = 1
-                Case Else : Return results.All(Function(b) b)
-            End Select
+            Return m_values.All(Function(tv) Test(ent, tv))
         End Function
 
         Private Shared Function Test(ByVal o As DBObject, ByVal tv As TypedValue) As Boolean
@@ -667,11 +562,7 @@ Namespace Autodesk.AutoCAD.EditorInput
         End Sub
 
         Public Function AcquirePoint(ByVal options As JigPromptPointOptions) As PromptPointResult
-            Dim o As New PromptPointOptions(options.Message) With {.UseBasePoint = options.UseBasePoint, .BasePoint = options.BasePoint, .AppendKeywordsToMessage = options.AppendKeywordsToMessage}
-            For Each k As Keyword In options.Keywords
-                o.Keywords.Add(k.GlobalName, k.LocalName, k.DisplayName)
-            Next
-            Dim r As PromptPointResult = m_ed.GetPoint(o)
+            Dim r As PromptPointResult = m_ed.GetPoint(New PromptPointOptions(options.Message) With {.UseBasePoint = options.UseBasePoint, .BasePoint = options.BasePoint})
             LastStatus = r.Status : LastString = r.StringResult
             Return r
         End Function
@@ -690,12 +581,6 @@ Namespace Autodesk.AutoCAD.EditorInput
             m_doc = doc
         End Sub
 
-        Public ReadOnly Property Document As Document
-            Get
-                Return m_doc
-            End Get
-        End Property
-
         ''' <summary>The current UCS (identity: the UCS is the WCS until a plug-in sets another).</summary>
         Public Property CurrentUserCoordinateSystem As Matrix3d = Matrix3d.Identity
 
@@ -708,10 +593,6 @@ Namespace Autodesk.AutoCAD.EditorInput
 
         Public Sub WriteMessage(ByVal message As String)
             CommandLine.Write(message)
-        End Sub
-
-        Public Sub WriteMessage(ByVal message As String, ByVal ParamArray parameter As Object())
-            CommandLine.Write(String.Format(CultureInfo.InvariantCulture, message, parameter))
         End Sub
 
         ''' <summary>World point under a pixel of the drawing area: SCREENSIZE pixels showing VIEWSIZE units of height
@@ -860,8 +741,8 @@ Namespace Autodesk.AutoCAD.EditorInput
 
         ' A keyword answer (or arbitrary input) gives a result with status Keyword; Nothing when the text is none.
         Private Shared Function KeywordAnswer(ByVal opts As PromptOptions, ByVal text As String, ByVal arbitrary As Boolean) As String
-            Dim k As Keyword = opts.Keywords.Find(text)
-            If k IsNot Nothing Then Return k.GlobalName
+            Dim k As String = opts.Keywords.Find(text)
+            If k IsNot Nothing Then Return k
             If arbitrary Then Return text
             Return Nothing
         End Function
@@ -889,7 +770,7 @@ Namespace Autodesk.AutoCAD.EditorInput
                     m_lastPoint = pt
                     Return New PromptPointResult(PromptStatus.OK, "", pt)
                 End If
-                Dim kw As String = KeywordAnswer(options, a, options.AllowArbitraryInput)
+                Dim kw As String = KeywordAnswer(options, a, False)
                 If kw IsNot Nothing Then Return New PromptPointResult(PromptStatus.Keyword, kw, Point3d.Origin)
                 CommandLine.Write("Invalid point." & vbLf)
             Loop
@@ -902,18 +783,9 @@ Namespace Autodesk.AutoCAD.EditorInput
         Public Function GetString(ByVal options As PromptStringOptions) As PromptResult
             Dim a As String = ReadAnswer(options.PromptText(), options.AllowSpaces)
             If a Is Nothing Then Return New PromptResult(PromptStatus.Cancel, "")
-            If a = "" AndAlso options.UseDefaultValue Then Return New PromptResult(PromptStatus.OK, options.DefaultValue)
             Dim kw As String = KeywordAnswer(options, a, False)
             If kw IsNot Nothing AndAlso a <> "" Then Return New PromptResult(PromptStatus.Keyword, kw)
             Return New PromptResult(PromptStatus.OK, a)
-        End Function
-
-        Public Function GetKeywords(ByVal message As String, ByVal ParamArray globalKeywords As String()) As PromptResult
-            Dim o As New PromptKeywordOptions(message)
-            For Each k As String In globalKeywords
-                o.Keywords.Add(k)
-            Next
-            Return GetKeywords(o)
         End Function
 
         Public Function GetKeywords(ByVal options As PromptKeywordOptions) As PromptResult
@@ -922,12 +794,11 @@ Namespace Autodesk.AutoCAD.EditorInput
                 If a Is Nothing Then Return New PromptResult(PromptStatus.Cancel, "")
                 If a = "" Then
                     If options.Keywords.Default <> "" Then Return New PromptResult(PromptStatus.OK, options.Keywords.Default)
-                    If options.AllowNone Then Return New PromptResult(PromptStatus.None, "")
                     CommandLine.Write("Invalid option keyword." & vbLf)
                     Continue Do
                 End If
-                Dim k As Keyword = options.Keywords.Find(a)
-                If k IsNot Nothing Then Return New PromptResult(PromptStatus.OK, k.GlobalName)
+                Dim k As String = options.Keywords.Find(a)
+                If k IsNot Nothing Then Return New PromptResult(PromptStatus.OK, k)
                 If options.AllowArbitraryInput Then Return New PromptResult(PromptStatus.OK, a)
                 CommandLine.Write("Invalid option keyword." & vbLf)
             Loop
@@ -951,29 +822,11 @@ Namespace Autodesk.AutoCAD.EditorInput
         End Function
 
         Public Function GetInteger(ByVal message As String) As PromptIntegerResult
-            Return GetInteger(New PromptIntegerOptions(message))
-        End Function
-
-        Public Function GetInteger(ByVal options As PromptIntegerOptions) As PromptIntegerResult
             Do
-                Dim a As String = ReadAnswer(options.PromptText())
+                Dim a As String = ReadAnswer(New PromptStringOptions(message).PromptText())
                 If a Is Nothing Then Return New PromptIntegerResult(PromptStatus.Cancel, "", 0)
-                If a = "" Then
-                    If options.UseDefaultValue Then Return New PromptIntegerResult(PromptStatus.OK, "", options.DefaultValue)
-                    If options.Keywords.Default <> "" Then Return New PromptIntegerResult(PromptStatus.Keyword, options.Keywords.Default, 0)
-                    If options.AllowNone Then Return New PromptIntegerResult(PromptStatus.None, "", 0)
-                    CommandLine.Write("Requires an integer value." & vbLf)
-                    Continue Do
-                End If
                 Dim v As Integer
-                If Integer.TryParse(a, NumberStyles.Integer, CultureInfo.InvariantCulture, v) Then
-                    Dim msg As String = CheckLimits(options, v)
-                    If msg Is Nothing Then Return New PromptIntegerResult(PromptStatus.OK, "", v)
-                    CommandLine.Write(msg & vbLf)
-                    Continue Do
-                End If
-                Dim kw As String = KeywordAnswer(options, a, options.AllowArbitraryInput)
-                If kw IsNot Nothing Then Return New PromptIntegerResult(PromptStatus.Keyword, kw, 0)
+                If Integer.TryParse(a, NumberStyles.Integer, CultureInfo.InvariantCulture, v) Then Return New PromptIntegerResult(PromptStatus.OK, "", v)
                 CommandLine.Write("Requires an integer value." & vbLf)
             Loop
         End Function
@@ -989,7 +842,6 @@ Namespace Autodesk.AutoCAD.EditorInput
                 If a Is Nothing Then Return New PromptDoubleResult(PromptStatus.Cancel, "", 0)
                 If a = "" Then
                     If options.UseDefaultValue Then Return New PromptDoubleResult(PromptStatus.OK, "", options.DefaultValue)
-                    If options.AllowNone Then Return New PromptDoubleResult(PromptStatus.None, "", 0)
                     CommandLine.Write("Requires valid numeric angle or two points." & vbLf)
                     Continue Do
                 End If
@@ -1007,10 +859,6 @@ Namespace Autodesk.AutoCAD.EditorInput
                     Dim kw As String = KeywordAnswer(options, a, False)
                     If kw IsNot Nothing Then Return New PromptDoubleResult(PromptStatus.Keyword, kw, 0)
                     CommandLine.Write("Requires valid numeric angle or two points." & vbLf)
-                    Continue Do
-                End If
-                If v = 0 AndAlso Not options.AllowZero Then
-                    CommandLine.Write("Requires a nonzero value." & vbLf)
                     Continue Do
                 End If
                 Return New PromptDoubleResult(PromptStatus.OK, "", v)
@@ -1099,8 +947,8 @@ Namespace Autodesk.AutoCAD.EditorInput
                 End If
                 Dim picked As Point3d
                 Dim id As ObjectId = ObjectId.Null
-                Dim exact As Keyword = options.Keywords.Find(a)
-                If exact IsNot Nothing AndAlso exact.GlobalName.Equals(a, StringComparison.OrdinalIgnoreCase) Then Return New PromptEntityResult(PromptStatus.Keyword, exact.GlobalName, ObjectId.Null, Point3d.Origin)
+                Dim exact As String = options.Keywords.Find(a)
+                If exact IsNot Nothing AndAlso exact.Equals(a, StringComparison.OrdinalIgnoreCase) Then Return New PromptEntityResult(PromptStatus.Keyword, exact, ObjectId.Null, Point3d.Origin)
                 If TryPoint(a, m_lastPoint, picked) Then
                     id = NearestEntity(picked)
                     If id.IsNull Then
@@ -1128,14 +976,6 @@ Namespace Autodesk.AutoCAD.EditorInput
 
         Public Function GetSelection() As PromptSelectionResult
             Return GetSelection(New PromptSelectionOptions(), Nothing)
-        End Function
-
-        Public Function GetSelection(ByVal filter As SelectionFilter) As PromptSelectionResult
-            Return GetSelection(New PromptSelectionOptions(), filter)
-        End Function
-
-        Public Function GetSelection(ByVal options As PromptSelectionOptions) As PromptSelectionResult
-            Return GetSelection(options, Nothing)
         End Function
 
         ''' <summary>Handles separated by spaces or commas, "ALL" (every entity of the current space), "P" (previous);
@@ -1177,10 +1017,6 @@ Namespace Autodesk.AutoCAD.EditorInput
         End Function
 
         ''' <summary>Every entity of the current space that passes the filter.</summary>
-        Public Function SelectAll() As PromptSelectionResult
-            Return SelectAll(Nothing)
-        End Function
-
         Public Function SelectAll(ByVal filter As SelectionFilter) As PromptSelectionResult
             Return Selected(Filtered(SpaceEntities(), filter))
         End Function
@@ -1191,10 +1027,7 @@ Namespace Autodesk.AutoCAD.EditorInput
             Do
                 Dim a As String = ReadAnswer(options.PromptText())
                 If a Is Nothing Then Return New PromptNestedEntityResult(PromptStatus.Cancel, "", ObjectId.Null, Point3d.Origin)
-                If a = "" Then
-                    If options.AllowNone Then Return New PromptNestedEntityResult(PromptStatus.None, "", ObjectId.Null, Point3d.Origin)
-                    Continue Do
-                End If
+                If a = "" Then Continue Do
                 Dim picked As Point3d
                 If TryPoint(a, m_lastPoint, picked) Then
                     Dim id As ObjectId = NearestEntity(picked)
@@ -1224,20 +1057,11 @@ Namespace Autodesk.AutoCAD.EditorInput
 
         ''' <summary>Entities of the current space inside or crossing the window of two corners (UCS).</summary>
         Public Function SelectCrossingWindow(ByVal pt1 As Point3d, ByVal pt2 As Point3d) As PromptSelectionResult
-            Return SelectCrossingWindow(pt1, pt2, Nothing)
-        End Function
-
-        Public Function SelectCrossingWindow(ByVal pt1 As Point3d, ByVal pt2 As Point3d, ByVal filter As SelectionFilter) As PromptSelectionResult
-            Dim poly As New Point3dCollection From {pt1, New Point3d(pt2.X, pt1.Y, pt1.Z), pt2, New Point3d(pt1.X, pt2.Y, pt1.Z)}
-            Return SelectCrossingPolygon(poly, filter)
+            Return SelectCrossingPolygon(New Point3dCollection From {pt1, New Point3d(pt2.X, pt1.Y, pt1.Z), pt2, New Point3d(pt1.X, pt2.Y, pt1.Z)})
         End Function
 
         ''' <summary>Entities of the current space inside or crossing the polygon (UCS corners).</summary>
         Public Function SelectCrossingPolygon(ByVal polygon As Point3dCollection) As PromptSelectionResult
-            Return SelectCrossingPolygon(polygon, Nothing)
-        End Function
-
-        Public Function SelectCrossingPolygon(ByVal polygon As Point3dCollection, ByVal filter As SelectionFilter) As PromptSelectionResult
             Dim poly As List(Of Point3d) = polygon.Cast(Of Point3d).Select(Function(p) p.TransformBy(CurrentUserCoordinateSystem)).ToList()
             Dim ids As New List(Of ObjectId)
             Using tr As Transaction = m_doc.Database.TransactionManager.StartOpenCloseTransaction()
@@ -1246,7 +1070,13 @@ Namespace Autodesk.AutoCAD.EditorInput
                     If e IsNot Nothing AndAlso Crosses(e, poly) Then ids.Add(id)
                 Next
             End Using
-            Return Selected(Filtered(ids, filter))
+            Return Selected(ids)
+        End Function
+
+        ''' <summary>Points along a curve (a line by its ends, other curves in 64 pieces), as it is picked and drawn.</summary>
+        Friend Shared Function CurvePoints(ByVal c As Curve) As List(Of Point3d)
+            Dim n As Integer = If(TypeOf c Is Line, 1, 64)
+            Return Enumerable.Range(0, n + 1).Select(Function(i) c.GetPointAtParameter(c.StartParam + (c.EndParam - c.StartParam) * i / n)).ToList()
         End Function
 
         ' A curve crosses when one of its sampled points lies inside or one of its pieces cuts an edge; other entities
@@ -1255,11 +1085,7 @@ Namespace Autodesk.AutoCAD.EditorInput
             Dim pts As New List(Of Point3d)
             Try
                 If TypeOf e Is Curve Then
-                    Dim c As Curve = CType(e, Curve)
-                    Dim n As Integer = If(TypeOf e Is Line, 1, 64)
-                    For i As Integer = 0 To n
-                        pts.Add(c.GetPointAtParameter(c.StartParam + (c.EndParam - c.StartParam) * i / n))
-                    Next
+                    pts.AddRange(CurvePoints(CType(e, Curve)))
                 Else
                     Dim x As Extents3d = e.GeometricExtents
                     pts.AddRange({x.MinPoint, New Point3d(x.MaxPoint.X, x.MinPoint.Y, 0), x.MaxPoint, New Point3d(x.MinPoint.X, x.MaxPoint.Y, 0), x.MinPoint})
@@ -1322,10 +1148,6 @@ Namespace Autodesk.AutoCAD.EditorInput
             If ids.SequenceEqual(m_implied) Then Return
             m_implied = ids
             m_doc.OnImpliedSelectionChanged()
-        End Sub
-
-        Public Sub SetImpliedSelection(ByVal selectionSet As SelectionSet)
-            SetImpliedSelection(If(selectionSet Is Nothing, New ObjectId() {}, selectionSet.GetObjectIds()))
         End Sub
 
         ' The selection made (it becomes the previous one); Error when it is empty.

@@ -70,7 +70,6 @@ Namespace Autodesk.AutoCAD.Interop
     Public Class IAcadDocument
         Private ReadOnly m_doc As Document
         Private m_activeUcs As ObjectId
-        Private m_undoMarks As Integer
 
         Friend Sub New(ByVal doc As Document)
             m_doc = doc
@@ -121,13 +120,11 @@ Namespace Autodesk.AutoCAD.Interop
             m_doc.SendStringToExecute(command, True, False, True)
         End Sub
 
-        ''' <summary>Opens an undo group (nested groups count up; only the outermost ends it).</summary>
+        ' The stand-in has no undo: undo groups keep the calls' order and nothing else.
         Public Sub StartUndoMark()
-            m_undoMarks += 1
         End Sub
 
         Public Sub EndUndoMark()
-            If m_undoMarks > 0 Then m_undoMarks -= 1
         End Sub
 
         ''' <summary>The object of a handle given as hex text; throws when the handle is unknown.</summary>
@@ -157,9 +154,9 @@ Namespace Autodesk.AutoCAD.Interop
             End Get
         End Property
 
-        Public ReadOnly Property Layers As AcadLayers
+        Public ReadOnly Property Layers As IAcadLayers
             Get
-                Return New AcadLayers(Db)
+                Return New IAcadLayers(Db)
             End Get
         End Property
 

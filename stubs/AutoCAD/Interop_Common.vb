@@ -227,17 +227,8 @@ Namespace Autodesk.AutoCAD.Interop.Common
             MyBase.New(id)
         End Sub
 
-        ''' <summary>All vertices as one array x1, y1, z1, x2, y2, z2, …; setting it replaces the vertices.</summary>
-        Public Property Coordinates As Object
-            Get
-                Return Read(Of Polyline3d, Double())(Function(p)
-                                                       Dim res As New List(Of Double)
-                                                       For Each pt As Point3d In p.GetVertices()
-                                                           res.AddRange(ComPoint.ToArray(pt))
-                                                       Next
-                                                       Return res.ToArray()
-                                                   End Function)
-            End Get
+        ''' <summary>Replaces the vertices by the points of one array x1, y1, z1, x2, y2, z2, ….</summary>
+        Public WriteOnly Property Coordinates As Object
             Set(ByVal value As Object)
                 Dim pts As Point3dCollection = ComPoint.ToPoints(value)
                 Write(Of Polyline3d)(Sub(p) p.SetVertices(pts))
@@ -350,14 +341,6 @@ Namespace Autodesk.AutoCAD.Interop.Common
         End Function
     End Class
 
-    Public NotInheritable Class AcadLayers
-        Inherits IAcadLayers
-
-        Friend Sub New(ByVal db As Database)
-            MyBase.New(db)
-        End Sub
-    End Class
-
     Public NotInheritable Class AcadDimStyle
         Inherits AcadObject
 
@@ -387,16 +370,7 @@ Namespace Autodesk.AutoCAD.Interop.Common
             MyBase.New(id)
         End Sub
 
-        Public ReadOnly Property Name As String
-            Get
-                Return Read(Of UcsTableRecord, String)(Function(u) u.Name)
-            End Get
-        End Property
-
-        Public Property Origin As Object
-            Get
-                Return ComPoint.ToArray(Read(Of UcsTableRecord, Point3d)(Function(u) u.Origin))
-            End Get
+        Public WriteOnly Property Origin As Object
             Set(ByVal value As Object)
                 Dim p As Point3d = ComPoint.ToPoint(value)
                 Write(Of UcsTableRecord)(Sub(u) u.Origin = p)
@@ -404,20 +378,14 @@ Namespace Autodesk.AutoCAD.Interop.Common
         End Property
 
         ''' <summary>X direction (a unit vector given as a point {x, y, z}).</summary>
-        Public Property XVector As Object
-            Get
-                Return ComPoint.ToArray(Point3d.Origin + Read(Of UcsTableRecord, Vector3d)(Function(u) u.XAxis))
-            End Get
+        Public WriteOnly Property XVector As Object
             Set(ByVal value As Object)
                 Dim v As Vector3d = ComPoint.ToVector(value).GetNormal()
                 Write(Of UcsTableRecord)(Sub(u) u.XAxis = v)
             End Set
         End Property
 
-        Public Property YVector As Object
-            Get
-                Return ComPoint.ToArray(Point3d.Origin + Read(Of UcsTableRecord, Vector3d)(Function(u) u.YAxis))
-            End Get
+        Public WriteOnly Property YVector As Object
             Set(ByVal value As Object)
                 Dim v As Vector3d = ComPoint.ToVector(value).GetNormal()
                 Write(Of UcsTableRecord)(Sub(u) u.YAxis = v)
@@ -459,9 +427,8 @@ Namespace Autodesk.AutoCAD.Interop.Common
             End Get
         End Property
 
-        ''' <summary>By index (0-based) or by name; throws when there is none.</summary>
+        ''' <summary>By index (0-based).</summary>
         Public Function Item(ByVal Index As Object) As AcadUCS
-            If TypeOf Index Is String Then Return New AcadUCS(RecordId(m_db, m_db.UcsTableId, CStr(Index), "UCS"))
             Return New AcadUCS(Ids()(CInt(Index)))
         End Function
 

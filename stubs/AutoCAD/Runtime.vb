@@ -56,38 +56,16 @@ Namespace Autodesk.AutoCAD.Runtime
         Transparent = 1
         UsePickSet = 2
         Redraw = 4
-        NoPerspective = 8
-        NoMultiple = &H10
-        NoTileMode = &H20
         NoPaperSpace = &H40
         NoOem = &H100
-        Undefined = &H200
-        InProgress = &H400
-        Defun = &H800
-        NoNewStack = &H10000
-        NoInternalLock = &H20000
-        DocReadLock = &H80000
-        DocExclusiveLock = &H100000
         Session = &H200000
         Interruptible = &H400000
-        NoHistory = &H800000
-        NoUndoMarker = &H1000000
         NoBlockEditor = &H2000000
-        NoActionRecording = &H4000000
-        ActionMacro = &H8000000
-        NoInferConstraint = &H40000000
-        TempShowDynDimension = -2147483648
     End Enum
 
     ''' <summary>Type codes of LISP values in a ResultBuffer.</summary>
     Public Enum LispDataType
-        None = 5000
-        [Double] = 5001
-        Int16 = 5003
-        Text = 5005
-        Int32 = 5010
         Nil = 5019
-        T_atom = 5021
     End Enum
 
 End Namespace

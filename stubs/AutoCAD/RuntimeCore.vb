@@ -1,6 +1,4 @@
 ' Stand-in for the AutoCAD .NET API (Autodesk.AutoCAD.Runtime base types): only what the plug-in calls, working in memory.
-Imports System.Reflection
-
 Namespace Autodesk.AutoCAD.Runtime
 
     ''' <summary>Base of every wrapped AutoCAD object: Dispose once, then IsDisposed.</summary>
@@ -80,16 +78,6 @@ Namespace Autodesk.AutoCAD.Runtime
             End Get
         End Property
 
-        Public ReadOnly Property MyParent As RXClass
-            Get
-                Return If(m_type.BaseType Is Nothing, Nothing, GetClass(m_type.BaseType))
-            End Get
-        End Property
-
-        Public Function IsDerivedFrom(ByVal other As RXClass) As Boolean
-            Return other IsNot Nothing AndAlso other.m_type.IsAssignableFrom(m_type)
-        End Function
-
         Friend ReadOnly Property ClrType As Type
             Get
                 Return m_type
@@ -110,22 +98,18 @@ Namespace Autodesk.AutoCAD.Runtime
         DuplicateKey
         DuplicateRecordName
         WasErased
-        NotOpenForWrite
         WasOpenedForWrite
         NotInDatabase
         AlreadyInDb
         NullObjectId
         InvalidKey
-        WrongDatabase
         RegappIdNotFound
         FileNotFound
-        FilerError
         BadDxfFile
         NotApplicable
         NoActiveTransactions
         WrongObjectType
         InvalidIndex
-        NotImplementedYet
         NoDatabase
         UndefinedLineType
     End Enum

@@ -23,11 +23,10 @@ Namespace Autodesk.AutoCAD.Windows
 
     ''' <summary>One tab of a palette set.</summary>
     Public Class Palette
-        Private ReadOnly m_set As PaletteSet
         Friend ReadOnly Page As TabPage
 
-        Friend Sub New(ByVal owner As PaletteSet, ByVal page As TabPage)
-            m_set = owner : Me.Page = page
+        Friend Sub New(ByVal page As TabPage)
+            Me.Page = page
         End Sub
 
         Public ReadOnly Property Name As String
@@ -35,30 +34,18 @@ Namespace Autodesk.AutoCAD.Windows
                 Return Page.Text
             End Get
         End Property
-
-        Public ReadOnly Property PaletteSet As PaletteSet
-            Get
-                Return m_set
-            End Get
-        End Property
     End Class
 
     Public Class PaletteActivatedEventArgs : Inherits EventArgs
-        Private ReadOnly m_activated, m_deactivated As Palette
+        Private ReadOnly m_activated As Palette
 
-        Public Sub New(ByVal activated As Palette, ByVal deactivated As Palette)
-            m_activated = activated : m_deactivated = deactivated
+        Public Sub New(ByVal activated As Palette)
+            m_activated = activated
         End Sub
 
         Public ReadOnly Property Activated As Palette
             Get
                 Return m_activated
-            End Get
-        End Property
-
-        Public ReadOnly Property Deactivated As Palette
-            Get
-                Return m_deactivated
             End Get
         End Property
     End Class
@@ -71,7 +58,6 @@ Namespace Autodesk.AutoCAD.Windows
         Private ReadOnly m_form As Form
         Private ReadOnly m_tabs As TabControl
         Private ReadOnly m_palettes As New List(Of Palette)
-        Private ReadOnly m_id As Guid
         Private m_dock As DockSides = DockSides.None
         Private m_dockEnabled As DockSides = DockSides.Left Or DockSides.Right
         Private m_floatLocation As Point = New Point(100, 100)
@@ -82,7 +68,6 @@ Namespace Autodesk.AutoCAD.Windows
         Public Event PaletteActivated As PaletteActivatedEventHandler
 
         Public Sub New(ByVal name As String, ByVal toolId As Guid)
-            m_id = toolId
             m_form = New Form With {.Text = name, .FormBorderStyle = FormBorderStyle.SizableToolWindow, .ShowInTaskbar = False,
                                     .StartPosition = FormStartPosition.Manual, .Location = m_floatLocation, .Size = m_floatSize}
             m_tabs = New TabControl With {.Dock = System.Windows.Forms.DockStyle.Fill}
@@ -94,21 +79,12 @@ Namespace Autodesk.AutoCAD.Windows
                                            End Sub
         End Sub
 
-        Public Property Name As String
-            Get
-                Return m_form.Text
-            End Get
-            Set(ByVal value As String)
-                m_form.Text = value
-            End Set
-        End Property
-
         ''' <summary>Adds the control as a new tab.</summary>
         Public Function Add(ByVal name As String, ByVal control As Control) As Palette
             Dim page As New TabPage(name)
             control.Dock = System.Windows.Forms.DockStyle.Fill
             page.Controls.Add(control)
-            Dim p As New Palette(Me, page)
+            Dim p As New Palette(page)
             m_palettes.Add(p)
             m_tabs.TabPages.Add(page)
             If m_current Is Nothing Then m_current = p
@@ -148,9 +124,8 @@ Namespace Autodesk.AutoCAD.Windows
         ' PaletteActivated is raised when another palette comes to the front.
         Private Sub RaiseActivated(ByVal p As Palette)
             If p Is m_current Then Return
-            Dim old As Palette = m_current
             m_current = p
-            RaiseEvent PaletteActivated(Me, New PaletteActivatedEventArgs(p, old))
+            RaiseEvent PaletteActivated(Me, New PaletteActivatedEventArgs(p))
         End Sub
 
         Public Property Visible As Boolean
@@ -288,15 +263,6 @@ Namespace Autodesk.AutoCAD.Windows
 
     ''' <summary>Receives what is dropped onto the drawing (see ApplicationServices.Application.DoDragDrop).</summary>
     Public MustInherit Class DropTarget
-        Public Overridable Sub OnDragEnter(ByVal e As DragEventArgs)
-        End Sub
-
-        Public Overridable Sub OnDragOver(ByVal e As DragEventArgs)
-        End Sub
-
-        Public Overridable Sub OnDragLeave()
-        End Sub
-
         Public Overridable Sub OnDrop(ByVal e As DragEventArgs)
         End Sub
     End Class

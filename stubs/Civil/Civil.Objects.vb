@@ -114,16 +114,6 @@ Namespace Autodesk.Civil.DatabaseServices
         Private m_labelSetName As String = "Standard"
         Private m_vertices As New List(Of Point3d)
 
-        Public Property LabelSetName As String
-            Get
-                Return m_labelSetName
-            End Get
-            Set(ByVal value As String)
-                Changing()
-                m_labelSetName = If(value, "")
-            End Set
-        End Property
-
         ''' <summary>Plan vertices of the alignment (from the polyline it was made of).</summary>
         Public ReadOnly Property Vertices As IList(Of Point3d)
             Get
@@ -183,7 +173,7 @@ Namespace Autodesk.Civil.DatabaseServices
 
         ''' <summary>New alignment along a polyline (its vertices in plan), in model space.</summary>
         Public Shared Function Create(ByVal db As Database, ByVal name As String, ByVal polylineId As ObjectId, ByVal styleName As String, ByVal labelSetName As String) As ObjectId
-            Dim a As New AeccDbAlignment With {.Name = name, .StyleName = styleName, .LabelSetName = labelSetName}
+            Dim a As New AeccDbAlignment With {.Name = name, .StyleName = styleName, .m_labelSetName = If(labelSetName, "")}
             Using tr As Transaction = db.TransactionManager.StartOpenCloseTransaction()
                 Dim crv As Curve = CType(tr.GetObject(polylineId, OpenMode.ForRead), Curve)
                 For i As Integer = 0 To CInt(Math.Round(crv.EndParam))
@@ -207,12 +197,6 @@ Namespace Autodesk.Civil.DatabaseServices
         Friend m_alignmentId, m_surfaceId As ObjectId
         Friend m_stations As Double() = {}
         Friend m_elevations As Double() = {}
-
-        Public ReadOnly Property AlignmentId As ObjectId
-            Get
-                Return m_alignmentId
-            End Get
-        End Property
 
         Protected Overrides Sub DxfOut(ByVal w As DxfWriter)
             MyBase.DxfOut(w)
@@ -256,18 +240,6 @@ Namespace Autodesk.Civil.DatabaseServices
 
         Friend m_alignmentId As ObjectId
         Friend m_location As Point3d
-
-        Public ReadOnly Property AlignmentId As ObjectId
-            Get
-                Return m_alignmentId
-            End Get
-        End Property
-
-        Public ReadOnly Property Location As Point3d
-            Get
-                Return m_location
-            End Get
-        End Property
 
         Protected Overrides Function ExtentPoints() As List(Of Point3d)
             Return New List(Of Point3d) From {m_location}
@@ -346,18 +318,6 @@ Namespace Autodesk.Civil.DatabaseServices
         Friend m_offsets As Double() = {}
         Friend m_elevations As Double() = {}
 
-        Public ReadOnly Property SampleLineId As ObjectId
-            Get
-                Return m_sampleLineId
-            End Get
-        End Property
-
-        Public ReadOnly Property PointCount As Integer
-            Get
-                Return m_offsets.Length
-            End Get
-        End Property
-
         Public Property LabelStyleName As String
             Get
                 Return m_labelStyleName
@@ -402,12 +362,6 @@ Namespace Autodesk.Civil.DatabaseServices
         Private m_vals As Double() = {1, 1, 0.5, 10, 5}
         Friend m_sampleLineId As ObjectId
         Friend m_location As Point3d
-
-        Public ReadOnly Property SampleLineId As ObjectId
-            Get
-                Return m_sampleLineId
-            End Get
-        End Property
 
         Private Function GetV(ByVal i As Integer) As Double
             Return m_vals(i)

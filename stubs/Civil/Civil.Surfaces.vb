@@ -180,33 +180,6 @@ Namespace Autodesk.Civil.DatabaseServices
             Return res
         End Function
 
-        ''' <summary>Visible triangles as 3 corner points each (for drawing and contours).</summary>
-        Public Function GetTriangles() As List(Of Point3d())
-            Triangulate()
-            Dim res As New List(Of Point3d())
-            For t As Integer = 0 To m_triangles.Count - 1 Step 3
-                res.Add({m_vertices(m_triangles(t)), m_vertices(m_triangles(t + 1)), m_vertices(m_triangles(t + 2))})
-            Next
-            Return res
-        End Function
-
-        ''' <summary>Contour line pieces at height z: one (start, end) pair per triangle the height crosses.</summary>
-        Public Function GetContourSegments(ByVal z As Double) As List(Of Point3d())
-            Dim res As New List(Of Point3d())
-            For Each tri In GetTriangles()
-                Dim pts As New List(Of Point3d)
-                For k As Integer = 0 To 2
-                    Dim p As Point3d = tri(k), q As Point3d = tri((k + 1) Mod 3)
-                    If (p.Z - z) * (q.Z - z) < 0 OrElse (p.Z = z AndAlso q.Z <> z) Then
-                        Dim u As Double = (z - p.Z) / (q.Z - p.Z)
-                        pts.Add(New Point3d(p.X + (q.X - p.X) * u, p.Y + (q.Y - p.Y) * u, z))
-                    End If
-                Next
-                If pts.Count >= 2 Then res.Add({pts(0), pts(1)})
-            Next
-            Return res
-        End Function
-
         ''' <summary>Lowest and highest point height.</summary>
         Public Function GetElevationRange() As Double()
             Triangulate()

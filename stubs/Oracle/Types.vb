@@ -38,7 +38,6 @@ Namespace Oracle.DataAccess.Types
         End Class
 
         Private Shared ReadOnly pFactories As New Dictionary(Of String, IOracleCustomTypeFactory)(StringComparer.OrdinalIgnoreCase)
-        Private Shared ReadOnly pTypes As New Dictionary(Of String, Type)(StringComparer.OrdinalIgnoreCase)
         Private Shared ReadOnly pScanned As New HashSet(Of Assembly)
 
         ' Value of attribute attrName (case-insensitive) of the UDT passed to ToCustomObject; NULL gives DBNull.
@@ -68,10 +67,7 @@ Namespace Oracle.DataAccess.Types
                         For Each t In types
                             Dim a = t.GetCustomAttribute(Of OracleCustomTypeMappingAttribute)()
                             If a IsNot Nothing AndAlso GetType(IOracleCustomTypeFactory).IsAssignableFrom(t) Then
-                                Dim f = CType(Activator.CreateInstance(t), IOracleCustomTypeFactory)
-                                Dim key = a.UdtTypeName.Substring(a.UdtTypeName.LastIndexOf("."c) + 1)
-                                pFactories(key) = f
-                                pTypes(key) = f.CreateObject().GetType()
+                                pFactories(a.UdtTypeName.Substring(a.UdtTypeName.LastIndexOf("."c) + 1)) = CType(Activator.CreateInstance(t), IOracleCustomTypeFactory)
                             End If
                         Next
                     Next
@@ -82,10 +78,7 @@ Namespace Oracle.DataAccess.Types
 
         ' The .NET type a column of this PostgreSQL type is read as, Nothing when not a mapped UDT.
         Friend Shared Function MappedType(pgType As PostgresType) As Type
-            If FindFactory(pgType) Is Nothing Then Return Nothing
-            SyncLock pFactories
-                Return pTypes(pgType.Name)
-            End SyncLock
+            Return FindFactory(pgType)?.CreateObject().GetType()
         End Function
 
         ' A value read by Npgsql, turned into the mapped custom type when it is a composite of a mapped type.

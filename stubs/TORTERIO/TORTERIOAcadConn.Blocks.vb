@@ -159,7 +159,7 @@ Namespace TORTERIO.TORTERIOAcadConn
                 Dim name As String = IO.Path.GetFileNameWithoutExtension(file)
                 Dim exists As Boolean
                 Using tr As Transaction = db.TransactionManager.StartTransaction()
-                    exists = CType(tr.GetObject(db.BlockTableId, OpenMode.ForRead), BlockTable).Has(name)
+                    exists = TORTERIOAcTools.getBlockDef(tr, db, name) IsNot Nothing
                     tr.Commit()
                 End Using
                 If Not exists Then Continue For

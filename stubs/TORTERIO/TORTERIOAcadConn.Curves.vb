@@ -273,11 +273,11 @@ Namespace TORTERIO.TORTERIOAcadConn
             For guard As Integer = 0 To data.Nodes.Count * 4
                 If v = a AndAlso face.Count > 1 Then Return face
                 face.Add(v)
-                Dim back As Double = angleOf(data.Nodes(v), data.Nodes(u))
+                Dim back As Double = (data.Nodes(u) - data.Nodes(v)).Angle
                 Dim best As Integer = -1, bestTurn As Double = Double.MaxValue
                 For Each w As Integer In data.Adj(v)
                     If w = u AndAlso data.Adj(v).Count > 1 Then Continue For
-                    Dim turn As Double = back - angleOf(data.Nodes(v), data.Nodes(w))
+                    Dim turn As Double = back - (data.Nodes(w) - data.Nodes(v)).Angle
                     While turn <= 0 : turn += 2 * Math.PI : End While
                     If turn < bestTurn Then bestTurn = turn : best = w
                 Next
@@ -285,10 +285,6 @@ Namespace TORTERIO.TORTERIOAcadConn
                 u = v : v = best
             Next
             Return Nothing
-        End Function
-
-        Private Shared Function angleOf(ByVal f As Point2d, ByVal t As Point2d) As Double
-            Return Math.Atan2(t.Y - f.Y, t.X - f.X)
         End Function
 
         Private Shared Function signedArea(ByVal poly As List(Of Point2d)) As Double

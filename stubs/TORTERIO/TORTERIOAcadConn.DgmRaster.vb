@@ -164,10 +164,7 @@ Namespace TORTERIO.TORTERIOAcadConn
         End Property
 
         ''' <summary>Both contour intervals at once: {major, minor}.</summary>
-        Public Property ContourDistALL As Double()
-            Get
-                Return {pContourMjr, pContourMnr}
-            End Get
+        Public WriteOnly Property ContourDistALL As Double()
             Set(ByVal value As Double())
                 If value Is Nothing OrElse value.Length < 2 OrElse value(1) <= 0 OrElse value(0) <= 0 Then Return
                 If value(0) = pContourMjr AndAlso value(1) = pContourMnr Then Return
@@ -207,10 +204,7 @@ Namespace TORTERIO.TORTERIOAcadConn
         End Property
 
         ''' <summary>Stored with the settings; the grid is computed in one thread.</summary>
-        Public Property Multithreading As Boolean
-            Get
-                Return pMultithreading
-            End Get
+        Public WriteOnly Property Multithreading As Boolean
             Set(ByVal value As Boolean)
                 If value = pMultithreading Then Return
                 pMultithreading = value

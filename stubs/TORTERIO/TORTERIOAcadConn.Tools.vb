@@ -474,25 +474,25 @@ Namespace TORTERIO.TORTERIOAcadConn
         End Function
 
         ''' <summary>Applies a transformation to a block reference and its attributes.</summary>
-        Private Sub transformBlockRef(ByVal tr As Transaction, ByVal br As BlockReference, ByVal m As Matrix3d)
+        Private Sub transformBlockRef(ByVal br As BlockReference, ByVal m As Matrix3d)
             If Not br.IsWriteEnabled Then br.UpgradeOpen()
             br.TransformBy(m)
         End Sub
 
         ''' <summary>Moves a block reference (with its attributes) to a new insertion point.</summary>
         Public Sub BlockRefMove(ByVal tr As Transaction, ByVal br As BlockReference, ByVal newPosition As Point3d)
-            transformBlockRef(tr, br, Matrix3d.Displacement(newPosition - br.Position))
+            transformBlockRef(br, Matrix3d.Displacement(newPosition - br.Position))
         End Sub
 
         ''' <summary>Sets a uniform scale (X of the current factors) about the insertion point, attributes included.</summary>
         Public Sub BlockRefScale(ByVal tr As Transaction, ByVal br As BlockReference, ByVal scale As Double)
             If scale = 0 OrElse br.ScaleFactors.X = 0 Then Return
-            transformBlockRef(tr, br, Matrix3d.Scaling(scale / Math.Abs(br.ScaleFactors.X), br.Position))
+            transformBlockRef(br, Matrix3d.Scaling(scale / Math.Abs(br.ScaleFactors.X), br.Position))
         End Sub
 
         ''' <summary>Turns a block reference (with its attributes) about its insertion point to an absolute angle (radians).</summary>
         Public Sub BlockRefRotation(ByVal tr As Transaction, ByVal br As BlockReference, ByVal angle As Double)
-            transformBlockRef(tr, br, Matrix3d.Rotation(angle - br.Rotation, br.Normal, br.Position))
+            transformBlockRef(br, Matrix3d.Rotation(angle - br.Rotation, br.Normal, br.Position))
         End Sub
 
         ''' <summary>Inserts a block reference into a space: the block is taken from the drawing or, for a file name
@@ -579,9 +579,7 @@ Namespace TORTERIO.TORTERIOAcadConn
         End Function
 
         Public Function getAngle(ByVal p1 As Point2d, ByVal p2 As Point2d) As Double
-            Dim a As Double = Math.Atan2(p2.Y - p1.Y, p2.X - p1.X)
-            If a < 0 Then a += 2 * Math.PI
-            Return a
+            Return (p2 - p1).Angle
         End Function
 
         ''' <summary>The same for COM points (x, y[, z] arrays).</summary>

@@ -12,20 +12,16 @@ Namespace TORTERIO.TORTERIOAcadConn
     ''' <summary>Link to the running host: current document/editor, COM objects, command line, version.</summary>
     Public Module TORTERIOAcConn
 
-        Private pConnected As Boolean = False
-
         ''' <summary>Connects to the running host; True when a document manager is there.</summary>
         Public Function AcConnect() As Boolean
             Try
-                pConnected = acApp.DocumentManager IsNot Nothing
+                Return acApp.DocumentManager IsNot Nothing
             Catch ex As Exception
-                pConnected = False
+                Return False
             End Try
-            Return pConnected
         End Function
 
         Public Sub AcDisConnect()
-            pConnected = False
         End Sub
 
         Public ReadOnly Property AcadDocument_Current As Document
@@ -80,9 +76,8 @@ Namespace TORTERIO.TORTERIOAcadConn
             End Get
         End Property
 
-        ''' <summary>Writes a text to the command line of the current document (to the console without one).
-        ''' endLine: ends the line after the text. The other flags are accepted as the callers pass them.</summary>
-        ''' <summary>Prints text on the command line; bSpace ends the line after it, bTrim trims the text first.</summary>
+        ''' <summary>Prints text on the command line (to the console without a document); bSpace ends the line after it,
+        ''' bTrim trims the text first. The last flag is accepted as the callers pass it.</summary>
         Public Sub AcSendMessage(ByVal text As String, Optional ByVal bSpace As Boolean = True, Optional ByVal bTrim As Boolean = False, Optional ByVal flag3 As Boolean = False)
             Dim ed As Editor = AcadDocEditor_Current
             Dim s As String = If(bTrim, If(text, "").Trim, If(text, "")) & If(bSpace, vbLf, "")
@@ -230,8 +225,7 @@ Namespace TORTERIO.TORTERIOAcadConn
             If Not cdoc.StyleNames("Alignment").Contains(styleName) Then cdoc.StyleNames("Alignment").Add(styleName) : CivilStylesAdded = True
             Dim n As Integer = 1
             Using tr As Transaction = doc.Database.TransactionManager.StartOpenCloseTransaction()
-                Dim ms As BlockTableRecord = CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(doc.Database), OpenMode.ForRead), BlockTableRecord)
-                For Each id As ObjectId In ms
+                For Each id As ObjectId In TORTERIOAcTools.getModelSpace(tr, doc.Database)
                     If Not id.IsErased AndAlso TypeOf tr.GetObject(id, OpenMode.ForRead) Is Autodesk.Civil.DatabaseServices.Alignment Then n += 1
                 Next
                 tr.Commit()
@@ -248,9 +242,9 @@ Namespace TORTERIO.TORTERIOAcadConn
             Return id
         End Function
 
-        Private Function readCivil(Of T As DBObject, R)(ByVal id As ObjectId, ByVal f As Func(Of T, R)) As R
+        Private Function readCivil(Of T As DBObject)(ByVal id As ObjectId) As T
             Using tr As Transaction = id.Database.TransactionManager.StartOpenCloseTransaction()
-                Dim res As R = f(CType(tr.GetObject(id, OpenMode.ForRead), T))
+                Dim res As T = CType(tr.GetObject(id, OpenMode.ForRead), T)
                 tr.Commit()
                 Return res
             End Using
@@ -260,7 +254,7 @@ Namespace TORTERIO.TORTERIOAcadConn
         Public Function getHMapObjCacheData_HMapSectionLine(ByVal id As ObjectId, ByRef name As Object, ByRef styleName As Object, ByRef styleNameList As Object,
                                                             ByRef labelStyleName As Object, ByRef labelStyleNameList As Object) As Boolean
             Try
-                Dim s As Autodesk.Civil.DatabaseServices.Section = readCivil(Of Autodesk.Civil.DatabaseServices.Section, Autodesk.Civil.DatabaseServices.Section)(id, Function(o) o)
+                Dim s As Autodesk.Civil.DatabaseServices.Section = readCivil(Of Autodesk.Civil.DatabaseServices.Section)(id)
                 name = s.Name : styleName = s.StyleName : labelStyleName = s.LabelStyleName
                 styleNameList = toCollection(civilDoc(id.Database).StyleNames("SampleLine"))
                 labelStyleNameList = toCollection(civilDoc(id.Database).StyleNames("SampleLineLabel"))
@@ -289,7 +283,7 @@ Namespace TORTERIO.TORTERIOAcadConn
         Public Function getHMapObjCacheData_HMapSectionView(ByVal id As ObjectId, ByRef name As Object, ByRef vertScale As Object, ByRef leftMain As Object, ByRef leftSub As Object,
                                                             ByRef bottomMain As Object, ByRef bottomSub As Object, ByRef styleName As Object, ByRef styleNameList As Object) As Boolean
             Try
-                Dim v As Autodesk.Civil.DatabaseServices.SectionView = readCivil(Of Autodesk.Civil.DatabaseServices.SectionView, Autodesk.Civil.DatabaseServices.SectionView)(id, Function(o) o)
+                Dim v As Autodesk.Civil.DatabaseServices.SectionView = readCivil(Of Autodesk.Civil.DatabaseServices.SectionView)(id)
                 name = v.Name : vertScale = v.VerticalExaggeration
                 leftMain = v.LeftAxisMajorInterval : leftSub = v.LeftAxisMinorInterval
                 bottomMain = v.BottomAxisMajorInterval : bottomSub = v.BottomAxisMinorInterval
@@ -338,11 +332,9 @@ Namespace TORTERIO.TORTERIOAcadConn
     Public NotInheritable Class TORTERIOAcDocDB
         Public Shared Property RunningInstance As TORTERIOAcDocDB
         Public Property EnableEvents As Boolean = True
-        Private ReadOnly pObjColl As New ObjectIdCollection
 
-        ''' <summary>Forgets the collected objects.</summary>
+        ''' <summary>Forgets the collected objects (none: it never runs).</summary>
         Public Sub cleanObjColl()
-            pObjColl.Clear()
         End Sub
     End Class
 

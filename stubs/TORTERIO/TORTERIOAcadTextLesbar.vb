@@ -52,8 +52,7 @@ Namespace TORTERIO.TORTERIOAcadTextLesbar
             Dim txt As DBText = TryCast(ent, DBText)
             If txt Is Nothing OrElse Not isUpsideDown(txt.Rotation, twist) Then Return False
             txt.UpgradeOpen()
-            Dim leftBase As Boolean = txt.HorizontalMode = TextHorizontalMode.TextLeft AndAlso txt.VerticalMode = TextVerticalMode.TextBase
-            Dim pos As Autodesk.AutoCAD.Geometry.Point3d = If(leftBase, txt.Position, txt.AlignmentPoint)
+            Dim pos As Autodesk.AutoCAD.Geometry.Point3d = TORTERIOAcTools.getTextPositionPoint(txt)
             txt.Rotation = turned(txt.Rotation)
             TORTERIOAcTools.setPositionPoint(txt, pos)
             Return True

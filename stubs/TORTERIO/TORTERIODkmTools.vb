@@ -6,11 +6,8 @@ Namespace TORTERIO.TORTERIODkmTools
         Private Sub New()
         End Sub
 
-        Private Shared pInitialized As Boolean = False
-
         ''' <summary>Early initialisation call of the palette (loads the library); nothing else to prepare here.</summary>
         Public Shared Sub HMapDummyInit()
-            pInitialized = True
         End Sub
 
         ''' <summary>Writes a copy of a DXF file that keeps only its ENTITIES section, so that an insert uses the

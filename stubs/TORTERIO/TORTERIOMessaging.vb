@@ -64,7 +64,6 @@ Namespace TORTERIO.TORTERIOTools
             Public Text As String
             Public Source As String
             Public Ex As Exception
-            Public Data As Object
             Public Time As DateTime
 
             Public ReadOnly Property IsError As Boolean
@@ -91,8 +90,7 @@ Namespace TORTERIO.TORTERIOTools
         Public Sub MessageAdd(Text As String, Source As String, Optional ex As Exception = Nothing,
                               Optional MsgType As MsgTypes = MsgTypes.Undefined, Optional ShowNow As Boolean = False,
                               Optional Data As Object = Nothing)
-            Dim item As New MessageItem With {.MsgType = MsgType, .Text = If(Text, ""), .Source = Source, .Ex = ex,
-                                              .Data = Data, .Time = DateTime.Now}
+            Dim item As New MessageItem With {.MsgType = MsgType, .Text = If(Text, ""), .Source = Source, .Ex = ex, .Time = DateTime.Now}
             SyncLock pLock
                 pLastID += 1
                 item.ID = pLastID

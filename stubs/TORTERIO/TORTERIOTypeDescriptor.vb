@@ -28,19 +28,19 @@ Namespace TORTERIO.TORTERIOTools.TORTERIOTypeDescriptor
         Public Function GetConverter() As TypeConverter Implements ICustomTypeDescriptor.GetConverter
             Return TypeDescriptor.GetConverter(Me, True)
         End Function
-        Public Overridable Function GetDefaultEvent() As EventDescriptor Implements ICustomTypeDescriptor.GetDefaultEvent
+        Public Function GetDefaultEvent() As EventDescriptor Implements ICustomTypeDescriptor.GetDefaultEvent
             Return TypeDescriptor.GetDefaultEvent(Me, True)
         End Function
-        Public Overridable Function GetDefaultProperty() As PropertyDescriptor Implements ICustomTypeDescriptor.GetDefaultProperty
+        Public Function GetDefaultProperty() As PropertyDescriptor Implements ICustomTypeDescriptor.GetDefaultProperty
             Return TypeDescriptor.GetDefaultProperty(Me, True)
         End Function
         Public Function GetEditor(editorBaseType As Type) As Object Implements ICustomTypeDescriptor.GetEditor
             Return TypeDescriptor.GetEditor(Me, editorBaseType, True)
         End Function
-        Public Overridable Function GetEvents() As EventDescriptorCollection Implements ICustomTypeDescriptor.GetEvents
+        Public Function GetEvents() As EventDescriptorCollection Implements ICustomTypeDescriptor.GetEvents
             Return TypeDescriptor.GetEvents(Me, True)
         End Function
-        Public Overridable Function GetEvents(attributes As Attribute()) As EventDescriptorCollection Implements ICustomTypeDescriptor.GetEvents
+        Public Function GetEvents(attributes As Attribute()) As EventDescriptorCollection Implements ICustomTypeDescriptor.GetEvents
             Return TypeDescriptor.GetEvents(Me, attributes, True)
         End Function
         Public Function GetPropertyOwner(pd As PropertyDescriptor) As Object Implements ICustomTypeDescriptor.GetPropertyOwner
@@ -242,19 +242,6 @@ Namespace TORTERIO.TORTERIOTools.TORTERIOTypeDescriptor
                 OnValueChanged(component, EventArgs.Empty)
             End Sub
         End Class
-
-        Public Overrides Function GetDefaultEvent() As EventDescriptor
-            Return Nothing
-        End Function
-        Public Overrides Function GetDefaultProperty() As PropertyDescriptor
-            Return Nothing
-        End Function
-        Public Overrides Function GetEvents() As EventDescriptorCollection
-            Return EventDescriptorCollection.Empty
-        End Function
-        Public Overrides Function GetEvents(attributes As Attribute()) As EventDescriptorCollection
-            Return EventDescriptorCollection.Empty
-        End Function
 
     End Class
 
