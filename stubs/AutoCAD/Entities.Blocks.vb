@@ -190,16 +190,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return c
         End Function
 
-        ''' <summary>Puts an attribute into the reference (and into its database).</summary>
-        Friend Function AddAttribute(ByVal a As AttributeReference) As ObjectId
-            If a Is Nothing Then Throw New Exception(ErrorStatus.NullObjectId)
-            If a.Database IsNot Nothing Then Throw New Exception(ErrorStatus.AlreadyInDb)
-            AssertWriteEnabled()
-            m_attributes.Add(a)
-            If Database IsNot Nothing Then Return Database.AddObject(a, Me.ObjectId, 0)
-            Return ObjectId.Null
-        End Function
-
         Friend Function AttributeIds() As List(Of ObjectId)
             AddOwned(m_attributes)
             Return m_attributes.Where(Function(a) Not a.IsErased).Select(Function(a) a.ObjectId).ToList()
@@ -267,14 +257,14 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
         End Property
 
-        Default Public ReadOnly Property Item(ByVal index As Integer) As ObjectId
-            Get
-                Return m_owner.AttributeIds()(index)
-            End Get
-        End Property
-
+        ''' <summary>Puts an attribute into the reference (and into its database).</summary>
         Public Function AppendAttribute(ByVal attributeToAdd As AttributeReference) As ObjectId
-            Return m_owner.AddAttribute(attributeToAdd)
+            If attributeToAdd Is Nothing Then Throw New Exception(ErrorStatus.NullObjectId)
+            If attributeToAdd.Database IsNot Nothing Then Throw New Exception(ErrorStatus.AlreadyInDb)
+            m_owner.AssertWriteEnabled()
+            m_owner.m_attributes.Add(attributeToAdd)
+            If m_owner.Database IsNot Nothing Then Return m_owner.Database.AddObject(attributeToAdd, m_owner.ObjectId, 0)
+            Return ObjectId.Null
         End Function
 
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator

@@ -98,7 +98,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return s(i).ParamOf(t)
         End Function
 
-        Private Shared Function OnCurveTol(ByVal p As Point3d) As Double
+        Friend Shared Function OnCurveTol(ByVal p As Point3d) As Double
             Return Math.Max(SegMath.Tol, 0.000000000001 * (Math.Abs(p.X) + Math.Abs(p.Y) + Math.Abs(p.Z)))
         End Function
 
@@ -163,10 +163,10 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return p - dir * ((p - origin).DotProduct(n) / dir.DotProduct(n))
         End Function
 
-        ''' <summary>A circle or arc stays one in a projection only onto a plane along its normal (else NotApplicable).</summary>
-        Friend Shared Sub CheckArcProjection(ByVal normal As Vector3d, ByVal n As Vector3d, ByVal dir As Vector3d)
-            If Math.Abs(Math.Abs(normal.DotProduct(n.GetNormal())) - 1) > 0.000000001 OrElse Math.Abs(Math.Abs(dir.GetNormal().DotProduct(n.GetNormal())) - 1) > 0.000000001 Then Throw New Exception(ErrorStatus.NotApplicable)
-        End Sub
+        ''' <summary>Projection onto a plane of normal n along that normal, the curve's plane (normal) parallel to it: arcs stay arcs.</summary>
+        Friend Shared Function AlongNormal(ByVal normal As Vector3d, ByVal n As Vector3d, ByVal dir As Vector3d) As Boolean
+            Return Math.Abs(Math.Abs(normal.DotProduct(n.GetNormal())) - 1) <= 0.000000001 AndAlso Math.Abs(Math.Abs(dir.GetNormal().DotProduct(n.GetNormal())) - 1) <= 0.000000001
+        End Function
 
         ''' <summary>The AcDbCircle codes of circles and arcs.</summary>
         Friend Shared Sub WriteCircleCodes(ByVal w As DxfWriter, ByVal center As Point3d, ByVal radius As Double, ByVal normal As Vector3d, ByVal thickness As Double)
@@ -403,15 +403,10 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Set
         End Property
 
-        Public Property Radius As Double
+        Public ReadOnly Property Radius As Double
             Get
                 Return m_radius
             End Get
-            Set(ByVal value As Double)
-                If value <= 0 Then Throw New Exception(ErrorStatus.InvalidInput)
-                AssertWriteEnabled()
-                m_radius = value
-            End Set
         End Property
 
         Friend Overrides Sub TransformCore(ByVal m As Matrix3d)
@@ -435,7 +430,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Function
 
         Friend Overrides Function ProjectCore(ByVal origin As Point3d, ByVal n As Vector3d, ByVal dir As Vector3d) As Curve
-            CheckArcProjection(m_normal, n, dir)
+            If Not AlongNormal(m_normal, n, dir) Then Throw New Exception(ErrorStatus.NotApplicable)
             Dim c = DirectCast(Me.Clone(), Circle)
             c.m_center = ProjectPoint(m_center, origin, n, dir)
             Return c
@@ -486,14 +481,8 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Public Sub New(ByVal center As Point3d, ByVal normal As Vector3d, ByVal radius As Double, ByVal startAngle As Double, ByVal endAngle As Double)
             m_center = center : m_normal = normal.GetNormal() : m_radius = radius
-            m_start = Norm(startAngle) : m_end = Norm(endAngle)
+            m_start = GeNorm2Pi(startAngle) : m_end = GeNorm2Pi(endAngle)
         End Sub
-
-        Private Shared Function Norm(ByVal a As Double) As Double
-            a = a Mod (2 * Math.PI)
-            If a < 0 Then a += 2 * Math.PI
-            Return a
-        End Function
 
         ''' <summary>Arc of a segment (a clockwise piece becomes the same arc, counter-clockwise from its end).</summary>
         Friend Shared Function FromSeg(ByVal s As Seg) As Arc
@@ -504,7 +493,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Private ReadOnly Property Sweep As Double
             Get
-                Dim sw = Norm(m_end - m_start)
+                Dim sw = GeNorm2Pi(m_end - m_start)
                 Return If(sw < 0.000000000001, 2 * Math.PI, sw)
             End Get
         End Property
@@ -531,14 +520,10 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Set
         End Property
 
-        Public Property StartAngle As Double
+        Public ReadOnly Property StartAngle As Double
             Get
                 Return m_start
             End Get
-            Set(ByVal value As Double)
-                AssertWriteEnabled()
-                m_start = Norm(value)
-            End Set
         End Property
 
         Friend Overrides Sub TransformCore(ByVal m As Matrix3d)
@@ -546,8 +531,8 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             If s.N.DotProduct(m_normal.TransformBy(m)) < 0 Then
                 ' mirrored: keep the normal's side, the arc then runs from the other end
                 m_normal = -s.N
-                m_start = Norm(SegMath.OcsAngle(s.P1 - s.C, m_normal))
-                m_end = Norm(SegMath.OcsAngle(s.P0 - s.C, m_normal))
+                m_start = GeNorm2Pi(SegMath.OcsAngle(s.P1 - s.C, m_normal))
+                m_end = GeNorm2Pi(SegMath.OcsAngle(s.P0 - s.C, m_normal))
                 m_center = s.C : m_radius = s.R
                 Return
             End If
@@ -563,7 +548,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Function
 
         Friend Overrides Function ProjectCore(ByVal origin As Point3d, ByVal n As Vector3d, ByVal dir As Vector3d) As Curve
-            CheckArcProjection(m_normal, n, dir)
+            If Not AlongNormal(m_normal, n, dir) Then Throw New Exception(ErrorStatus.NotApplicable)
             Dim c = DirectCast(Me.Clone(), Arc)
             c.m_center = ProjectPoint(m_center, origin, n, dir)
             Return c
@@ -585,8 +570,8 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 Case 10, 20, 30 : m_ocsCenter = DxfCoord(m_ocsCenter, code, d)
                 Case 40 : m_radius = d
                 Case 39 : m_thickness = d
-                Case 50 : m_start = Norm(d * Math.PI / 180)
-                Case 51 : m_end = Norm(d * Math.PI / 180)
+                Case 50 : m_start = GeNorm2Pi(d * Math.PI / 180)
+                Case 51 : m_end = GeNorm2Pi(d * Math.PI / 180)
                 Case 210, 220, 230 : m_normal = DxfCoord(m_normal, code, d)
                 Case Else : MyBase.DxfIn(code, value)
             End Select
@@ -824,7 +809,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
 
         Friend Overrides Function ProjectCore(ByVal origin As Point3d, ByVal n As Vector3d, ByVal dir As Vector3d) As Curve
             Dim nn = n.GetNormal()
-            Dim keepArcs = Math.Abs(Math.Abs(m_normal.DotProduct(nn)) - 1) < 0.000000001 AndAlso Math.Abs(Math.Abs(dir.GetNormal().DotProduct(nn)) - 1) < 0.000000001
+            Dim keepArcs = AlongNormal(m_normal, n, dir)
             Dim r As New Polyline()
             r.SetPropertiesFrom(Me)
             r.m_normal = nn

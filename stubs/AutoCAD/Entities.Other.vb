@@ -58,28 +58,18 @@ Namespace Autodesk.AutoCAD.DatabaseServices
     End Class
 
     Public Enum HatchPatternType
-        UserDefined = 0
         PreDefined = 1
         CustomDefined = 2
     End Enum
 
     Public Enum HatchStyle
         Normal = 0
-        Outer = 1
-        Ignore = 2
     End Enum
 
     <Flags> Public Enum HatchLoopTypes
         [Default] = 0
-        External = 1
         Polyline = 2
-        Derived = 4
-        Textbox = 8
         Outermost = 16
-        NotClosed = 32
-        SelfIntersecting = 64
-        TextIsland = 128
-        Duplicate = 256
     End Enum
 
     ''' <summary>One boundary of a hatch, kept as a closed outline of vertices with bulges (OCS of the hatch).</summary>
@@ -108,7 +98,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Private m_patternAngle As Double
         Private m_patternScale As Double = 1
         Private m_loops As New List(Of HatchLoopData)
-        <NotUndone> Private m_evaluated As Boolean
 
         Public Sub New()
         End Sub
@@ -184,10 +173,9 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             m_loops.Add(lp)
         End Sub
 
-        ''' <summary>Computes the fill (here: marks the hatch evaluated; the outline is the loops).</summary>
+        ''' <summary>Computes the fill (here: nothing to compute, the outline is the loops).</summary>
         Public Sub EvaluateHatch(ByVal underEstimateNumLines As Boolean)
             If m_loops.Count = 0 Then Throw New Exception(ErrorStatus.InvalidInput)
-            m_evaluated = True
         End Sub
 
         Friend Overrides Function OutlineSegs() As List(Of Seg)
@@ -345,13 +333,10 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Set
         End Property
 
-        Public Property DimensionStyleName As String
+        Public ReadOnly Property DimensionStyleName As String
             Get
                 Return m_style
             End Get
-            Set(ByVal value As String)
-                m_style = CheckedName(NameDb?.DimStyleTableId, value)
-            End Set
         End Property
 
         ''' <summary>Text override ("" = the measurement, "&lt;&gt;" stands for it).</summary>
@@ -395,17 +380,11 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Set
         End Property
 
-        Private ReadOnly Property StyleRecord As DimStyleTableRecord
-            Get
-                Return TryCast(DimensionStyle.Target, DimStyleTableRecord)
-            End Get
-        End Property
-
         ''' <summary>Overall scale: the override, else the style's DIMSCALE.</summary>
         Public Property Dimscale As Double
             Get
                 If Not Double.IsNaN(m_dimscale) Then Return m_dimscale
-                Dim r = StyleRecord
+                Dim r = TryCast(DimensionStyle.Target, DimStyleTableRecord)
                 Return If(r Is Nothing, 1.0, r.Dimscale)
             End Get
             Set(ByVal value As Double)
@@ -416,15 +395,10 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Property
 
         ''' <summary>Text height: the override, else 2.5 (DIMTXT of the metric styles; the stand-in's styles keep no DIMTXT).</summary>
-        Public Property Dimtxt As Double
+        Public ReadOnly Property Dimtxt As Double
             Get
                 Return If(Double.IsNaN(m_dimtxt), 2.5, m_dimtxt)
             End Get
-            Set(ByVal value As Double)
-                If value <= 0 Then Throw New Exception(ErrorStatus.InvalidInput)
-                AssertWriteEnabled()
-                m_dimtxt = value
-            End Set
         End Property
 
         Friend MustOverride Function DefinitionPoints() As List(Of Point3d)
@@ -499,11 +473,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             m_textPos = SegMath.OcsToWcs(m_ocsText.X, m_ocsText.Y, m_ocsText.Z, m_normal)
         End Sub
 
-        ''' <summary>Text position when none is set: middle of two points, lifted by the text height.</summary>
-        Friend Sub DefaultTextPosition(ByVal a As Point3d, ByVal b As Point3d)
-            m_textPos = a + (b - a) * 0.5
-        End Sub
-
     End Class
 
     ''' <summary>Dimension of the distance between two points, measured parallel to them, drawn through DimLinePoint.</summary>
@@ -519,8 +488,8 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             m_p1 = xLine1Point : m_p2 = xLine2Point : m_dimLine = dimLinePoint
             DimensionText = dimText
             InitStyle(dimStyle)
-            Dim a = DimLineStart(), b = DimLineEnd()
-            DefaultTextPosition(a, b)
+            Dim a = DimLineStart()
+            TextPosition = a + (DimLineEnd() - a) * 0.5
         End Sub
 
         ''' <summary>Ends of the dimension line: the extension points moved across to the line through DimLinePoint.</summary>
@@ -836,7 +805,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Function
 
         ''' <summary>Annotation scale of the viewport (the drawing's current scale until one is set).</summary>
-        Public Property AnnotationScale As AnnotationScale
+        Public ReadOnly Property AnnotationScale As AnnotationScale
             Get
                 Dim db = NameDb
                 If db Is Nothing Then Return Nothing
@@ -847,10 +816,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 End If
                 Return db.Cannoscale
             End Get
-            Set(ByVal value As AnnotationScale)
-                AssertWriteEnabled()
-                m_scaleName = If(value Is Nothing, "", value.Name)
-            End Set
         End Property
 
         Protected Friend Overrides Function ExtentPoints() As List(Of Point3d)
@@ -1001,7 +966,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Function
 
         Private Shared Function Near(ByVal a As Point3d, ByVal b As Point3d) As Boolean
-            Return a.DistanceTo(b) <= Math.Max(SegMath.Tol, 0.000000000001 * (Math.Abs(a.X) + Math.Abs(a.Y) + Math.Abs(a.Z)))
+            Return a.DistanceTo(b) <= Curve.OnCurveTol(a)
         End Function
 
         Private Shared Function Reversed(ByVal sg As List(Of Seg)) As List(Of Seg)

@@ -41,14 +41,10 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Set
         End Property
 
-        Public Property Bulge As Double
+        Public ReadOnly Property Bulge As Double
             Get
                 Return m_bulge
             End Get
-            Set(ByVal value As Double)
-                AssertWriteEnabled()
-                m_bulge = value
-            End Set
         End Property
 
         Protected Friend Overrides Function ExtentPoints() As List(Of Point3d)
@@ -234,20 +230,8 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Next
         End Sub
 
-        ''' <summary>Projection: a Polyline2d onto a plane parallel to it (along its normal) stays one; otherwise
-        ''' a Polyline3d through the projected points (arcs as short chords).</summary>
+        ''' <summary>Projection: a Polyline3d through the projected points (arcs as short chords).</summary>
         Friend Overrides Function ProjectCore(ByVal origin As Point3d, ByVal n As Vector3d, ByVal dir As Vector3d) As Curve
-            Dim nn = n.GetNormal()
-            Dim p2 = TryCast(Me, Polyline2d)
-            If p2 IsNot Nothing AndAlso Math.Abs(Math.Abs(p2.Normal.DotProduct(nn)) - 1) < 0.000000001 AndAlso Math.Abs(Math.Abs(dir.GetNormal().DotProduct(nn)) - 1) < 0.000000001 Then
-                Dim c = DirectCast(Me.Clone(), Polyline2d)
-                For Each v In c.m_vertices
-                    Dim vx = DirectCast(v, Vertex2d)
-                    vx.Position = ProjectPoint(vx.Position, origin, n, dir)
-                Next
-                c.Elevation = SegMath.WcsToOcs(ProjectPoint(SegMath.OcsToWcs(0, 0, p2.Elevation, p2.Normal), origin, n, dir), p2.Normal).Z
-                Return c
-            End If
             Dim pts As New Point3dCollection()
             Dim sg = Segs()
             For Each s In sg
@@ -346,6 +330,18 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Return r
         End Function
 
+        ''' <summary>Projection onto a plane parallel to it (along its normal) keeps a Polyline2d; otherwise as the base.</summary>
+        Friend Overrides Function ProjectCore(ByVal origin As Point3d, ByVal n As Vector3d, ByVal dir As Vector3d) As Curve
+            If Not AlongNormal(m_normal, n, dir) Then Return MyBase.ProjectCore(origin, n, dir)
+            Dim c = DirectCast(Me.Clone(), Polyline2d)
+            For Each v In c.m_vertices
+                Dim vx = DirectCast(v, Vertex2d)
+                vx.Position = ProjectPoint(vx.Position, origin, n, dir)
+            Next
+            c.Elevation = SegMath.WcsToOcs(ProjectPoint(SegMath.OcsToWcs(0, 0, m_elevation, m_normal), origin, n, dir), m_normal).Z
+            Return c
+        End Function
+
         Public Property Elevation As Double
             Get
                 Return m_elevation
@@ -436,15 +432,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Next
             pts.Add(pieces(pieces.Count - 1).P1)
             Return New Polyline3d(Poly3dType.SimplePoly, pts, False)
-        End Function
-
-        ''' <summary>Vertex positions in order (for the COM wrapper's Coordinates).</summary>
-        Friend Function GetVertices() As Point3dCollection
-            Dim r As New Point3dCollection()
-            For Each v In m_vertices
-                r.Add(VertexPoint(v))
-            Next
-            Return r
         End Function
 
         ''' <summary>Replaces the vertices (old vertex objects in the database are erased).</summary>

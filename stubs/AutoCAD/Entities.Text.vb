@@ -291,7 +291,8 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             stretchPoints.Add(Position)
         End Sub
 
-        Private Sub WriteTextCodes(ByVal w As DxfWriter)
+        Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
+            MyBase.DxfOut(w)
             w.Write(100, "AcDbText")
             If m_thickness <> 0 Then w.Write(39, m_thickness)
             w.Write(10, SegMath.WcsToOcs(Position, m_normal))
@@ -305,11 +306,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             If m_hmode <> TextHorizontalMode.TextLeft Then w.Write(72, CInt(m_hmode))
             If Not IsLeftBase Then w.Write(11, SegMath.WcsToOcs(m_alignment, m_normal))
             If m_normal <> Vector3d.ZAxis Then w.Write(210, m_normal)
-        End Sub
-
-        Protected Friend Overrides Sub DxfOut(ByVal w As DxfWriter)
-            MyBase.DxfOut(w)
-            WriteTextCodes(w)
             DxfOutTail(w)
         End Sub
 
@@ -632,18 +628,14 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Set
         End Property
 
-        Public Property IsMTextAttribute As Boolean
+        Public ReadOnly Property IsMTextAttribute As Boolean
             Get
                 Return m_isMText
             End Get
-            Set(ByVal value As Boolean)
-                AssertWriteEnabled()
-                m_isMText = value
-            End Set
         End Property
 
         ''' <summary>The attribute's text as an MText (same place, height, rotation and text).</summary>
-        Public Property MTextAttribute As MText
+        Public ReadOnly Property MTextAttribute As MText
             Get
                 Dim mt As New MText()
                 mt.SetPropertiesFrom(Me)
@@ -654,12 +646,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
                 mt.Contents = TextString.Replace(vbCrLf, "\P").Replace(vbLf, "\P")
                 Return mt
             End Get
-            Set(ByVal value As MText)
-                AssertWriteEnabled()
-                m_isMText = True
-                TextString = value.Text
-                Height = value.TextHeight
-            End Set
         End Property
 
         ''' <summary>Brings the multi-line form in line with TextString (the MText is always derived here).</summary>
@@ -674,7 +660,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             m_tag = attributeDefinition.Tag
             m_invisible = attributeDefinition.Invisible
             m_constant = attributeDefinition.Constant
-            m_isMText = attributeDefinition.IsMTextAttributeDefinition
+            m_isMText = False ' definitions here are never multi-line
             TransformCore(blockTransform)
         End Sub
 
@@ -702,17 +688,8 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Private m_prompt As String = ""
         Private m_invisible As Boolean
         Private m_constant As Boolean
-        Private m_isMText As Boolean
 
         Public Sub New()
-        End Sub
-
-        Public Sub New(ByVal position As Point3d, ByVal text As String, ByVal tag As String, ByVal prompt As String, ByVal style As ObjectId)
-            Me.Position = position
-            TextString = text
-            m_tag = If(tag, "").ToUpperInvariant()
-            m_prompt = If(prompt, "")
-            If Not style.IsNull Then TextStyleId = style
         End Sub
 
         Public Property Tag As String
@@ -735,19 +712,9 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Set
         End Property
 
-        Public Property Constant As Boolean
+        Public ReadOnly Property Constant As Boolean
             Get
                 Return m_constant
-            End Get
-            Set(ByVal value As Boolean)
-                AssertWriteEnabled()
-                m_constant = value
-            End Set
-        End Property
-
-        Public ReadOnly Property IsMTextAttributeDefinition As Boolean
-            Get
-                Return m_isMText
             End Get
         End Property
 

@@ -90,7 +90,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         Private m_ltScale As Double = 1.0
         Private m_lineWeight As LineWeight = LineWeight.ByLayer
         Private m_visible As Boolean = True
-        <NotUndone> Private m_highlighted As Boolean
 
         Protected Sub New()
         End Sub
@@ -272,7 +271,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             SetDatabaseDefaults(NameDb)
         End Sub
 
-        ''' <summary>Current layer, colour, linetype, linetype scale and lineweight of the database.</summary>
+        ''' <summary>Current layer and linetype (texts: style) of the database.</summary>
         Public Sub SetDatabaseDefaults(ByVal db As Database)
             If db Is Nothing Then Return
             AssertWriteEnabled()
@@ -298,18 +297,10 @@ Namespace Autodesk.AutoCAD.DatabaseServices
         End Sub
 
         Public Sub Highlight()
-            m_highlighted = True
         End Sub
 
         Public Sub Unhighlight()
-            m_highlighted = False
         End Sub
-
-        Friend ReadOnly Property IsHighlighted As Boolean
-            Get
-                Return m_highlighted
-            End Get
-        End Property
 
         ' ---- geometry ----
 

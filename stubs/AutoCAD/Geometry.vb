@@ -281,11 +281,6 @@ Namespace Autodesk.AutoCAD.Geometry
             Return New Vector3d(mY * v.Z - mZ * v.Y, mZ * v.X - mX * v.Z, mX * v.Y - mY * v.X)
         End Function
 
-        ' Angle between the two vectors in [0, π].
-        Public Function GetAngleTo(ByVal v As Vector3d) As Double
-            Return Math.Atan2(CrossProduct(v).Length, DotProduct(v))
-        End Function
-
         Public Function TransformBy(ByVal m As Matrix3d) As Vector3d
             Return m * Me
         End Function
@@ -432,15 +427,6 @@ Namespace Autodesk.AutoCAD.Geometry
                                                      ByVal toOrigin As Point3d, ByVal toXAxis As Vector3d, ByVal toYAxis As Vector3d, ByVal toZAxis As Vector3d) As Matrix3d
             Dim src As Matrix3d = FromAxes(fromXAxis, fromYAxis, fromZAxis, fromOrigin.GetAsVector())
             Return FromAxes(toXAxis, toYAxis, toZAxis, toOrigin.GetAsVector()) * src.Inverse()
-        End Function
-
-        ' Maps coordinates in the plane through the origin with this normal (axes by the arbitrary axis
-        ' algorithm, as an entity's OCS) to WCS.
-        Public Shared Function PlaneToWorld(ByVal normal As Vector3d) As Matrix3d
-            Dim pl As New Plane(Point3d.Origin, normal)
-            Dim u As Vector3d = Nothing, v As Vector3d = Nothing
-            pl.GetAxes(u, v)
-            Return FromAxes(u, v, normal.GetNormal(), New Vector3d(0, 0, 0))
         End Function
 
         ' Rotation by angle (radians, right hand rule) about an axis through a center point.
