@@ -84,6 +84,18 @@ Public Class ValisTests
         Return result
     End Function
 
+    ''' <summary>Edits the grid's property with that label as WinForms does: value set, then PropertyValueChanged with the old value (Mono's grid passes the new one).</summary>
+    Private Shared Sub GridEdit(ByVal label As String, ByVal value As Object, ByVal old As Object)
+        Dim pg = Ctl(Of PropertyGrid)("PG_02_ObjectProperties")
+        Dim root As GridItem = pg.SelectedGridItem
+        While root.Parent IsNot Nothing
+            root = root.Parent
+        End While
+        Dim item As GridItem = root.GridItems.Cast(Of GridItem).SelectMany(Function(c) c.GridItems.Cast(Of GridItem)).Single(Function(g) g.Label = label)
+        item.GetType.GetMethod("SetValueCore", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance, Nothing, {GetType(Object), GetType(String).MakeByRefType}, Nothing).Invoke(item, {value, Nothing})
+        GetType(PropertyGrid).GetMethod("OnPropertyValueChanged", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(pg, {New PropertyValueChangedEventArgs(item, old)})
+    End Sub
+
     Private Shared Function Items(ByVal combo As String) As List(Of String)
         Return Ctl(Of ComboBox)(combo).Items.Cast(Of Object).Select(Function(o) o.ToString).ToList
     End Function
@@ -395,15 +407,7 @@ Public Class ValisTests
         Dim doc = Queried()
         Dim pt = GisPoint(doc, 1040, 2000)
         GetData(doc, pt.Handle.ToString)
-        Dim root As GridItem = Ctl(Of PropertyGrid)("PG_02_ObjectProperties").SelectedGridItem
-        While root.Parent IsNot Nothing
-            root = root.Parent
-        End While
-        Dim x As GridItem = root.GridItems.Cast(Of GridItem).SelectMany(Function(c) c.GridItems.Cast(Of GridItem)).Single(Function(g) g.Label = "X")
-        ' the edit as WinForms makes it: value set, then PropertyValueChanged with the old value (Mono's grid passes the new one)
-        Dim pg = Ctl(Of PropertyGrid)("PG_02_ObjectProperties")
-        x.GetType.GetMethod("SetValueCore", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance, Nothing, {GetType(Object), GetType(String).MakeByRefType}, Nothing).Invoke(x, {1050.0, Nothing})
-        GetType(PropertyGrid).GetMethod("OnPropertyValueChanged", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(pg, {New PropertyValueChangedEventArgs(x, 1040.0)})
+        GridEdit("X", 1050.0, 1040.0)
         Assert.Equal(1050.0, GisPoint(doc, 1050, 2000).Position.X)
         Assert.Equal("1050", GetData(doc, pt.Handle.ToString)("X"))
     End Sub
@@ -468,21 +472,15 @@ Public Class ValisTests
     End Sub
 
     <Fact>
-    Public Sub G24_SelectChanged_SelectsOnlyFlaggedObjects()
+    Public Sub G24_SelectChanged_SelectsTheGridEditedObjects()
         Dim doc = Queried()
-        Dim pt = GisPoint(doc, 1040, 2000)
+        Dim a = GisPoint(doc, 1040, 2000), b = GisPoint(doc, 1000, 2000)
         Assert.Contains("No objects modified", Click("CMD_Save_SelectChangedItems"))
-        Using lk = doc.LockDocument(), tr = doc.Database.TransactionManager.StartTransaction()
-            Dim apps = CType(tr.GetObject(doc.Database.RegAppTableId, OpenMode.ForWrite), RegAppTable)
-            Dim app As New RegAppTableRecord With {.Name = "ValisGisBaseChangedFlag"}
-            apps.Add(app)
-            tr.AddNewlyCreatedDBObject(app, True)
-            CType(tr.GetObject(pt.ObjectId, OpenMode.ForWrite), Entity).XData = New ResultBuffer(New TypedValue(1001, "ValisGisBaseChangedFlag"), New TypedValue(1000, "1"))
-            tr.Commit()
-        End Using
+        GetData(doc, a.Handle.ToString & " " & b.Handle.ToString)
+        GridEdit("Höhe (Z)", 300.0, 310.0)
         doc.Editor.SetImpliedSelection(New ObjectId() {})
         Click("CMD_Save_SelectChangedItems")
-        Assert.Equal({pt.ObjectId}, doc.Editor.SelectImplied().Value.GetObjectIds())
+        Assert.Equal({a.ObjectId, b.ObjectId}.OrderBy(Function(i) i.Handle.Value), doc.Editor.SelectImplied().Value.GetObjectIds().OrderBy(Function(i) i.Handle.Value))
     End Sub
 
     <Fact>

@@ -107,9 +107,13 @@ Public Class VDbGisDataRowWrapper : Inherits VDbDataRowWrapper
 
     ''' <summary>
     ''' Punktartige Objekte (Block mit X/Y) werden an die neue Lage verschoben, dann wird die Darstellung neu gezeichnet.
+    ''' Das GIS-Objekt wird als geändert gekennzeichnet (XData ValisGisBaseChangedFlag, "Geänderte Objekte wählen").
     ''' </summary>
     Public Overrides Sub updateGeomFromProperties(ByRef VDoc As VDocument, ByVal GisEntID As ObjectId, ByRef TrAct As Transaction, ByRef ModSp As BlockTableRecord, ByVal DwgScale As Double)
         If Not GisEntID.IsValid OrElse GisEntID.IsErased Then Return
+        Dim gisEnt As Entity = CType(TrAct.GetObject(GisEntID, OpenMode.ForWrite), Entity)
+        VDocument.registerEEDAppNames_ValisDataIndividuell(gisEnt.Database, TrAct, ValisEEDAppName_GisBaseDataChangedFlag)
+        gisEnt.XData = New ResultBuffer(New TypedValue(1001, ValisEEDAppName_GisBaseDataChangedFlag), New TypedValue(1000, TableName & ":ID:" & ID.ToString))
         If pRow IsNot Nothing AndAlso pRow.Table.Columns.Contains("X") AndAlso pRow.Table.Columns.Contains("Y") Then
             Dim br As BlockReference = TryCast(TrAct.GetObject(GisEntID, OpenMode.ForWrite), BlockReference)
             If br IsNot Nothing Then
