@@ -557,7 +557,8 @@ Partial Public Class ValisEnvironmentContent
     ''' Plotansichten (Layout) eines Projekts aus der Datei &lt;Projektname&gt;.PLA im Ordner der
     ''' Einstellung PLAVERZEICHNIS (relativ zum Environment-Basisordner, Vorgabe "pla").
     ''' Kopfzeile VALIS&lt;Version&gt;, dann je Ansicht: Name TAB X TAB Y TAB Breite TAB Höhe TAB Maßstabszahl
-    ''' [TAB Modell-X TAB Modell-Y [TAB Layerbits ...]] (Papiermaß mm, Modell m). Ansicht 1 = "Kopf"
+    ''' [TAB Modell-X TAB Modell-Y [TAB Layerbits ...]] (Papiermaß mm, Modell m; Modell-X/Y = Mitte des
+    ''' Modellausschnitts im Ansichtsfenster). Ansicht 1 = "Kopf"
     ''' (Rahmen des Schriftfelds), Ansicht 2 = "Daten" (Ansichtsfenster).
     ''' </summary>
     Public Class EnvSettings_PLA
@@ -605,6 +606,8 @@ Partial Public Class ValisEnvironmentContent
             Friend pBreite As Double = 0
             Friend pHoehe As Double = 0
             Friend pMaßstabsZahl As Double = 1000
+            Friend pModellX As Double = 0
+            Friend pModellY As Double = 0
             Friend pLayerSettings As New List(Of Long)
 
             Friend Sub New(ByVal LineStr As String)
@@ -613,6 +616,7 @@ Partial Public Class ValisEnvironmentContent
                 pAusschnittName = cols(0).Trim.Replace("""", "")
                 pX = Val(cols(1)) : pY = Val(cols(2)) : pBreite = Val(cols(3)) : pHoehe = Val(cols(4))
                 If Val(cols(5)) > 0 Then pMaßstabsZahl = Val(cols(5))
+                If cols.GetUpperBound(0) >= 7 Then pModellX = Val(cols(6)) : pModellY = Val(cols(7))
                 For k As Integer = 8 To cols.GetUpperBound(0)
                     pLayerSettings.Add(CLng(Val(cols(k))))
                 Next
@@ -632,6 +636,8 @@ Partial Public Class ValisEnvironmentContent
                     vp.CenterPoint = New Point3d(x0 + pBreite / 2, y0 + pHoehe / 2, 0)
                     vp.Width = pBreite
                     vp.Height = pHoehe
+                    vp.ViewCenter = New Point2d(pModellX, pModellY)
+                    vp.ViewHeight = pHoehe * pMaßstabsZahl / 1000.0
                     ent = vp
                 Else
                     Dim pl As New Polyline(4)

@@ -291,6 +291,15 @@ Public Class ValisTests
         Assert.Equal("Musterprojekt", LayoutManager.Current.CurrentLayout)
         Assert.Equal(8, OnLayers(doc, "ValisGisBaseGeom_Point").Count)
         LayoutManager.Current.CurrentLayout = "Model"
+        Dim saved As String = IO.Path.Combine(TestHost.OutDir, "plotview.dxf")
+        doc.Database.SaveAs(saved, DwgVersion.Current)
+        Using tr = TestHost.Open(saved).Database.TransactionManager.StartTransaction()
+            Dim lay = CType(tr.GetObject(LayoutManager.Current.GetLayoutId("Musterprojekt"), OpenMode.ForRead), Layout)
+            Dim vp = CType(tr.GetObject(lay.BlockTableRecordId, OpenMode.ForRead), BlockTableRecord).Cast(Of ObjectId).Select(Function(i) tr.GetObject(i, OpenMode.ForRead)).OfType(Of Viewport).Single()
+            ' the PLA's view "Daten": 400 x 277 mm at 1:500 around model point 1040,2030
+            Assert.Equal(New Autodesk.AutoCAD.Geometry.Point2d(1040, 2030), vp.ViewCenter)
+            Assert.Equal(138.5, vp.ViewHeight, 6)
+        End Using
     End Sub
 
     <Fact>

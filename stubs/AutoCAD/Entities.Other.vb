@@ -785,6 +785,28 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Set
         End Property
 
+        ''' <summary>Centre of the view in model space (DCS).</summary>
+        Public Property ViewCenter As Point2d
+            Get
+                Return m_viewCenter
+            End Get
+            Set(ByVal value As Point2d)
+                AssertWriteEnabled()
+                m_viewCenter = value
+            End Set
+        End Property
+
+        ''' <summary>Height of the view in model units (the frame's Height / ViewHeight is the viewport's scale).</summary>
+        Public Property ViewHeight As Double
+            Get
+                Return m_viewHeight
+            End Get
+            Set(ByVal value As Double)
+                AssertWriteEnabled()
+                m_viewHeight = value
+            End Set
+        End Property
+
         Public Sub FreezeLayersInViewport(ByVal layerIds As IEnumerator)
             AssertWriteEnabled()
             While layerIds.MoveNext()
