@@ -291,20 +291,14 @@ Public Class CommandTests
 
     <Fact>
     Public Sub UpdateAllBlocks_RenewsDefinitionsFromTheSymbolFolder()
-        Dim folder As String = Path.Combine(TestHost.OutDir, "Symbols", "HMap", "TALTEVEL")
-        Directory.CreateDirectory(folder)
-        Try
-            System.IO.File.Copy(Path.Combine(TestHost.DataDir, "cmd_text.dxf"), Path.Combine(folder, "SCH.dwg"), True)
-            Dim doc = TestHost.Open("cmd_misc.dxf")
-            Assert.Contains("1 Blockdefinitionen aktualisiert", TestHost.Type("HMapUpdateAllBlocks"))
-            Using tr As Transaction = doc.Database.TransactionManager.StartTransaction()
-                Dim bt As BlockTable = CType(tr.GetObject(doc.Database.BlockTableId, OpenMode.ForRead), BlockTable)
-                Dim def As BlockTableRecord = CType(tr.GetObject(bt("SCH"), OpenMode.ForRead), BlockTableRecord)
-                Assert.Contains(def.Cast(Of ObjectId), Function(id) TypeOf tr.GetObject(id, OpenMode.ForRead) Is MText)
-            End Using
-        Finally
-            Directory.Delete(folder, True)
-        End Try
+        Dim doc = TestHost.Open("cmd_points.dxf")
+        Assert.Contains("2 Blockdefinitionen aktualisiert", TestHost.Type("HMapUpdateAllBlocks"))
+        Using tr As Transaction = doc.Database.TransactionManager.StartTransaction()
+            Dim bt As BlockTable = CType(tr.GetObject(doc.Database.BlockTableId, OpenMode.ForRead), BlockTable)
+            Dim def As BlockTableRecord = CType(tr.GetObject(bt("VP"), OpenMode.ForRead), BlockTableRecord)
+            Assert.Contains(def.Cast(Of ObjectId), Function(id) TypeOf tr.GetObject(id, OpenMode.ForRead) Is Line)
+        End Using
+        Assert.Equal("1", Obj(Of AttributeReference)(doc, "D1A").TextString)
     End Sub
 
 End Class

@@ -215,6 +215,17 @@ Public Class ValisTests
         Palette()
         TORTERIO.TORTERIOTools.TORTERIOMessaging.MessageAdd2("Valis-Testmeldung G7")
         Assert.Contains("Valis-Testmeldung G7", Click("CMD_04_ShowErrMsg"))
+        Dim pwd = Ctl(Of TextBox)("TXT_UserPwd")
+        Dim good As String = pwd.Text
+        Try
+            pwd.Text = "falsch" ' a failed "Prüfen USER" adds "Connection failed" (type All) and shows it
+            MessageBoxes(Sub() Click("CMD_04_ConnectionCheck"))
+        Finally
+            pwd.Text = good
+        End Try
+        Assert.Contains("Connection failed", Click("CMD_04_ShowErrMsg"))
+        Assert.Contains("Connection failed", Click("CMD_04_ShowErrMsg"))
+        Assert.Contains("Connection successful", MessageBoxes(Sub() Click("CMD_04_ConnectionCheck")))
     End Sub
 
     <Fact>

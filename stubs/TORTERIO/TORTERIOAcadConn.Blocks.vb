@@ -155,7 +155,8 @@ Namespace TORTERIO.TORTERIOAcadConn
                 Return
             End If
             Dim count As Integer = 0
-            For Each file As String In IO.Directory.GetFiles(folder, "*.dwg", If(withSubFolders, IO.SearchOption.AllDirectories, IO.SearchOption.TopDirectoryOnly))
+            For Each file As String In IO.Directory.GetFiles(folder, "*", If(withSubFolders, IO.SearchOption.AllDirectories, IO.SearchOption.TopDirectoryOnly))
+                If Not file.EndsWith(".dwg", StringComparison.OrdinalIgnoreCase) Then Continue For ' .dwg and .DWG
                 Dim name As String = IO.Path.GetFileNameWithoutExtension(file)
                 Dim exists As Boolean
                 Using tr As Transaction = db.TransactionManager.StartTransaction()

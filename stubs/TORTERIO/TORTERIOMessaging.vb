@@ -48,7 +48,7 @@ Namespace TORTERIO.TORTERIOTools
             LogFile = &H80000L
             Valis = &H100000L
             constOrangeBlue = &H200000L
-            All = &HFFFFFFL
+            All = &HFFFFFFL And Not AutoErase ' every kind; a message added with All stays listed once shown
             Any = All
             ShowAll = All
             last = All
