@@ -173,8 +173,8 @@ Partial Public Class HMapObjects
                         ' marker, so no empty block is made. The first marker's start becomes
                         ' the insertion point.
                         If SigBlock Is Nothing Then
-                            ' The block name is built from curve 1's handle.
-                            Dim BName As String = CreateBlockName("HMapTreppe", Hex(Crv1.Handle.Value), 0.0)
+                            ' The block name is built from border 1's handle (Crv1 is a projected copy without one).
+                            Dim BName As String = CreateBlockName("HMapTreppe", Hex(Me.pBorderObjID1.Handle.Value), 0.0)
                             SigBlock = createBlockDef(TrAct, AcadDoc.Database, BName, AcadDoc.Database.Insunits, Nothing, True)
                             BasePoint = tmpLine.StartPoint
                             BaseVector = tmpLine.StartPoint.GetAsVector

@@ -275,6 +275,8 @@ Public Class PaletteTests
         Click("CMD_AcadSig_Treppe", "A1", "A2")
         Dim stairs = Assert.Single(Blocks("HMapTreppe"))
         Assert.True(HasXData(stairs, "HMapSig"))
+        Click("CMD_AcadSig_Treppe", "A4", "A2")
+        Assert.Equal(2, Blocks("HMapTreppe").Select(Function(b) b.Name).Distinct().Count())
     End Sub
 
     <Fact>
