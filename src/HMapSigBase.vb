@@ -162,7 +162,7 @@ Partial Public Class HMapObjects
                 End If
             Else
                 btr = New BlockTableRecord With {.Name = Name, .Units = Units}
-                bt.UpgradeOpen()
+                If Not bt.IsWriteEnabled Then bt.UpgradeOpen()
                 bt.Add(btr)
                 TrAct.AddNewlyCreatedDBObject(btr, True)
             End If

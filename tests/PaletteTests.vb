@@ -283,10 +283,14 @@ Public Class PaletteTests
     Public Sub C21_C22_SignatureRegeneratedAfterScaleChangeThenExploded()
         Open("pal_edges.dxf")
         Click("CMD_AcadSig_Mauer0", "A1", "A2")
-        Dim h As Long = Assert.Single(Blocks("HMapMauer")).Handle.Value
+        Click("CMD_AcadSig_Zaun0", "A3")
+        Click("CMD_AcadSig_Treppe", "A1", "A2")
+        Click("CMD_AcadSig_Treppe", "A4", "A2")
         Ctl(Of ComboBox)("COMB_DWGProperties_MassStab").Text = "500"
         Dim out As String = Click("CMD_AcadSig_Update", "ALL", "")
         Assert.EndsWith("$500", Assert.Single(Blocks("HMapMauer")).Name)
+        Assert.EndsWith("$500", Assert.Single(Blocks("HMapZaun")).Name)
+        Assert.Equal(2, Blocks("HMapTreppe").Select(Function(b) b.Name).Distinct().Count())
         out = Click("CMD_AcadSig_Explode0", "ALL", "")
         Assert.False(Entities().Any(Function(e) HasXData(e, "HMapSig")), out)
         Assert.True(Entities().OfType(Of BlockReference).Any(), out)
