@@ -10,7 +10,7 @@ Imports Autodesk.AutoCAD.Geometry
 Partial Public Class HMapObjects
     ''' <summary>
     ''' HMap-Punkt: Blockreferenz eines Symbols der Bibliothek (Type2Block). Die Eigenschaften (PNR, HOEHE, KGNR, LCODE,
-    ''' DATUM, ... und HOEHE_Visible, PNR_Visible, HOEHE_DecPlaces) stehen in den XDaten "HMapPoint" der Blockreferenz
+    ''' DATUM, ... und HOEHE_Visible, PNR_Visible, HOEHE_DecPlaces) stehen in den XDaten "HMapPoint$Handle" (Key) der Blockreferenz
     ''' (Aufbau siehe ISHXData: feste Positionen 0-14, ab 15 "Name:Wert") und werden über die Attributvorlagen des
     ''' Symbols in die Attribute geschrieben. Ohne XDaten werden sie aus den Attributtexten gelesen.
     ''' </summary>
@@ -430,9 +430,9 @@ Partial Public Class HMapObjects
             Next
         End Sub
 
-        ''' <summary>Eigenschaften aus den XDaten "HMapPoint"; False, wenn der Block keine hat. XDScale: gespeicherter Symbolmaßstab.</summary>
+        ''' <summary>Eigenschaften aus den XDaten unter dem Key; False, wenn der Block keine hat. XDScale: gespeicherter Symbolmaßstab.</summary>
         Private Function readXData(ByVal br As BlockReference, ByRef XDScale As Double) As Boolean
-            Dim rb As ResultBuffer = br.GetXDataForApplication(HMapPoint_XDataAppName)
+            Dim rb As ResultBuffer = br.GetXDataForApplication(Key)
             If rb Is Nothing Then Return False
             Dim tvs() As TypedValue = rb.AsArray
             For i As Integer = 1 To tvs.GetUpperBound(0)
@@ -462,11 +462,11 @@ Partial Public Class HMapObjects
             Return True
         End Function
 
-        ''' <summary>Schreibt die Eigenschaften als XDaten "HMapPoint" (Aufbau wie ISHXData).</summary>
+        ''' <summary>Schreibt die Eigenschaften als XDaten unter dem Key (Aufbau wie ISHXData).</summary>
         Private Sub writeXData(ByRef TrAct As Transaction, ByVal br As BlockReference)
-            HMapValis.VDocument.registerEEDAppNames_ValisDataIndividuell(br.Database, TrAct, HMapPoint_XDataAppName)
+            HMapValis.VDocument.registerEEDAppNames_ValisDataIndividuell(br.Database, TrAct, Key)
 
-            Dim tvs As New List(Of TypedValue) From {New TypedValue(DxfCode.ExtendedDataRegAppName, HMapPoint_XDataAppName)}
+            Dim tvs As New List(Of TypedValue) From {New TypedValue(DxfCode.ExtendedDataRegAppName, Key)}
             For i As Integer = 1 To pXDSlotProps.GetUpperBound(0)
                 Dim sName As String = pXDSlotProps(i)
                 Select Case i

@@ -19,6 +19,8 @@ Public Class UC_HMapAGMainUI
     Public Sub New()
         InitializeComponent()
         fillActions()
+        ' The symbol library of the actions; the HMap palette reads it only when its tab is first shown.
+        HMapSymbols.InitSymbols()
     End Sub
 
     ''' <summary>
@@ -55,7 +57,7 @@ Public Class UC_HMapAGMainUI
         Try
             HMapClassBaseAG.startCommandGlobal(PGMain, TXT_Command)
         Catch ex As System.Exception
-            TORTERIO.TORTERIOTools.TORTERIOMessaging.MessageAdd2("Fehler beim Start der Aktion", ex)
+            TORTERIO.TORTERIOTools.TORTERIOMessaging.MessageAdd2("Fehler beim Start der Aktion", ex, TORTERIO.TORTERIOTools.TORTERIOMessaging.MsgTypes.Failure, True)
         End Try
     End Sub
 

@@ -5,6 +5,10 @@ Imports Xunit
 ''' palette (action chosen in the combo, settings in the grid, "Start / OK", the prompts answered).</summary>
 Public Class AutografMoreTests
 
+    Shared Sub New()
+        PaletteHost.AutografStart()
+    End Sub
+
     <Fact>
     Public Sub F5_OrthogonalSurveyPlacesTheSymbolFromAbscissaAndOrdinate()
         Dim doc = TestHost.Open("draw_ag.dxf")

@@ -7,8 +7,12 @@ Imports Xunit
 ''' <summary>F: the Autograf palette: an action chosen in the combo, its settings in the grid, run by "Start / OK".</summary>
 Public Class AutografTests
 
+    Shared Sub New()
+        PaletteHost.AutografStart()
+    End Sub
+
     Private Shared Function Palette() As UC_HMapAGMainUI
-        PaletteHost.Ensure()
+        PaletteHost.Ensure(False)
         ShowTab(AppGlobal.HMapAGMainUI)
         Return AppGlobal.HMapAGMainUI
     End Function
@@ -46,21 +50,38 @@ Public Class AutografTests
         Assert.StartsWith("HMap Programminfo|HMap|Version ", shown)
     End Sub
 
-    Private Shared Sub InsertPoint(ByVal block As String, ByVal pnr As String, ByVal at As String)
-        Act("AGPunkt", Sub(s)
-                           s.BlockName = block : s.LayerName = "NEUPUNKTE" : s.Point_VorgabePNR = pnr : s.Point_PnrCount = True
-                       End Sub, at)
-    End Sub
+    Private Shared Function InsertPoint(ByVal block As String, ByVal pnr As String, ByVal at As String) As String
+        Return Act("AGPunkt", Sub(s)
+                                  s.BlockName = block : s.LayerName = "NEUPUNKTE" : s.Point_VorgabePNR = pnr : s.Point_PnrCount = True
+                              End Sub, at)
+    End Function
 
     <Fact>
     Public Sub Punkt_SymbolInsertedWithCountedNumber()
         Dim doc = TestHost.Open("draw_ag.dxf")
         KeepSettings(Sub()
-                         InsertPoint("VP", "10", "1,2")
+                         Assert.DoesNotContain("Punkttyp, der nicht als HMap-Objekt", InsertPoint("VP", "10", "1,2"))
                          Dim b = Entities(doc).OfType(Of BlockReference).Last()
                          Assert.Equal({"VP", "NEUPUNKTE", "(1,2,0)"}, {b.Name, b.Layer, b.Position.ToString()})
                          Assert.Equal("10", TestHost.BlockAttributes(doc).Last()("PNR"))
                          Assert.Equal("11", TestHost.Setting("AppForm_Point_VorgabePNR"))
+                         ' a code (kept only in the point's XData) read back after save and reopen
+                         Using tr = doc.Database.TransactionManager.StartTransaction()
+                             Dim p As New HMapObjects.HMapBlock(b.ObjectId)
+                             p.getCacheData(tr) : p("LCODE") = "K7" : p.saveCacheData(tr)
+                             tr.Commit()
+                         End Using
+                         Dim f As String = Path.Combine(TestHost.OutDir, "ag_punkt.dxf")
+                         doc.Database.SaveAs(f, DwgVersion.Current)
+                         Dim re = TestHost.Open(f)
+                         Using tr = re.Database.TransactionManager.StartTransaction()
+                             Dim p As New HMapObjects.HMapBlock(Entities(re).OfType(Of BlockReference).Last().ObjectId)
+                             p.getCacheData(tr)
+                             Assert.Equal({"10", "K7"}, {p.PNrFull, p.LCodeInternal})
+                         End Using
+                         ' an error of the action reaches the user (here: a symbol neither in the library nor in the symbol folder)
+                         TestHost.Setting("HMapSymbolDir") = Path.Combine(TestHost.OutDir, "NoSymbols")
+                         Assert.Contains("Fehler beim Start der Aktion", InsertPoint("NOSUCH", "12", "3,4"))
                      End Sub)
     End Sub
 
