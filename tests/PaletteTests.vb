@@ -130,6 +130,12 @@ Public Class PaletteTests
         AcApp.DocumentManager.MdiActiveDocument = doc1
         Assert.Equal("500", combo.Text)
         Assert.True(MainUI().Enabled)
+        Dim f As String = Path.Combine(TestHost.OutDir, "PaletteScale.dxf")
+        doc1.Database.SaveAs(f, DwgVersion.Current)
+        Using db As New Database(False, True)
+            db.ReadDwgFile(f, FileShare.Read, True, "")
+            Assert.Equal(500, Autodesk.Civil.ApplicationServices.CivilDocument.GetCivilDocument(db).DrawingScale)
+        End Using
     End Sub
 
 #End Region

@@ -347,11 +347,12 @@ Public Class TerrainTests
         WithDgm()
         Dim styles = {"Alignment", "Profile", "ProfileView", "SectionLine", "SectionView"}.Select(Function(c) Ctl(Of ComboBox)("COMB_HMapCivilObj_" & c & "Style")).ToList()
         Dim names As Func(Of ComboBox, IEnumerable(Of String)) = Function(c) c.Items.Cast(Of Object)().Select(Function(o) o.ToString())
-        Click("CMD_HMapCivilObj_AlignmentStyleImport", "Achse Vorlage")
-        Assert.Contains("Achse Vorlage", names(styles(0)))
+        Click("CMD_HMapCivilObj_SectionViewStyleImport", Path.Combine(TestHost.OutDir, "Templates", "HMapCivilVorlage.dwg"), "hmap querprofil")
+        Assert.Contains("HMap Querprofil", names(styles(4)))
+        SavedEntities("dgm_c51.dxf")
         styles.ForEach(Sub(c) c.Items.Clear())
         Click("CMD_HMapCivilObj_UpdateStyles")
-        Assert.Contains("Achse Vorlage", names(styles(0)))
+        Assert.Contains("HMap Querprofil", names(styles(4)))
         Assert.All(styles, Sub(c) Assert.Contains("Standard", names(c)))
     End Sub
 

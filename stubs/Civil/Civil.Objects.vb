@@ -1,35 +1,73 @@
 ' Stand-in for Autodesk Civil 3D (.NET API, Autodesk.Civil.ApplicationServices / DatabaseServices: document settings, styles,
-' alignments, profiles, profile views, sample lines, sections, section views): only what the plug-in calls, working in memory.
+' alignments, profiles, profile views, sample lines, sections, section views): only what the plug-in calls, working in memory;
+' the document settings (CivilDocument) are kept in the drawing.
 ' Each object's class name is its COM object name (AeccDbAlignment, AeccDbVAlignment, ...).
-Imports System.Runtime.CompilerServices
 Imports Autodesk.AutoCAD.DatabaseServices
 Imports Autodesk.AutoCAD.Geometry
 
 Namespace Autodesk.Civil.ApplicationServices
 
-    ''' <summary>Civil data of one drawing: drawing scale and the style names per style kind.</summary>
+    ''' <summary>Civil data of one drawing: drawing scale and the style names per style kind, kept in the Xrecord
+    ''' AECC_DRAWING_SETTINGS of the named objects dictionary (scale 40, then kind 1 and name 3 of each style added), so
+    ''' they are saved with the drawing.</summary>
     Public NotInheritable Class CivilDocument
-        Private Shared ReadOnly s_docs As New ConditionalWeakTable(Of Database, CivilDocument)
+        Private Const cKey As String = "AECC_DRAWING_SETTINGS"
+        Private ReadOnly m_db As Database
 
-        Public Property DrawingScale As Double = 1000
-        ''' <summary>Style names per kind ("Alignment", "Profile", "ProfileView", "SampleLine", "SectionView"); each starts with "Standard".</summary>
-        Public ReadOnly Property Styles As New Dictionary(Of String, List(Of String))(StringComparer.OrdinalIgnoreCase)
-
-        Private Sub New()
+        Private Sub New(ByVal db As Database)
+            m_db = db
         End Sub
 
         Public Shared Function GetCivilDocument(ByVal db As Database) As CivilDocument
-            Return s_docs.GetValue(db, Function(d) New CivilDocument())
+            Return New CivilDocument(db)
         End Function
 
-        Public Function StyleNames(ByVal kind As String) As List(Of String)
-            Dim l As List(Of String) = Nothing
-            If Not Styles.TryGetValue(kind, l) Then
-                l = New List(Of String) From {"Standard"}
-                Styles(kind) = l
-            End If
-            Return l
+        Private Function Values() As List(Of TypedValue)
+            Using tr As Transaction = m_db.TransactionManager.StartOpenCloseTransaction()
+                Dim nod = CType(tr.GetObject(m_db.NamedObjectsDictionaryId, OpenMode.ForRead), DBDictionary)
+                If Not nod.Contains(cKey) Then Return New List(Of TypedValue) From {New TypedValue(40, 1000.0)}
+                Return CType(tr.GetObject(nod.GetAt(cKey), OpenMode.ForRead), Xrecord).Data.AsArray().ToList()
+            End Using
         End Function
+
+        Private Sub Store(ByVal v As List(Of TypedValue))
+            Using tr As Transaction = m_db.TransactionManager.StartOpenCloseTransaction()
+                Dim nod = CType(tr.GetObject(m_db.NamedObjectsDictionaryId, OpenMode.ForWrite), DBDictionary)
+                Dim xr As Xrecord
+                If nod.Contains(cKey) Then
+                    xr = CType(tr.GetObject(nod.GetAt(cKey), OpenMode.ForWrite), Xrecord)
+                Else
+                    xr = New Xrecord()
+                    nod.SetAt(cKey, xr)
+                    tr.AddNewlyCreatedDBObject(xr, True)
+                End If
+                xr.Data = New ResultBuffer(v.ToArray())
+                tr.Commit()
+            End Using
+        End Sub
+
+        Public Property DrawingScale As Double
+            Get
+                Return CDbl(Values()(0).Value)
+            End Get
+            Set(ByVal value As Double)
+                Dim v = Values()
+                v(0) = New TypedValue(40, value)
+                Store(v)
+            End Set
+        End Property
+
+        ''' <summary>Style names of a kind ("Alignment", "Profile", "ProfileView", "SampleLine", "SectionView"), "Standard" first.</summary>
+        Public Function StyleNames(ByVal kind As String) As List(Of String)
+            Dim v = Values()
+            Return {"Standard"}.Concat(Enumerable.Range(0, (v.Count - 1) \ 2).Where(Function(i) String.Equals(CStr(v(2 * i + 1).Value), kind, StringComparison.OrdinalIgnoreCase)).Select(Function(i) CStr(v(2 * i + 2).Value))).ToList()
+        End Function
+
+        Public Sub AddStyle(ByVal kind As String, ByVal name As String)
+            Dim v = Values()
+            v.Add(New TypedValue(1, kind)) : v.Add(New TypedValue(3, name))
+            Store(v)
+        End Sub
     End Class
 
 End Namespace

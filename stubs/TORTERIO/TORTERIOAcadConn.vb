@@ -195,18 +195,30 @@ Namespace TORTERIO.TORTERIOAcadConn
             Return New Collection()
         End Function
 
-        ''' <summary>Imports a style (by the name the user gives) of a Civil style type into the current drawing.</summary>
+        ''' <summary>Imports a style of a Civil style type from a template drawing the user names (its styles of that type
+        ''' are offered) into the current drawing.</summary>
         Public Function importCivilStyle(ByVal styleType As Object) As Boolean
             Dim doc As Document = AcadDocument_Current
             If doc Is Nothing Then Return False
-            Dim res As PromptResult = doc.Editor.GetString(New PromptStringOptions(vbCr & "Name des zu importierenden Stils: ") With {.AllowSpaces = True})
+            Dim file As PromptFileNameResult = doc.Editor.GetFileNameForOpen(New PromptOpenFileOptions(vbCr & "Vorlagen-Zeichnung (DWG) wählen: "))
+            If file.Status <> PromptStatus.OK Then Return False
+            Dim offered As List(Of String)
+            Using tdb As New Database(False, True)
+                tdb.ReadDwgFile(file.StringResult, IO.FileShare.Read, True, "")
+                offered = civilDoc(tdb).StyleNames(civilStyleKind(styleType))
+            End Using
+            Dim res As PromptResult = doc.Editor.GetString(New PromptStringOptions(vbCr & "Stil wählen [" & String.Join("/", offered) & "]: ") With {.AllowSpaces = True})
             If res.Status <> PromptStatus.OK OrElse res.StringResult.Trim = "" Then Return False
-            Dim names As List(Of String) = civilDoc(doc.Database).StyleNames(civilStyleKind(styleType))
-            If names.Contains(res.StringResult.Trim) Then
-                TORTERIO.TORTERIOTools.TORTERIOMessaging.MessageAdd2("Stil '" & res.StringResult.Trim & "' ist bereits vorhanden")
+            Dim name As String = offered.Find(Function(n) String.Equals(n, res.StringResult.Trim, StringComparison.OrdinalIgnoreCase))
+            If name Is Nothing Then
+                TORTERIO.TORTERIOTools.TORTERIOMessaging.MessageAdd2("Stil '" & res.StringResult.Trim & "' ist in der Vorlage nicht vorhanden")
                 Return False
             End If
-            names.Add(res.StringResult.Trim)
+            If civilDoc(doc.Database).StyleNames(civilStyleKind(styleType)).Contains(name) Then
+                TORTERIO.TORTERIOTools.TORTERIOMessaging.MessageAdd2("Stil '" & name & "' ist bereits vorhanden")
+                Return False
+            End If
+            civilDoc(doc.Database).AddStyle(civilStyleKind(styleType), name)
             CivilStylesAdded = True
             Return True
         End Function
@@ -222,7 +234,7 @@ Namespace TORTERIO.TORTERIOAcadConn
             Dim cdoc = civilDoc(doc.Database)
             If String.IsNullOrWhiteSpace(styleName) Then styleName = "Standard"
             If String.IsNullOrWhiteSpace(labelStyleName) Then labelStyleName = "Standard"
-            If Not cdoc.StyleNames("Alignment").Contains(styleName) Then cdoc.StyleNames("Alignment").Add(styleName) : CivilStylesAdded = True
+            If Not cdoc.StyleNames("Alignment").Contains(styleName) Then cdoc.AddStyle("Alignment", styleName) : CivilStylesAdded = True
             Dim n As Integer = 1
             Using tr As Transaction = doc.Database.TransactionManager.StartOpenCloseTransaction()
                 For Each id As ObjectId In TORTERIOAcTools.getModelSpace(tr, doc.Database)
