@@ -32,15 +32,9 @@ Namespace Autodesk.Civil.ApplicationServices
 
         Private Sub Store(ByVal v As List(Of TypedValue))
             Using tr As Transaction = m_db.TransactionManager.StartOpenCloseTransaction()
-                Dim nod = CType(tr.GetObject(m_db.NamedObjectsDictionaryId, OpenMode.ForWrite), DBDictionary)
-                Dim xr As Xrecord
-                If nod.Contains(cKey) Then
-                    xr = CType(tr.GetObject(nod.GetAt(cKey), OpenMode.ForWrite), Xrecord)
-                Else
-                    xr = New Xrecord()
-                    nod.SetAt(cKey, xr)
-                    tr.AddNewlyCreatedDBObject(xr, True)
-                End If
+                Dim xr As New Xrecord()
+                CType(tr.GetObject(m_db.NamedObjectsDictionaryId, OpenMode.ForWrite), DBDictionary).SetAt(cKey, xr)
+                tr.AddNewlyCreatedDBObject(xr, True)
                 xr.Data = New ResultBuffer(v.ToArray())
                 tr.Commit()
             End Using
