@@ -238,6 +238,8 @@ Public Class HMapDGM
             TORTERIOMessaging.MessageAdd2("Keine Bruchkanten auf den Layern " & String.Join(", ", Layers2D.Concat(Layers3D)) & " gefunden", Nothing, TORTERIOMessaging.MsgTypes.Warning, False, Nothing)
             Return False
         End If
+        ' a curve the DGM already holds (same vertices in plan) is not added again
+        lines = lines.Where(Function(pts) Not surf.Breaklines.Any(Function(b) b.Length = pts.Count AndAlso Enumerable.Range(0, b.Length).All(Function(i) Math.Abs(b(i).X - pts(i).X) < 0.000001 AndAlso Math.Abs(b(i).Y - pts(i).Y) < 0.000001))).ToList()
         surf.AddStandardBreaklines(lines)
         TORTERIOAcConn.AcSendMessage(vbCr & lines.Count & " Bruchkante(n) ins DGM '" & surf.Name & "' übernommen", True, False, True)
         Return True

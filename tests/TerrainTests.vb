@@ -100,6 +100,7 @@ Public Class TerrainTests
     Public Sub C34_BreakLinesOfTheirLayersIntoTheDgm()
         WithDgm()
         Click("CMD_DGMSurface6")
+        Click("CMD_DGMSurface6")
         Assert.Equal(1, Tin(SavedEntities("dgm_c34.dxf")).BreaklineCount)
     End Sub
 

@@ -118,6 +118,12 @@ Namespace Autodesk.Civil.DatabaseServices
             Next
         End Sub
 
+        Public ReadOnly Property Breaklines As IList(Of Point3d())
+            Get
+                Return m_breaklines.AsReadOnly()
+            End Get
+        End Property
+
         Public ReadOnly Property BreaklineCount As Integer
             Get
                 Return m_breaklines.Count
