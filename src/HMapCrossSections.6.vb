@@ -14,8 +14,8 @@ Partial Public Class HMapObjects
             ''' <summary>Width of the band title box and text size of the band labels (before the plot scale).</summary>
             Private Const cBandTitleWidth As Double = 20.0
             Private Const cBandTextSize As Double = 2.5
-            ''' <summary>Gap between two diagrams side by side.</summary>
-            Private Const cDistBetweenProfileViews As Double = 10.0
+            ''' <summary>Gap between two diagrams side by side: the next one's band title box (cBandTitleWidth) and room for the height labels.</summary>
+            Private Const cDistBetweenProfileViews As Double = 35.0
             ''' <summary>Chord height for arcs when the section line is cut with the terrain models.</summary>
             Private Const cTolerance As Double = 0.01
 

@@ -196,16 +196,22 @@ Public Class TerrainTests
     <Fact>
     Public Sub C50_CrossSectionDiagramPerStation()
         WithDgm()
-        Click("CMD_AcadCrossSectionView_CreationTools1", "1A0", "0", "18", "5", "3", "3", "0,-50")
+        Assert.DoesNotContain("Linientyp nicht geladen", Click("CMD_AcadCrossSectionView_CreationTools1", "1A0", "0", "18", "5", "3", "3", "0,-50"))
         Dim view As BlockReference = SavedEntities("dgm_c50.dxf").OfType(Of BlockReference)().Single(Function(b) b.Layer = "HMap_Querprofil")
         Dim titles As New List(Of String)
+        Dim bands As New List(Of Extents3d)
         Using tr As Transaction = view.Database.TransactionManager.StartTransaction()
             For Each id As ObjectId In CType(tr.GetObject(view.BlockTableRecord, OpenMode.ForRead), BlockTableRecord)
-                Dim t = TryCast(tr.GetObject(id, OpenMode.ForRead), DBText)
+                Dim e = tr.GetObject(id, OpenMode.ForRead)
+                Dim t = TryCast(e, DBText)
                 If t IsNot Nothing AndAlso t.TextString.StartsWith("QP-") AndAlso t.TextString.Contains("/") Then titles.Add(t.TextString)
+                If TypeOf e Is Polyline AndAlso CType(e, Polyline).Closed Then bands.Add(CType(e, Polyline).GeometricExtents)
+                If TypeOf e Is Line AndAlso CType(e, Line).LinetypeScale = 0.1 Then Assert.Equal("ISHOOC_STRICHPUNKT", CType(e, Line).Linetype)
             Next
         End Using
         Assert.Equal({"QP-1 / 0+000.00", "QP-2 / 0+005.00", "QP-3 / 0+010.00", "QP-4 / 0+015.00"}, titles)
+        ' band frames of neighbouring views (same height) do not overlap
+        Assert.DoesNotContain(bands, Function(a) bands.Any(Function(b) a.MinPoint.Y = b.MinPoint.Y AndAlso a.MinPoint.X < b.MinPoint.X AndAlso b.MinPoint.X < a.MaxPoint.X))
     End Sub
 
     <Fact>
