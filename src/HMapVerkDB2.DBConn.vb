@@ -237,7 +237,7 @@ Namespace HMapVerkDB2
 
         ''' <summary>
         ''' Löscht die gewählten Verkehrsobjekte aus der Datenbank (Mast mit seinen Betrachtungen und Zeichen, Betrachtung mit
-        ''' ihren Zeichen, Zeichen); in der Zeichnung bleiben sie, ihre ID wird geleert.
+        ''' ihren Zeichen, Zeichen); in der Zeichnung bleiben sie, die IDs gelöschter Zeilen werden geleert.
         ''' </summary>
         Public Shared Sub deleteFromDB()
             Dim lastMsg As Long = TORTERIOMessaging.MessagesLastID
@@ -256,14 +256,19 @@ Namespace HMapVerkDB2
                         If Not Long.TryParse(o.ID, id) Then Continue For
                         If TypeOf o Is VerkehrObj_Mast Then
                             n += execute("DELETE FROM VERK_MAST WHERE VS_ID = :p0", id)
-                            setAtt(tr, o, "MAST_ID", "")
                         ElseIf TypeOf o Is VerkehrObj_Betrachtung Then
                             n += execute("DELETE FROM VERK_MASTSICHT WHERE MS_ID = :p0", id)
-                            setAtt(tr, o, "MASTSICHT_ID", "")
                         ElseIf TypeOf o Is VerkehrObj_VZ Then
                             n += execute("DELETE FROM VERK_VZ WHERE VZ_ID = :p0", id)
-                            setAtt(tr, o, "DB_ID", "")
                         End If
+                    Next
+                    ' Betrachtungen und Zeichen gehen mit ihrem Mast bzw. ihrer Betrachtung (ON DELETE CASCADE): jede ID
+                    ' der Zeichnung, deren Zeile nicht mehr besteht, wird geleert
+                    For Each o As VerkehrObj_Base In objs.VerkehrObjArr
+                        For Each t As String() In {({"MAST_ID", "VERK_MAST", "VS_ID"}), ({"MASTSICHT_ID", "VERK_MASTSICHT", "MS_ID"}), ({"DB_ID", "VERK_VZ", "VZ_ID"})}
+                            Dim id As Long
+                            If Long.TryParse(o.AttValue(t(0)), id) AndAlso getFromDB("SELECT 1 FROM " & t(1) & " WHERE " & t(2) & " = :p0", id).Rows.Count = 0 Then setAtt(tr, o, t(0), "")
+                        Next
                     Next
                     tr.Commit()
                 End Using

@@ -451,7 +451,7 @@ Public Class TrafficTests
     End Sub
 
     <Fact>
-    Public Sub C70_VzDelete_DeletesThePickedSign()
+    Public Sub C70_VzDelete_DeletesThePickedSignAndMast()
         MainUI()
         TestHost.Open("trf_signs.dxf")
         Login()
@@ -459,6 +459,21 @@ Public Class TrafficTests
             Assert.Contains("1 Verkehrsobjekte aus der Datenbank gelöscht", Click("CMD_SkatInt_VzDelete", "6E", ""))
             Assert.Equal("", Att("6E", "DB_ID").TextString)
             Assert.Equal("0", Psql("-c ""SELECT COUNT(*) FROM VERK_VZ WHERE VZ_ID = 4"""))
+            ' mast &h20 (ID 2) goes with its view &h32; the mast is erased and a new one saved (ID 2 again)
+            Click("CMD_SkatInt_VzDelete", "20", "")
+            Dim doc = AcApp.DocumentManager.MdiActiveDocument
+            Using lk = doc.LockDocument(), tr As Transaction = doc.Database.TransactionManager.StartTransaction()
+                tr.GetObject(Obj(Of BlockReference)("20").ObjectId, OpenMode.ForWrite).Erase()
+                tr.Commit()
+            End Using
+            Click("CMD_Verkehr_InsertBefestigung", "50,50", "0")
+            Click("CMD_SkatInt_VzSave")
+            ' every ID a block keeps is a row of the database with the block's parents
+            Dim rows = Psql("-c ""SELECT 'M'||VS_ID FROM VERK_MAST UNION ALL SELECT 'B'||MS_ID||'|'||VS_ID FROM VERK_MASTSICHT UNION ALL SELECT 'Z'||VZ_ID||'|'||VS_ID||'|'||MS_ID FROM VERK_VZ""").Split(CChar(vbLf))
+            For Each a In TestHost.BlockAttributes(doc).Where(Function(d) d.ContainsKey("MAST_ID"))
+                Dim key As String = If(a.ContainsKey("DB_ID"), "Z" & a("DB_ID") & "|" & a("MAST_ID") & "|" & a("MASTSICHT_ID"), If(a.ContainsKey("MASTSICHT_ID"), "B" & a("MASTSICHT_ID") & "|" & a("MAST_ID"), "M" & a("MAST_ID")))
+                If key.Trim("ZBM|".ToCharArray) <> "" Then Assert.Contains(key, rows)
+            Next
         Finally
             Logout()
             ReloadTrafficDB()
