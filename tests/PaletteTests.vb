@@ -213,6 +213,9 @@ Public Class PaletteTests
             Assert.Equal("20", Att(CType(ByHandle(&H11), BlockReference), "PNR"))
             Assert.Equal("21", Att(CType(ByHandle(&H10), BlockReference), "PNR"))
             Assert.Equal("22", txt.Text)
+            ' "Polylinie entlang": the points near polyline 14 (10,10 -> 10,0 -> 0,0) in its order.
+            Click("CMD_AcadRenumberPoints", "P", "14", "1")
+            Assert.Equal({"22", "23", "24"}, {&H12, &H11, &H10}.Select(Function(h) Att(CType(ByHandle(h), BlockReference), "PNR")))
         Finally
             txt.Text = old
         End Try

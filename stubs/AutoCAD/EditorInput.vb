@@ -24,18 +24,21 @@ Namespace Autodesk.AutoCAD.EditorInput
 
     Public Class KeywordCollection
         Private ReadOnly m_items As New List(Of String)
+        Private ReadOnly m_display As New List(Of String)
 
         ''' <summary>Global name of the keyword an empty answer gives ("" when none).</summary>
         Public Property [Default] As String = ""
 
+        ''' <summary>A keyword is one word: of a text with spaces the first word is the keyword, the whole text is shown.</summary>
         Public Sub Add(ByVal globalName As String)
-            m_items.Add(globalName)
+            m_items.Add(globalName.Split(" "c)(0))
+            m_display.Add(globalName)
         End Sub
 
         ''' <summary>" [A/B/C] &lt;Default&gt;" as AutoCAD appends it to a prompt.</summary>
         Friend Function DisplayString() As String
             If m_items.Count = 0 Then Return ""
-            Dim s As String = " [" & String.Join("/", m_items) & "]"
+            Dim s As String = " [" & String.Join("/", m_display) & "]"
             If [Default] <> "" Then s &= " <" & [Default] & ">"
             Return s
         End Function
