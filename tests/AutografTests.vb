@@ -201,11 +201,18 @@ Public Class OwnerLabelTests
                          TestHost.Setting("HMap_GstBeschriftung_LayerName") = "EIGENTUEMER"
                          TestHost.Setting("HMap_GstBeschriftung_BlockName") = "ET_LABEL"
                          TestHost.Setting("HMap_GstBeschriftung_BlockPosRelative") = "2,-3"
-                         Answering(Sub(f) Press(f, "OK"), Function() TestHost.Type("HMap_GstEigentuemer"))
-                         Dim label = Entities(doc).OfType(Of BlockReference).Single(Function(b) b.Name = "ET_LABEL")
-                         Assert.Equal({"EIGENTUEMER", "(102,97,0)"}, {label.Layer, label.Position.ToString()})
-                         Dim atts = TestHost.BlockAttributes(doc).Last()
-                         Assert.Equal({"Muster Max", "EZ 77"}, {atts("EIGENTUEMER"), atts("EZ")})
+                         TestHost.Setting("HMap_GstBeschriftung_BlockPosReassign") = True
+                         ' Manual step: ZOOM to the label at (102,97), MOVE it from there to the typed point; then ATTSYNC
+                         ' gives the older label 2D1 the EZ attribute of the definition.
+                         Dim view = doc.Editor.GetCurrentView()
+                         Dim out As String = Answering(Sub(f) Press(f, "OK"), Function() TestHost.Type("HMap_GstEigentuemer", "110,90"))
+                         Dim zoomed = doc.Editor.GetCurrentView().CenterPoint
+                         doc.Editor.SetCurrentView(view) ' the view is the host's: later tests find boundaries in it
+                         Dim label = Entities(doc).OfType(Of BlockReference).Last()
+                         Assert.Equal({"ET_LABEL", "EIGENTUEMER", "(110,90,0)"}, {label.Name, label.Layer, label.Position.ToString()})
+                         Assert.True(zoomed.GetDistanceTo(New Autodesk.AutoCAD.Geometry.Point2d(102, 97)) < 3, out)
+                         Dim atts = TestHost.BlockAttributes(doc)
+                         Assert.Equal({"Muster Max", "EZ 77", "Alt Anna", "EZ <<EZ>>"}, {atts.Last()("EIGENTUEMER"), atts.Last()("EZ"), atts(atts.Count - 2)("EIGENTUEMER"), atts(atts.Count - 2)("EZ")})
                      End Sub)
     End Sub
 

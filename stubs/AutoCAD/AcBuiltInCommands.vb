@@ -1,5 +1,5 @@
 ' Host side of the AutoCAD stand-in (not AutoCAD API): AutoCAD's own commands that the plug-in sends through
-' AcadDocument.SendCommand (-INSERT, -LAYER), in their command-line form.
+' AcadDocument.SendCommand or the command line (-INSERT, -LAYER, ATTSYNC), in their command-line form.
 Imports System.Globalization
 Imports Autodesk.AutoCAD.ApplicationServices
 Imports Autodesk.AutoCAD.DatabaseServices
@@ -17,6 +17,9 @@ Namespace Autodesk.AutoCAD.Internal
             Register("3DPOLY", AddressOf Ac3DPoly)
             Register("CIRCLE", AddressOf AcCircle)
             Register("ARC", AddressOf AcArc)
+            Register("ZOOM", AddressOf AcZoom)
+            Register("MOVE", AddressOf AcMove)
+            Register("ATTSYNC", AddressOf AttSyncCommand)
         End Sub
 
         Private Shared Function Num(ByVal s As String) As Double
@@ -84,14 +87,53 @@ Namespace Autodesk.AutoCAD.Internal
                 Dim space As BlockTableRecord = CType(tr.GetObject(db.CurrentSpaceId, OpenMode.ForWrite), BlockTableRecord)
                 space.AppendEntity(br)
                 tr.AddNewlyCreatedDBObject(br, True)
-                For Each id As ObjectId In btr
-                    Dim ad As AttributeDefinition = TryCast(tr.GetObject(id, OpenMode.ForRead), AttributeDefinition)
-                    If ad Is Nothing OrElse ad.Constant Then Continue For
-                    Dim ar As New AttributeReference()
-                    ar.SetAttributeFromBlock(ad, br.BlockTransform)
-                    ar.TextString = ad.TextString
-                    br.AttributeCollection.AppendAttribute(ar)
-                    tr.AddNewlyCreatedDBObject(ar, True)
+                AddAttributes(tr, br, btr, New Dictionary(Of String, String))
+                tr.Commit()
+            End Using
+        End Sub
+
+        ''' <summary>Gives the reference the attributes of its definition, each with the text that values holds under its
+        ''' tag, else the definition's default text.</summary>
+        Private Shared Sub AddAttributes(ByVal tr As Transaction, ByVal br As BlockReference, ByVal btr As BlockTableRecord, ByVal values As Dictionary(Of String, String))
+            For Each id As ObjectId In btr
+                Dim ad As AttributeDefinition = TryCast(tr.GetObject(id, OpenMode.ForRead), AttributeDefinition)
+                If ad Is Nothing OrElse ad.Constant Then Continue For
+                Dim ar As New AttributeReference()
+                ar.SetAttributeFromBlock(ad, br.BlockTransform)
+                ar.TextString = If(values.ContainsKey(ad.Tag), values(ad.Tag), ad.TextString)
+                br.AttributeCollection.AppendAttribute(ar)
+                tr.AddNewlyCreatedDBObject(ar, True)
+            Next
+        End Sub
+
+        ''' <summary>ATTSYNC: _Name and the block name: each reference of the block gets the attributes of the definition
+        ''' anew (place, height and the other properties from it); an attribute whose tag the definition still has keeps
+        ''' its value.</summary>
+        Private Shared Sub AttSyncCommand()
+            Dim db As Database = Core.Application.DocumentManager.MdiActiveDocument.Database
+            Dim a As String = ReadLine(vbLf & "Enter an option [?/Name/Select] <Select>: ", False)
+            If a Is Nothing OrElse Not a.Trim().TrimStart("_"c).ToUpperInvariant().StartsWith("N") Then Return
+            Dim name As String = ReadLine("Enter name of block to synchronize or [?]: ")
+            If Not String.IsNullOrWhiteSpace(name) Then OutsideTransactions(db, Sub() SyncAttributes(db, name.Trim()))
+        End Sub
+
+        Private Shared Sub SyncAttributes(ByVal db As Database, ByVal name As String)
+            Using tr As Transaction = db.TransactionManager.StartTransaction()
+                Dim bt As BlockTable = CType(tr.GetObject(db.BlockTableId, OpenMode.ForRead), BlockTable)
+                If Not bt.Has(name) Then
+                    Write(vbLf & "Block """ & name & """ not found." & vbLf)
+                    Return
+                End If
+                Dim btr As BlockTableRecord = CType(tr.GetObject(bt(name), OpenMode.ForRead), BlockTableRecord)
+                For Each refId As ObjectId In btr.GetBlockReferenceIds(True, False)
+                    Dim br As BlockReference = CType(tr.GetObject(refId, OpenMode.ForWrite), BlockReference)
+                    Dim values As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+                    For Each id As ObjectId In br.AttributeCollection
+                        Dim ar As AttributeReference = CType(tr.GetObject(id, OpenMode.ForWrite), AttributeReference)
+                        values(ar.Tag) = ar.TextString
+                        ar.Erase()
+                    Next
+                    AddAttributes(tr, br, btr, values)
                 Next
                 tr.Commit()
             End Using

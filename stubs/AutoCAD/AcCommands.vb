@@ -1,6 +1,6 @@
 ' Host side of the AutoCAD stand-in (not AutoCAD API): AutoCAD's drawing commands that the plug-in sends through the
-' command line (LINE, PLINE, CIRCLE, ARC; registered with -INSERT/-LAYER in AcBuiltInCommands.vb), their prompts reading
-' the points from the command line; and a command text run at once (AcadDocument.SendCommand).
+' command line (LINE, PLINE, CIRCLE, ARC, ZOOM, MOVE; registered with -INSERT/-LAYER in AcBuiltInCommands.vb), their
+' prompts reading the points from the command line; and a command text run at once (AcadDocument.SendCommand).
 Imports Autodesk.AutoCAD.ApplicationServices
 Imports Autodesk.AutoCAD.DatabaseServices
 Imports Autodesk.AutoCAD.EditorInput
@@ -122,6 +122,46 @@ Namespace Autodesk.AutoCAD.Internal
             ' Counter-clockwise unless the second point lies on the clockwise side.
             If d < 0 Then Dim t As Double = a0 : a0 = a2 : a2 = t
             AddToModel({New Arc(New Point3d(ux, uy, p(0).Z), radius, a0, a2)})
+        End Sub
+
+        ''' <summary>ZOOM: _Object fits the view to the extents of the selected objects.</summary>
+        Private Shared Sub AcZoom()
+            Dim a As String = ReadLine(vbLf & "Specify corner of window, enter a scale factor (nX or nXP), or [All/Center/Dynamic/Extents/Previous/Scale/Window/Object] <real time>: ", False)
+            If a Is Nothing OrElse Not a.Trim().TrimStart("_"c).ToUpperInvariant().StartsWith("O") Then Return
+            Dim sel As PromptSelectionResult = Ed().GetSelection()
+            If sel.Status <> PromptStatus.OK Then Return
+            Dim boxes As New List(Of Extents3d)
+            WithEntities(sel.Value.GetObjectIds(), OpenMode.ForRead, Sub(e) boxes.Add(e.GeometricExtents))
+            Dim ext As Extents3d = boxes(0)
+            For Each x As Extents3d In boxes
+                ext.AddExtents(x)
+            Next
+            Ed().SetCurrentView(New ViewTableRecord With {.CenterPoint = New Point2d((ext.MinPoint.X + ext.MaxPoint.X) / 2, (ext.MinPoint.Y + ext.MaxPoint.Y) / 2),
+                                                         .Height = ext.MaxPoint.Y - ext.MinPoint.Y, .Width = ext.MaxPoint.X - ext.MinPoint.X})
+        End Sub
+
+        ''' <summary>MOVE: the selected objects are moved by the distance from the base point to the second point.</summary>
+        Private Shared Sub AcMove()
+            Dim sel As PromptSelectionResult = Ed().GetSelection()
+            If sel.Status <> PromptStatus.OK Then Return
+            Dim b As PromptPointResult = NextPoint(vbLf & "Specify base point: ")
+            If b.Status <> PromptStatus.OK Then Return
+            Dim p As PromptPointResult = Ed().GetPoint(New PromptPointOptions(vbLf & "Specify second point: ") With {.BasePoint = b.Value, .UseBasePoint = True})
+            If p.Status <> PromptStatus.OK Then Return
+            WithEntities(sel.Value.GetObjectIds(), OpenMode.ForWrite, Sub(e) e.TransformBy(Matrix3d.Displacement(p.Value - b.Value)))
+        End Sub
+
+        ''' <summary>Does the action on each of the entities, outside the plug-in's transactions.</summary>
+        Private Shared Sub WithEntities(ByVal ids As ObjectId(), ByVal mode As OpenMode, ByVal action As Action(Of Entity))
+            Dim db As Database = Core.Application.DocumentManager.MdiActiveDocument.Database
+            OutsideTransactions(db, Sub()
+                                        Using tr As Transaction = db.TransactionManager.StartTransaction()
+                                            For Each id As ObjectId In ids
+                                                action(CType(tr.GetObject(id, mode), Entity))
+                                            Next
+                                            tr.Commit()
+                                        End Using
+                                    End Sub)
         End Sub
 
     End Class

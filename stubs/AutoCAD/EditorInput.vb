@@ -626,24 +626,35 @@ Namespace Autodesk.AutoCAD.EditorInput
         Public Shared ReadOnly PauseToken As String = "\"
 
         ''' <summary>Runs a command synchronously: the first argument names it, the others answer its prompts (strings as
-        ''' typed, "" = Enter, ObjectIds by handle, points as x,y,z, PauseToken = the user's next line). Commands the
-        ''' stand-in does not have (AutoCAD's own) are reported and their input is dropped.</summary>
+        ''' typed, "" = Enter, ObjectIds by handle, points as x,y,z). The input may come in several calls: it is collected
+        ''' and run at a PauseToken (the user answers the prompts that follow on the command line) or when the calling
+        ''' command ends. Commands the stand-in does not have (AutoCAD's own) are reported and their input is dropped.</summary>
         Public Sub Command(ByVal ParamArray parameter As Object())
-            If parameter Is Nothing OrElse parameter.Length = 0 Then Return
+            If parameter Is Nothing OrElse parameter.Length = 0 OrElse m_foreignCommand <> "" Then Return
             Dim name As String = TryCast(parameter(0), String)
-            If name IsNot Nothing AndAlso CommandLine.IsCommand(name) Then
-                Dim inputs As IEnumerable(Of String) = parameter.Skip(1).Where(Function(p) Not PauseToken.Equals(p)).Select(AddressOf InputText)
-                If inputs.Any() Then CommandLine.PushFront(String.Join(vbLf, inputs) & vbLf)
-                CommandLine.Execute(name)
-            ElseIf name IsNot Nothing AndAlso m_foreignCommand = "" AndAlso name.Trim() <> "" Then
+            If m_sync.Count = 0 AndAlso name IsNot Nothing AndAlso name.Trim() <> "" AndAlso Not CommandLine.IsCommand(name) Then
                 m_foreignCommand = name
                 CommandLine.Write(vbLf & "Unknown command """ & name.TrimStart("_"c, "."c).ToUpperInvariant() & """ (an AutoCAD command the stand-in does not have)." & vbLf)
+                Return
             End If
+            For Each p As Object In parameter
+                If PauseToken.Equals(p) Then RunCommandInput() Else m_sync.Add(InputText(p))
+            Next
         End Sub
         Private m_foreignCommand As String = ""
+        Private ReadOnly m_sync As New List(Of String)
 
+        ''' <summary>The calling command has ended: its collected command input runs.</summary>
         Friend Sub EndForeignCommand()
             m_foreignCommand = ""
+            RunCommandInput()
+        End Sub
+
+        Private Sub RunCommandInput()
+            If m_sync.Count = 0 Then Return
+            Dim text As String = String.Join(vbLf, m_sync) & vbLf
+            m_sync.Clear()
+            CommandLine.ExecuteText(text)
         End Sub
 
         Private Shared Function InputText(ByVal value As Object) As String
