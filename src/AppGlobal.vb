@@ -142,7 +142,7 @@ Partial Public Class AppGlobal
         Return ret
     End Function
 
-    Private Shared pAcadSave_CurrentLayer As String = ""
+    Friend Shared pAcadSave_CurrentLayer As String = ""
     Private Shared pAcadSave_Osnap As Integer = 0
     Private Shared pAcadSave_UndoSet As Boolean = False
     Private Shared pLastErrID As Long

@@ -567,6 +567,8 @@ Public Class UC_HMapDrawUI
                     ' with database defaults (for example in DrawFunc_TrennstueckRahmen) end up on
                     ' it.
                     AcadDoc.Database.Clayer = LaThere.ObjectId
+                    ' The sent AutoCAD commands run after HMapCommand has ended: the layer is kept current for them.
+                    If {"LINIE", "LINE", "POLYLINIE", "KREIS", "CIRCLE", "BOGEN", "ARC"}.Contains(pLastDroppedDrawFunc.FunctionName.ToUpper) Then AppGlobal.pAcadSave_CurrentLayer = LaThere.Name
                     ' The cases compare the upper-cased FunctionName. Each entry of pDrawFuncNames
                     ' must have a matching case here, and the ASCII spellings accept names typed
                     ' without umlauts.
