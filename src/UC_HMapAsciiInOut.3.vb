@@ -145,7 +145,7 @@ Partial Public Class UC_HMapAsciiInOut
         Return ln.Substring(fromCol - 1, Math.Min(toCol, ln.Length) - fromCol + 1).Trim
     End Function
 
-    ''' <summary>A point from a line of the file in the chosen format; Nothing for empty, comment or coordinate-less lines.</summary>
+    ''' <summary>A point from a line of the file in the chosen format; Nothing for empty, comment or coordinate-less lines and for lines whose X or Y is no number (a header).</summary>
     Private Function parseLine(ByVal ln As String) As AsciiPnt
         If ln Is Nothing Then Return Nothing
         ln = ln.TrimEnd(vbCr(0), vbLf(0))
@@ -154,7 +154,7 @@ Partial Public Class UC_HMapAsciiInOut
         Dim csvFields As String() = If(CHK_AsciiPntImport_IsCSV.Checked, Split(ln, csvSep()), Nothing)
         Dim p As New AsciiPnt
         Dim sx As String = columnValue(ln, csvFields, 1), sy As String = columnValue(ln, csvFields, 2), sz As String = columnValue(ln, csvFields, 3)
-        If sx = "" OrElse sy = "" Then Return Nothing
+        If Not (IsNumeric(sx) AndAlso IsNumeric(sy)) Then Return Nothing
         p.X = Val(sx.Replace(decSep(TXT_AsciiInOut_DecSepX), ".")) * multOf(TXT_AsciiInOut_MultiplikatorX)
         p.Y = Val(sy.Replace(decSep(TXT_AsciiInOut_DecSepY), ".")) * multOf(TXT_AsciiInOut_MultiplikatorY)
         p.HasZ = sz <> ""
