@@ -115,7 +115,7 @@ Partial Public Class HMapObjects
             If pLayerName.Length > 0 AndAlso ent.Layer <> pLayerName Then
                 Dim lt As LayerTable = CType(TrAct.GetObject(ent.Database.LayerTableId, OpenMode.ForRead), LayerTable)
                 If lt.Has(pLayerName) Then
-                    ent.UpgradeOpen()
+                    If Not ent.IsWriteEnabled Then ent.UpgradeOpen()
                     ent.Layer = pLayerName
                 End If
             End If

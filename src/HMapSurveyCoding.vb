@@ -613,6 +613,7 @@ Public Class HMapSurveyCoding
                 End If
 
                 If pSymbLayer <> "" AndAlso pSymbLayer.ToUpper <> HMapPnt.LayerName.ToUpper Then
+                    ACTools.createLayer(TrAct, HMapPnt.ObjID.Database, pSymbLayer, 7, -1, 0, "", True, True, 0)
                     HMapPnt.LayerName = pSymbLayer
                     doPointHandling = True
                 End If

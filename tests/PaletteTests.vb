@@ -318,8 +318,8 @@ Public Class PaletteTests
     Public Sub C29_SurveyCodesDrawSymbolsAndLines()
         Open("pal_coded.dxf")
         Ctl(Of ComboBox)("COMB_SurveyCodingFileName").SelectedItem = "HMap_Vermessung.csv"
-        Dim out As String = Click("CMD_SurveyCodingDraw_PointAndLine")
-        Assert.True(Blocks("BAUM").Count = 1, out)
+        Click("CMD_SurveyCodingDraw_PointAndLine")
+        Assert.Equal("T_Baum", Assert.Single(Blocks("BAUM")).Layer)
         Assert.Contains(Entities().OfType(Of Curve), Function(c) c.Layer = "T_Randstein")
     End Sub
 
