@@ -89,7 +89,6 @@ Partial Class F_BenuetzungsArten
         '
         'CMD_OK
         '
-        Me.CMD_OK.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.CMD_OK.FlatStyle = System.Windows.Forms.FlatStyle.Flat
         Me.CMD_OK.Location = New System.Drawing.Point(192, 152)
         Me.CMD_OK.Name = "CMD_OK"

@@ -76,10 +76,12 @@ Public Class F_BenuetzungsArten
     End Function
 
     Private Sub CMD_OK_Click(sender As Object, e As EventArgs) Handles CMD_OK.Click
-        ' Without a usage on both sides the block would be filled with empty codes.
+        ' Without a usage on both sides the block would be filled with empty codes. OK closes the dialog only here: a
+        ' DialogResult of the button closes it (under Mono) before this handler runs.
         If GDBCodeAUS = "" OrElse GDBCodeZU = "" Then
             MsgBox("Benützungsart AUS und ZU angeben", MsgBoxStyle.Exclamation)
-            Me.DialogResult = DialogResult.None
+        Else
+            Me.DialogResult = DialogResult.OK
         End If
     End Sub
 
