@@ -68,6 +68,8 @@ Public Class F_HMapScaleListEdit
             ' Taken after the list is rebuilt, so it reflects the state the dialog opens with.
             pHMapAnnoScaleNamesActive_beforeShow = HMapAnnoScaleNamesActive
             pHMapAnnoScaleEnabled_beforeShow = HMapAnnoScalingIsCurrentlyActive
+            ' Reset on every show: under Mono OK's Click handler runs after FormClosed and would leave it set.
+            tFormObj.pSaveClicked = False
 
             If showModal Then
                 Autodesk.AutoCAD.ApplicationServices.Application.ShowModalDialog(tFormObj)
@@ -263,7 +265,7 @@ Public Class F_HMapScaleListEdit
 
     ''' <summary>
     ''' Only OK sets pSaveClicked. Cancel and the window's close box take the Else branch and reload
-    ''' the stored setting into the grid. The flag is reset so the next show starts unsaved.
+    ''' the stored setting into the grid. The flag is reset when the form is shown.
     ''' </summary>
     Private Sub F_HMapScaleListEdit_FormClosed(sender As Object, e As FormClosedEventArgs) Handles MyBase.FormClosed
         ' Mono closes a modal form as soon as OK sets its DialogResult, before OK's Click handler runs.
@@ -279,7 +281,6 @@ Public Class F_HMapScaleListEdit
             AppGlobal.getDwgScale()
             ScaleNamesActiveToDGV()
         End If
-        pSaveClicked = False
     End Sub
 
     Private Sub CMD_CheckAll_Click(sender As System.Object, e As System.EventArgs) Handles CMD_CheckAll.Click

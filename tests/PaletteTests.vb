@@ -416,12 +416,12 @@ Public Class PaletteTests
 #Region "H: settings, scale list"
 
     ''' <summary>Opens the scale-list dialog from the palette; while it is shown, the scaling switch is set, all scales
-    ''' ticked and OK pressed.</summary>
-    Private Shared Sub ScaleListDialog(ByVal scalingOn As Boolean)
+    ''' ticked and OK pressed (cancelled: all unticked and Abbruch pressed).</summary>
+    Private Shared Sub ScaleListDialog(ByVal scalingOn As Boolean, Optional ByVal cancelled As Boolean = False)
         Answering(Sub(f)
                       CType(f.Controls.Find("CHK_HMapScalingActiv", True)(0), CheckBox).Checked = scalingOn
-                      If scalingOn Then CType(f.Controls.Find("CMD_CheckAll", True)(0), Button).PerformClick()
-                      CType(f.Controls.Find("CMD_OK", True)(0), Button).PerformClick()
+                      If scalingOn Then CType(f.Controls.Find(If(cancelled, "CMD_UncheckAll", "CMD_CheckAll"), True)(0), Button).PerformClick()
+                      CType(f.Controls.Find(If(cancelled, "CMD_Cancel", "CMD_OK"), True)(0), Button).PerformClick()
                   End Sub, Function()
                                Ctl(Of Button)("CMD_DWGProperties_ScaleListEdit").PerformClick()
                                Return ""
@@ -438,6 +438,9 @@ Public Class PaletteTests
             Assert.True(active)
             Assert.Contains("1:100", names)
             Assert.Contains("1:1", names)
+            ScaleListDialog(True, cancelled:=True)
+            AcadDocHandler.getDwgHMapProperties(scale, user, names, active)
+            Assert.Contains("1:100", names)
             AcApp.SetSystemVariable("CANNOSCALE", "1:50")
             Assert.Equal("50", Ctl(Of ComboBox)("COMB_DWGProperties_MassStab").Text)
         Finally
