@@ -333,8 +333,8 @@ Public Class PaletteTests
     Public Sub C29_SurveyCodesDrawSymbolsAndLines()
         Open("pal_coded.dxf")
         Ctl(Of ComboBox)("COMB_SurveyCodingFileName").SelectedItem = "HMap_Vermessung.csv"
-        Dim out As String = Click("CMD_SurveyCodingDraw_PointAndLine")
-        Assert.True(Blocks("BAUM").Count = 1, out)
+        Click("CMD_SurveyCodingDraw_PointAndLine")
+        Assert.Equal("T_Baum", Assert.Single(Blocks("BAUM")).Layer)
         Assert.Contains(Entities().OfType(Of Curve), Function(c) c.Layer = "T_Randstein")
     End Sub
 
@@ -431,12 +431,12 @@ Public Class PaletteTests
 #Region "H: settings, scale list"
 
     ''' <summary>Opens the scale-list dialog from the palette; while it is shown, the scaling switch is set, all scales
-    ''' ticked and OK pressed.</summary>
-    Private Shared Sub ScaleListDialog(ByVal scalingOn As Boolean)
+    ''' ticked and OK pressed (cancelled: all unticked and Abbruch pressed).</summary>
+    Private Shared Sub ScaleListDialog(ByVal scalingOn As Boolean, Optional ByVal cancelled As Boolean = False)
         Answering(Sub(f)
                       CType(f.Controls.Find("CHK_HMapScalingActiv", True)(0), CheckBox).Checked = scalingOn
-                      If scalingOn Then CType(f.Controls.Find("CMD_CheckAll", True)(0), Button).PerformClick()
-                      CType(f.Controls.Find("CMD_OK", True)(0), Button).PerformClick()
+                      If scalingOn Then CType(f.Controls.Find(If(cancelled, "CMD_UncheckAll", "CMD_CheckAll"), True)(0), Button).PerformClick()
+                      CType(f.Controls.Find(If(cancelled, "CMD_Cancel", "CMD_OK"), True)(0), Button).PerformClick()
                   End Sub, Function()
                                Ctl(Of Button)("CMD_DWGProperties_ScaleListEdit").PerformClick()
                                Return ""
@@ -453,6 +453,9 @@ Public Class PaletteTests
             Assert.True(active)
             Assert.Contains("1:100", names)
             Assert.Contains("1:1", names)
+            ScaleListDialog(True, cancelled:=True)
+            AcadDocHandler.getDwgHMapProperties(scale, user, names, active)
+            Assert.Contains("1:100", names)
             AcApp.SetSystemVariable("CANNOSCALE", "1:50")
             Assert.Equal("50", Ctl(Of ComboBox)("COMB_DWGProperties_MassStab").Text)
         Finally
