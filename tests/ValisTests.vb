@@ -228,13 +228,14 @@ Public Class ValisTests
         TORTERIO.TORTERIOTools.TORTERIOMessaging.MessageAdd2("Valis-Testmeldung G7")
         Assert.Contains("Valis-Testmeldung G7", Click("CMD_04_ShowErrMsg"))
         Dim pwd = Ctl(Of TextBox)("TXT_UserPwd")
-        Dim good As String = pwd.Text
+        Dim good As String = pwd.Text, out As String = ""
         Try
-            pwd.Text = "falsch" ' a failed "Prüfen USER" adds "Connection failed" (type All) and shows it
-            MessageBoxes(Sub() Click("CMD_04_ConnectionCheck"))
+            pwd.Text = "falsch" ' a failed "Prüfen USER" adds "Connection failed" (type All) and shows it once
+            MessageBoxes(Sub() out = Click("CMD_04_ConnectionCheck"))
         Finally
             pwd.Text = good
         End Try
+        Assert.Equal(2, out.Split({"Connection failed"}, StringSplitOptions.None).Length)
         Assert.Contains("Connection failed", Click("CMD_04_ShowErrMsg"))
         Assert.Contains("Connection failed", Click("CMD_04_ShowErrMsg"))
         Assert.Contains("Connection successful", MessageBoxes(Sub() Click("CMD_04_ConnectionCheck")))

@@ -65,6 +65,7 @@ Namespace TORTERIO.TORTERIOTools
             Public Source As String
             Public Ex As Exception
             Public Time As DateTime
+            Public Shown As Boolean ' shown at once by MessageAdd
 
             Public ReadOnly Property IsError As Boolean
                 Get
@@ -98,6 +99,7 @@ Namespace TORTERIO.TORTERIOTools
             End SyncLock
             If ShowNow OrElse (MsgType And (MsgTypes.ErrMessageBoxNow Or MsgTypes.ErrMessageBoxNowAppEnd)) <> 0 Then
                 MessagesShow(item.ID - 1, MsgTypes.All)
+                item.Shown = True
             End If
         End Sub
 
@@ -150,12 +152,13 @@ Namespace TORTERIO.TORTERIOTools
         ''' <summary>Shows the messages after FromID of the given kinds: always printed to the console; also listed in a
         ''' window (not modal, so nothing waits for a click) if ShowWindow and a display exists. OnlyErrors leaves out
         ''' warnings and notes; RemoveShown takes the shown messages out of the list (ids are not reused), as happens
-        ''' anyway to messages of type AutoErase.</summary>
+        ''' anyway to messages of type AutoErase. After an id above 0, messages MessageAdd showed at once are left out;
+        ''' from 0 every listed message is shown.</summary>
         Public Sub MessagesShow(FromID As Long, Optional Types As MsgTypes = MsgTypes.All, Optional Owner As IWin32Window = Nothing,
                                 Optional ShowWindow As Boolean = True, Optional RemoveShown As Boolean = False,
                                 Optional OnlyErrors As Boolean = False)
             Dim items = getMessages(FromID, Types)
-            If OnlyErrors Then items = items.Where(Function(m) m.IsError).ToList
+            items = items.Where(Function(m) (Not OnlyErrors OrElse m.IsError) AndAlso (FromID = 0 OrElse Not m.Shown)).ToList
             If items.Count = 0 Then Return
             Dim text As String = String.Join(vbCrLf, items.Select(Function(m) m.ToString))
             Console.WriteLine("---- Meldungen (" & items.Count & ") ----" & vbCrLf & text)
