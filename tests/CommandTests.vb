@@ -270,7 +270,8 @@ Public Class CommandTests
 
     <Fact>
     Public Sub AutografUpdateBlocks_RenewsDefinitionsAndFillsAttributesFromXData()
-        Dim doc = OpenWithSymbols("cmd_points.dxf")
+        PaletteHost.AutografStart()
+        Dim doc = TestHost.Open("cmd_points.dxf")
         ' The module switch is read from the setting ModuleUse_Autograf once, when the plug-in starts.
         Dim autograf = GetType(AppGlobal).Assembly.GetType("TORTERIO.HMap.M_Declaration").GetField("ModuleEnable_AutoGraf")
         Try
