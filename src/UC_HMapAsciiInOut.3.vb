@@ -154,7 +154,7 @@ Partial Public Class UC_HMapAsciiInOut
         Dim csvFields As String() = If(CHK_AsciiPntImport_IsCSV.Checked, Split(ln, csvSep()), Nothing)
         Dim p As New AsciiPnt
         Dim sx As String = columnValue(ln, csvFields, 1), sy As String = columnValue(ln, csvFields, 2), sz As String = columnValue(ln, csvFields, 3)
-        If Not (IsNumeric(sx) AndAlso IsNumeric(sy)) Then Return Nothing
+        If Not {sx.Replace(decSep(TXT_AsciiInOut_DecSepX), "."), sy.Replace(decSep(TXT_AsciiInOut_DecSepY), ".")}.All(Function(v) Double.TryParse(v, Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, Nothing)) Then Return Nothing
         p.X = Val(sx.Replace(decSep(TXT_AsciiInOut_DecSepX), ".")) * multOf(TXT_AsciiInOut_MultiplikatorX)
         p.Y = Val(sy.Replace(decSep(TXT_AsciiInOut_DecSepY), ".")) * multOf(TXT_AsciiInOut_MultiplikatorY)
         p.HasZ = sz <> ""
