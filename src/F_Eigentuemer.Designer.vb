@@ -164,7 +164,6 @@ Partial Class F_Eigentuemer
         'CMD_OK
         '
         Me.CMD_OK.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.CMD_OK.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.CMD_OK.Location = New System.Drawing.Point(316, 396)
         Me.CMD_OK.Name = "CMD_OK"
         Me.CMD_OK.Size = New System.Drawing.Size(75, 23)

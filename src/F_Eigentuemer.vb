@@ -119,10 +119,11 @@ Public Class F_Eigentuemer
         If pGSTitems.Count = 0 Then readFiles()
         If Not isOK Then
             MsgBox("Dateien, Layer und Block angeben (Dateien mit Grundstücken und Eigentümern)", MsgBoxStyle.Exclamation)
-            Me.DialogResult = DialogResult.None
             Exit Sub
         End If
+        ' OK closes the dialog only here: a DialogResult of the button closes it (under Mono) before this handler runs.
         pClosedWithOK = True
+        Me.DialogResult = DialogResult.OK
     End Sub
 
     Private Sub TREE_Items_AfterCheck(sender As Object, e As TreeViewEventArgs) Handles TREE_Items.AfterCheck

@@ -217,8 +217,8 @@ Public Class OwnerLabelTests
         File.WriteAllLines(gst, {"KG;GSTNR;EZ;BA;NU", "45001;12/3;77;G=Garten;"})
         File.WriteAllLines(ez, {"45001;77;Muster;Max;;;;4020;Hauptstrasse 1"})
         KeepSettings(Sub()
-                         TestHost.Setting("HMap_GstBeschriftung_FileName_GstToEz") = gst
-                         TestHost.Setting("HMap_GstBeschriftung_FileName_EzToEigentuemer") = ez
+                         TestHost.Setting("HMap_GstBeschriftung_FileName_GstToEz") = ""
+                         TestHost.Setting("HMap_GstBeschriftung_FileName_EzToEigentuemer") = ""
                          TestHost.Setting("HMap_GstBeschriftung_LayerName") = "EIGENTUEMER"
                          TestHost.Setting("HMap_GstBeschriftung_BlockName") = "ET_LABEL"
                          TestHost.Setting("HMap_GstBeschriftung_BlockPosRelative") = "2,-3"
@@ -226,7 +226,12 @@ Public Class OwnerLabelTests
                          ' Manual step: ZOOM to the label at (102,97), MOVE it from there to the typed point; then ATTSYNC
                          ' gives the older label 2D1 the EZ attribute of the definition.
                          Dim view = doc.Editor.GetCurrentView()
-                         Dim out As String = Answering(Sub(f) Press(f, "OK"), Function() TestHost.Type("HMap_GstEigentuemer", "110,90"))
+                         ' In the dialog OK with the file fields empty gives the messages (answered) and the dialog stays open; a
+                         ' moment later the files are filled in and OK.
+                         Dim out As String = Answering(Sub(f) PressOKThenAgain(f, Sub()
+                                                                                   Ctl(Of TextBox)(f, "TXT_GstToEZ").Text = gst
+                                                                                   Ctl(Of TextBox)(f, "TXT_EzToEigentuemer").Text = ez
+                                                                               End Sub), Function() TestHost.Type("HMap_GstEigentuemer", "110,90"))
                          Dim zoomed = doc.Editor.GetCurrentView().CenterPoint
                          doc.Editor.SetCurrentView(view) ' the view is the host's: later tests find boundaries in it
                          Dim label = Entities(doc).OfType(Of BlockReference).Last()
