@@ -172,7 +172,7 @@ Partial Public Class AppGlobal
 
                                 'Alle Kurven in Polylines segmentieren
                                 Dim pnts As Point3dCollection = Nothing
-                                pnts = TORTERIOCurveSegmented.CurveToPoints_SegArcsOnly(tcurve, My.Settings.ProjectTo3DTolerance, My.Settings.ProjectTo3DSegmentionDist)
+                                pnts = TORTERIOCurveSegmented.CurveToPoints_SegArcsOnly(tcurve, Tolerance, If(SegDist > 0, SegDist, My.Settings.ProjectTo3DSegmentionDist))
 
                                 ' A flat 2D polyline is used only for measuring plan stations.
                                 ' It is never added to the drawing and is disposed after each
@@ -210,7 +210,7 @@ Partial Public Class AppGlobal
                                                     ' The near test uses the block insertion point.
                                                     ' Height and station come from getHMapBlockCoords
                                                     ' below.
-                                                    If (homepnt2D.DistanceTo(pntOnPoly2d) <= My.Settings.ProjectTo3DTolerance) Then
+                                                    If (homepnt2D.DistanceTo(pntOnPoly2d) <= Tolerance) Then
 
                                                         Dim hpntPos As Point3d = HMapObjects.HMapBlock.getHMapBlockCoords(TrAct, ACDoc, tBref.ObjectId)
                                                         Dim closestpnt As Point3d = np3dpoly.GetClosestPointTo(hpntPos, Vector3d.ZAxis, False)
@@ -219,9 +219,9 @@ Partial Public Class AppGlobal
                                                         ' Stations closer to the start or end than a tenth
                                                         ' of the tolerance are snapped onto them. Example:
                                                         ' tolerance 0.5 gives a snap range of 0.05.
-                                                        If Math.Abs(uparam) < My.Settings.ProjectTo3DTolerance / 10.0 Then
+                                                        If Math.Abs(uparam) < Tolerance / 10.0 Then
                                                             uparam = 0
-                                                        ElseIf Math.Abs(uparam - maxParam) < My.Settings.ProjectTo3DTolerance / 10.0 Then
+                                                        ElseIf Math.Abs(uparam - maxParam) < Tolerance / 10.0 Then
                                                             uparam = maxParam
                                                         End If
                                                         pntDists.Add(New PntDist(closestpnt.X, closestpnt.Y, hpntPos.Z, uparam))
@@ -438,6 +438,7 @@ Partial Public Class AppGlobal
 
         Catch ex As System.Exception
             'Fehlermeldung nur im Befehl?
+            TORTERIOMessaging.MessageAdd("Unbekannter Fehler", "TORTERIO.HMap.AppGlobal.createDtmCutObject", ex, TORTERIOMessaging.MsgTypes.Undefined, False, Nothing)
         Finally
             ' Disposing a transaction that was not committed rolls back everything done in it.
             If TrAct IsNot Nothing Then
