@@ -413,7 +413,7 @@ Partial Public Class AppGlobal
 			Dim DGMName As String = pHMapMainUI.COMB_DGMName.Text
 			If DGMName IsNot Nothing AndAlso DGMName.Trim.Length > 0 Then
 				Dim ThisDocument As Document = AcadDocHandler.AcadDoc
-				Dim DocumentLocker As DocumentLock = ThisDocument.LockDocument
+				Dim DocumentLocker As DocumentLock = Nothing
 				Dim TrAct As Autodesk.AutoCAD.DatabaseServices.Transaction = Nothing
 
 				Try
@@ -467,7 +467,7 @@ Partial Public Class AppGlobal
 			Dim DGMName As String = pHMapMainUI.COMB_DGMName.Text
 			If DGMName IsNot Nothing AndAlso DGMName.Trim.Length > 0 Then
 				Dim ThisDocument As Document = AcadDocHandler.AcadDoc
-				Dim DocumentLocker As DocumentLock = ThisDocument.LockDocument
+				Dim DocumentLocker As DocumentLock = Nothing
 				Dim TrAct As Autodesk.AutoCAD.DatabaseServices.Transaction = Nothing
 
 				Try
