@@ -379,6 +379,7 @@ Partial Public Class AppGlobal
     ''' offset in the profile.
     ''' </summary>
     Public Shared Sub setProfileBaseStationOffset()
+        Dim DoCommit As Boolean = True
         Dim AcDoc As Document = Nothing
         Dim AcDocLock As DocumentLock = Nothing
         Dim TrAct As Transaction = Nothing
@@ -417,9 +418,7 @@ Partial Public Class AppGlobal
                                     ' point. Example: point 120.5 along the axis, entered station
                                     ' 1000 → offset 879.5.
                                     profil.StationBaseOffset = -GetDist + GetStation.Value
-                                    If profil.saveCacheData(TrAct, AcDoc, True, True) Then
-                                        TrAct.Commit()
-                                    End If
+                                    DoCommit = profil.saveCacheData(TrAct, AcDoc, True, True)
                                 Else
                                     TORTERIO.TORTERIOTools.TORTERIOMessaging.MessageAdd2("Kein gültiger Wert für Station angegeben.", Nothing, TORTERIOTools.TORTERIOMessaging.MsgTypes.All, False, Nothing)
                                 End If
@@ -428,7 +427,8 @@ Partial Public Class AppGlobal
                             End If
                         End If
                     Catch ex As Exception
-
+                        DoCommit = False
+                        TORTERIOTools.TORTERIOMessaging.MessageAdd("Fehler bei Setzen der Stationierung", "TORTERIO.HMap.AppGlobal.setProfileBaseStationOffset", ex, TORTERIOTools.TORTERIOMessaging.MsgTypes.All, False, Nothing)
                     End Try
 
                     'Highlight Achsenobjekt
@@ -440,7 +440,7 @@ Partial Public Class AppGlobal
                 TORTERIOTools.TORTERIOMessaging.MessageAdd("gewähltes Objekt ist kein updatebares Profil", "TORTERIO.HMap.AppGlobal.setProfileBaseStationOffset", Nothing, TORTERIOTools.TORTERIOMessaging.MsgTypes.All, False, Nothing)
             End If
 
-            TrAct.Commit()
+            If DoCommit Then TrAct.Commit()
 
         Catch ex As Exception
 
@@ -465,6 +465,7 @@ Partial Public Class AppGlobal
     ''' stored as XData under "HMapAchsStat" and drawn as text.
     ''' </summary>
     Public Shared Sub setProfileMultipleStations()
+        Dim DoCommit As Boolean = True
         Dim AcDoc As Document = Nothing
         Dim AcDocLock As DocumentLock = Nothing
         Dim TrAct As Transaction = Nothing
@@ -531,7 +532,9 @@ Partial Public Class AppGlobal
                                             stationInfos.Add(dist, New AchsStationInfo(dist, station))
                                             'save
                                             setProfileMultipleStations_saveStationInfosToEED(crv, stationInfos)
-                                            setProfileMultipleStations_drawStationInfos(TrAct, crv)
+                                            Dim ModSp = getModelSpace(TrAct, crv.Database, OpenMode.ForWrite)
+                                            Dim pnt = crv.GetPointAtDist(dist)
+                                            setProfileMultipleStations_drawStationInfo(TrAct, ModSp, pnt, CurvePointAngle(crv, pnt), station.ToString)
                                         Catch ex As Exception
                                             ' Any failure while saving or drawing ends up here,
                                             ' not only a duplicate point.
@@ -552,7 +555,8 @@ Partial Public Class AppGlobal
                             End If
                         End While
                     Catch ex As Exception
-
+                        DoCommit = False
+                        TORTERIOTools.TORTERIOMessaging.MessageAdd("Fehler bei Setzen der Stationierungen", "TORTERIO.HMap.AppGlobal.setProfileMultipleStations", ex, TORTERIOTools.TORTERIOMessaging.MsgTypes.All, False, Nothing)
                     End Try
 
                     'Highlight Achsenobjekt
@@ -565,7 +569,7 @@ Partial Public Class AppGlobal
             End If
 
             'Änderungen sichern (EED)
-            TrAct.Commit()
+            If DoCommit Then TrAct.Commit()
 
         Catch ex As Exception
 
@@ -642,6 +646,7 @@ Partial Public Class AppGlobal
             dbT.TextString = Str
 
             ModSp.AppendEntity(dbT)
+            TrAct.AddNewlyCreatedDBObject(dbT, True)
             dbT.Draw()
             ret = True
         Catch ex As Exception

@@ -274,6 +274,15 @@ Public Class TerrainTests
     End Sub
 
     <Fact>
+    Public Sub C42_EachStationTextDrawnOnce()
+        WithProfile()
+        Click("CMD_AcadProfil_CreationTools_SetMultipleStations", ProfileLines()(0).Handle.ToString, "6,7.5", "500", "14,12.5", "1500", "")
+        Dim texts = SavedEntities("dgm_c42b.dxf").OfType(Of DBText)().Select(Function(t) t.TextString).ToList()
+        Assert.Single(texts, "500")
+        Assert.Single(texts, "1500")
+    End Sub
+
+    <Fact>
     Public Sub C43_SurveyPointAddedToAProfile()
         WithProfile()
         Dim hp As String = HpAt(10, 10)
