@@ -167,7 +167,7 @@ Partial Public Class AppGlobal
   ''' <summary>
   ''' Creates traffic lines. The transaction is committed only when createObjMultiple reports
   ''' success; otherwise, or on any exception, disposing it rolls back whatever was drawn.
-  ''' Exceptions are swallowed without a message.
+  ''' Exceptions are reported through TORTERIOMessaging.
   ''' </summary>
   Public Shared Sub addVerkehrObj_Linie()
 
@@ -185,6 +185,13 @@ Partial Public Class AppGlobal
       End If
 
     Catch ex As System.Exception
+      Call TORTERIOMessaging.MessageAdd(
+                "Unbekanter Fehler aufgetreten",
+                "TORTERIO.HMap.HMapLoad.HMapCommands.addVerkehrObj_Linie",
+                ex,
+                TORTERIOMessaging.MsgTypes.Undefined,
+                False,
+                Nothing)
     Finally
 
       If Not Transaction Is Nothing Then
@@ -574,6 +581,13 @@ Partial Public Class AppGlobal
       End While
 
     Catch ex As System.Exception
+      Call TORTERIOMessaging.MessageAdd(
+                "Unbekanter Fehler aufgetreten",
+                "TORTERIO.HMap.HMapLoad.HMapCommands.zuweisenVerkehr_VZMastBetrachtung",
+                ex,
+                TORTERIOMessaging.MsgTypes.Undefined,
+                False,
+                Nothing)
     Finally
       If Not Transaction Is Nothing Then
         Transaction.Dispose()
@@ -712,6 +726,13 @@ Partial Public Class AppGlobal
       End If
 
     Catch ex As System.Exception
+      Call TORTERIOMessaging.MessageAdd(
+                "Unbekanter Fehler aufgetreten",
+                "TORTERIO.HMap.HMapLoad.HMapCommands.zuweisenVerkehr_VerweisLinieDraw",
+                ex,
+                TORTERIOMessaging.MsgTypes.Undefined,
+                False,
+                Nothing)
     Finally
       If Not Transaction Is Nothing Then
         Transaction.Dispose()
@@ -772,6 +793,13 @@ Partial Public Class AppGlobal
       Transaction.Commit()
 
     Catch ex As System.Exception
+      Call TORTERIOMessaging.MessageAdd(
+                "Unbekanter Fehler aufgetreten",
+                "TORTERIO.HMap.HMapLoad.HMapCommands.drawVzBackgroundBlock",
+                ex,
+                TORTERIOMessaging.MsgTypes.Undefined,
+                False,
+                Nothing)
     Finally
       If Not Transaction Is Nothing Then
         Transaction.Dispose()
