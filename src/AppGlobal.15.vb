@@ -83,6 +83,7 @@ Partial Public Class AppGlobal
 				oTrans = Nothing
 			Loop
 		Catch ex As Exception
+			TORTERIOMessaging.MessageAdd("Unbekannter Fehler aufgetreten", "TORTERIO.HMap.AppGlobal.drawVzGroupBlock", ex)
 		Finally
 			If oTrans IsNot Nothing Then
 				oTrans.Dispose()
@@ -159,6 +160,7 @@ Partial Public Class AppGlobal
 				oTrans = Nothing
 			Loop
 		Catch ex As Exception
+			TORTERIOMessaging.MessageAdd("Unbekannter Fehler aufgetreten", "TORTERIO.HMap.AppGlobal.drawVzGroupEndBlock", ex)
 		Finally
 			If oTrans IsNot Nothing Then
 				oTrans.Dispose()
@@ -190,6 +192,7 @@ Partial Public Class AppGlobal
 			End If
 
 		Catch ex As Exception
+			TORTERIOMessaging.MessageAdd("Unbekannter Fehler aufgetreten", "TORTERIO.HMap.AppGlobal.addVerkehrObj_ParkplatzFlaeche", ex)
 		Finally
 
 			If oTrans IsNot Nothing Then
@@ -252,6 +255,8 @@ Partial Public Class AppGlobal
 		If HMapVerkDB_IsInstalled Then
 			If HMapVerkDB.HMapVerkDBMain.DllIsEnabled Then
 				HMapVerkDB_IsInstalled = True
+			Else
+				HMapVerkDB_IsInstalled = False
 			End If
 		End If
 	End Function
