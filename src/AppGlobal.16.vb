@@ -119,21 +119,33 @@ Partial Public Class AppGlobal
 
     Public Shared Sub AsciiFileImport()
         ' Document events are off while the import runs.
+        Dim enableEventsOld As Boolean = AcadDocHandler.EnableEvents
         AcadDocHandler.EnableEvents = False
-        HMapLoad.HMapAsciiInOut.AsciiFileImport()
-        AcadDocHandler.EnableEvents = True
+        Try
+            HMapLoad.HMapAsciiInOut.AsciiFileImport()
+        Finally
+            AcadDocHandler.EnableEvents = enableEventsOld
+        End Try
     End Sub
 
     Public Shared Sub AsciiFileExport()
+        Dim enableEventsOld As Boolean = AcadDocHandler.EnableEvents
         AcadDocHandler.EnableEvents = False
-        HMapLoad.HMapAsciiInOut.AsciiFileExport()
-        AcadDocHandler.EnableEvents = True
+        Try
+            HMapLoad.HMapAsciiInOut.AsciiFileExport()
+        Finally
+            AcadDocHandler.EnableEvents = enableEventsOld
+        End Try
     End Sub
 
     Public Shared Sub AcadPointToHMapSymbol()
+        Dim enableEventsOld As Boolean = AcadDocHandler.EnableEvents
         AcadDocHandler.EnableEvents = False
-        HMapLoad.HMapAsciiInOut.AcadPointToHMapSymbol()
-        AcadDocHandler.EnableEvents = True
+        Try
+            HMapLoad.HMapAsciiInOut.AcadPointToHMapSymbol()
+        Finally
+            AcadDocHandler.EnableEvents = enableEventsOld
+        End Try
     End Sub
 
     Public Shared Sub updateAllBlocks()
@@ -284,7 +296,7 @@ Partial Public Class AppGlobal
                                                     ' The current layer cannot be frozen. It is skipped
                                                     ' both by its COM name and by comparing its ID with
                                                     ' CLAYER.
-                                                    If TORTERIOAcConn.AcadDocCOM.ActiveLayer.ToString.ToUpper <> layerName.ToUpper Then
+                                                    If TORTERIOAcConn.AcadDocCOM.ActiveLayer.Name.ToUpper <> layerName.ToUpper Then
                                                         ltr.UpgradeOpen()
                                                         If MyAcadDoc.Database.Clayer <> ltr.ObjectId Then ltr.IsFrozen = True
                                                         bRegen = True
@@ -325,7 +337,8 @@ Partial Public Class AppGlobal
             ' Commits only when a layer state changed. Otherwise disposing the transaction
             ' discards it, and no regen follows.
             If bRegen Then trans.Commit()
-        Catch
+        Catch e As System.Exception
+            TORTERIOTools.TORTERIOMessaging.MessageAdd("Layerfilter konnte nicht angewendet werden", "TORTERIO.HMap.AppGlobal.HMapDraw_SetLayerFilter", e, TORTERIOTools.TORTERIOMessaging.MsgTypes.WarningCAD, False, Nothing)
         Finally
             If Not trans Is Nothing Then
                 trans.Dispose()
@@ -359,7 +372,8 @@ Partial Public Class AppGlobal
             If bRegen AndAlso Not trans.IsDisposed Then
                 trans.Commit()
             End If
-        Catch
+        Catch e As System.Exception
+            TORTERIOTools.TORTERIOMessaging.MessageAdd("Darstellung endete mit Fehler, Abbruch", "TORTERIO.HMap.AppGlobal.HMapDrawFuncDropped", e, TORTERIOTools.TORTERIOMessaging.MsgTypes.WarningCAD, False, Nothing)
         Finally
             ' Each cleanup step has its own Try, so a failing dispose still lets the lock be
             ' released and focus be returned.
