@@ -171,6 +171,7 @@ Partial Public Class AppGlobal
     ''' Es werden die Attribute HMap_ClassName, HMap_SymbolID und HMap_Bemerkung gesetzt.
     ''' </remarks>
     Public Shared Function AcadInsertSimulate(ByRef BlRefCOM As Autodesk.AutoCAD.Interop.Common.AcadBlockReference) As Boolean
+        Dim returnVal As Boolean = False
         Try
             ' Block info keys use the upper case block name, so the lookup ignores case.
             If HMapSymbols.torteRioMapKnownBlock(BlRefCOM.Name, False, False) AndAlso _
@@ -181,11 +182,15 @@ Partial Public Class AppGlobal
                 If Not pHMapBlockInfo Is Nothing Then
                     'Post Processing starten
                     AcadInsertSimulatePostProcess(AcadDocHandler.AcadDoc, BlRefCOM, pHMapBlockInfo)
+                    returnVal = True
                 End If
             End If
         Catch ex As Exception
+            returnVal = False
+            TORTERIOMessaging.MessageAdd2("Block-Attribute konnten nicht geschrieben werden: " & ex.Message)
         Finally
         End Try
+        Return returnVal
     End Function
     ''' <summary>
     ''' Simuliert Insert einer FileName(DWG oder DXF) - Referenz und schreibt alle Attribute wieder in HMapConData (Setzt komplettes Set an Attributen).
