@@ -388,6 +388,7 @@ Partial Public Class AppGlobal
       End Try
     End If
 
+    Return True
   End Function
 
 #End Region
@@ -552,6 +553,7 @@ Partial Public Class AppGlobal
         TORTERIOMessaging.MessageAdd("Vorlagendatei in HMap-Einstellungen nicht angegeben oder ungültig ('" & pTemplatePath & "')", "TORTERIO.HMap.AppGlobal.insertTemplate", Nothing, TORTERIOTools.TORTERIOMessaging.MsgTypes.MsgError, False, Nothing)
       End If
     Catch ex As Exception
+      TORTERIOMessaging.MessageAdd("Fehler beim Einlesen der Vorlagendefinitionen", "TORTERIO.HMap.AppGlobal.insertTemplate", ex, TORTERIOTools.TORTERIOMessaging.MsgTypes.MsgError, False, Nothing)
     Finally
       If Not ObjTrans Is Nothing Then
         ObjTrans.Dispose()
