@@ -37,6 +37,8 @@ Partial Public Class AppGlobal
       acTrans.Commit()
 
     Catch ex As Exception
+      TORTERIO.TORTERIOTools.TORTERIOMessaging.MessageAdd("Error while updating raster geometry", "TORTERIO.HMap.AppGlobal.rasterGeom", ex,
+                                           TORTERIO.TORTERIOTools.TORTERIOMessaging.MsgTypes.All, False, Nothing)
 
     Finally
       ' The transaction is ended before the document lock is released.
@@ -86,9 +88,9 @@ Partial Public Class AppGlobal
         Try
           Dim Hoehe_X As Double = hBlk.PntX
           Dim Hoehe_Y As Double = hBlk.PntY
-          ' CDbl parses with the current culture and throws on text, which the inner Catch turns
-          ' into skipping this symbol.
-          Dim Hoehe_Z As Double = CDbl(hBlk("HOEHE"))
+          ' Val reads "." (or "," turned into ".") as decimal sign independent of the culture and
+          ' returns 0 for text, which the zero check below turns into skipping this symbol.
+          Dim Hoehe_Z As Double = Val(CStr(hBlk("HOEHE")).Replace(",", "."))
 
           ' A height of 0 counts as missing, so no point is created for it.
           If Not Hoehe_Z = 0 Then
@@ -107,6 +109,8 @@ Partial Public Class AppGlobal
       acTrans.Commit()
       commitOk = True
     Catch ex As Exception
+      TORTERIO.TORTERIOTools.TORTERIOMessaging.MessageAdd("Error while creating height points", "TORTERIO.HMap.AppGlobal.createPointsFromHMapSymbols", ex,
+                                           TORTERIO.TORTERIOTools.TORTERIOMessaging.MsgTypes.All, False, Nothing)
     Finally
       If Not acTrans Is Nothing Then
         acTrans.Dispose()
@@ -303,7 +307,7 @@ Partial Public Class AppGlobal
                 End If
               End Try
             End If
-          Case "Polylinie" 'Polylinie entlang
+          Case "Polylinie", "Polylinie entlang" 'Polylinie entlang
 
             Dim selSet As Autodesk.AutoCAD.EditorInput.SelectionSet
             selSet = TORTERIO.TORTERIOAcadConn.TORTERIOAcTools.getSelectionSet_ByBlockNames(AcDoc.Editor, HMapSymbols.BlockNames_PNR, Nothing, True, False, "")
@@ -343,7 +347,7 @@ Partial Public Class AppGlobal
                         ' renumbered. Symbols farther away are ignored, not reported.
                         If hoirzDistToCurve <= MaxDist Then 'max. erlaubten Abstand berücksichten
                           ' Distanz der Projektion entlang der Curve ermitteln
-                          Dim param As Double = curve.GetParameterAtPoint(curvePlan.GetClosestPointTo(pntP3d, False))
+                          Dim param As Double = curve.GetParameterAtPoint(curve.GetClosestPointTo(pntP3d, New Autodesk.AutoCAD.Geometry.Vector3d(0, 0, 1), False))
                           ' SortedList keys must be unique, so a symbol that projects onto an
                           ' already used parameter is pushed 0.0001 further along. For example,
                           ' two symbols at parameter 2.5 get 2.5 and 2.5001 and are numbered in

@@ -500,6 +500,23 @@ Public Class PaletteTests
     End Sub
 
     <Fact>
+    Public Sub C11_HeightPointsUnderADecimalCommaCulture()
+        Open("pal_points.dxf")
+        Dim b = Ctl(Of Button)("CMD_AcadCreatePoints")
+        ' A German user: the height "102.00" of the symbol is no number with a point in the thread's culture.
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        b.Visible = True
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Click("CMD_AcadCreatePoints")
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+            b.Visible = False
+        End Try
+        Assert.Contains(Entities().OfType(Of DBPoint), Function(p) p.Position.IsEqualTo(New Autodesk.AutoCAD.Geometry.Point3d(10, 0, 102)))
+    End Sub
+
+    <Fact>
     Public Sub C12_WipeoutSymbolsBroughtToTheFront()
         Open("pal_draworder.dxf")
         Dim b = Ctl(Of Button)("CMD_AcadDrawOrder")
