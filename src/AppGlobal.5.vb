@@ -238,8 +238,8 @@ Partial Public Class AppGlobal
                                                 TORTERIOMessaging.MessageAdd("Höhe kann dem Zielblock nicht zugewiesen werden", "TORTERIO.HMap.AppGlobal.interpolatePoints")
                                             End If
                                         End If
-                                    Catch
-
+                                    Catch excTarget As System.Exception
+                                        TORTERIOMessaging.MessageAdd("Höhe kann dem Zielblock nicht zugewiesen werden", "TORTERIO.HMap.AppGlobal.interpolatePoints", excTarget)
                                     End Try
 
                                 End If
@@ -374,7 +374,7 @@ Partial Public Class AppGlobal
                                                 'gleiche nummer mit ungleicher Position > Meldung verzögern (einen pro Nummer)
                                                 If checkDoppelteNR.IndexOf("," & hMapBLk.PNrFull & ",") < 0 Then
 
-                                                    checkDoppelteNR = hMapBLk.PNrFull & "," & checkDoppelteNR
+                                                    checkDoppelteNR = "," & hMapBLk.PNrFull & checkDoppelteNR
                                                 End If
                                             End If
                                         Else
@@ -402,7 +402,7 @@ Partial Public Class AppGlobal
                             While checkDoppelteNR.EndsWith(",") = True
                                 checkDoppelteNR = checkDoppelteNR.Substring(0, checkDoppelteNR.Length - 1)
                             End While
-                            MsgBox("Doppelte Punktnummern vorhanden" & ControlChars.CrLf & ControlChars.CrLf & checkDoppelteNR.Replace(",,", ","))
+                            MsgBox("Doppelte Punktnummern vorhanden" & ControlChars.CrLf & ControlChars.CrLf & checkDoppelteNR.Replace(",,", ",").TrimStart(","c))
                         End If
                         ' Blocks with an empty point number are not put in the list, only
                         ' reported.
