@@ -216,6 +216,7 @@ Partial Public Class AppGlobal
               TORTERIOAcadConn.TORTERIOAcConn.AcSendMessage(vbCrLf & "Keine Punkte mit LinienCode '-' vorhanden", True, False, True)
             End If
           Catch ex As Exception
+            MessageAdd("Fehler bei Linienerstellung ueber LCode", "TORTERIO.HMap.AppGlobal.drawPlineByPNr", ex, MsgTypes.All, False, Nothing)
           Finally
             If Not tr Is Nothing Then
               tr.Dispose()
@@ -225,6 +226,7 @@ Partial Public Class AppGlobal
         End If
 
       Catch ex As Exception
+        MessageAdd("Fehler bei Linienerstellung", "TORTERIO.HMap.AppGlobal.drawPlineByPNr", ex, MsgTypes.All, False, Nothing)
       Finally
         ' A preview exists only in number mode with at least two points. With Draw3D True the COM
         ' 3D polyline remains as the drawn line. Otherwise a 2D copy is built from the collected
@@ -248,6 +250,7 @@ Partial Public Class AppGlobal
 
             tr.Commit()
           Catch ex As Exception
+            MessageAdd("Fehler bei Linienerstellung (2D)", "TORTERIO.HMap.AppGlobal.drawPlineByPNr", ex, MsgTypes.All, False, Nothing)
           Finally
             If Not tr Is Nothing Then
               tr.Dispose()
@@ -325,6 +328,7 @@ Partial Public Class AppGlobal
       End If
 
     Catch ex As Exception
+      MessageAdd("Fehler bei Boeschungserstellung", "TORTERIO.HMap.AppGlobal.createSigBoesch", ex, MsgTypes.All, False, Nothing)
     Finally
       If Not tr Is Nothing Then
         tr.Dispose()
@@ -461,6 +465,7 @@ Partial Public Class AppGlobal
       End If
 
     Catch ex As Exception
+      MessageAdd("Fehler bei Zaunerstellung", "TORTERIO.HMap.AppGlobal.createSigZaun", ex, MsgTypes.All, False, Nothing)
     Finally
       If Not tr Is Nothing Then
         tr.Dispose()
@@ -499,6 +504,7 @@ Partial Public Class AppGlobal
       End If
 
     Catch ex As Exception
+      MessageAdd("Fehler bei Treppenerstellung", "TORTERIO.HMap.AppGlobal.createSigTreppe", ex, MsgTypes.All, False, Nothing)
     Finally
       If Not tr Is Nothing Then
         tr.Dispose()
@@ -564,6 +570,7 @@ Partial Public Class AppGlobal
       End If
 
     Catch ex As Exception
+      MessageAdd("Fehler bei Signatur-Update", "TORTERIO.HMap.AppGlobal.updateSig", ex, MsgTypes.All, False, Nothing)
     Finally
       If Not tr Is Nothing Then
         tr.Dispose()
@@ -631,6 +638,7 @@ Partial Public Class AppGlobal
       End If
 
     Catch ex As Exception
+      MessageAdd("Fehler beim Explodieren der Signatur", "TORTERIO.HMap.AppGlobal.explodeSig", ex, MsgTypes.All, False, Nothing)
     Finally
       If Not tr Is Nothing Then
         tr.Dispose()
