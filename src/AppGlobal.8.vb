@@ -345,6 +345,10 @@ Partial Public Class AppGlobal
                             Continue Do
 
                         Loop 'While true
+                        If Not AcadLock Is Nothing Then
+                            AcadLock.Dispose()
+                            AcadLock = Nothing
+                        End If
 
                     Catch ex As Exception
                         TORTERIOTools.TORTERIOMessaging.MessageAdd("Bemassungsstil '" + My.Settings.HMapDim_StyleNameLaufmass + "' nicht gefunden ", _
