@@ -101,7 +101,7 @@ Partial Public Class AppGlobal
                                     End If
                                 End If
                                 If bContinue Then
-                                    Dim ordOrdDim As OrdinateDimension = New OrdinateDimension(False, PointDimLineWcs, PointDimLineWcs, "", dimStyLaufmass)
+                                    Dim ordOrdDim As OrdinateDimension = New OrdinateDimension(False, getUcsPoint(doc, PointDimLineWcs), getUcsPoint(doc, PointDimLineWcs), "", dimStyLaufmass)
                                     If Not ordOrdDim Is Nothing Then
                                         ordOrdDim.TransformBy(moProjTot)
                                         If Not My.Settings.HMapDim_OnActiveLayer Then
