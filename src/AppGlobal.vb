@@ -199,6 +199,10 @@ Partial Public Class AppGlobal
             TORTERIOTools.TORTERIOMessaging.MessageAdd("Fehler von Command-Start", "TORTERIO.HMap.AppGlobal.HMapCommandBeforeStart", ex)
             ok = False
         End Try
+        If Not ok AndAlso pAcadSave_UndoSet Then
+            pAcadDocHandler.AcadDocCOM.EndUndoMark()
+            pAcadSave_UndoSet = False
+        End If
         Return ok
     End Function
     Public Shared Function HMapCommandAfterEnd() As Boolean
