@@ -114,6 +114,7 @@ Public Class BlockRotateTools
                                 ' uncommitted, which discards every rotation in the selection.
                                 transact.Commit()
                             Catch ex As Exception
+                                MessageAdd("Fehler bei Drehen der Bloecke", "TORTERIO.HMap.BlockRotateTools.BlRotate", ex)
                             End Try
                         End Using
                     End Using  ' End Lock
