@@ -139,7 +139,7 @@ Public Class F_HMapScaleListEdit
         ' Beginnenden Semikolon löschen
         If tNameActiveStr.StartsWith(";") Then tNameActiveStr = Mid(tNameActiveStr, 2)
         ' String-Array aus Ergebnis erstellen
-        pHMapAnnoScaleNamesActive = tNameActiveStr.Split(";")
+        pHMapAnnoScaleNamesActive = If(tNameActiveStr.Length > 0, tNameActiveStr.Split(";"), New String() {})
     End Sub
 
     ''' <summary>
@@ -448,7 +448,7 @@ Public Class F_HMapScaleListEdit
                     For Each tObjID As Autodesk.AutoCAD.DatabaseServices.ObjectId In tSelSet.GetObjectIds
                         If tObjID.IsValid AndAlso Not tObjID.IsErased Then
                             Dim tBlockRef As Autodesk.AutoCAD.DatabaseServices.BlockReference = TORTERIOAcadConn.TORTERIOAcTools.getObjectByObjectID(TrAct, tObjID, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForRead)
-                            tColSigDBObjsBlockNames.Add(tBlockRef, tBlockRef.Name.ToUpper)
+                            If Not tColSigDBObjsBlockNames.Contains(tBlockRef.Name.ToUpper) Then tColSigDBObjsBlockNames.Add(tBlockRef, tBlockRef.Name.ToUpper)
                             Dim tBlockFull As String = TORTERIOTools.TORTERIOString.TORTERIO_StringPart(tBlockRef.Name, 0, "$") & "$" & TORTERIOTools.TORTERIOString.TORTERIO_StringPart(tBlockRef.Name, 1, "$")
                             If Not tColSigDBObjs.Contains(tBlockFull) Then
                                 tColSigDBObjs.Add(tBlockRef, tBlockFull)
