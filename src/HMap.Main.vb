@@ -164,7 +164,7 @@ Partial Public Class HMapLoad
     <Autodesk.AutoCAD.Runtime.CommandMethod("HMapVerkehr_updateVerweisLinienAll", CommandFlags.Redraw)> _
     Public Shared Sub HMapVerkehr_updateVerweisLinienAll()
       Try
-        ' The flag is cleared for this call and set back to True after a normal run, so other
+        ' The flag is cleared for this call and set back to True afterwards, so other
         ' uses of the drawing routine see it True.
         pAppGlobal.pZuweisenVerkehr_VerweisLinieDraw_Selectmanually = False
         pAppGlobal.zuweisenVerkehr_VerweisLinieDraw()
@@ -173,6 +173,8 @@ Partial Public Class HMapLoad
         ' Errors here are shown directly in a message box instead of being collected like in the
         ' other commands.
         MsgBox("Fehler bei HMapVerkehr_updateVerweisLinienAll: " & vbNewLine & ex.Message)
+      Finally
+        pAppGlobal.pZuweisenVerkehr_VerweisLinieDraw_Selectmanually = True
       End Try
     End Sub
 
@@ -390,7 +392,7 @@ Partial Public Class HMapLoad
                             ' If the attribute text already contains this GZ entry, nothing is
                             ' added, so running the same file twice leaves the attribute
                             ' unchanged.
-                            If Not newdbid.Contains("GZ:" & s_gz) Then
+                            If Array.IndexOf(newdbid.Split("|"c), "GZ:" & s_gz) < 0 Then
                               newdbid = newdbid & "|" & "GZ:" & s_gz
                             End If
                           Else

@@ -165,6 +165,15 @@ Public Class TrafficTests
     End Sub
 
     <Fact>
+    Public Sub B4_SetDBIDSTR_fromGZFile_AddsAGZThatBeginsAnExistingOne()
+        TestHost.Open("trf_signs.dxf")
+        Dim gz As String = Path.Combine(TestHost.OutDir, "trf_gz_prefix.txt")
+        File.WriteAllText(gz, "1;A-1" & vbCrLf)
+        TestHost.Type("HMapVerkehr_SetDBIDSTR_fromGZFile", gz)
+        Assert.Equal("GZ:A-12|GZ:A-1", Att("41", "DB_IDSTR").TextString)
+    End Sub
+
+    <Fact>
     Public Sub B4_SetDBIDSTR_fromGZFile_MissingFileIsReported()
         TestHost.Open("trf_signs.dxf")
         Dim out As String = TestHost.Type("HMapVerkehr_SetDBIDSTR_fromGZFile", Path.Combine(TestHost.OutDir, "trf_none.txt"))
