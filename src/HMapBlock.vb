@@ -138,9 +138,10 @@ Partial Public Class HMapObjects
                 Dim s_AcadAtt As String = ""
 
                 Dim pHMapAtt_TS As String = ""
-                ' Only an unformatted placeholder in the tag selects the tag. A tag "<HOEHE|0.00>"
-                ' does not contain "<HOEHE>", so the text string is read instead.
-                If pHMapAtt.TagString.ToUpper.IndexOf(sPropName) >= 0 Then
+                ' A placeholder in the tag, with or without a format such as "<HOEHE|0.00>",
+                ' selects the tag; otherwise the text string is read.
+                If pHMapAtt.TagString.ToUpper.IndexOf(sPropName) >= 0 OrElse
+                   pHMapAtt.TagString.ToUpper.IndexOf(sPropNameFmt) >= 0 Then
                     s_AcadAtt = Me.AcadTagString
                     pHMapAtt_TS = pHMapAtt.TagString.ToUpper
                 Else
@@ -234,6 +235,8 @@ Partial Public Class HMapObjects
 
                 Dim ret As Boolean = False ' true: Öffner für Text-Splitting gefunden
                 Dim UpdateDB As Boolean = False
+                Dim OldAttTag As String = pAttTag
+                Dim OldAttValue As String = pAttValue
                 ' Either flag makes the attribute visible. Placeholder evaluation below can only
                 ' turn it off, through And.
                 Dim AttVis As Boolean = pAttVisible Or pHMapAtt.AttVisibleEnable
@@ -296,6 +299,8 @@ Partial Public Class HMapObjects
                         ' TEXTSPLIT, in any case.
                         If Att.Tag.ToUpper Like "TEXTSPLIT*" Then ret = True
                     Catch ex As Exception
+                        pAttTag = OldAttTag
+                        pAttValue = OldAttValue
                     End Try
                 Else
                     ' ggf. Visibility überprüfen
@@ -335,12 +340,12 @@ Partial Public Class HMapObjects
                 Dim sValue As String = CfgStr
 
                 ' Placeholders are replaced left to right until no "<" remains. Each "<" needs a
-                ' ">" after it, and no stray ">" may come before it, because s2 is the first ">"
-                ' in the whole string. Substituted values are scanned again, so a value containing
+                ' ">" after it; s2 is the first ">" after that "<".
+                ' Substituted values are scanned again, so a value containing
                 ' "<" is itself treated as a placeholder.
                 Do Until sValue.IndexOf("<") < 0
                     Dim s1 As Integer = sValue.IndexOf("<")
-                    Dim s2 As Integer = sValue.IndexOf(">")
+                    Dim s2 As Integer = sValue.IndexOf(">", s1)
                     ' The text between the brackets, e.g. "HOEHE|0.00", goes to
                     ' Type2BlockProperties for name, type and format.
                     Dim BlPrp As New Type2BlockProperties(sValue.Substring(s1 + 1, s2 - s1 - 1))
