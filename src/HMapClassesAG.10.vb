@@ -34,6 +34,7 @@ Partial Public Class HMapClassesAG
                 End If
 
                 If lastIdx < MessagesLastID() Then MessagesShow(lastIdx)
+                Return ModuleEnabled_DGMV2
             End Function
 
             ''' <summary>Standard-Parameter speichern</summary>
