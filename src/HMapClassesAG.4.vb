@@ -513,10 +513,9 @@ Partial Public Class HMapClassesAG
                             If HMapSymbols.torteRioMapKnownBlock(AcBlockRef.Name, False, False) Then
                                 Dim AcBlockRefObjId As ObjectId = DirectCast(AcBlockRef, DBObject).ObjectId
                                 Dim HMapObj As New HMapObjects.HMapBlock(AcBlockRefObjId)
-                                ' Only blocks whose cached data includes HOEHE are processed at
-                                ' all, so with only 'Punktnummer ändern' active, a block that has
-                                ' PNR but no HOEHE is left unchanged.
-                                If HMapObj IsNot Nothing AndAlso HMapObj.getCacheData(AcTrans) AndAlso HMapObj.includes_HOEHE Then
+                                ' Height and point number are each changed only when the cached
+                                ' data includes HOEHE or PNR respectively.
+                                If HMapObj IsNot Nothing AndAlso HMapObj.getCacheData(AcTrans) Then
                                     If pElevChange AndAlso HMapObj.includes_HOEHE Then
                                         ' Relative adds to the current height, e.g. PntZ 412.30
                                         ' with pElevNew 0.50 gives 412.80; absolute assigns
