@@ -249,17 +249,17 @@ Partial Public Class HMapClassesAG
                             ' The number format has as many zeros as pCoordRound, e.g. 3 gives
                             ' "0.000". This makes the cell show the rounded digits, including
                             ' trailing zeros.
-                            IntPointFormatRange1.Style.Numberformat.Format = "0." & Space(pCoordRound).Replace(" ", "0")
+                            IntPointFormatRange1.Style.Numberformat.Format = ("0." & Space(pCoordRound).Replace(" ", "0")).TrimEnd("."c)
                             IntPointFormatRange1.Style.HorizontalAlignment = ExcelHorizontalAlignment.Right
 
                             Dim IntPointFormatRange2 = xlsSheet.Cells(TableStartRowIndex, PntNrColumnIndex, actRowIndex, PntNrColumnIndex)
-                            IntPointFormatRange2.Style.Numberformat.Format = "0." & Space(pCoordRound).Replace(" ", "0")
+                            IntPointFormatRange2.Style.Numberformat.Format = ("0." & Space(pCoordRound).Replace(" ", "0")).TrimEnd("."c)
                             IntPointFormatRange2.Style.HorizontalAlignment = ExcelHorizontalAlignment.Right
 
                             Dim IntPointFormatRange3 = xlsSheet.Cells(TableStartRowIndex, 4, actRowIndex, 4)
                             ' The elevation column uses pElevRound for its format and keeps the
                             ' default alignment.
-                            IntPointFormatRange3.Style.Numberformat.Format = "0." & Space(pElevRound).Replace(" ", "0")
+                            IntPointFormatRange3.Style.Numberformat.Format = ("0." & Space(pElevRound).Replace(" ", "0")).TrimEnd("."c)
 
                             ' The file exists on disk only after Save; nothing is written before
                             ' this point.
@@ -271,6 +271,7 @@ Partial Public Class HMapClassesAG
                             ' afterwards.
                             MessageAdd2("Fehler beim Anlegen/Schreiben der XLSX-Datei ('" & localFileName & "')", ex)
                             canContinue = False
+                            If xlsPack Is Nothing = False Then xlsPack.Dispose()
                         End Try
 
                     Else
