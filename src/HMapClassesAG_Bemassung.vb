@@ -118,6 +118,7 @@ done:
                 Call AppGlobal.createBemSperrmass()
 
             Catch ex As System.Exception
+                bResult = False
                 TORTERIOTools.TORTERIOMessaging.MessageAdd2("Unbekannter Fehler aufgetreten:", ex)
             Finally
                 If tmgr IsNot Nothing Then
@@ -129,6 +130,7 @@ done:
                     docLock = Nothing
                 End If
             End Try
+            Return bResult
 
 
         End Function
@@ -142,9 +144,11 @@ done:
                 My.Settings.HMapDim_StyleNameSperrmass = Me.pDimStyleName
                 My.Settings.HMapDim_Layer = Me.pDimLayerName
                 My.Settings.Save()
+                bRet = True
             Catch ex As System.Exception
                 TORTERIOTools.TORTERIOMessaging.MessageAdd2("Fehler beim Speichern der Vorgabewerte", ex)
             End Try
+            Return bRet
         End Function
 
 
