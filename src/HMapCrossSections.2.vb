@@ -182,8 +182,8 @@ Partial Public Class HMapObjects
                 'Wobei diese aber über die Höhenbänder 0 gerechnet werden (ohne senkr. Abstand)
                 Dim bolRet As Boolean = False
 
-                ' Any exception ends silently with False. No message is written, and entities
-                ' already appended stay in the transaction.
+                ' Any exception is logged and ends with False. Entities already appended stay in
+                ' the transaction.
                 Try
                     ' This line is only used to cut the terrain models and is never added to the
                     ' drawing.
@@ -199,11 +199,12 @@ Partial Public Class HMapObjects
                         If Not sortProfData Is Nothing AndAlso sortProfData.Count > 0 Then
                             Dim PntHandle As String = BaseID.Handle.ToString
                             ' Handles are the keys, so a duplicate ID in pDgmIDs makes Add throw.
-                            ' The empty Catch then turns that into a return of False.
+                            ' The Catch then logs that and returns False.
                             sortDgmData.Add(PntHandle, sortProfData)
                         End If
 
                     Next ' BaseID In pDgmIDs
+                    LineOnPlaneOnAlignment.Dispose()
 
                     If Not sortDgmData Is Nothing AndAlso sortDgmData.Count > 0 Then
                         'Die Variable nach rechts aufteilen...
@@ -270,6 +271,8 @@ Partial Public Class HMapObjects
 
 
                 Catch ex As Exception
+                    TORTERIOMessaging.MessageAdd2("Fehler bei Erstellung der Querprofil-Diagramme", ex)
+                    bolRet = False
                 End Try
 
                 Return bolRet
