@@ -278,6 +278,7 @@ Partial Public Class HMapObjects
                                              DiagExtents.MaxPoint.Y,
                                              0)
                         Dim XPointLineTOP As Line = New Line(sPoint, ePoint)
+                        XPointLineTOP.LayerId = getLayer_QPDiagramAxis(TrAct, DestBlTabRec.Database)
                         ' The grid line is moved before intersecting, so intersections are found
                         ' in the same space as the profile polylines.
                         XPointLineTOP.TransformBy(MoveMat)
@@ -289,7 +290,7 @@ Partial Public Class HMapObjects
                         If RasterLinesToProfile Then
                             ' Starts at the bottom of the grid line so that any crossing above it
                             ' wins the height comparison.
-                            Dim EndPoint As Geometry.Point3d = sPoint
+                            Dim EndPoint As Geometry.Point3d = XPointLineTOP.StartPoint
                             ' Each item of ProfileLines is cast to Polyline, so any other entity
                             ' type in the collection throws InvalidCastException.
                             For Each DgmLine As Polyline In ProfileLines
@@ -301,9 +302,9 @@ Partial Public Class HMapObjects
                                     If ISects.Item(0).Y > EndPoint.Y Then EndPoint = ISects.Item(0)
                                 End If
                             Next
-                            ' If no profile line qualified, EndPoint stays at sPoint, and the grid
+                            ' If no profile line qualified, EndPoint stays at the start point, and the grid
                             ' line keeps its full height up to MaxPoint.Y.
-                            If EndPoint.DistanceTo(sPoint) > cTolerance Then XPointLineTOP.EndPoint = EndPoint
+                            If EndPoint.DistanceTo(XPointLineTOP.StartPoint) > cTolerance Then XPointLineTOP.EndPoint = EndPoint
                         End If
 
                         DestBlTabRec.AppendEntity(XPointLineTOP)
@@ -337,12 +338,13 @@ Partial Public Class HMapObjects
                     ' Major grid lines are always drawn, whatever the RasterLinesMajorOnly
                     ' setting.
                     Dim XPointLineTOP As Line = New Line(sPoint, ePoint)
+                    XPointLineTOP.LayerId = getLayer_QPDiagramAxis(TrAct, DestBlTabRec.Database)
                     XPointLineTOP.TransformBy(MoveMat)
 
                     XPointLineTOP.ColorIndex = TicsColorMajor
 
                     If RasterLinesToProfile Then
-                        Dim EndPoint As Geometry.Point3d = sPoint
+                        Dim EndPoint As Geometry.Point3d = XPointLineTOP.StartPoint
                         For Each DgmLine As Polyline In ProfileLines
                             Dim ISects As New Point3dCollection
                             XPointLineTOP.IntersectWith(DgmLine, Intersect.OnBothOperands, ISects, 0, 0)
@@ -350,7 +352,7 @@ Partial Public Class HMapObjects
                                 If ISects.Item(0).Y > EndPoint.Y Then EndPoint = ISects.Item(0)
                             End If
                         Next
-                        If EndPoint.DistanceTo(sPoint) > cTolerance Then XPointLineTOP.EndPoint = EndPoint
+                        If EndPoint.DistanceTo(XPointLineTOP.StartPoint) > cTolerance Then XPointLineTOP.EndPoint = EndPoint
                     End If
 
                     DestBlTabRec.AppendEntity(XPointLineTOP)
@@ -398,12 +400,13 @@ Partial Public Class HMapObjects
                                                  DiagExtents.MaxPoint.Y,
                                                  0)
                         Dim XPointLineTOP As Line = New Line(sPoint, ePoint)
+                        XPointLineTOP.LayerId = getLayer_QPDiagramAxis(TrAct, DestBlTabRec.Database)
                         XPointLineTOP.TransformBy(MoveMat)
 
                         XPointLineTOP.ColorIndex = TicsColorMinor
 
                         If RasterLinesToProfile Then
-                            Dim EndPoint As Geometry.Point3d = sPoint
+                            Dim EndPoint As Geometry.Point3d = XPointLineTOP.StartPoint
                             For Each DgmLine As Polyline In ProfileLines
                                 Dim ISects As New Point3dCollection
                                 XPointLineTOP.IntersectWith(DgmLine, Intersect.OnBothOperands, ISects, 0, 0)
@@ -411,7 +414,7 @@ Partial Public Class HMapObjects
                                     If ISects.Item(0).Y > EndPoint.Y Then EndPoint = ISects.Item(0)
                                 End If
                             Next
-                            If EndPoint.DistanceTo(sPoint) > cTolerance Then XPointLineTOP.EndPoint = EndPoint
+                            If EndPoint.DistanceTo(XPointLineTOP.StartPoint) > cTolerance Then XPointLineTOP.EndPoint = EndPoint
                         End If
 
                         DestBlTabRec.AppendEntity(XPointLineTOP)
@@ -444,12 +447,13 @@ Partial Public Class HMapObjects
                                                  DiagExtents.MaxPoint.Y,
                                                  0)
                     Dim XPointLineTOP As Line = New Line(sPoint, ePoint)
+                    XPointLineTOP.LayerId = getLayer_QPDiagramAxis(TrAct, DestBlTabRec.Database)
                     XPointLineTOP.TransformBy(MoveMat)
 
                     XPointLineTOP.ColorIndex = TicsColorMajor
 
                     If RasterLinesToProfile Then
-                        Dim EndPoint As Geometry.Point3d = sPoint
+                        Dim EndPoint As Geometry.Point3d = XPointLineTOP.StartPoint
                         For Each DgmLine As Polyline In ProfileLines
                             Dim ISects As New Point3dCollection
                             XPointLineTOP.IntersectWith(DgmLine, Intersect.OnBothOperands, ISects, 0, 0)
@@ -457,7 +461,7 @@ Partial Public Class HMapObjects
                                 If ISects.Item(0).Y > EndPoint.Y Then EndPoint = ISects.Item(0)
                             End If
                         Next
-                        If EndPoint.DistanceTo(sPoint) > cTolerance Then XPointLineTOP.EndPoint = EndPoint
+                        If EndPoint.DistanceTo(XPointLineTOP.StartPoint) > cTolerance Then XPointLineTOP.EndPoint = EndPoint
                     End If
 
                     DestBlTabRec.AppendEntity(XPointLineTOP)

@@ -215,6 +215,19 @@ Public Class TerrainTests
     End Sub
 
     <Fact>
+    Public Sub C50_CrossSectionGridLinesOnTheAxisLayer()
+        WithDgm()
+        TestHost.Type("-LAYER", "_MAKE", "ANDERER", "")
+        Click("CMD_AcadCrossSectionView_CreationTools1", "1A0", "0", "18", "5", "3", "3", "0,-50")
+        Dim view As BlockReference = SavedEntities("dgm_c50_layer.dxf").OfType(Of BlockReference)().Single(Function(b) b.Layer = "HMap_Querprofil")
+        Using tr As Transaction = view.Database.TransactionManager.StartTransaction()
+            Dim lines = CType(tr.GetObject(view.BlockTableRecord, OpenMode.ForRead), BlockTableRecord).Cast(Of ObjectId)().Select(Function(id) tr.GetObject(id, OpenMode.ForRead)).OfType(Of Line)()
+            ' the grid lines too lie on the axis layer, not on the layer current at the start
+            Assert.Equal({"0"}, lines.Select(Function(l) l.Layer).Distinct().ToArray())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub C53_C54_CivilAlignmentWithProfileSampleLinesAndViews()
         WithDgm()
         Click("CMD_HMapCivilObj_AlignmentCreate", "1A0")
