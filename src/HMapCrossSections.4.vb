@@ -81,7 +81,7 @@ Partial Public Class HMapObjects
                         retSortLst.Add(dist, pnt.Z)
                     Next
                 End If
-
+                profileLine.Dispose()
 
                 Return retSortLst
             End Function

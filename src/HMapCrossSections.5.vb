@@ -89,6 +89,7 @@ Partial Public Class HMapObjects
                             End If
                         End If
                     Next
+                    QPLine.Dispose()
 
                     If Not diagrams Is Nothing AndAlso diagrams.Count > 0 Then
                         ' Diagrams are placed side by side along X, one slot per pID. With 30
@@ -133,6 +134,8 @@ Partial Public Class HMapObjects
                         ret = False
                     End If
                 Catch ex As System.Exception
+                    Call TORTERIOTools.TORTERIOMessaging.MessageAdd2("Fehler bei Erstellung Querprofildiagramm", ex, TORTERIOTools.TORTERIOMessaging.MsgTypes.Err, False, Nothing)
+                    ret = False
                 End Try
                 Return ret
             End Function
