@@ -246,6 +246,7 @@ Partial Public Class HMapObjects
                         'Posi Punkte oben
                         pos2 = New Point3d(DiagExtents.MinPoint.X + pDistLeft + LeftMinorPos, DiagExtents.MaxPoint.Y, 0)
                         Dim PosLineOben As New Line(pos1, pos2)
+                        PosLineOben.LayerId = getLayer_QPDiagramAxis(TrAct, DestBlTabRec.Database)
                         ' The grid line is moved by MoveMat before IntersectWith, so the crossings
                         ' are found against the line at its final place.
                         PosLineOben.TransformBy(MoveMat)
@@ -253,7 +254,7 @@ Partial Public Class HMapObjects
                         PosLineOben.ColorIndex = TicsColorMinor
 
                         If RasterLinesToProfile Then
-                            Dim tmpPos As Point3d = pos1
+                            Dim tmpPos As Point3d = PosLineOben.StartPoint
                             ' Every entry of ProfileLines must be a Polyline, because any other
                             ' type makes the For Each throw an InvalidCastException.
                             For Each proLine As Polyline In ProfileLines
@@ -272,9 +273,9 @@ Partial Public Class HMapObjects
                                 End If
                             Next
 
-                            ' With no crossing, tmpPos is still pos1 and its distance is zero, so
+                            ' With no crossing, tmpPos is still the line's start point and its distance is zero, so
                             ' the line keeps its full height up to the frame top.
-                            If tmpPos.DistanceTo(pos1) > cTolerance Then
+                            If tmpPos.DistanceTo(PosLineOben.StartPoint) > cTolerance Then
                                 PosLineOben.EndPoint = tmpPos
                             End If
                         End If
@@ -305,6 +306,7 @@ Partial Public Class HMapObjects
                     'Posi Punkte oben
                     pos2 = New Point3d(DiagExtents.MinPoint.X + pDistLeft + LeftMajorPos, DiagExtents.MaxPoint.Y, 0)
                     Dim PosLineOben As New Line(pos1, pos2)
+                    PosLineOben.LayerId = getLayer_QPDiagramAxis(TrAct, DestBlTabRec.Database)
                     PosLineOben.TransformBy(MoveMat)
 
                     PosLineOben.ColorIndex = TicsColorMajor
@@ -313,7 +315,7 @@ Partial Public Class HMapObjects
                     ' ones: they end at the highest single crossing, or keep full height when
                     ' there is none.
                     If RasterLinesToProfile Then
-                        Dim tmpPos As Point3d = pos1
+                        Dim tmpPos As Point3d = PosLineOben.StartPoint
                         For Each proLine As Polyline In ProfileLines
                             Dim PointColl As New Point3dCollection()
                             PosLineOben.IntersectWith(proLine, Intersect.OnBothOperands, PointColl, 0, 0)
@@ -324,7 +326,7 @@ Partial Public Class HMapObjects
                             End If
                         Next
 
-                        If tmpPos.DistanceTo(pos1) > cTolerance Then
+                        If tmpPos.DistanceTo(PosLineOben.StartPoint) > cTolerance Then
                             PosLineOben.EndPoint = tmpPos
                         End If
                     End If
@@ -375,13 +377,14 @@ Partial Public Class HMapObjects
                         'Posi Punkte oben
                         pos2 = New Point3d(DiagExtents.MinPoint.X + pDistLeft + RightMinorPos, DiagExtents.MaxPoint.Y, 0)
                         Dim PosLineOben As New Line(pos1, pos2)
+                        PosLineOben.LayerId = getLayer_QPDiagramAxis(TrAct, DestBlTabRec.Database)
                         PosLineOben.TransformBy(MoveMat)
 
                         PosLineOben.ColorIndex = TicsColorMinor
 
                         ' The same cut-off as on the left side applies here.
                         If RasterLinesToProfile Then
-                            Dim tmpPos As Point3d = pos1
+                            Dim tmpPos As Point3d = PosLineOben.StartPoint
                             For Each proLine As Polyline In ProfileLines
                                 Dim PointColl As New Point3dCollection()
                                 PosLineOben.IntersectWith(proLine, Intersect.OnBothOperands, PointColl, 0, 0)
@@ -392,7 +395,7 @@ Partial Public Class HMapObjects
                                 End If
                             Next
 
-                            If tmpPos.DistanceTo(pos1) > cTolerance Then
+                            If tmpPos.DistanceTo(PosLineOben.StartPoint) > cTolerance Then
                                 PosLineOben.EndPoint = tmpPos
                             End If
                         End If
@@ -424,13 +427,14 @@ Partial Public Class HMapObjects
                     'Posi Punkte oben
                     pos2 = New Point3d(DiagExtents.MinPoint.X + pDistLeft + RightMajorPos, DiagExtents.MaxPoint.Y, 0)
                     Dim PosLineOben As New Line(pos1, pos2)
+                    PosLineOben.LayerId = getLayer_QPDiagramAxis(TrAct, DestBlTabRec.Database)
                     PosLineOben.TransformBy(MoveMat)
 
                     PosLineOben.ColorIndex = TicsColorMajor
 
                     ' The same cut-off as on the left side applies here.
                     If RasterLinesToProfile Then
-                        Dim tmpPos As Point3d = pos1
+                        Dim tmpPos As Point3d = PosLineOben.StartPoint
                         For Each proLine As Polyline In ProfileLines
                             Dim PointColl As New Point3dCollection()
                             PosLineOben.IntersectWith(proLine, Intersect.OnBothOperands, PointColl, 0, 0)
@@ -441,7 +445,7 @@ Partial Public Class HMapObjects
                             End If
                         Next
 
-                        If tmpPos.DistanceTo(pos1) > cTolerance Then
+                        If tmpPos.DistanceTo(PosLineOben.StartPoint) > cTolerance Then
                             PosLineOben.EndPoint = tmpPos
                         End If
                     End If
