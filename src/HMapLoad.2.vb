@@ -239,6 +239,9 @@ Partial Public Class HMapLoad
                     ' ";DEPTH;COVER;".
                     ZValSLbl = "," & ZValRslt.StringResult.ToUpper.Trim & ","
                     ZValSLbl = ZValSLbl.Replace(",", ";")  'Zeichen in Zeichen konvertieren, kein substring
+                    Do While ZValSLbl.Contains("; ") OrElse ZValSLbl.Contains(" ;")
+                        ZValSLbl = ZValSLbl.Replace("; ", ";").Replace(" ;", ";")
+                    Loop
                     Do While ZValSLbl.Contains(";;")
                         ZValSLbl = ZValSLbl.Replace(";;", ";")  'Zeichen in Zeichen konvertieren, kein substring
                     Loop
@@ -402,7 +405,7 @@ Partial Public Class HMapLoad
                 ' released in Finally.
                 TORTERIOAcBPoly.createBPoly(AcadDoc)
             Catch ex As System.Exception
-
+                MessageAdd2("Unbekannter Fehler", ex, MsgTypes.All, False, Nothing)
             Finally
                 If (DocLock IsNot Nothing) Then
                     DocLock.Dispose()
@@ -424,7 +427,7 @@ Partial Public Class HMapLoad
                 DocLock = AcadDoc.LockDocument()
                 TORTERIOAcKPoly.createKPoly(AcadDoc)
             Catch ex As System.Exception
-
+                MessageAdd2("Unbekannter Fehler", ex, MsgTypes.All, False, Nothing)
             Finally
                 If (DocLock IsNot Nothing) Then
                     DocLock.Dispose()
