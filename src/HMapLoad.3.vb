@@ -302,6 +302,11 @@ Partial Public Class HMapLoad
                                         End If
                                     Catch exExplode As System.Exception
                                         MessageAdd("Fehler bei _EXPLODE von Block Handle: " & Hex(inpBlkRef.Handle.Value) & ", Element nicht ausgewertet!", "TORTERIO.HMap.HMapLoad.HMapCommands.HMapVerkehr_ParkflaechenAnzahlPerRegion")
+                                    Finally
+                                        For Each tmpEcolObj As Autodesk.AutoCAD.DatabaseServices.DBObject In ecol
+                                            tmpEcolObj.Dispose()
+                                        Next
+                                        ecol.Clear()
                                     End Try
 
                                 Else
