@@ -37,6 +37,7 @@ Partial Public Class HMapLoad
     Private Shared pHMapAGMainUI As UC_HMapAGMainUI
     Private Shared pHMapValisUI As UC_ValisMain
 
+    Private Shared pProductNameIndex As Integer = -1
     Private Shared pHMapMainUI_PaletteName As String = "HMap"
     Private Shared pHMapDrawUI_PaletteName As String = ProductDisplayName & "Draw"
     Private Shared pHMapAsciiInOutUI_PaletteName As String = "AsciiInOut"
@@ -60,7 +61,6 @@ Partial Public Class HMapLoad
 
     Private Shared isRegistered As Boolean = True
 
-    Private Shared pProductNameIndex As Integer = -1
     Friend Shared ReadOnly Property ProductDisplayName As String
         Get
             ' The index is fixed on first read: 0 by default, 1 when ModuleUse_Autograf is set.
@@ -517,6 +517,7 @@ Partial Public Class HMapLoad
                 End If
 
             Catch ex As System.Exception
+                AcSendMessage("Unbekannter Fehler: " & ex.Message)
             Finally
                 ' The transaction is never committed, so nothing is written to the drawing.
                 If tr IsNot Nothing Then
@@ -567,6 +568,7 @@ Partial Public Class HMapLoad
                 End If
 
             Catch ex As System.Exception
+                AcSendMessage("Unbekannter Fehler: " & ex.Message)
             Finally
                 If tr IsNot Nothing Then
                     tr.Dispose()
