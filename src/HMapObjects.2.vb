@@ -167,7 +167,7 @@ Partial Public Class HMapObjects
             deleteSigLines(TrAct, AcadDoc)
             If Not createSigLines(TrAct, AcadDoc) Then
                 MessageAdd("Es konnten keine Signaturlinien generiert werden", "TORTERIO.HMap.HMapObjects.HMapSigMauer.saveCacheData", Nothing, MsgTypes.All, False, Nothing)
-                Exit Function
+                Return False
             End If
 
             Dim codes(2) As Short
@@ -374,7 +374,8 @@ Partial Public Class HMapObjects
                     result = MySig
                 End If
             Catch ex As Exception
-
+                MessageAdd("Erzeugung der Mauersignatur wurde abgebrochen", "TORTERIO.HMap.HMapObjects.HMapSigMauer.createSig", ex, MsgTypes.All, False, Nothing)
+                If Not twoK AndAlso Not BorderEntity2 Is Nothing AndAlso Not BorderEntity2.IsErased Then BorderEntity2.Erase(True)
             End Try
             Return result
         End Function

@@ -74,7 +74,7 @@ Partial Public Class HMapObjects
             If Not pBorderObjID1.IsValid OrElse Not pBorderObjID2.IsValid Then Exit Function
             If Not createSigLines(TrAct, AcadDoc) Then
                 MessageAdd("Es konnten keine Signaturlinien generiert werden", "TORTERIO.HMap.HMapObjects.HMapSigTreppe.saveCacheData", Nothing, MsgTypes.All, False, Nothing)
-                Exit Function
+                Return False
             End If
             Try
                 Dim codes() As Short = {1001, 1071, 1070}
@@ -116,6 +116,7 @@ Partial Public Class HMapObjects
                 MySig.pBorderObjID2 = Crv2.ObjectId
                 If MySig.saveCacheData(TrAct, AcadDoc) Then createSig = MySig
             Catch ex As Exception
+                MessageAdd("Erzeugung der Treppensignatur wurde abgebrochen", "TORTERIO.HMap.HMapObjects.HMapSigTreppe.createSig", ex, MsgTypes.All, False, Nothing)
             End Try
         End Function
 #End Region
