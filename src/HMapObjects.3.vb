@@ -203,6 +203,8 @@ Partial Public Class HMapObjects
                     ' have already been deleted at this point even when the result is False.
                     FuncOK = True
                 End If
+                Crv1.Dispose()
+                Crv2.Dispose()
                 If My.Settings.HMapDebugOutput Then
                     AcSendMessage(" finished", bSpace:=True, bTrim:=False)
                 End If
@@ -372,6 +374,7 @@ Partial Public Class HMapObjects
                 Else
                     TORTERIOMessaging.MessageAdd("Es konnten keine Signaturlinien generiert werden", _
                             "TORTERIO.HMap.HMapObjects.HMapSigZaun.saveCacheData", Nothing, TORTERIOMessaging.MsgTypes.Exception)
+                    FuncOK = False
                 End If
 
             End If
@@ -405,7 +408,8 @@ Partial Public Class HMapObjects
                         "TORTERIO.HMap.HMapObjects.HMapSigZaun.createSig", Nothing, TORTERIOMessaging.MsgTypes.TempStatus)
                 End If
             Catch ex As System.Exception
-
+                TORTERIOMessaging.MessageAdd("Erzeugen der Signatur wurde abgebrochen", _
+                    "TORTERIO.HMap.HMapObjects.HMapSigZaun.createSig", ex, TORTERIOMessaging.MsgTypes.Exception)
             End Try
 
             Return functionReturnValue
