@@ -437,6 +437,8 @@ Partial Public Class HMapObjects
 
 			End If
 
+			If myAlignCurveProj IsNot Nothing Then myAlignCurveProj.Dispose()
+
 			Return CurSects
 
 		End Function
