@@ -680,7 +680,7 @@ Partial Public Class HMapObjects
         Public Overloads Function getCacheData(ByRef TrAct As ACADDB.Transaction, ByRef AcadDoc As ACADCore.ApplicationServices.Document, ByVal ReInit As Boolean) As Boolean
 
             Dim ret As Boolean = False
-            If getAllGeom(TrAct, AcadDoc, ReInit) Then
+            If getAllGeom(TrAct, AcadDoc, ReInit) AndAlso Not pDispLines Is Nothing AndAlso pDispLines.Count > 0 Then
                 ' Alle Eigenschaftswerte eintragen (aber nur die Object-eigenschaften - die Properties sollten Objektunabhängig sein)
                 Dim testobj As ACADDB.DBObject = TORTERIOAcadConn.TORTERIOAcTools.getObjectByObjectID(TrAct, pDispLines.Item(0), ACADDB.OpenMode.ForRead)
                 If Not testobj Is Nothing AndAlso Not testobj.XData Is Nothing Then
