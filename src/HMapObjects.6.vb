@@ -78,6 +78,7 @@ Partial Public Class HMapObjects
 
         End If
 
+        ACurve.Dispose()
         ' Returns Nothing, not an empty list, when the section line yields no terrain points.
         Return RetSorList
 
@@ -227,7 +228,7 @@ Partial Public Class HMapObjects
         ElseIf DxfEntTypeStr = GetType(Polyline2d).Name Then
           Dim plFliess As Polyline2d = DxfEnt
           For Each objId_Vertex2d As ObjectId In plFliess
-            Dim VertexDxfEnt As Vertex2d = TrAct.GetObject(objId_Vertex2d, OpenMode.ForWrite)
+            Dim VertexDxfEnt As Vertex2d = TrAct.GetObject(objId_Vertex2d, OpenMode.ForRead)
             Dim staElev As projectedGeomPoint = projectedGeomPoint.getStaElev(VertexDxfEnt.Position, profile)
             If Not pGeomPoints.ContainsKey(staElev.Sta) Then
               pGeomPoints.Add(staElev.Sta, staElev)
@@ -249,8 +250,8 @@ Partial Public Class HMapObjects
           Dim staElev1 As projectedGeomPoint = projectedGeomPoint.getStaElev(DxfLine.StartPoint, profile)
           Dim staElev2 As projectedGeomPoint = projectedGeomPoint.getStaElev(DxfLine.EndPoint, profile)
           pGeomPoints.Add(staElev1.Sta, staElev1)
-          ' A line whose two ends project to the same station makes the second Add throw.
-          pGeomPoints.Add(staElev2.Sta, staElev2)
+          ' A line whose two ends project to the same station keeps only its start point.
+          If Not pGeomPoints.ContainsKey(staElev2.Sta) Then pGeomPoints.Add(staElev2.Sta, staElev2)
 
         ElseIf DxfEntTypeStr = GetType(DBText).Name Then
           Dim DxfText As DBText = DxfEnt
@@ -376,7 +377,7 @@ Partial Public Class HMapObjects
         pManPnt = ObjID
         ' isValid stays False when the conversion reports failure.
         If getProfCoord(ProfObj, PntCAD, tmpX, tmpZ) Then
-          pDist0 = tmpX
+          pDist0 = tmpX - ProfObj.StationBaseOffset
           pHeight = tmpZ
           pCadCoordOK = False
           pIsValid = True
@@ -489,6 +490,7 @@ Partial Public Class HMapObjects
           Dim dY As Double = PntCAD.Y - ProfObj.pInsPntPrev.Y
           Station = (dX / ProfObj.pScaleXPrev) / ProfObj.pScaleAllPrev + ProfObj.StationBaseOffset
           Height = (dY / ProfObj.pScaleYPrev) / ProfObj.pScaleAllPrev + ProfObj.pBaseHeightPrev
+          retVal = True
 
         Catch ex As Exception
 
@@ -527,7 +529,7 @@ Partial Public Class HMapObjects
         Return retval
       End Function
       Friend Shared Function createPntLines(ByRef TrAct As Transaction, ByRef AcadDoc As Document, ByRef ModSp As BlockTableRecord, ByRef ProfObj As HMapProfile, ByRef LayID As ObjectId, ByRef ObjIDs As ObjectIdCollection, GeomPnt As projectedGeomPoint) As Boolean
-        Dim retval As Boolean = True
+        Dim retval As Boolean = False
         Try
           Dim vertexPoint As Point3d = projectedGeomPoint.getXYZ(GeomPnt, ProfObj)
           If ProfObj.pPntLineXShow Then
