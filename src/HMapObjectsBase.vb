@@ -523,6 +523,7 @@ Partial Public Class HMapObjects
                 Next
             End If
 
+            If polProjected IsNot Nothing Then polProjected.Dispose()
             Return pNewCrossSections
         End Function
 
@@ -689,7 +690,7 @@ Partial Public Class HMapObjects
         End Property
 
         <Browsable(True), _
-            DefaultValue(100.0), _
+            DefaultValue(1000.0), _
             DisplayName("Maßstab Länge"), _
             Description("Längenmaßstab 1:xxx"), _
             Category("HMapProfil-Maßstab")> _
