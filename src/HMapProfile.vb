@@ -145,7 +145,7 @@ Partial Public Class HMapObjects
                                         Me.pBandOffset = CDbl(typArray(lngCheckValueIndex1 + 2).Value)   'Studie Höhenbalken, 17.12.2013
                                         Me.pBandBaseBlockName = CStr(typArray(lngCheckValueIndex1 + 3).Value)
                                         Me.pBandPntBlockNameDGM = CStr(typArray(lngCheckValueIndex1 + 4).Value)
-                                        Me.pPntTextScaleLTG = CDbl(typArray(iCount + 5).Value)
+                                        Me.pPntTextScaleLTG = My.Settings.HMapPro_PntTextScaleLTG
 
                                     Else
                                         'vorhandene Werte laden
@@ -194,6 +194,7 @@ Partial Public Class HMapObjects
                                         Me.PntLineRasterXCUT = CShort(typArray(lngCheckValueIndex + 4).Value)
                                         Me.pBandPntBlockNameLTG = typArray(lngCheckValueIndex + 5).Value.ToString
                                         Me.pBandPntBlockNameINTERVAL = typArray(lngCheckValueIndex + 6).Value.ToString
+                                        Me.pPntTextScaleLTG = CDbl(typArray(lngCheckValueIndex + 7).Value)
                                     Else
                                         Me.pPntLineRasterXShow = My.Settings.HMapPro_PntLineRasterXShow
                                         Me.pPntLineRasterYShow = My.Settings.HMapPro_PntLineRasterYShow

@@ -194,6 +194,21 @@ Public Class TerrainTests
     End Sub
 
     <Fact>
+    Public Sub C45_ProfileUpdateKeepsItsPointTextScale()
+        WithDgm()
+        Try
+            TestHost.Setting("HMapPro_PntTextScaleLTG") = 2.0
+            Click("CMD_AcadProfil_CreationTools1", "1A0", "Gelaende", "40,0")
+        Finally
+            TestHost.Setting("HMapPro_PntTextScaleLTG") = 1.0
+        End Try
+        ' the update reads the profile's data back and writes it again: the stored text scale, not the overall scale
+        Click("CMD_AcadProfil_CreationTools0", ProfileLines()(0).Handle.ToString)
+        Dim xd = ProfileLines()(0).XData.AsArray().ToList()
+        Assert.Equal(2.0, CDbl(xd(xd.FindIndex(Function(v) CStr(v.Value) = "Add02 {") + 7).Value))
+    End Sub
+
+    <Fact>
     Public Sub C50_CrossSectionDiagramPerStation()
         WithDgm()
         Assert.DoesNotContain("Linientyp nicht geladen", Click("CMD_AcadCrossSectionView_CreationTools1", "1A0", "0", "18", "5", "3", "3", "0,-50"))
