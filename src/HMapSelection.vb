@@ -100,7 +100,7 @@ Imports Autodesk.Civil
         End If
         If Not pSelObjs_VerkParkplatzFlaeche Is Nothing Then
             pSelObjs_VerkParkplatzFlaeche.Clear()
-            pSelObjs_VerkFlaeche = Nothing
+            pSelObjs_VerkParkplatzFlaeche = Nothing
         End If
         If Not pSelObjs_CivilAlignment Is Nothing Then
             pSelObjs_CivilAlignment.Clear()
@@ -129,6 +129,10 @@ Imports Autodesk.Civil
         If Not pSelObjs_BCDGM Is Nothing Then
             pSelObjs_BCDGM.Clear()
             pSelObjs_BCDGM = Nothing
+        End If
+        If Not pSelObjs_RasterDgm Is Nothing Then
+            pSelObjs_RasterDgm.Clear()
+            pSelObjs_RasterDgm = Nothing
         End If
     End Sub
 
@@ -460,6 +464,7 @@ Imports Autodesk.Civil
                     ' Commit is reached only when every object saved without an exception.
                     ' Disposing an uncommitted transaction in Finally discards its changes.
                     Trans.Commit()
+                    saveObjectProperties = True
                     'Refresh screen to show the modifications
                     AcadDocHandler.AcadDocED.UpdateScreen()
                 Catch ex As System.Exception
@@ -619,6 +624,9 @@ Imports Autodesk.Civil
                             Case GetType(HMapVerkFlaeche).ToString
                                 Dim TmpVerkFlaeche As HMapVerkFlaeche = DirectCast(TmpObj, HMapVerkFlaeche)
                                 If Not TmpVerkFlaeche Is Nothing Then : TmpVerkFlaeche.saveCacheData(TrAct, AcadDoc) : End If
+                            Case GetType(HMapVerkParkplatzFlaeche).ToString
+                                Dim TmpVerkParkplatzFlaeche As HMapVerkParkplatzFlaeche = DirectCast(TmpObj, HMapVerkParkplatzFlaeche)
+                                If Not TmpVerkParkplatzFlaeche Is Nothing Then : TmpVerkParkplatzFlaeche.saveCacheData(TrAct, AcadDoc) : End If
                         End Select
                     Next
                 Catch ex As System.Exception
