@@ -79,8 +79,8 @@ Partial Public Class HMapObjects
 		End Function
 
 		Public Function saveCacheData(ByRef TrAct As Transaction, ByRef AcadDoc As Document) As Boolean
-			' Stays True when the borders are invalid or no lines were built. Only an
-			' exception while writing xdata sets False.
+			' Stays True when the borders are invalid. No lines built or an exception
+			' while writing xdata sets False.
 			saveCacheData = True
 			'write xdata, if any
 			If pBorderObjID1.IsValid AndAlso pBorderObjID2.IsValid Then
@@ -171,6 +171,7 @@ Partial Public Class HMapObjects
 					End Try
 				Else
 					TORTERIOMessaging.MessageAdd("Es konnten keine Signaturlinien generiert werden", "TORTERIO.HMap.HMapObjects.HMapSigBoesch.saveCacheData", Nothing, TORTERIOMessaging.MsgTypes.Err_Exception, False, Nothing)
+					saveCacheData = False
 				End If
 			End If
 		End Function
@@ -201,6 +202,7 @@ Partial Public Class HMapObjects
 					End If
 				End If
 			Catch ex As Exception
+				TORTERIOMessaging.MessageAdd("Erzeugen der Signatur wurde abgebrochen", "TORTERIO.HMap.HMapObjects.HMapSigBoesch.createSig", ex, TORTERIOMessaging.MsgTypes.Err_Exception, False, Nothing)
 			End Try
 		End Function
 
@@ -286,9 +288,8 @@ Partial Public Class HMapObjects
 							Loop
 							Dim delta As Double = endAngleReal - startAngleReal
 							If delta > Math.PI Then delta -= Math.PI * 2
-							' Divided by Count rather than Count-1, so the last line turns
-							' delta*(Count-1)/Count.
-							changeAngleReal = delta / pointsVirt.Count
+							' Divided by Count-1, so the last line turns the full delta.
+							changeAngleReal = delta / (pointsVirt.Count - 1)
 						ElseIf pCalcType = CalcTypes.variabel Then
 							pointsReal = TORTERIOAcadConn.TORTERIOCurveSegmented.CurveToPoints(TrAct, pBorderObjID2, pointsVirt.Count - 1, False)
 							' Reverses the bottom points when the edges run opposite, so index

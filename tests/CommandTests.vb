@@ -261,6 +261,32 @@ Public Class CommandTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub Boesch_LastFallLinePointsToTheEndOfTheBottomEdge()
+        Dim doc = OpenWithSymbols("cmd_points.dxf")
+        Try
+            TestHost.Setting("HMapSig_BoeschCalcType") = 1
+            TestHost.Setting("HMapSig_BoeschStep") = 0
+            Using tr As Transaction = doc.Database.TransactionManager.StartTransaction()
+                Dim bottom As Polyline = CType(tr.GetObject(Obj(Of Polyline)(doc, "F3").ObjectId, OpenMode.ForWrite), Polyline)
+                bottom.SetPointAt(0, New Point2d(5, 15))
+                bottom.SetPointAt(1, New Point2d(15, 10))
+                tr.Commit()
+            End Using
+            TestHost.Type("AG_BOESCH", "F2", "F3")
+            Dim sig = All(Of BlockReference)(doc).Single(Function(b) BlockName(b).StartsWith("HMapBoesch", StringComparison.OrdinalIgnoreCase))
+            Using tr As Transaction = doc.Database.TransactionManager.StartTransaction()
+                Dim btr As BlockTableRecord = CType(tr.GetObject(sig.BlockTableRecord, OpenMode.ForRead), BlockTableRecord)
+                ' the line from the top edge's end (20,20) turns the full way, towards the bottom edge's end (15,10)
+                Dim last As Line = btr.Cast(Of ObjectId).Select(Function(id) CType(tr.GetObject(id, OpenMode.ForRead), Line)).Single(Function(l) (l.StartPoint + sig.Position.GetAsVector).DistanceTo(New Point3d(20, 20, 0)) < 0.000001)
+                Assert.Equal(Deg(Math.Atan2(-10, -5)), Deg(Math.Atan2(last.EndPoint.Y - last.StartPoint.Y, last.EndPoint.X - last.StartPoint.X)), 3)
+            End Using
+        Finally
+            TestHost.Setting("HMapSig_BoeschCalcType") = 0
+            TestHost.Setting("HMapSig_BoeschStep") = 1
+        End Try
+    End Sub
+
     Private Shared Function SigLineCount(ByVal br As BlockReference) As Integer
         Using tr As Transaction = br.Database.TransactionManager.StartTransaction()
             Dim btr As BlockTableRecord = CType(tr.GetObject(br.BlockTableRecord, OpenMode.ForRead), BlockTableRecord)
