@@ -895,9 +895,9 @@ Public Class HMapSurveyCoding
                             If sConfigFileContent.Replace(vbCr, "").Replace(vbLf, "").Length <= 0 Then
                                 MsgBsc.MessageAdd("ConfigFile '" & FullFileName & "' leer", "TORTERIO.HMap.HMapSurveyCoding.CodeDefItem.readConfigFile", Nothing, MsgBsc.MsgTypes.Error, False, Nothing)
                             Else
-                                ' LF characters are removed and the text is split on CR, so a CRLF
-                                ' file gives one entry per line.
-                                Dim sConfigFileLines() As String = sConfigFileContent.Replace(vbLf, "").Split(vbCr)
+                                ' CRLF and CR are turned into LF and the text is split on LF, so
+                                ' CRLF, CR-only and LF-only files give one entry per line.
+                                Dim sConfigFileLines() As String = sConfigFileContent.Replace(vbCrLf, vbLf).Replace(vbCr, vbLf).Split(vbLf)
                                 If sConfigFileLines.Length <= 0 Then
                                     MsgBsc.MessageAdd("ConfigFile '" & FullFileName & "' leer", "TORTERIO.HMap.HMapSurveyCoding.CodeDefItem.readConfigFile", Nothing, MsgBsc.MsgTypes.Error, False, Nothing)
                                 Else

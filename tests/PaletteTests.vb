@@ -339,6 +339,15 @@ Public Class PaletteTests
     End Sub
 
     <Fact>
+    Public Sub C29_CodeListWithLineFeedsOnlyGivesTheSameCodes()
+        Dim crlf As String = Path.Combine(TestHost.OutDir, "HMapNET", "HMapCodeLists", "HMap_Vermessung.csv")
+        Dim lf As String = Path.Combine(TestHost.OutDir, "HMap_Vermessung_lf.csv")
+        File.WriteAllText(lf, File.ReadAllText(crlf).Replace(vbCrLf, vbLf))
+        Dim expected As Integer = HMapSurveyCoding.CodeDefItem.readConfigFile(crlf, False, True).Count
+        Assert.Equal(expected, HMapSurveyCoding.CodeDefItem.readConfigFile(lf, False, True).Count)
+    End Sub
+
+    <Fact>
     Public Sub C74_C75_C76_SelectedSignatureEditedInTheGridAndSavedAsDefault()
         Dim doc = Open("pal_edges.dxf")
         Click("CMD_AcadSig_Zaun0", "A3")
