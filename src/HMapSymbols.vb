@@ -166,7 +166,7 @@ Public Class HMapSymbols
                 End If
                 Dim aType2BlockGroup As Type2BlockGroups
                 If (BlockGroups.Contains("TORTERIOKey_" + aType2Block.GroupName.Trim.ToUpper)) Then
-                    aType2BlockGroup = CType(BlockGroups("TORTERIOKey_" + aType2Block.GroupName.ToUpper), Type2BlockGroups)
+                    aType2BlockGroup = CType(BlockGroups("TORTERIOKey_" + aType2Block.GroupName.Trim.ToUpper), Type2BlockGroups)
                 Else
                     aType2BlockGroup = New Type2BlockGroups()
                     aType2BlockGroup.GroupName = aType2Block.GroupName
@@ -327,8 +327,8 @@ Public Class HMapSymbols
         If (BlockName IsNot Nothing) AndAlso (BlockName.Length > 0) Then
             If (HMapBlockInfos.Contains("TORTERIOKey_" + BlockName.ToUpper)) Then
                 With CType(HMapBlockInfos("TORTERIOKey_" + BlockName.ToUpper), Type2Block)
-                    If (HMapBlockGroups.Contains("TORTERIOKey_" + .GroupName)) Then
-                        getPointGroup = CType(HMapBlockGroups("TORTERIOKey_" + .GroupName.ToUpper), Type2BlockGroups)
+                    If (HMapBlockGroups.Contains("TORTERIOKey_" + .GroupName.Trim.ToUpper)) Then
+                        getPointGroup = CType(HMapBlockGroups("TORTERIOKey_" + .GroupName.Trim.ToUpper), Type2BlockGroups)
                     End If
                 End With
             End If
