@@ -220,6 +220,7 @@ Public Class VApplication
         End If
 
       Catch ex As Exception
+        TORTERIOMessaging.MessageAdd2("Error updating Valis GIS point scale", ex)
 
       Finally
         If Not acadTrans Is Nothing Then
@@ -274,6 +275,7 @@ Public Class VApplication
         End If
 
       Catch ex As Exception
+        TORTERIOMessaging.MessageAdd2("Error updating Valis display items", ex)
 
       Finally
         If Not acadTrans Is Nothing Then
