@@ -11,9 +11,9 @@ Public Class VDbTables
             Dim DBConn As ValisDbConnect = ValisDbConnect.getDbConnMaster(resetConnection, outputMsgBox, outputErrMsg)
             If Not DBConn Is Nothing Then
 
-                ' The cache is reused only while getDbId() equals the VID cached at the last read
+                ' The cache is reused only while VID equals the VID cached at the last read
                 ' and the connection IP is unchanged; resetConnection always forces a new read.
-                Dim tmp_Is_a_Cached_Result As Boolean = (UC_ValisMain.SharedInstance.getDbId() = pAllTableNamesCached_forVID AndAlso DBConn.DBConnIP = pAllTableNamesCached_forIP)
+                Dim tmp_Is_a_Cached_Result As Boolean = (VID = pAllTableNamesCached_forVID AndAlso DBConn.DBConnIP = pAllTableNamesCached_forIP)
                 If resetConnection Then tmp_Is_a_Cached_Result = False
                 If Not tmp_Is_a_Cached_Result Then
                     ' The cache is cleared before querying, so a failed or empty read leaves
@@ -31,10 +31,9 @@ Public Class VDbTables
                             Dim TbName As String = r("TABLE_NAME").ToString()
                             If TbName Like FilterMask Then
                                 Dim nextItem As New VDbTableItem(r)
-                                ' The key is the table name, so each table may appear in only one
-                                ' row. A second row for the same table makes Add throw, and the
-                                ' Catch below handles it.
-                                Result.Add(nextItem.Key, nextItem)
+                                ' The key is the table name. A table with both columns has two
+                                ' rows; its item already covers both, so the second row is skipped.
+                                If Not Result.ContainsKey(nextItem.Key) Then Result.Add(nextItem.Key, nextItem)
                             End If
                         Next
                         ' The cache is filled only after a read that returned rows.
@@ -51,6 +50,7 @@ Public Class VDbTables
                 If outputMsgBox Then MsgBox("Fehler beim Einlesen der Liste der Datentabellen aus DB")
             End If
         Catch ex As Exception
+            Result = Nothing
             If outputErrMsg Then TORTERIO.TORTERIOTools.TORTERIOMessaging.MessageAdd2("Fehler beim Einlesen der Liste der Datentabellen aus DB", ex)
             If outputMsgBox Then MsgBox("Fehler beim Einlesen der Liste der Datentabellen aus DB")
         End Try
@@ -108,7 +108,7 @@ Public Class VDbTables
     Private Shared pAllTableNamesCached_forIP As String = ""
     Private Shared pAllTableNamesCached_forVID As Integer = -1
     ''' <summary>
-    ''' One row of the column query: a table name plus the single column that matched.
+    ''' One table of the column query: a table name plus the columns that matched.
     ''' </summary>
     Public Class VDbTableItem
         Private pTableName As String
@@ -119,9 +119,18 @@ Public Class VDbTables
         Private pHasColumnSEGMENT_ID As Boolean = False
         Public Sub New(ByRef Row As DataRow)
             pTableName = Row("TABLE_NAME").ToString()
-            ' Each row carries one column name, so at most one of the two flags is true per item.
+            ' Each row carries one column name; the other rows of the same table are read too,
+            ' so both flags can be true per item.
             pHasColumnLAYER = (Row("COLUMN_NAME").ToString().ToUpper() = "LAYER")
             pHasColumnSEGMENT_ID = (Row("COLUMN_NAME").ToString().ToUpper() = "SEGMENT_ID")
+            If Row.Table IsNot Nothing Then
+                For Each other As DataRow In Row.Table.Rows
+                    If other("TABLE_NAME").ToString() = pTableName Then
+                        If other("COLUMN_NAME").ToString().ToUpper() = "LAYER" Then pHasColumnLAYER = True
+                        If other("COLUMN_NAME").ToString().ToUpper() = "SEGMENT_ID" Then pHasColumnSEGMENT_ID = True
+                    End If
+                Next
+            End If
             ' "V_12_WEGE_ALT" gives part 1 = "12", and Mid from 2+4 = 6 gives "WEGE_ALT".
             Dim TbNameParts() As String = pTableName.Split("_")
             pTableVID = TbNameParts(1)
