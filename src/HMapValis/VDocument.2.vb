@@ -152,6 +152,7 @@ Partial Public Class VDocument
                     If useConnOpen Then
                         oraConnMaster = ValisDbConnect.getData2_ConnOpen(False, False, True)
                     End If
+                    Try
 
                     If useTaskAsync Then 'im Thread 
                         Dim dictTasks As New Dictionary(Of String, Task(Of DataTable))
@@ -165,6 +166,7 @@ Partial Public Class VDocument
                         Dim endTimeA As Date = Now
                         Debug.Print("DbQueryTimeA vor WaitAll: " & (endTimeA - startTime).TotalSeconds.ToString)
                         Task.WaitAny(dictTasks.Item("PUNKT"))
+                        dtPkt = dictTasks.Item("PUNKT").Result
                         dictTasks.Add("SYMBOL", Task.Run(Function() getDbContentSymbolsForPoints(dtPkt, tabNameSym, Nothing, False)))
                         Task.WaitAll(dictTasks.Values.ToArray)
                         Dim endTimeB As Date = Now
@@ -206,9 +208,11 @@ Partial Public Class VDocument
                     TORTERIOAcConn.AcSendMessage("DbQueryTime1: " & (endTime - startTime).TotalSeconds.ToString)
                     Debug.Print("XXX")
 
+                    Finally
                     If Not oraConnMaster Is Nothing AndAlso Not oraConnMaster.OraConnMaster Is Nothing Then
                         If oraConnMaster.OraConnMaster.State = ConnectionState.Open Then oraConnMaster.OraConnMaster.Close()
                     End If
+                    End Try
 
                 ElseIf queryOk AndAlso AskWithFilter Then
                     If showDebugger Then TORTERIOAcConn.AcSendMessage(vbNewLine & "Abfragen (mit Filter) starten ...")
@@ -411,6 +415,7 @@ Partial Public Class VDocument
                             For Each drSym As DataRow In dtSym.Rows
                                 Dim hookId As Integer = Convert.ToInt32(drSym.Item("HOOK_ID"))
                                 Dim drHook As DataRow = dtPktGIS.Rows.Find(hookId)
+                                If drHook Is Nothing Then Continue For
                                 Dim entHandle As Object = drHook.Item("V_ObjID")
                                 Dim entId As ObjectId = If(entHandle Is Nothing, Nothing, CType(entHandle, ObjectId))
                                 Dim ent As Entity = CType(tr.GetObject(CType(entId, ObjectId), OpenMode.ForWrite), Entity)
