@@ -454,7 +454,7 @@ Partial Public Class VDocument
       End If
 
     Catch ex As Exception
-      MessageAdd2("Keine Valis-Gis-Elemente vorhanden.")
+      MessageAdd2("Fehler beim Erstellen der Valis-DispRep-Elemente: " & ex.Message)
       OK = False
     End Try
 
