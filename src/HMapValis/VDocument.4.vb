@@ -121,9 +121,9 @@ Namespace HMapValis
                                 ' before saveGisValuesToEntity writes to it.
                                 TrAct.AddNewlyCreatedDBObject(InsertPos, True)
 
-                                ' A failed value write stops the remaining rows, but the function
-                                ' still returns True.
-                                If saveGisValuesToEntity(TrAct, InsertPos, AktRow, VEntType.GIS_Punkt) = False Then Exit For
+                                ' A failed value write stops the remaining rows, and the function
+                                ' returns False.
+                                If saveGisValuesToEntity(TrAct, InsertPos, AktRow, VEntType.GIS_Punkt) = False Then Return False
 
                             Else
                                 ' if InsertBlockInLayout is nothing:
