@@ -170,8 +170,8 @@ Namespace HMapValis
                         Dim TSortedTable = TView.ToTable(True, {"TableNameMain"})
                         Dim TableMainArr() As String = (From myrow In TSortedTable Select myrow.Field(Of String)("TableNameMain")).ToArray
 
-                        ' TypeID lives outside the loop. An unknown main table name keeps the
-                        ' TypeID of the previous pass, or -1 on the first pass.
+                        ' TypeID lives outside the loop. An unknown main table name is reported
+                        ' and its linked data is not queried.
                         Dim TypeID As Integer = -1
 
                         For Each TempMainTable As String In TableMainArr
@@ -187,6 +187,7 @@ Namespace HMapValis
 
                                 Case Else
                                     TORTERIO.TORTERIOTools.TORTERIOMessaging.MessageAdd2("Fehler bei Objekttyp-ID für Tabellenname: '" & TempMainTable & "'", Nothing, TORTERIO.TORTERIOTools.TORTERIOMessaging.MsgTypes.Err_unexp_exc, False, Nothing)
+                                    Continue For
 
                             End Select
 
@@ -242,11 +243,11 @@ Namespace HMapValis
                         Dim list = From tRow In TempTable Group tRow By TableName = tRow.Field(Of String)("TableName") Into Group Select TableName, Anzahl = Group.Count
 
 
-                        Dim sortedlist = From g In list Order By g.TableName
+                        Dim sortedlist = (From g In list Order By g.TableName).ToList
                         Dim SortedHits As New List(Of String)
 
                         For N As Integer = 0 To sortedlist.Count - 1
-                            COMBDest.Items.Add(list(N).TableName & " (" & list(N).Anzahl.ToString & ")")
+                            COMBDest.Items.Add(sortedlist(N).TableName & " (" & sortedlist(N).Anzahl.ToString & ")")
                         Next
                         ' Tag is filled before SelectedIndex is set, because setting the index
                         ' raises SelectedIndexChanged.
@@ -376,6 +377,7 @@ Namespace HMapValis
 
                     tstamp = Now
 
+                    Dim SaveFailed As Boolean = False
                     For Each myrow As DataRow In SourceTB.Rows
                         Dim NewExec As Boolean = True
                         If ExistisTab Then
@@ -396,31 +398,37 @@ Namespace HMapValis
                             Dim RegLine As Boolean = True
                             Dim polycurve2d As Curve
                             polycurve2d = createPolyline2DFromGrafik(myrow, PointsTB)
-                            ' SetDatabaseDefaults resets the layer, so LayerId must be assigned
-                            ' after it.
-                            polycurve2d.SetDatabaseDefaults()
-                            polycurve2d.LayerId = LayID
-
-                            ' PLAN 0 and 3 go to model space, and 2 goes to the layout's paper
-                            ' space. PLAN 1, or PLAN 2 without a VLayout, leaves TargetSpace
-                            ' empty. A DBNull or non-numeric PLAN throws, and then the function
-                            ' returns False with earlier lines already appended in the caller's
-                            ' transaction.
-                            Dim SpaceTyp As Integer = Convert.ToInt32(myrow("PLAN"))
+                            Dim SpaceTyp As Integer
                             Dim TargetSpace As BlockTableRecord = Nothing
-                            Select Case SpaceTyp
-                                Case 0 : TargetSpace = ModSp
-                                Case 1 : TargetSpace = Nothing
-                                Case 2
-                                    If Not VLayout Is Nothing Then
-                                        TargetSpace = VLayout.getPaperSpaceBlRef(TrAct, OpenMode.ForWrite)
-                                        ' The curve is moved into layout coordinates before it is
-                                        ' appended.
-                                        VLayout.transformEntToLayoutCoords(CType(polycurve2d, Entity), SpaceTyp)
+                            Try
+                                ' SetDatabaseDefaults resets the layer, so LayerId must be assigned
+                                ' after it.
+                                polycurve2d.SetDatabaseDefaults()
+                                polycurve2d.LayerId = LayID
 
-                                    End If
-                                Case 3 : TargetSpace = ModSp
-                            End Select
+                                ' PLAN 0 and 3 go to model space, and 2 goes to the layout's paper
+                                ' space. PLAN 1, or PLAN 2 without a VLayout, leaves TargetSpace
+                                ' empty. A DBNull or non-numeric PLAN throws, and then the function
+                                ' returns False with earlier lines already appended in the caller's
+                                ' transaction.
+                                SpaceTyp = Convert.ToInt32(myrow("PLAN"))
+                                Select Case SpaceTyp
+                                    Case 0 : TargetSpace = ModSp
+                                    Case 1 : TargetSpace = Nothing
+                                    Case 2
+                                        If Not VLayout Is Nothing Then
+                                            TargetSpace = VLayout.getPaperSpaceBlRef(TrAct, OpenMode.ForWrite)
+                                            ' The curve is moved into layout coordinates before it is
+                                            ' appended.
+                                            VLayout.transformEntToLayoutCoords(CType(polycurve2d, Entity), SpaceTyp)
+
+                                        End If
+                                    Case 3 : TargetSpace = ModSp
+                                End Select
+                            Catch
+                                If Not polycurve2d Is Nothing Then polycurve2d.Dispose()
+                                Throw
+                            End Try
                             If Not TargetSpace Is Nothing Then
                                 ' AppendEntity must precede AddNewlyCreatedDBObject, and both
                                 ' precede the XData save.
@@ -429,8 +437,9 @@ Namespace HMapValis
 
                                 'und GIS-Daten zuweisen
                                 If Not saveGisValuesToEntity(TrAct, CType(polycurve2d, Entity), myrow, VDocument.VEntType.GIS_Grafik) Then
-                                    ' A failed XData save stops drawing the remaining rows, but
-                                    ' ret is still set to True below.
+                                    ' A failed XData save stops drawing the remaining rows, and
+                                    ' False is returned.
+                                    SaveFailed = True
                                     Exit For
                                 End If
 
@@ -445,7 +454,7 @@ Namespace HMapValis
 
                     Debug.Print("TimeLap02: " & (Now - tstamp).TotalSeconds.ToString & "s ... insert block incl XRecord (2).")
 
-                    ret = True
+                    ret = Not SaveFailed
 
                 Catch ex As Exception
                     TORTERIO.TORTERIOTools.TORTERIOMessaging.MessageAdd2("Unbekannter Fehler bei 'Linien darstellen'.", ex, TORTERIO.TORTERIOTools.TORTERIOMessaging.MsgTypes.Err_unexp_exc, False, Nothing)
