@@ -172,7 +172,7 @@ Partial Public Class VDocument
                         Case "Int32[]", "Int64[]", "Integer[]"
                             ' Arrays are joined with ";", e.g. {3, 5, 8} becomes "3;5;8"; the
                             ' reader splits on the same character.
-                            XValue = col.ColumnName & ":::" & String.Join(";", CType(RowCellValueTest, Integer()).ToArray)
+                            XValue = col.ColumnName & ":::" & String.Join(";", CType(RowCellValueTest, Array).Cast(Of Object)())
 
                         Case "Double[]"
                             XValue = col.ColumnName & ":::" & String.Join(";", CType(RowCellValueTest, Double()).ToArray)
@@ -292,10 +292,14 @@ Partial Public Class VDocument
                                     Case "Decimal", "Double"
                                         newRow(col.ColumnName) = CDbl(data(1))
                                     Case "Int32", "Int64", "Integer"
-                                        newRow(col.ColumnName) = CInt(data(1))
-                                    Case "Int32[]", "Int64[]", "Integer[]"
+                                        newRow(col.ColumnName) = CLng(data(1))
+                                    Case "Int32[]", "Integer[]"
                                         If String.IsNullOrWhiteSpace(data(1)) = False Then
                                             newRow(col.ColumnName) = Array.ConvertAll(CStr(data(1)).Split({";"c}), Function(str) Integer.Parse(str))
+                                        End If
+                                    Case "Int64[]"
+                                        If String.IsNullOrWhiteSpace(data(1)) = False Then
+                                            newRow(col.ColumnName) = Array.ConvertAll(CStr(data(1)).Split({";"c}), Function(str) Long.Parse(str))
                                         End If
 
                                     Case "Double[]"
