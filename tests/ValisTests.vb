@@ -285,6 +285,22 @@ Public Class ValisTests
     End Sub
 
     <Fact>
+    Public Sub G9_FilterQueryAfterAnother_DrawsOnlyItsOwnObject()
+        Palette()
+        TestHost.Open()
+        Ctl(Of ComboBox)("COMB_02_QueryFunction").SelectedIndex = 0
+        Ctl(Of ComboBox)("COMB_02_QryFilterTablename").Text = "V_1_GRENZE"
+        Ctl(Of TextBox)("TXT_02_QueryFilter_Value").Text = "ID = 701"
+        Click("CMD_02_QueryFunction_Execute")
+        Dim doc = TestHost.Open()
+        Ctl(Of ComboBox)("COMB_02_QryFilterTablename").Text = "V_1_BAUM"
+        Ctl(Of TextBox)("TXT_02_QueryFilter_Value").Text = "ID = 801"
+        Click("CMD_02_QueryFunction_Execute")
+        Assert.Single(OnLayers(doc, "ValisGisBaseGeom_Point"))  ' the tree's point, none of the boundary's
+        Assert.Empty(OnLayers(doc, "ValisGisBaseGeom_Line"))
+    End Sub
+
+    <Fact>
     Public Sub G9_FilterQueryWithoutFilter_GivesItsMessage()
         Palette()
         Dim doc = TestHost.Open()

@@ -70,7 +70,7 @@ Namespace HMapValis
                                 TVal = clm.ColumnName & ":::" & RowValue.ToString
                             Case "Int32[]", "Int64[]", "Integer[]"
                                 ' Array values are joined with ";", e.g. {1,2,3} becomes "1;2;3".
-                                TVal = clm.ColumnName & ":::" & String.Join(";", CType(RowValue, Integer()).ToArray)
+                                TVal = clm.ColumnName & ":::" & String.Join(";", CType(RowValue, Array).Cast(Of Object).ToArray)
                             Case "Double[]"
                                 TVal = clm.ColumnName & ":::" & String.Join(";", CType(RowValue, Double()).ToArray)
                             Case "String"
@@ -335,7 +335,7 @@ Namespace HMapValis
                 DBTable.AcceptChanges()
             Catch ex As Exception
                 TORTERIOMessaging.MessageAdd2("Fehler beim Anlegen eines PrimaryKeys, Table = " & DBTable.TableName & " / KeyColumn = " & ColName & ".")
-                RetBoo = True
+                RetBoo = False
             End Try
 
             Return RetBoo
@@ -350,7 +350,7 @@ Namespace HMapValis
                 ' Cached tables are disposed before the reference is dropped; anyone still holding
                 ' one gets a disposed table.
                 For Each entry As DataTable In pCachedTables.Values
-                    entry.Dispose()
+                    If entry IsNot Nothing Then entry.Dispose()
                 Next
                 pCachedTables = Nothing
             End If
@@ -464,6 +464,8 @@ Namespace HMapValis
                     pCachedSqlWhere.Remove(SourceTableName.ToUpper)
                 End If
 
+                pCachedSqlWhereInternal = SqlWhere
+
                 Dim SelStr As String = "Select * FROM " & SourceTableName
 
                 ' Window filter and where text are combined with AND; with neither, all rows are
@@ -551,7 +553,7 @@ Namespace HMapValis
                     ' and batches starting at 0, 50000 and 100000 with 50000, 50000 and 20000 IDs.
                     For i As Integer = 0 To uBound Step 50000
                         Dim tRestChars As Integer = uBound - i
-                        If tRestChars > 50000 Then
+                        If tRestChars >= 50000 Then
                             tRestChars = 50000
                         Else
                             tRestChars += 1
@@ -618,9 +620,10 @@ Namespace HMapValis
                 RetDaTa = pCachedTables(DestTableName.ToUpper)
             Else
                 cachedTB = getDBTableStructByFullName(DestTableName, False)
-                ' cachedTB is the same DataTable instance held in the Shared structure cache, not
-                ' a copy, so rows added below also appear in that cached structure, and
-                ' clearCachedTables later disposes it.
+                If cachedTB IsNot Nothing Then cachedTB = cachedTB.Clone()
+                ' cachedTB is a copy of the structure held in the Shared structure cache, so rows
+                ' added below stay out of that cached structure, and clearCachedTables later
+                ' disposes only the copy.
                 pCachedTables.Add(DestTableName.ToUpper, cachedTB)
                 ' Nothing is stored as window and no where text is stored, so a later getDbContent
                 ' call for this name with window coordinates counts the window as changed,
