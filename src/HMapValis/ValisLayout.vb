@@ -268,11 +268,11 @@ Namespace HMapValis
             ''-- get layer-ids for the data-limimit "null" (=bit=0: not in use) layers
 
 
-            If GisBaseGeomLayers.Count > 0 Then
+            If GisBaseGeomLayers.Count > 0 OrElse NullLayerCol.Count > 0 Then
                 ' Layout for paper space  
                 Dim LC As Integer = 0
-                ' Reached only when a ValisGisBaseGeom layer exists; with none, the zero-bit
-                ' layers are not frozen either.
+                ' Reached when a ValisGisBaseGeom layer or a zero-bit base-map layer was
+                ' collected.
                 Dim LayBlDefLayout As BlockTableRecord = TrAct.GetObject(Me.pLayoutBlDefID, OpenMode.ForRead)
                 For Each idInLayout As ObjectId In LayBlDefLayout
                     If idInLayout.IsValid AndAlso Not idInLayout.IsErased Then
