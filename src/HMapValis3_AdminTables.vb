@@ -21,8 +21,8 @@ Public Class HMapValis3_AdminTables
     ''' </summary>
     Public Class ValisAdmin_TableNameItem
         ''' <summary>
-        ''' Each item is built from one all_tab_columns row, and that row names a single column. So
-        ''' at most one of the two flags below is true per item.
+        ''' Each item is built from one all_tab_columns row, and that row names a single column.
+        ''' getTables merges the flags when a table has rows for both columns.
         ''' </summary>
         Private pTableName As String
         Private pTableID As String
@@ -108,8 +108,8 @@ Public Class HMapValis3_AdminTables
         End Function
 
         ''' <summary>
-        ''' True only when this item's row was the LAYER column. A table listed by its OBJ_TYPE row
-        ''' gives False.
+        ''' True only when a LAYER row was seen for this table. A table listed only by its OBJ_TYPE
+        ''' row gives False.
         ''' </summary>
         Public Function isGeomDisplayTable() As Boolean
             Return pHasColumnLAYER
@@ -176,9 +176,15 @@ Public Class HMapValis3_AdminTables
                 If rows IsNot Nothing AndAlso rows.Length > 0 Then
                     For Each row As DataRow In rows
                         Dim neueTabelle As New ValisAdmin_TableNameItem(row)
-                        ' Add throws on a name already present. For example, a table with both
-                        ' LAYER and OBJ_TYPE appears in two rows, and nothing here catches it.
-                        res.Add(neueTabelle.pTableName, neueTabelle)
+                        ' A table with both LAYER and OBJ_TYPE appears in two rows; the second
+                        ' row's flag is merged into the item already present.
+                        If res.ContainsKey(neueTabelle.pTableName) Then
+                            Dim vorhanden As ValisAdmin_TableNameItem = res(neueTabelle.pTableName)
+                            vorhanden.pHasColumnLAYER = vorhanden.pHasColumnLAYER Or neueTabelle.pHasColumnLAYER
+                            vorhanden.pHasColumnOBJTYPE = vorhanden.pHasColumnOBJTYPE Or neueTabelle.pHasColumnOBJTYPE
+                        Else
+                            res.Add(neueTabelle.pTableName, neueTabelle)
+                        End If
                     Next
                 Else
                     If outputErrMsg Then
