@@ -275,12 +275,14 @@ Partial Public Class HMapObjects
         End Function
 
         ''' <summary>
-        ''' Removes this object's XData from the base curve, the detail block and the display
-        ''' entities, or erases the display entities when EraseSigLines is True. An array
+        ''' Removes this object's XData from the base curve, the extra curves, the detail block
+        ''' and the display entities, or erases the display entities when EraseSigLines is True. An array
         ''' holding only the 1001 app name deletes that app's XData. Any exception stops
         ''' processing silently, and changes made before it remain.
         ''' </summary>
         Public Shadows Function explodeSig(ByRef TrAct As Transaction, ByRef AcadDoc As Document, ByVal EraseSigLines As Boolean) As Boolean
+
+            explodeSig = True
 
             Try
 
@@ -300,6 +302,19 @@ Partial Public Class HMapObjects
                     ' Base entities only carry the Me.Key set, so the "HMapSig" set is removed
                     ' from display entities only.
                     CType(getObjectByObjectID(TrAct, pLineObjID, OpenMode.ForWrite).AcadObject, AcadEntity).SetXData(xD1, xV1)
+                End If
+
+                ' Remove Data from the extra curves
+                If pCurveID2.IsValid AndAlso pCurveID2.IsErased = False Then
+                    CType(getObjectByObjectID(TrAct, pCurveID2, OpenMode.ForWrite).AcadObject, AcadEntity).SetXData(xD1, xV1)
+                End If
+
+                If pCurveID3.IsValid AndAlso pCurveID3.IsErased = False Then
+                    CType(getObjectByObjectID(TrAct, pCurveID3, OpenMode.ForWrite).AcadObject, AcadEntity).SetXData(xD1, xV1)
+                End If
+
+                If pCurveID4.IsValid AndAlso pCurveID4.IsErased = False Then
+                    CType(getObjectByObjectID(TrAct, pCurveID4, OpenMode.ForWrite).AcadObject, AcadEntity).SetXData(xD1, xV1)
                 End If
 
                 ' Remove Data from Detail-Block-Object
@@ -330,6 +345,7 @@ Partial Public Class HMapObjects
 
             Catch ex2 As System.Exception
                 ' nothing
+                explodeSig = False
             End Try
 
         End Function

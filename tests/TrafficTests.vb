@@ -383,6 +383,16 @@ Public Class TrafficTests
     End Sub
 
     <Fact>
+    Public Sub C64_AcadSig_Explode0_FreesAllFourCurvesOfTheParkingArea()
+        MainUI()
+        TestHost.Open("trf_park.dxf")
+        Click("CMD_AcadPF_Create", "5,0", "5,5", "0,2", "10,2")
+        Click("CMD_AcadSig_Explode0", "ALL", "")
+        Assert.Equal(4, Entities().OfType(Of Polyline).Count)
+        Assert.All(Entities().OfType(Of Polyline), Sub(p) Assert.Null(p.XData))
+    End Sub
+
+    <Fact>
     Public Sub C65_SignsToGreyAndBack()
         MainUI()
         TestHost.Open("trf_signs.dxf")
