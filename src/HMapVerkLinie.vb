@@ -139,7 +139,7 @@ Partial Public Class HMapObjects
 
             Catch ex2 As System.Exception
                 TORTERIOMessaging.MessageAdd("Feher ", "TORTERIO.HMap.HMapObjects.HMapVerkLinie.createObj", ex2, TORTERIOMessaging.MsgTypes.All, False, Nothing)
-                retVal = True
+                retVal = False
             End Try
             Return retVal
         End Function
