@@ -286,7 +286,7 @@ Public Class UC_HMapDrawUI
         Dim d As New Windows.Forms.OpenFileDialog
         d.CheckFileExists = True
         d.CheckPathExists = True
-        d.DefaultExt = "*.txt"
+        d.DefaultExt = "txt"
         d.InitialDirectory = "C:\"
         Dim ofdres As DialogResult = d.ShowDialog
         If ofdres = Windows.Forms.DialogResult.OK Then
