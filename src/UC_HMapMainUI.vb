@@ -292,7 +292,7 @@ Partial Public Class UC_HMapMainUI
                     'nur hinzufügen, wenn nicht vorhanden
                     Dim NewBlockGroupsText As Integer = COMB_AcadBlockCodeGroups.Items.Add(thisBlockGroup.GroupName)
                     If thisBlockGroup.GroupName = BlockGroupsLastSelectedItemText Then ' funzt nicht :sel.setselectedvalue('trap',-1)
-                        COMB_AcadBlockCodeGroups.SelectedItem = COMB_AcadBlockCodeGroups.Items.Item(BlockGroupsLastSelectedItemIndex)
+                        COMB_AcadBlockCodeGroups.SelectedItem = COMB_AcadBlockCodeGroups.Items.Item(NewBlockGroupsText)
                     End If
                     BlockGroupsLastSelectedItemIndex += 1
                 End If
@@ -387,8 +387,9 @@ Partial Public Class UC_HMapMainUI
             If Not COMB_AcadBlockCodes.Text Is Nothing AndAlso COMB_AcadBlockCodes.Text.Length > 0 Then
                 ' The picture box surface is cleared before the new thumbnail is set. Errors are
                 ' swallowed, so the old preview can remain.
-                Dim sureDraw As Graphics = PIC_DWGThumbNail_FileName.CreateGraphics()
-                sureDraw.Clear(Color.White)
+                Using sureDraw As Graphics = PIC_DWGThumbNail_FileName.CreateGraphics()
+                    sureDraw.Clear(Color.White)
+                End Using
                 Dim DropBlockInfoDat As Type2Block = CType(HMapSymbols.HMapBlockInfos("TORTERIOKey_" & COMB_AcadBlockCodes.Text), Type2Block)
                 PIC_DWGThumbNail_FileName.Image = TORTERIOAcadConn.TORTERIOAcadDwgThumbNail.getThumbNail(DropBlockInfoDat.BlockFullName,
                                                                                                 PIC_DWGThumbNail_FileName.Handle, 0)
