@@ -356,14 +356,22 @@ Partial Public Class UC_ValisMain
                 fTemplateIsLoading = True
                 ' GetTempFileName creates an empty ".tmp" file. The last 4 characters are swapped
                 ' for ".dwg", so the template is copied to a new name beside it, e.g.
-                ' "tmp1A2B.tmp" becomes "tmp1A2B.dwg". The ".tmp" file itself is left in place.
+                ' "tmp1A2B.tmp" becomes "tmp1A2B.dwg". Both files are deleted once the new drawing is made from it.
                 Dim NewTempName As String = My.Computer.FileSystem.GetTempFileName()
+                Dim ReservedTempName As String = NewTempName
                 NewTempName = Strings.Left(NewTempName, NewTempName.Length - 4) & ".dwg"
                 ' The drawing is opened from the copy, so the template file itself is never the
                 ' open document.
                 My.Computer.FileSystem.CopyFile(pFileName, NewTempName)
 
                 Dim oDoc As Autodesk.AutoCAD.ApplicationServices.Document = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.Add(NewTempName)
+                ' Add makes a new, unnamed drawing from the copy, so the copy is not needed any more.
+                Try
+                    My.Computer.FileSystem.DeleteFile(NewTempName)
+                    My.Computer.FileSystem.DeleteFile(ReservedTempName)
+                Catch ex As Exception
+                    Debug.Print("Temp file not deleted: " & ex.Message)
+                End Try
 
                 ' The new document is made active before the database selection handler runs
                 ' below.
