@@ -233,6 +233,7 @@ Partial Public Class UC_ValisMain
                 ' Nothing modified means no transaction is started and the drawing stays
                 ' untouched.
                 If vModifiedData.Count > 0 Then
+                    If pDocLock Is Nothing Then pDocLock = pDoc.LockDocument()
                     If pDbTrans Is Nothing Then pDbTrans = pDoc.Database.TransactionManager.StartTransaction
 
                     ''' alte DispRep löschen
