@@ -85,7 +85,8 @@ Partial Public Class UC_ValisMain
                             If tClorKeys.Count > 0 Then
                                 If Not tDictX.IsWriteEnabled Then tDictX.UpgradeOpen()
                                 For Each tClorKey As String In tClorKeys
-                                    tDictX.Remove(tClorKey)
+                                    Dim tEntryId As ObjectId = tDictX.Remove(tClorKey)
+                                    If tEntryId.IsValid AndAlso Not tEntryId.IsErased Then tTrans.GetObject(tEntryId, OpenMode.ForWrite).Erase()
                                 Next
                             End If
                         End If
