@@ -144,7 +144,7 @@ Public Class ValisDbConnect
         If TEST IsNot Nothing AndAlso TEST.isValid Then
             With TEST
                 Try
-                    .pOraConnMaster.Open()
+                    If (.pOraConnMaster.State <> ConnectionState.Open) Then .pOraConnMaster.Open()
                     Dim session As OracleGlobalization = .OraConnMaster.GetSessionInfo()
                     session.Language = "GERMAN"
                     .OraConnMaster.SetSessionInfo(session)
@@ -268,7 +268,8 @@ Public Class ValisDbConnect
            Pwd = pSharedInstance.DBLoginPwd AndAlso
            IP = pSharedInstance.DBConnIP AndAlso
            Port = pSharedInstance.DBConnPort AndAlso
-           SID = pSharedInstance.DBSID Then
+           SID = pSharedInstance.DBSID AndAlso
+           SIDasSERVICE = pSharedInstance.DBSIDasSERVICE Then
 
             getDbConnMaster = pSharedInstance
         Else
@@ -300,6 +301,7 @@ Public Class ValisDbConnect
                             InstName.DBSIDasSERVICE = SIDasSERVICE
                             My.Settings.Save()
 
+                            If (pSharedInstance IsNot Nothing AndAlso pSharedInstance.pOraConnMaster IsNot Nothing) Then pSharedInstance.pOraConnMaster.Dispose()
                             pSharedInstance = InstName
                             getDbConnMaster = InstName
 
@@ -345,6 +347,8 @@ Public Class ValisDbConnect
                 If DbConn.OraConnMaster.State <> ConnectionState.Open Then
                     OraConnHadBeenOpen = False
                     DbConn.OraConnMaster.Open()
+                Else
+                    OraConnHadBeenOpen = True
                 End If
                 OraConnToUse = DbConn.OraConnMaster
             Else
@@ -530,7 +534,7 @@ Public Class ValisDbConnect
                 If (OraReader IsNot Nothing) Then OraReader.Dispose()
                 If (OraAdapt IsNot Nothing) Then OraAdapt.Dispose()
             End Try
-            pCachedGetData.Add(SqlStr, ReturnValue)
+            If (ReturnValue IsNot Nothing) Then pCachedGetData.Add(SqlStr, ReturnValue)
         End If
 
         Return ReturnValue
@@ -659,7 +663,7 @@ Public Class ValisDbConnect
                 If (OraReader IsNot Nothing) Then OraReader.Dispose()
                 If (OraAdapt IsNot Nothing) Then OraAdapt.Dispose()
             End Try
-            pCachedGetData.Add(SqlStr, ReturnValue)
+            If (ReturnValue IsNot Nothing) Then pCachedGetData.Add(SqlStr, ReturnValue)
         End If
 
         Return ReturnValue
@@ -807,7 +811,7 @@ Public Class ValisDbConnect
                     DbConn.OraConnMaster.Close()
                 End If
             End Try
-            pCachedGetData.Add(SqlStr, ReturnValue)
+            If (ReturnValue IsNot Nothing) Then pCachedGetData.Add(SqlStr, ReturnValue)
         End If
 
         Return ReturnValue
@@ -879,9 +883,10 @@ Public Class ValisDbConnect
         Dim OraCommand As OracleCommand = Nothing
         Dim OraDataAdapter As OracleDataAdapter = Nothing
 
+        Dim DbOraToUse As OracleConnection = Nothing
         Try
 
-            Dim DbOraToUse As OracleConnection = OraConnObj
+            DbOraToUse = OraConnObj
             If (Multitasking) Then
                 DbOraToUse = getOraConnClone(
                                     My.Settings.VALIS_ORA_LoginUser,
@@ -900,7 +905,7 @@ Public Class ValisDbConnect
             End If
 
             Dim ExecNonQueryCount As Integer = -1
-            Using CommandInsert As New OracleCommand("INSERT INTO " & TBName & " (" & IDColNameSource & ") VALUES (:" & IDColNameSource & ")", DbOraToUse)
+            Using CommandInsert As New OracleCommand("INSERT INTO " & TBName & " (ID) VALUES (:" & IDColNameSource & ")", DbOraToUse)
                 Dim ParamID = New OracleParameter(IDColNameSource, OracleDbType.Int64)
                 ParamID.Value = (From myrow In SourceTable Select myrow.Field(Of Long)(IDColNameSource)).ToArray
                 CommandInsert.Parameters.Add(ParamID)
@@ -909,7 +914,7 @@ Public Class ValisDbConnect
             End Using
 
             If (ExecNonQueryCount > 0) Then
-                Dim SqlStr As String = "SELECT t2.* FROM " & TBName & " t1 INNER JOIN " & JoinTableName & " t2 ON t1." & IDColNameSource & " = t2." & IDColNameJoin
+                Dim SqlStr As String = "SELECT t2.* FROM " & TBName & " t1 INNER JOIN " & JoinTableName & " t2 ON t1.ID = t2." & IDColNameJoin
                 OraDataAdapter = New OracleDataAdapter(SqlStr, DbOraToUse)
                 If (OraDataAdapter IsNot Nothing) Then
                     Dim ReturnTable2 As New DataTable
@@ -922,6 +927,7 @@ Public Class ValisDbConnect
             If (Multitasking) Then closeOraConnClone(DbOraToUse)
 
         Catch ex As Exception
+            If (Multitasking) Then closeOraConnClone(DbOraToUse)
             MSGH.MessageAdd2("Fehler bei Anlegen/Füllen Temporärtabelle mit ID-Werten.", ex, MSGH.MsgTypes.All, False, Nothing)
             ReturnTable = Nothing
         Finally
@@ -996,7 +1002,7 @@ Public Class ValisDbConnect
 
         Dim SqlCheckExists As String = "SELECT COUNT(*) FROM USER_TABLES WHERE TABLE_NAME = :TableName"
         Using cmd As New OracleCommand(SqlCheckExists, DbConn)
-            cmd.Parameters.Add("TableName", OracleDbType.Varchar2).Value = TableName
+            cmd.Parameters.Add("TableName", OracleDbType.Varchar2).Value = TableName.ToUpper()
             Dim count As Integer = Convert.ToInt32(cmd.ExecuteScalar())
             verifyTemporaryTableExists = count > 0
         End Using
@@ -1042,9 +1048,9 @@ Public Class ValisDbConnect
                 CreateFct = "CREATE or REPLACE function TORTERIO_GET_ArrayCount(arr in VARRAY_LONG) return number Is begin"
                 CreateFct &= vbNewLine & "     Return arr.count;"
                 CreateFct &= vbNewLine & "End TORTERIO_GET_ArrayCount;"
-                runSqlStatement(CreateFct, DbConn.OraConnMaster)
-
-                lastOracleIpInitialized = DbConn.DBConnIP
+                If runSqlStatement(CreateFct, DbConn.OraConnMaster) Then
+                    lastOracleIpInitialized = DbConn.DBConnIP
+                End If
             End If
         Catch ex As Exception
             MSGH.MessageAdd2("Fehler bei Initialisierung globaler Oracle Einstellungen", Nothing, MSGH.MsgTypes.All, False, Nothing)
@@ -1147,7 +1153,7 @@ Public Class ValisDbConnect
                         Dim Sql As String = "SELECT COUNT(*) as ANZ FROM <TABLENAME> WHERE ""USER"" = 0"
                         Dim Dt As DataTable = getData(Sql.Replace("<TABLENAME>", tab.TableName), False, False, "TB01", False, False, True)
                         Dim Anz As Integer = CInt(Dt.Rows(0)("ANZ"))
-                        If (Anz > 1) Then
+                        If (Anz > 0) Then
                             Res &= vbNewLine & vbTab & "Tablename: " & tab.TableName & " " & Anz.ToString()
                         End If
                     End If
@@ -1298,7 +1304,7 @@ Public Class ValisDbConnect
         End If
 
         Dim CoordStr As String = X1.ToString().Replace(",", ".") & "," & Y1.ToString().Replace(",", ".") & "," & X2.ToString().Replace(",", ".") & "," & Y2.ToString().Replace(",", ".")
-        Dim SdoSql As String = "  sdo_anyinteract(" & TableName & ".SDO, SDO_geometry(2003,NULL,NULL,SDO_elem_info_array(1, 1003, 3), SDO_ordinate_array(" & CoordStr & ")) mask=ANYINTERACT ) = 'TRUE'"
+        Dim SdoSql As String = "  sdo_anyinteract(" & TableName & ".SDO, SDO_geometry(2003,NULL,NULL,SDO_elem_info_array(1, 1003, 3), SDO_ordinate_array(" & CoordStr & ")) ) = 'TRUE'"
         Return SdoSql
 
     End Function

@@ -177,6 +177,28 @@ Public Class ValisTests
         Assert.Contains("Connection successful", MessageBoxes(Sub() Click("CMD_04_ConnectionCheck")))
     End Sub
 
+    ''' <summary>A database list that could not be read (wrong password) is read again once the login is right.</summary>
+    <Fact>
+    Public Sub G5_DbListFailedOnce_IsReadAgainWithTheRightLogin()
+        Dim pwd = Ctl(Of TextBox)("TXT_UserPwd")
+        Dim ip = Ctl(Of TextBox)("TXT_IP")
+        Dim good As String = pwd.Text, host As String = ip.Text
+        Try
+            HMapValis.VApplication.createValisCommandID()
+            ip.Text = "127.0.0.1" ' another server than the list's cache
+            pwd.Text = "falsch"
+            Click("CMD_01_DbSelect_Refresh")
+            Assert.Empty(Items("COMB_01_DbSelect"))
+            pwd.Text = good
+            Click("CMD_01_DbSelect_Refresh")
+            Assert.Equal({"Musterprojekt [1]"}, Items("COMB_01_DbSelect"))
+        Finally
+            pwd.Text = good
+            ip.Text = host
+            Click("CMD_01_DbSelect_Refresh")
+        End Try
+    End Sub
+
     ' ---- environment, messages, template ----
 
     <Fact>
