@@ -377,13 +377,13 @@ Partial Public Class ValisEnvironmentContent
 
                 Dim TzaehlerX As Integer = 0
                 ' Leading comment lines are skipped before the version header.
-                While InhaltLines(TzaehlerX).StartsWith("#") = True AndAlso TzaehlerX < InhaltLines.Count
+                While TzaehlerX < InhaltLines.Count AndAlso InhaltLines(TzaehlerX).StartsWith("#") = True
                     TzaehlerX += 1
                 End While
 
                 ' The first non-comment line must start with "VALIS". Its trimmed text, e.g.
                 ' "VALIS4.4.1", becomes the version every item is parsed with.
-                If InhaltLines(TzaehlerX).StartsWith("VALIS") = True Then
+                If TzaehlerX < InhaltLines.Count AndAlso InhaltLines(TzaehlerX).StartsWith("VALIS") = True Then
 
                     pValisVersion = InhaltLines(TzaehlerX).Trim
                     TzaehlerX += 1
@@ -730,8 +730,9 @@ Partial Public Class ValisEnvironmentContent
 
                 Catch ex As System.Exception
                     ' Lines already consumed stay counted in pLinesRead, which is set below.
+                    pIsValid = False
                     TORTERIOMessaging.MessageAdd2("Error importing  " & _
-                        MyBase.pParentTypeStr & " Line " & StartIndex.ToString)
+                        MyBase.pParentTypeStr & " Line " & StartIndex.ToString, ex)
                 End Try
 
                 ' The count is set even after an exception, because the caller uses it to jump to
