@@ -240,6 +240,8 @@ Partial Public Class ValisEnvironmentContent
                 If Not symbLine.isWipeout Then
                     btr.AppendEntity(pl)
                     TrAct.AddNewlyCreatedDBObject(pl, True)
+                Else
+                    pl.Dispose()
                 End If
             Next
         End If
