@@ -39,12 +39,12 @@ Partial Public Class ValisEnvironmentContent
                     Dim ctstr As String = My.Computer.FileSystem.ReadAllText(FileNameAbsolute)
                     ' Removing CR lets CRLF and LF files split into the same lines.
                     ctstr = ctstr.Replace(vbCr, "")
-                    ' The file needs at least one non-empty line, because textLines(0) is read
-                    ' outside the Try. Blank lines are dropped here, so indices count only
+                    ' A file without non-empty lines is treated as not starting with VALIS.
+                    ' Blank lines are dropped here, so indices count only
                     ' non-empty lines.
                     Dim textLines As String() = ctstr.Split(vbLf.ToCharArray(), StringSplitOptions.RemoveEmptyEntries)
                     'Check First Line
-                    If textLines(0).StartsWith("VALIS") = True Then
+                    If textLines.Length > 0 AndAlso textLines(0).StartsWith("VALIS") = True Then
                         pValisVersion = textLines(0).Trim
                         Dim idx As Integer = 1
                         Do Until idx > textLines.GetUpperBound(0)
@@ -235,7 +235,7 @@ Partial Public Class ValisEnvironmentContent
                     ' The first line is taken as the version without checking for a VALIS prefix.
                     ' Any other text only surfaces as an unsupported-version message from each
                     ' Item.
-                    pValisVersion = textLines(0).Trim
+                    If textLines.Length > 0 Then pValisVersion = textLines(0).Trim
                     'Example of an Item:
                     '"3,35" 
                     '	5	"1102"	0	1,       130,60000        14,27500	          0,        18,02500	1
