@@ -402,7 +402,7 @@ Partial Public Class ValisEnvironmentContent
 
           ' The check for the VALIS prefix is case-sensitive. The item constructors compare the
           ' trimmed version in upper case.
-          If TextLines(0).StartsWith("VALIS") Then
+          If TextLines.Length > 0 AndAlso TextLines(0).StartsWith("VALIS") Then
             pValisVersion = TextLines(0).Trim
 
             For Index As Integer = 1 To TextLines.GetUpperBound(0)  'ab Zeile nach valisX.X.X
@@ -708,7 +708,7 @@ Partial Public Class ValisEnvironmentContent
 
           Dim TextLines() As String = My.Computer.FileSystem.ReadAllText(FileNameAbsolute).Replace(vbCr, "").Split(vbLf.ToCharArray, StringSplitOptions.RemoveEmptyEntries)
 
-          If TextLines(0).StartsWith("VALIS") Then
+          If TextLines.Length > 0 AndAlso TextLines(0).StartsWith("VALIS") Then
             pValisVersion = TextLines(0).Trim
 
             For Index As Integer = 1 To TextLines.GetUpperBound(0)  'ab Zeile nach valisX.X.X
@@ -726,7 +726,7 @@ Partial Public Class ValisEnvironmentContent
 
                     ' Advances by the lines this item consumed, including comment lines skipped
                     ' between header and parameter line.
-                    Index += x.pLinesRead
+                    Index += x.pLinesRead - 1
 
                   End If
                 End If
