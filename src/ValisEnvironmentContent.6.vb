@@ -86,7 +86,7 @@ Partial Public Class ValisEnvironmentContent
                                                     locAng = P1.GetVectorTo(P2).Angle
                                                     locDist = P1.GetDistanceTo(P2)
                                                     'Abstand unter Minimum, hier nix machen
-                                                    If locDist - pStartDistVal - pEndDistVal < pDistMin Then Continue For
+                                                    If locDist - pStartDistVal - pEndDistVal < pMinDistVal Then Continue For
                                                     'Abstand unter Mitte, ein Symbol in Segmentmitte
                                                     If locDist - pStartDistVal - pEndDistVal < pMidDistVal Then
                                                         Dim pPntMidAbschnitt = New AcGe.Point3d((P1.X + P2.X) / 2.0, (P1.Y + P2.Y) / 2.0, 0)
@@ -97,6 +97,12 @@ Partial Public Class ValisEnvironmentContent
                                                         Dim locoVec As AcGe.Vector3d = locoBaseGeom.GetFirstDerivative(locoBaseGeom.GetClosestPointTo(pPntMidAbschnitt, False))
                                                         'Punkt in Liste
                                                         myPointInfoColl.Add(New SegPoint(pPntMidAbschnitt, locoVec))
+                                                        Dim locoMidObjID As AcDb.ObjectId = TORTERIOAcTools.BlockRefInsert(TrAct, pBlkTabRecord, pBlkName, pPntMidAbschnitt, insLayID, BlkScale, correctAng(locAng))
+                                                        If locoMidObjID.IsValid AndAlso Not locoMidObjID.IsErased Then
+                                                            retCol.Add(locoMidObjID)
+                                                        Else
+                                                            ishmessaging.messageadd2("Error inserting block '" & pBlkName & "' for Linesymbol Code '" & pSymbCode & "', yet.")
+                                                        End If
                                                         Continue For
                                                     End If
                                                     Dim pLineP1 As AcGe.Point2d = P1
@@ -152,25 +158,31 @@ Partial Public Class ValisEnvironmentContent
                                                     Exit Select
                                                 End If
                                                 'Abstand kleiner als Mittel, eines in die Mitte
-                                                If locGeomLength - pDistStart - pDistEnd < pDistMid Then
+                                                If locGeomLength - pStartDistVal - pEndDistVal < pMidDistVal Then
                                                     ' The midpoint is taken by arc length, not by chord.
                                                     locPntOnCurve = locoBaseGeom.GetPointAtDist(locGeomLength / 2.0)
                                                     locVec = locoBaseGeom.GetFirstDerivative(locoBaseGeom.GetClosestPointTo(locPntOnCurve, False))
                                                     'Punkt in Liste
                                                     myPointInfoColl.Add(New SegPoint(locPntOnCurve, locVec))
+                                                    Dim locoMidObjID As AcDb.ObjectId = TORTERIOAcTools.BlockRefInsert(TrAct, pBlkTabRecord, pBlkName, locPntOnCurve, insLayID, BlkScale, correctAng(locVec.AngleOnPlane(locoPlane)))
+                                                    If locoMidObjID.IsValid AndAlso Not locoMidObjID.IsErased Then
+                                                        retCol.Add(locoMidObjID)
+                                                    Else
+                                                        ishmessaging.messageadd2("Error inserting block '" & pBlkName & "' for Linesymbol Code '" & pSymbCode & "', yet.")
+                                                    End If
                                                     Exit Select
                                                 End If
-                                                If pDistStart > 0 Then
-                                                    locPnt = locoBaseGeom.GetPointAtDist(pDistStart)
+                                                If pStartDistVal > 0 Then
+                                                    locPnt = locoBaseGeom.GetPointAtDist(pStartDistVal)
                                                 End If
-                                                If pDistEnd > 0 Then
-                                                    locPnt2 = locoBaseGeom.GetPointAtDist(pDistEnd)
+                                                If pEndDistVal > 0 Then
+                                                    locPnt2 = locoBaseGeom.GetPointAtDist(pEndDistVal)
                                                 End If
-                                                Dim locSubGeomDist As Double = locGeomLength - pDistStart - pDistEnd 'veringerte Länge
-                                                Dim locSubGeomIntervalAnz As Integer = CInt(Math.Round(locSubGeomDist / locGeomLength, 0))
+                                                Dim locSubGeomDist As Double = locGeomLength - pStartDistVal - pEndDistVal 'veringerte Länge
+                                                Dim locSubGeomIntervalAnz As Integer = CInt(Math.Round(locSubGeomDist / DistMS(DispScale), 0))
                                                 Dim locSubGeomIntervallDist As Double = locSubGeomDist / locSubGeomIntervalAnz
                                                 For intervalnr As Integer = 1 To locSubGeomIntervalAnz
-                                                    Dim locoPnt As AcGe.Point3d = locoBaseGeom.GetPointAtDist(locSubGeomIntervallDist * intervalnr)
+                                                    Dim locoPnt As AcGe.Point3d = locoBaseGeom.GetPointAtDist(pStartDistVal + locSubGeomIntervallDist * (intervalnr - 1))
                                                     Dim locAng As Double = locoBaseGeom.GetFirstDerivative(locoPnt).AngleOnPlane(locoPlane)
                                                     Dim locoObjID As AcDb.ObjectId = TORTERIOAcTools.BlockRefInsert(TrAct, pBlkTabRecord, pBlkName, locoPnt, insLayID, BlkScale, correctAng(locAng))
                                                     If locoObjID.IsValid AndAlso Not locoObjID.IsErased Then
@@ -276,9 +288,9 @@ Partial Public Class ValisEnvironmentContent
                                 '--------------------
                                 Exit Select
                             Case 1 'Objektpunkte Ohne Start/Endpunkt
-                                ' Under VALIS4.1.1 every stretch point, including start and
-                                ' end, gets a block rotated by the raw tangent angle without
-                                ' correctAng.
+                                ' VALIS4.1.1 and VALIS4.3.1 were already placed in the version
+                                ' select above, so they leave here before the branches below.
+                                If pValisVersion = "VALIS4.1.1" OrElse pValisVersion = "VALIS4.3.1" Then Exit Select
                                 If pValisVersion = "VALIS4.1.1" Then
                                     Dim myDefinitionPoints3d As New AcGe.Point3dCollection
                                     locoBaseGeom.GetStretchPoints(myDefinitionPoints3d)
@@ -397,12 +409,12 @@ Partial Public Class ValisEnvironmentContent
                     pContentItems = New Dictionary(Of String, EnvSettingsFileItem_SubItem)
                     ' CR is stripped and the text is split on LF with empty entries removed,
                     ' so CRLF and LF files both load and blank lines vanish. An empty file
-                    ' leaves no element 0, and the index below throws outside the Try.
+                    ' leaves no element 0 and is treated as not starting with VALIS.
                     Dim ContentStr() As String = My.Computer.FileSystem.ReadAllText(FileNameAbsolute).Replace(vbCr, "").Split(vbLf.ToCharArray, System.StringSplitOptions.RemoveEmptyEntries)
 
                     ' This StartsWith is case-sensitive, unlike the section headers below,
                     ' which are upper-cased first.
-                    If ContentStr(0).StartsWith("VALIS") Then
+                    If ContentStr.Length > 0 AndAlso ContentStr(0).StartsWith("VALIS") Then
                         pValisVersion = ContentStr(0).Trim
                         Dim count As Integer = 1
                         Dim locoCode As String = ""
@@ -538,7 +550,7 @@ Partial Public Class ValisEnvironmentContent
                     pContentItems = New Dictionary(Of String, EnvSettingsFileItem_SubItem)
                     Dim ContentStr() As String = My.Computer.FileSystem.ReadAllText(FileNameAbsolute).Replace(vbCr, "").Split(vbLf.ToCharArray, System.StringSplitOptions.RemoveEmptyEntries)
 
-                    If ContentStr(0).StartsWith("VALIS") Then
+                    If ContentStr.Length > 0 AndAlso ContentStr(0).StartsWith("VALIS") Then
                         ' Every line after the first goes to an Item; this table has no
                         ' section headers.
                         pValisVersion = ContentStr(0).Trim

@@ -245,6 +245,50 @@ Public Class ValisTests
     End Sub
 
     <Fact>
+    Public Sub G6_TableEntriesOneAfterAnother_AllRead()
+        Dim nodes As New List(Of String)
+        WithEnvironment("ValisEntriesInARow",
+                        Sub(tab)
+                            Dim lin As String = IO.Path.Combine(tab, "linien.lin"), slin As String = IO.Path.Combine(tab, "slinien.slin")
+                            IO.File.WriteAllLines(lin, IO.File.ReadAllLines(lin).Where(Function(l) l <> "#"))
+                            Dim sl As String() = IO.File.ReadAllLines(slin).Take(3).ToArray ' VALIS4.1.1, SL01 and its line
+                            IO.File.WriteAllLines(slin, sl.Concat({"SL02", sl(2)}))
+                        End Sub,
+                        Sub()
+                            Dim walk As Action(Of TreeNodeCollection) = Nothing
+                            walk = Sub(col)
+                                       For Each n As TreeNode In col
+                                           nodes.Add(n.FullPath) : walk(n.Nodes)
+                                       Next
+                                   End Sub
+                            walk(CType(OpenForm("F_ValisEnvironment").Controls.Find("TREE_Environment", True)(0), TreeView).Nodes)
+                        End Sub)
+        Assert.Equal(3, nodes.Where(Function(n) n Like "Dateien\LINIENTABELLE\*\#|ALLE (*").Count) ' line types 1, 2 and 4
+        Assert.Equal(2, nodes.Where(Function(n) n Like "Dateien\SYMBOLLINIENTABELLE\*\SL0# (*").Count)
+    End Sub
+
+    ''' <summary>Runs the action with a copy of the sample environment loaded, its table files (folder tab) changed by edit.</summary>
+    Private Shared Sub WithEnvironment(ByVal name As String, ByVal edit As Action(Of String), ByVal action As Action)
+        Palette()
+        Dim dir As String = IO.Path.Combine(TestHost.OutDir, name)
+        Microsoft.VisualBasic.FileIO.FileSystem.CopyDirectory(IO.Path.Combine(TestHost.OutDir, "Valis"), dir, True)
+        edit(IO.Path.Combine(dir, "tab"))
+        Dim old As Object = TestHost.Setting("VALIS_EnvironmentFile")
+        Ctl(Of CheckBox)("CHK_11_OpenConfigDialog_ForceReset").Checked = True
+        Try
+            TestHost.Setting("VALIS_EnvironmentFile") = IO.Path.Combine(dir, "env", "ENVIRONMENT")
+            Click("CMD_11_OpenConfigDialog")
+            action()
+        Finally
+            TestHost.Setting("VALIS_EnvironmentFile") = old
+            Click("CMD_11_OpenConfigDialog")
+            Ctl(Of CheckBox)("CHK_11_OpenConfigDialog_ForceReset").Checked = False
+            Dim f = OpenForm("F_ValisEnvironment")
+            If f IsNot Nothing Then f.Close()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub G7_ShowMessages_ListsEarlierMessages()
         Palette()
         TORTERIO.TORTERIOTools.TORTERIOMessaging.MessageAdd2("Valis-Testmeldung G7")
@@ -381,6 +425,17 @@ Public Class ValisTests
         Assert.Contains("ValisDispRepLabel", blocks)                                   ' labels and point numbers
         Assert.Equal(2, disp.OfType(Of Polyline).Count)                               ' building and boundary lines
         Assert.Single(disp.OfType(Of Hatch).Where(Function(h) h.Layer = "ValisDispRep_Gebaeude_")) ' building area
+    End Sub
+
+    <Fact>
+    Public Sub G12_Regen_ContinuousSymbolLine_SpacedAlongTheWholeLine()
+        Dim symbols As New List(Of BlockReference)
+        WithEnvironment("ValisSymbolLineCont",
+                        Sub(tab) IO.File.WriteAllText(IO.Path.Combine(tab, "linien.lin"), IO.File.ReadAllText(IO.Path.Combine(tab, "linien.lin")).Replace("SL01" & vbTab & "SEP", "SL01" & vbTab & "CONT")),
+                        Sub() symbols = OnLayers(Queried(), "ValisDispRep").OfType(Of BlockReference).Where(Function(b) BlockName(b).StartsWith("ValisLS01")).ToList)
+        ' the boundary 2-5-6 (58.4 long) with symbol line SL01 (spacing 5 at 1:1000): 12 symbols, the first at its start
+        Assert.Equal(12, symbols.Count)
+        Assert.Contains(symbols, Function(b) b.Position.DistanceTo(New Autodesk.AutoCAD.Geometry.Point3d(1040, 2000, 0)) < 0.001)
     End Sub
 
     <Fact>
