@@ -354,7 +354,7 @@ Partial Public Class ValisEnvironmentContent
                     Dim tmpContentLines() As String = tmpContent.Replace(vbCr, "").Split(vbLf.ToCharArray, StringSplitOptions.RemoveEmptyEntries)
                     ' The test is case-sensitive. The trimmed first line, e.g. "VALIS4.2.1",
                     ' becomes the version string the item parser switches on.
-                    If tmpContentLines(0).StartsWith("VALIS") Then
+                    If tmpContentLines.Length > 0 AndAlso tmpContentLines(0).StartsWith("VALIS") Then
                         pValisVersion = tmpContentLines(0).Trim
                         Dim i As Integer = 1 ' .. da Nummer der Version noch darüber steht
                         While i <= tmpContentLines.GetUpperBound(0)
@@ -373,7 +373,7 @@ Partial Public Class ValisEnvironmentContent
                                         End If
 
                                         ' Verweise auf Dateien etc. werden eingelesen ...
-                                        i += tmpItem.pLinesRead
+                                        i += tmpItem.pLinesRead - 1
                                     End If
                                 End If
                             Catch ex As Exception
