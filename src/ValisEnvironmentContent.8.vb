@@ -81,6 +81,7 @@ Partial Public Class ValisEnvironmentContent
                             Else
 
                             End If
+                            If newPoly.ObjectId.IsNull Then newPoly.Dispose()
                         Else '--- Wipeout
                             Dim PptColl As New Autodesk.AutoCAD.Geometry.Point2dCollection
                             Dim BulgeColl As New Autodesk.AutoCAD.Geometry.DoubleCollection
@@ -441,6 +442,7 @@ Partial Public Class ValisEnvironmentContent
                             TORTERIOMessaging.MessageAdd2("Valis-Version not supported: '" & ValisVersion & "' / Filetype: '" & CallingTypeStr & "'", Nothing, TORTERIOMessaging.MsgTypes.Standard, False, Nothing)
                     End Select
                 Catch ex As Exception
+                    pIsValid = False
                     TORTERIOMessaging.MessageAdd2("Error importing  " & pParentTypeStr & " Line " & StartIndex.ToString(), Nothing, TORTERIOMessaging.MsgTypes.Standard, False, Nothing)
                 End Try
                 ' Also set after a caught exception, so the caller skips the lines already
