@@ -571,6 +571,7 @@ Partial Public Class ValisEnvironmentContent
                     ' Reading past the array on a truncated last entry ends up here. The message
                     ' names the entry's start index, and the count read so far is still stored.
                     MessageAdd2("Error importing  " & pParentTypeStr & " Line " & StartIndex.ToString, ex)
+                    pIsValid = False
                 End Try
 
                 ' The caller uses this count only for valid entries.
@@ -736,6 +737,7 @@ Partial Public Class ValisEnvironmentContent
                     PlineRect.LineWeight = LineWeight
 
                     Space.AppendEntity(PlineRect)
+                    TrAct.AddNewlyCreatedDBObject(PlineRect, True)
 
                     coll.Add(PlineRect.ObjectId)
 
@@ -753,6 +755,7 @@ Partial Public Class ValisEnvironmentContent
                     LineForContrast.Color = Color
                     LineForContrast.LineWeight = LineWeight
                     Space.AppendEntity(LineForContrast)
+                    TrAct.AddNewlyCreatedDBObject(LineForContrast, True)
 
                     coll.Add(LineForContrast.ObjectId)
 
@@ -804,6 +807,7 @@ Partial Public Class ValisEnvironmentContent
                     acCirc.LineWeight = LineWeight
 
                     Space.AppendEntity(acCirc)
+                    TrAct.AddNewlyCreatedDBObject(acCirc, True)
 
                     coll.Add(acCirc.ObjectId)
 
