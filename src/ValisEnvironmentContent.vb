@@ -92,7 +92,7 @@ Partial Public Class ValisEnvironmentContent
                         ' The match is on the key prefix. Content is a SortedList, so the
                         ' first matching key in sort order wins.
                         If TypeOf item Is EnvSettingItem AndAlso item.Key.StartsWith("HEKTARMARKEN_GROESZE|||") Then
-                            pHektarMarkenGroesse = Convert.ToDouble(item.Value.Replace(",", "."))
+                            pHektarMarkenGroesse = Convert.ToDouble(item.Value.Replace(",", "."), System.Globalization.CultureInfo.InvariantCulture)
                             pHektarMarkenGroesse_cached = pHektarMarkenGroesse
                             Exit For
                         End If
@@ -115,7 +115,7 @@ Partial Public Class ValisEnvironmentContent
                 If (initEnvironment(False, False, False) = True) Then
                     For Each item As EnvSettingItem In pValisEnvContent.Content.Values
                         If TypeOf item Is EnvSettingItem AndAlso item.Key.StartsWith("HEKTARMARKEN_ABSTAND|||") Then
-                            pHektarMarkenAbstand = Convert.ToDouble(item.Value.Replace(",", "."))
+                            pHektarMarkenAbstand = Convert.ToDouble(item.Value.Replace(",", "."), System.Globalization.CultureInfo.InvariantCulture)
                             pHektarMarkenAbstand_cached = pHektarMarkenGroesse
                             Exit For
                         End If
