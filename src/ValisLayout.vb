@@ -138,7 +138,7 @@ Public Class DwgConnect
             End Select
             '---check, if a Solid pattern hatch is added --> if so, move to the bottom of the DrawOrder-List        **NEW** 03.02.2021
 
-            If Ent.[GetType]().Equals(GetType(Autodesk.AutoCAD.DatabaseServices.Hatch)) Then
+            If pObjId.IsValid AndAlso Ent.[GetType]().Equals(GetType(Autodesk.AutoCAD.DatabaseServices.Hatch)) Then
 
                 Dim pHatchEnt As Autodesk.AutoCAD.DatabaseServices.Hatch = DirectCast( _
                     Ent, Autodesk.AutoCAD.DatabaseServices.Hatch)
@@ -290,7 +290,7 @@ Public Class DwgConnect
             '*********************************************************************
             '* set up viewport
             '*********************************************************************
-            If pLayerNamesList.Count > 0 Then
+            If pLayerNamesList.Count > 0 OrElse pLayersToFreeze.Count > 0 Then
                 Dim pVportCounter As Integer = 0
                 Dim pLayBTR As BlockTableRecord = TrAct.GetObject( _
                        Me.pLayoutBlDefID, _
@@ -301,7 +301,7 @@ Public Class DwgConnect
                             Dim pViewPortObj As Viewport = TrAct.GetObject(pEntryObjId, OpenMode.ForWrite)
                             ' The base-map layers are frozen in every viewport of the layout,
                             ' including the first one.
-                            pViewPortObj.FreezeLayersInViewport(pLayerNamesList.GetEnumerator)
+                            If pLayerNamesList.Count > 0 Then pViewPortObj.FreezeLayersInViewport(pLayerNamesList.GetEnumerator)
                             '--
                             If pVportCounter > 0 Then
                                 pViewPortObj.FreezeLayersInViewport(pLayersToFreeze.GetEnumerator)
