@@ -339,6 +339,15 @@ Public Class PaletteTests
     End Sub
 
     <Fact>
+    Public Sub C29_CodeListWithLineFeedsOnlyGivesTheSameCodes()
+        Dim crlf As String = Path.Combine(TestHost.OutDir, "HMapNET", "HMapCodeLists", "HMap_Vermessung.csv")
+        Dim lf As String = Path.Combine(TestHost.OutDir, "HMap_Vermessung_lf.csv")
+        File.WriteAllText(lf, File.ReadAllText(crlf).Replace(vbCrLf, vbLf))
+        Dim expected As Integer = HMapSurveyCoding.CodeDefItem.readConfigFile(crlf, False, True).Count
+        Assert.Equal(expected, HMapSurveyCoding.CodeDefItem.readConfigFile(lf, False, True).Count)
+    End Sub
+
+    <Fact>
     Public Sub C74_C75_C76_SelectedSignatureEditedInTheGridAndSavedAsDefault()
         Dim doc = Open("pal_edges.dxf")
         Click("CMD_AcadSig_Zaun0", "A3")
@@ -494,6 +503,23 @@ Public Class PaletteTests
         Try
             Click("CMD_AcadCreatePoints")
         Finally
+            b.Visible = False
+        End Try
+        Assert.Contains(Entities().OfType(Of DBPoint), Function(p) p.Position.IsEqualTo(New Autodesk.AutoCAD.Geometry.Point3d(10, 0, 102)))
+    End Sub
+
+    <Fact>
+    Public Sub C11_HeightPointsUnderADecimalCommaCulture()
+        Open("pal_points.dxf")
+        Dim b = Ctl(Of Button)("CMD_AcadCreatePoints")
+        ' A German user: the height "102.00" of the symbol is no number with a point in the thread's culture.
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        b.Visible = True
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Click("CMD_AcadCreatePoints")
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
             b.Visible = False
         End Try
         Assert.Contains(Entities().OfType(Of DBPoint), Function(p) p.Position.IsEqualTo(New Autodesk.AutoCAD.Geometry.Point3d(10, 0, 102)))

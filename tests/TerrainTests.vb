@@ -194,6 +194,21 @@ Public Class TerrainTests
     End Sub
 
     <Fact>
+    Public Sub C45_ProfileUpdateKeepsItsPointTextScale()
+        WithDgm()
+        Try
+            TestHost.Setting("HMapPro_PntTextScaleLTG") = 2.0
+            Click("CMD_AcadProfil_CreationTools1", "1A0", "Gelaende", "40,0")
+        Finally
+            TestHost.Setting("HMapPro_PntTextScaleLTG") = 1.0
+        End Try
+        ' the update reads the profile's data back and writes it again: the stored text scale, not the overall scale
+        Click("CMD_AcadProfil_CreationTools0", ProfileLines()(0).Handle.ToString)
+        Dim xd = ProfileLines()(0).XData.AsArray().ToList()
+        Assert.Equal(2.0, CDbl(xd(xd.FindIndex(Function(v) CStr(v.Value) = "Add02 {") + 7).Value))
+    End Sub
+
+    <Fact>
     Public Sub C50_CrossSectionDiagramPerStation()
         WithDgm()
         Assert.DoesNotContain("Linientyp nicht geladen", Click("CMD_AcadCrossSectionView_CreationTools1", "1A0", "0", "18", "5", "3", "3", "0,-50"))
@@ -212,6 +227,19 @@ Public Class TerrainTests
         Assert.Equal({"QP-1 / 0+000.00", "QP-2 / 0+005.00", "QP-3 / 0+010.00", "QP-4 / 0+015.00"}, titles)
         ' band frames of neighbouring views (same height) do not overlap
         Assert.DoesNotContain(bands, Function(a) bands.Any(Function(b) a.MinPoint.Y = b.MinPoint.Y AndAlso a.MinPoint.X < b.MinPoint.X AndAlso b.MinPoint.X < a.MaxPoint.X))
+    End Sub
+
+    <Fact>
+    Public Sub C50_CrossSectionGridLinesOnTheAxisLayer()
+        WithDgm()
+        TestHost.Type("-LAYER", "_MAKE", "ANDERER", "")
+        Click("CMD_AcadCrossSectionView_CreationTools1", "1A0", "0", "18", "5", "3", "3", "0,-50")
+        Dim view As BlockReference = SavedEntities("dgm_c50_layer.dxf").OfType(Of BlockReference)().Single(Function(b) b.Layer = "HMap_Querprofil")
+        Using tr As Transaction = view.Database.TransactionManager.StartTransaction()
+            Dim lines = CType(tr.GetObject(view.BlockTableRecord, OpenMode.ForRead), BlockTableRecord).Cast(Of ObjectId)().Select(Function(id) tr.GetObject(id, OpenMode.ForRead)).OfType(Of Line)()
+            ' the grid lines too lie on the axis layer, not on the layer current at the start
+            Assert.Equal({"0"}, lines.Select(Function(l) l.Layer).Distinct().ToArray())
+        End Using
     End Sub
 
     <Fact>
@@ -271,6 +299,15 @@ Public Class TerrainTests
         Dim xd = ents.Single(Function(e) e.Handle.ToString = "1A0").GetXDataForApplication("HMapAchsStat").AsArray()
         Assert.Equal(Math.Sqrt(356) / 2, CDbl(xd(1).Value), 6)
         Assert.Equal(2000.0, CDbl(xd(4).Value))
+    End Sub
+
+    <Fact>
+    Public Sub C42_EachStationTextDrawnOnce()
+        WithProfile()
+        Click("CMD_AcadProfil_CreationTools_SetMultipleStations", ProfileLines()(0).Handle.ToString, "6,7.5", "500", "14,12.5", "1500", "")
+        Dim texts = SavedEntities("dgm_c42b.dxf").OfType(Of DBText)().Select(Function(t) t.TextString).ToList()
+        Assert.Single(texts, "500")
+        Assert.Single(texts, "1500")
     End Sub
 
     <Fact>

@@ -165,6 +165,15 @@ Public Class TrafficTests
     End Sub
 
     <Fact>
+    Public Sub B4_SetDBIDSTR_fromGZFile_AddsAGZThatBeginsAnExistingOne()
+        TestHost.Open("trf_signs.dxf")
+        Dim gz As String = Path.Combine(TestHost.OutDir, "trf_gz_prefix.txt")
+        File.WriteAllText(gz, "1;A-1" & vbCrLf)
+        TestHost.Type("HMapVerkehr_SetDBIDSTR_fromGZFile", gz)
+        Assert.Equal("GZ:A-12|GZ:A-1", Att("41", "DB_IDSTR").TextString)
+    End Sub
+
+    <Fact>
     Public Sub B4_SetDBIDSTR_fromGZFile_MissingFileIsReported()
         TestHost.Open("trf_signs.dxf")
         Dim out As String = TestHost.Type("HMapVerkehr_SetDBIDSTR_fromGZFile", Path.Combine(TestHost.OutDir, "trf_none.txt"))
@@ -371,6 +380,16 @@ Public Class TrafficTests
         Click("CMD_AcadPF_Create", "5,0", "5,5", "0,2", "10,2")
         Assert.Equal(3, OnLayer("VT_PF_Parkplatz").OfType(Of Line).Count)
         Assert.Equal("4", TestHost.BlockAttributes(AcApp.DocumentManager.MdiActiveDocument).Single(Function(a) a.ContainsKey("ANZAHL"))("ANZAHL"))
+    End Sub
+
+    <Fact>
+    Public Sub C64_AcadSig_Explode0_FreesAllFourCurvesOfTheParkingArea()
+        MainUI()
+        TestHost.Open("trf_park.dxf")
+        Click("CMD_AcadPF_Create", "5,0", "5,5", "0,2", "10,2")
+        Click("CMD_AcadSig_Explode0", "ALL", "")
+        Assert.Equal(4, Entities().OfType(Of Polyline).Count)
+        Assert.All(Entities().OfType(Of Polyline), Sub(p) Assert.Null(p.XData))
     End Sub
 
     <Fact>
