@@ -1,7 +1,7 @@
 Imports Autodesk.AutoCAD.DatabaseServices
 Imports Xunit
 
-''' <summary>F5, F10: Autograf actions that insert symbols found in the settings' symbol folder, run from the Autograf
+''' <summary>Autograf actions that insert symbols found in the settings' symbol folder, run from the Autograf
 ''' palette (action chosen in the combo, settings in the grid, "Start / OK", the prompts answered).</summary>
 Public Class AutografMoreTests
 
@@ -10,7 +10,7 @@ Public Class AutografMoreTests
     End Sub
 
     <Fact>
-    Public Sub F5_OrthogonalSurveyPlacesTheSymbolFromAbscissaAndOrdinate()
+    Public Sub OrthogonalSurveyPlacesTheSymbolFromAbscissaAndOrdinate()
         Dim doc = TestHost.Open("draw_ag.dxf")
         KeepSettings(Sub()
                          ' baseline (0,0)-(0,10) measured as 20: abscissa 4 / ordinate 2 are (2, 1) in the drawing
@@ -24,7 +24,7 @@ Public Class AutografMoreTests
     End Sub
 
     <Fact>
-    Public Sub F10_SymbolsAtTheVerticesOfAPickedCurve()
+    Public Sub SymbolsAtTheVerticesOfAPickedCurve()
         Dim doc = TestHost.Open("draw_ag.dxf")
         KeepSettings(Sub()
                          AutografTests.Act("AGBlockAlongCurve", Sub(s)

@@ -4,7 +4,7 @@ Imports Autodesk.AutoCAD.DatabaseServices
 Imports TORTERIO.HMap
 Imports Xunit
 
-''' <summary>F: the Autograf palette: an action chosen in the combo, its settings in the grid, run by "Start / OK".</summary>
+''' <summary>The Autograf palette: an action chosen in the combo, its settings in the grid, run by "Start / OK".</summary>
 Public Class AutografTests
 
     Shared Sub New()
@@ -222,7 +222,7 @@ Public Class AutografTests
 
 End Class
 
-''' <summary>B30: parcels labelled with their owners (HMap_GstEigentuemer and its dialog F_Eigentuemer).</summary>
+''' <summary>Parcels labelled with their owners (HMap_GstEigentuemer and its dialog F_Eigentuemer).</summary>
 Public Class OwnerLabelTests
 
     <Fact>
@@ -260,7 +260,7 @@ Public Class OwnerLabelTests
 
 End Class
 
-''' <summary>H3-H6: the geometry converters of TORTERIOGeomConvert (no menu in the first commit; called as a form or command would).</summary>
+''' <summary>The geometry converters of TORTERIOGeomConvert (no menu in the first commit; called as a form or command would).</summary>
 Public Class GeomConvertTests
 
     Private Shared Function Folder(ByVal name As String) As String
@@ -292,7 +292,7 @@ Public Class GeomConvertTests
         Assert.Equal(2, faces.Count)
         Assert.Equal("GELAENDE", faces(0).Layer.ToUpperInvariant())
 
-        ' H5: the 3DFACE vertices of the drawings of the folder, each point once.
+        ' The 3DFACE vertices of the drawings of the folder, each point once.
         File.Copy(dxf, Path.Combine(dest, "faces.DWG"))
         Run(AddressOf TORTERIOGeomConvert.TORTERIOGeomToPoints_createPointsFromTriangles, Path.Combine(dest, "faces.DWG"))
         Assert.Equal({"0;0;1", "0;10;3", "10;0;2", "10;10;4"}, File.ReadAllLines(Path.Combine(dest, "PntsFromFaces01.txt")).OrderBy(Function(l) l).ToArray())

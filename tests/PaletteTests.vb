@@ -7,7 +7,7 @@ Imports Xunit
 Imports TORTERIO.HMap
 Imports AcApp = Autodesk.AutoCAD.ApplicationServices.Core.Application
 
-''' <summary>A2-A5, C, H1/H2, H7-H9: the palette set and its main palette "HMap", used as a user does: a control of the
+''' <summary>The palette set and its main palette "HMap", used as a user does: a control of the
 ''' palette (button, combo, grid) and the answers to the prompts at the command line; the result is read in the
 ''' drawing.</summary>
 Public Class PaletteTests
@@ -95,7 +95,7 @@ Public Class PaletteTests
 #Region "A: palette set"
 
     <Fact>
-    Public Sub A2_PaletteSetHasItsTabsWithTheirControls()
+    Public Sub PaletteSetHasItsTabsWithTheirControls()
         ' With ModuleUse_Autograf the Autograf palette comes first.
         Dim names = Tabs().TabPages.Cast(Of TabPage).Select(Function(p) p.Text).Where(Function(n) n <> "Autograf").ToArray()
         Assert.Equal({"HMap", "HMapDraw", "AsciiInOut", "Valis", "Einstellungen", "DevEnv"}, names)
@@ -107,7 +107,7 @@ Public Class PaletteTests
     End Sub
 
     <Fact>
-    Public Sub A4_ValisTabSwitchesTheDocumentEventsOff()
+    Public Sub ValisTabSwitchesTheDocumentEventsOff()
         Dim t = Tabs()
         Try
             t.SelectedTab = Tab("Valis")
@@ -120,7 +120,7 @@ Public Class PaletteTests
     End Sub
 
     <Fact>
-    Public Sub A5_C3_ScaleIsKeptPerDrawingAndFollowsTheActiveOne()
+    Public Sub ScaleIsKeptPerDrawingAndFollowsTheActiveOne()
         Dim doc1 = Open("pal_edges.dxf")
         Dim combo = Ctl(Of ComboBox)("COMB_DWGProperties_MassStab")
         combo.Text = "500"
@@ -143,7 +143,7 @@ Public Class PaletteTests
 #Region "C: main palette"
 
     <Fact>
-    Public Sub C1_PaletteIsFilledFromLibraryCodeListsAndStyles()
+    Public Sub PaletteIsFilledFromLibraryCodeListsAndStyles()
         Dim groups = Ctl(Of ComboBox)("COMB_AcadBlockCodeGroups").Items.Cast(Of Object).Select(Function(o) o.ToString).ToList()
         Assert.Contains("Vermessungspunkte", groups)
         Assert.Contains("HMap_Vermessung.csv", Ctl(Of ComboBox)("COMB_SurveyCodingFileName").Items.Cast(Of Object).Select(Function(o) o.ToString))
@@ -151,7 +151,7 @@ Public Class PaletteTests
     End Sub
 
     <Fact>
-    Public Sub C2_SectionCollapsesAndExpands()
+    Public Sub SectionCollapsesAndExpands()
         Dim pan = Ctl(Of Panel)("PAN_HMapMain_Verkehr")
         Dim chk = Ctl(Of CheckBox)("CHK_PanVisible_Verkehr")
         Dim h As Integer = pan.Height
@@ -162,7 +162,7 @@ Public Class PaletteTests
     End Sub
 
     <Fact>
-    Public Sub C6_C24_TemplateBringsTheDimensionStylesForTheChainDimension()
+    Public Sub TemplateBringsTheDimensionStylesForTheChainDimension()
         Open("pal_edges.dxf")
         Dim out As String = Click("CMD_AcadBem_Sperrmass", "0,0", "4,0", "")
         Assert.Contains("nicht definiert", out)
@@ -174,7 +174,7 @@ Public Class PaletteTests
     End Sub
 
     <Fact>
-    Public Sub C25_C27_PolylineAndRightAngleDimensions()
+    Public Sub PolylineAndRightAngleDimensions()
         Open("pal_edges.dxf")
         ReimportTemplate()
         Click("CMD_AcadBem_Polylinie", "A3", "")
@@ -184,7 +184,7 @@ Public Class PaletteTests
     End Sub
 
     <Fact>
-    Public Sub C26_RunningDimensionAlongALine()
+    Public Sub RunningDimensionAlongALine()
         Open("pal_edges.dxf")
         ReimportTemplate()
         ' While the command runs, the UCS has Y along the line: typed points are UCS points.
@@ -195,7 +195,7 @@ Public Class PaletteTests
     End Sub
 
     <Fact>
-    Public Sub C8_SymbolChosenByGroupShowsItsPreview()
+    Public Sub SymbolChosenByGroupShowsItsPreview()
         Dim groups = Ctl(Of ComboBox)("COMB_AcadBlockCodeGroups")
         Dim symbols = Ctl(Of ComboBox)("COMB_AcadBlockCodes")
         Dim pic = Ctl(Of PictureBox)("PIC_DWGThumbNail_FileName")
@@ -209,7 +209,7 @@ Public Class PaletteTests
     End Sub
 
     <Fact>
-    Public Sub C13_PointsRenumberedFromTheStartNumber()
+    Public Sub PointsRenumberedFromTheStartNumber()
         Open("pal_points.dxf")
         Dim txt = Ctl(Of TextBox)("TXT_Point_VorgabePNr")
         Dim old As String = txt.Text
@@ -228,7 +228,7 @@ Public Class PaletteTests
     End Sub
 
     <Fact>
-    Public Sub C14_C15_HeightPointsMovedToZAndInterpolated()
+    Public Sub HeightPointsMovedToZAndInterpolated()
         Open("pal_points.dxf")
         Dim out As String = Click("CMD_AcadPointsZtoHeight")
         Assert.Equal(100.0, CType(ByHandle(&H10), BlockReference).Position.Z)
@@ -238,7 +238,7 @@ Public Class PaletteTests
     End Sub
 
     <Fact>
-    Public Sub C16_ZeroHeightsHiddenAndShown()
+    Public Sub ZeroHeightsHiddenAndShown()
         Open("pal_points.dxf")
         Click("CMD_Point_HeightZeroOff")
         Assert.Null(Att(CType(ByHandle(&H12), BlockReference), "HOEHE"))
@@ -248,7 +248,7 @@ Public Class PaletteTests
     End Sub
 
     <Fact>
-    Public Sub C17_PointFoundByNumberIsSelected()
+    Public Sub PointFoundByNumberIsSelected()
         Dim doc = Open("pal_points.dxf")
         Click("CMD_PointSearch", "2")
         Dim v = doc.Editor.GetCurrentView()
@@ -258,7 +258,7 @@ Public Class PaletteTests
     End Sub
 
     <Fact>
-    Public Sub C18_WallBetweenTwoEdgesOrFromOneEdgeAndWidth()
+    Public Sub WallBetweenTwoEdgesOrFromOneEdgeAndWidth()
         Open("pal_edges.dxf")
         Click("CMD_AcadSig_Mauer0", "A1", "A2")
         Dim wall = Assert.Single(Blocks("HMapMauer"))
@@ -269,7 +269,7 @@ Public Class PaletteTests
     End Sub
 
     <Fact>
-    Public Sub C18_NoEdgePickedGivesItsMessage()
+    Public Sub NoEdgePickedGivesItsMessage()
         Open("pal_edges.dxf")
         Dim out As String = Click("CMD_AcadSig_Mauer0", "")
         Assert.Contains("Kein Element gezeigt", out)
@@ -277,7 +277,7 @@ Public Class PaletteTests
     End Sub
 
     <Fact>
-    Public Sub C19_C20_FenceAndStairSignatures()
+    Public Sub FenceAndStairSignatures()
         Open("pal_edges.dxf")
         Click("CMD_AcadSig_Zaun0", "A3")
         Assert.Single(Blocks("HMapZaun"))
@@ -289,7 +289,7 @@ Public Class PaletteTests
     End Sub
 
     <Fact>
-    Public Sub C21_C22_SignatureRegeneratedAfterScaleChangeThenExploded()
+    Public Sub SignatureRegeneratedAfterScaleChangeThenExploded()
         Open("pal_edges.dxf")
         Click("CMD_AcadSig_Mauer0", "A1", "A2")
         Click("CMD_AcadSig_Zaun0", "A3")
@@ -306,7 +306,7 @@ Public Class PaletteTests
     End Sub
 
     <Fact>
-    Public Sub C23_PolylineThroughPointNumbers2DAnd3D()
+    Public Sub PolylineThroughPointNumbers2DAnd3D()
         Open("pal_points.dxf")
         Click("CMD_AcadDraw_PlinePointToPoint0", "1", "2", "3", "")
         Dim pl = Assert.Single(Entities().OfType(Of Polyline).Where(Function(p) p.Handle.Value <> &H14))
@@ -318,7 +318,7 @@ Public Class PaletteTests
     End Sub
 
     <Fact>
-    Public Sub C28_DimensionStyleChoiceIsKept()
+    Public Sub DimensionStyleChoiceIsKept()
         Dim combo = Ctl(Of ComboBox)("COMB_AcadBemStil")
         Dim old As Integer = combo.SelectedIndex
         Try
@@ -330,7 +330,7 @@ Public Class PaletteTests
     End Sub
 
     <Fact>
-    Public Sub C29_SurveyCodesDrawSymbolsAndLines()
+    Public Sub SurveyCodesDrawSymbolsAndLines()
         Open("pal_coded.dxf")
         Ctl(Of ComboBox)("COMB_SurveyCodingFileName").SelectedItem = "HMap_Vermessung.csv"
         Click("CMD_SurveyCodingDraw_PointAndLine")
@@ -339,7 +339,7 @@ Public Class PaletteTests
     End Sub
 
     <Fact>
-    Public Sub C29_CodeListWithLineFeedsOnlyGivesTheSameCodes()
+    Public Sub CodeListWithLineFeedsOnlyGivesTheSameCodes()
         Dim crlf As String = Path.Combine(TestHost.OutDir, "HMapNET", "HMapCodeLists", "HMap_Vermessung.csv")
         Dim lf As String = Path.Combine(TestHost.OutDir, "HMap_Vermessung_lf.csv")
         File.WriteAllText(lf, File.ReadAllText(crlf).Replace(vbCrLf, vbLf))
@@ -348,7 +348,7 @@ Public Class PaletteTests
     End Sub
 
     <Fact>
-    Public Sub C74_C75_C76_SelectedSignatureEditedInTheGridAndSavedAsDefault()
+    Public Sub SelectedSignatureEditedInTheGridAndSavedAsDefault()
         Dim doc = Open("pal_edges.dxf")
         Click("CMD_AcadSig_Zaun0", "A3")
         Dim fence = Assert.Single(Blocks("HMapZaun"))
@@ -374,7 +374,7 @@ Public Class PaletteTests
     End Sub
 
     <Fact>
-    Public Sub C10_PointOptionsAreKeptInTheSettings()
+    Public Sub PointOptionsAreKeptInTheSettings()
         Dim txt = Ctl(Of TextBox)("TXT_Point_VorgabePNr")
         Dim chk = Ctl(Of CheckBox)("CHK_BlockInsert_DrawBlockOnZ0")
         Dim oldTxt As String = txt.Text, oldChk As Boolean = chk.Checked
@@ -391,7 +391,7 @@ Public Class PaletteTests
     End Sub
 
     <Fact>
-    Public Sub C9_SymbolDraggedFromThePreviewIsInserted()
+    Public Sub SymbolDraggedFromThePreviewIsInserted()
         Open("pal_edges.dxf")
         Ctl(Of ComboBox)("COMB_AcadBlockCodeGroups").SelectedItem = "Vermessungspunkte"
         Ctl(Of ComboBox)("COMB_AcadBlockCodes").SelectedItem = "VP"
@@ -403,7 +403,7 @@ Public Class PaletteTests
     End Sub
 
     <Fact>
-    Public Sub C7_GeometryRasteredToTheSnapAndTheFenceRegenerated()
+    Public Sub GeometryRasteredToTheSnapAndTheFenceRegenerated()
         Open("pal_edges.dxf")
         Click("CMD_AcadSig_Zaun0", "A4")
         Dim old As Object = AcApp.GetSystemVariable("SNAPUNIT")
@@ -420,7 +420,7 @@ Public Class PaletteTests
     End Sub
 
     <Fact>
-    Public Sub C77_FenceFollowsAnEditOfItsCurve()
+    Public Sub FenceFollowsAnEditOfItsCurve()
         Dim doc = Open("pal_edges.dxf")
         Click("CMD_AcadSig_Zaun0", "A3")
         ' The user drags the first vertex of the curve (a grip edit: a command that modifies it).
@@ -453,7 +453,7 @@ Public Class PaletteTests
     End Sub
 
     <Fact>
-    Public Sub H7_H8_H9_C4_ScaleListSavedIntoTheDrawingAndTheComboFollowsTheAnnotationScale()
+    Public Sub ScaleListSavedIntoTheDrawingAndTheComboFollowsTheAnnotationScale()
         Open("pal_edges.dxf")
         Dim scale As Double, user As String = Nothing, names As String() = Nothing, active As Boolean
         Try
@@ -475,7 +475,7 @@ Public Class PaletteTests
     End Sub
 
     <Fact>
-    Public Sub H1_H2_SettingsTabWritesTheSettingsAndDevEnvTabExists()
+    Public Sub SettingsTabWritesTheSettingsAndDevEnvTabExists()
         Dim grid = CType(Tab("Einstellungen").Controls(0).Controls.Find("PG_Settings", True)(0), PropertyGrid)
         Dim old As Object = TestHost.Setting("HMapVerk_BoundarySegDist")
         Try
@@ -488,7 +488,7 @@ Public Class PaletteTests
     End Sub
 
     <Fact>
-    Public Sub C5_SymbolsFittedToTheDrawingScale()
+    Public Sub SymbolsFittedToTheDrawingScale()
         Open("pal_coded.dxf")
         Ctl(Of ComboBox)("COMB_DWGProperties_MassStab").Text = "500"
         Click("CMD_DWGProperties_UpdateMassstab")
@@ -496,7 +496,7 @@ Public Class PaletteTests
     End Sub
 
     <Fact>
-    Public Sub C11_HiddenButtonMakesAutoCADPointsAtTheHeightSymbols()
+    Public Sub HiddenButtonMakesAutoCADPointsAtTheHeightSymbols()
         Open("pal_points.dxf")
         Dim b = Ctl(Of Button)("CMD_AcadCreatePoints")
         b.Visible = True
@@ -509,7 +509,7 @@ Public Class PaletteTests
     End Sub
 
     <Fact>
-    Public Sub C11_HeightPointsUnderADecimalCommaCulture()
+    Public Sub HeightPointsUnderADecimalCommaCulture()
         Open("pal_points.dxf")
         Dim b = Ctl(Of Button)("CMD_AcadCreatePoints")
         ' A German user: the height "102.00" of the symbol is no number with a point in the thread's culture.
@@ -526,7 +526,7 @@ Public Class PaletteTests
     End Sub
 
     <Fact>
-    Public Sub C12_WipeoutSymbolsBroughtToTheFront()
+    Public Sub WipeoutSymbolsBroughtToTheFront()
         Open("pal_draworder.dxf")
         Dim b = Ctl(Of Button)("CMD_AcadDrawOrder")
         Dim wasVisible As Boolean = b.Visible

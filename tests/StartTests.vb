@@ -1,7 +1,7 @@
 Imports System.IO
 Imports Xunit
 
-''' <summary>A: the plug-in is loaded by the host; its licence check stays in force.</summary>
+''' <summary>The plug-in is loaded by the host; its licence check stays in force.</summary>
 Public Class StartTests
 
     <Fact>

@@ -7,7 +7,7 @@ Imports Xunit
 Imports TORTERIO.HMap
 Imports AcApp = Autodesk.AutoCAD.ApplicationServices.Core.Application
 
-''' <summary>B10, B31, C30-C54: terrain model (DGM), profiles, cross sections and Civil objects, driven from the main
+''' <summary>Terrain model (DGM), profiles, cross sections and Civil objects, driven from the main
 ''' palette's buttons (as after a good licence check) and the commands, with the results read in the saved drawing.</summary>
 Public Class TerrainTests
 
@@ -16,7 +16,7 @@ Public Class TerrainTests
     Private Shared Function Click(ByVal button As String, ParamArray answers As String()) As String
         Dim b As Button = Ctl(Of Button)(button)
         ' the answers come first: a button that runs its routine at once reads them during the click, one that
-        ' starts HMapCommand puts the command in front of them; a hidden button (C49) cannot be clicked, its Click
+        ' starts HMapCommand puts the command in front of them; a hidden button cannot be clicked, its Click
         ' event is raised as the palette would
         Return TestHost.Licensed(Sub() If b.CanSelect Then b.PerformClick() Else GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(b, {EventArgs.Empty}), answers)
     End Function
@@ -28,7 +28,7 @@ Public Class TerrainTests
         Return Entities(TestHost.Open(outFile))
     End Function
 
-    ''' <summary>The drawing with a TIN "Gelaende" made from its height points (C30), saved and read back.</summary>
+    ''' <summary>The drawing with a TIN "Gelaende" made from its height points, saved and read back.</summary>
     Private Shared Function WithDgm() As List(Of Entity)
         MainUI()
         TestHost.Open("dgm_points.dxf")
@@ -47,7 +47,7 @@ Public Class TerrainTests
     End Function
 
     <Fact>
-    Public Sub C30_TinFromHeightPoints()
+    Public Sub TinFromHeightPoints()
         Dim surf As TinSurface = Tin(WithDgm())
         Assert.Equal("Gelaende", surf.Name)
         Assert.Equal(9, surf.PointCount)
@@ -55,7 +55,7 @@ Public Class TerrainTests
     End Sub
 
     <Fact>
-    Public Sub B10_PolylineProjectedOntoTheDgm()
+    Public Sub PolylineProjectedOntoTheDgm()
         WithDgm()
         TestHost.Type("HMapProjectPolyTo3D", "1A0", "", "Gelaende")
         Dim pl As Polyline3d = SavedEntities("dgm_b10.dxf").OfType(Of Polyline3d)().Single()
@@ -71,7 +71,7 @@ Public Class TerrainTests
     End Sub
 
     <Fact>
-    Public Sub C33_IslandHidesTheDgm()
+    Public Sub IslandHidesTheDgm()
         WithDgm()
         Click("CMD_DGMSurface_CreateIslands", "1A2", "")
         Dim surf As TinSurface = Tin(SavedEntities("dgm_c33.dxf"))
@@ -80,7 +80,7 @@ Public Class TerrainTests
     End Sub
 
     <Fact>
-    Public Sub C35_BorderLimitsTheDgm()
+    Public Sub BorderLimitsTheDgm()
         WithDgm()
         Click("CMD_DGMSurface8", "1A1")
         Dim surf As TinSurface = Tin(SavedEntities("dgm_c35.dxf"))
@@ -89,7 +89,7 @@ Public Class TerrainTests
     End Sub
 
     <Fact>
-    Public Sub C36_ContoursLabelledAlongALine()
+    Public Sub ContoursLabelledAlongALine()
         WithDgm()
         Click("CMD_DGMSurface1", "2,5", "18,15")
         Dim labels = SavedEntities("dgm_c36.dxf").OfType(Of DBText)().Where(Function(t) t.Layer = "HMap_DGM_Hoehenlinien_Text").Select(Function(t) t.TextString).ToList()
@@ -97,7 +97,7 @@ Public Class TerrainTests
     End Sub
 
     <Fact>
-    Public Sub C34_BreakLinesOfTheirLayersIntoTheDgm()
+    Public Sub BreakLinesOfTheirLayersIntoTheDgm()
         WithDgm()
         Click("CMD_DGMSurface6")
         Click("CMD_DGMSurface6")
@@ -105,7 +105,7 @@ Public Class TerrainTests
     End Sub
 
     <Fact>
-    Public Sub C37_ContourBreakLinesIntoTheDgm()
+    Public Sub ContourBreakLinesIntoTheDgm()
         WithDgm()
         Click("CMD_DGMSurface7")
         Dim surf As TinSurface = Tin(SavedEntities("dgm_c37.dxf"))
@@ -114,7 +114,7 @@ Public Class TerrainTests
     End Sub
 
     <Fact>
-    Public Sub C38_BreakLineDrawnOnItsLayerAndTheDgmUpdated()
+    Public Sub BreakLineDrawnOnItsLayerAndTheDgmUpdated()
         WithDgm()
         Click("CMD_DGMBruchkanteDraw_3D", "3,3,101", "15,3,102.2", "")
         Dim ents = SavedEntities("dgm_c38.dxf")
@@ -123,7 +123,7 @@ Public Class TerrainTests
     End Sub
 
     <Fact>
-    Public Sub B31_C32_RasterDgmCreatedAndDeleted()
+    Public Sub RasterDgmCreatedAndDeleted()
         MainUI()
         TestHost.Open("dgm_points.dxf")
         Ctl(Of ComboBox)("COMB_DGMName").Text = "Raster"
@@ -147,14 +147,14 @@ Public Class TerrainTests
         Return Entities(AcApp.DocumentManager.MdiActiveDocument).OfType(Of Polyline).Where(Function(pl) pl.Layer = "HMapProfil").ToList()
     End Function
 
-    ''' <summary>The drawing with its DGM and a profile of the axis 1A0 (C39) placed at (40,0), scales 10.</summary>
+    ''' <summary>The drawing with its DGM and a profile of the axis 1A0 placed at (40,0), scales 10.</summary>
     Private Shared Function WithProfile() As String
         WithDgm()
         Return Click("CMD_AcadProfil_CreationTools1", "1A0", "Gelaende", "40,0")
     End Function
 
     <Fact>
-    Public Sub C39_ProfileOfTheAxisFromTheDgm()
+    Public Sub ProfileOfTheAxisFromTheDgm()
         WithProfile()
         Dim pl As Polyline = ProfileLines().Single()
         For k As Integer = 0 To pl.NumberOfVertices - 1
@@ -166,7 +166,7 @@ Public Class TerrainTests
     End Sub
 
     <Fact>
-    Public Sub C41_StationValueSetForAPointOfTheAxis()
+    Public Sub StationValueSetForAPointOfTheAxis()
         WithProfile()
         Click("CMD_AcadProfil_CreationTools3", ProfileLines()(0).Handle.ToString, "10,10", "1000")
         Dim texts = SavedEntities("dgm_c41.dxf").OfType(Of DBText)().Select(Function(t) t.TextString).ToList()
@@ -175,7 +175,7 @@ Public Class TerrainTests
     End Sub
 
     <Fact>
-    Public Sub C47_ProfileMovedWithItsDiagram()
+    Public Sub ProfileMovedWithItsDiagram()
         WithProfile()
         Click("CMD_AcadProfil_CreationToolsA01", ProfileLines()(0).Handle.ToString, "40,0", "40,-100")
         Dim ents = SavedEntities("dgm_c47.dxf")
@@ -183,9 +183,9 @@ Public Class TerrainTests
         Assert.Equal(New Point2d(5, 5), ents.OfType(Of Polyline)().Single(Function(p) p.Handle.ToString = "1A2").GetPoint2dAt(0))
     End Sub
 
-    ''' <summary>The derived profile (C40) lies inside the diagram: its vertical lines are projected into the update too.</summary>
+    ''' <summary>The derived profile lies inside the diagram: its vertical lines are projected into the update too.</summary>
     <Fact>
-    Public Sub C40_C45_DerivedProfileThenProfileUpdated()
+    Public Sub DerivedProfileThenProfileUpdated()
         WithProfile()
         Click("CMD_AcadProfil_CreationTools1A", ProfileLines()(0).Handle.ToString, "Punkte", "ALL", "")
         Dim out As String = Click("CMD_AcadProfil_CreationTools0", ProfileLines()(0).Handle.ToString)
@@ -194,7 +194,7 @@ Public Class TerrainTests
     End Sub
 
     <Fact>
-    Public Sub C45_ProfileUpdateKeepsItsPointTextScale()
+    Public Sub ProfileUpdateKeepsItsPointTextScale()
         WithDgm()
         Try
             TestHost.Setting("HMapPro_PntTextScaleLTG") = 2.0
@@ -209,7 +209,7 @@ Public Class TerrainTests
     End Sub
 
     <Fact>
-    Public Sub C50_CrossSectionDiagramPerStation()
+    Public Sub CrossSectionDiagramPerStation()
         WithDgm()
         Assert.DoesNotContain("Linientyp nicht geladen", Click("CMD_AcadCrossSectionView_CreationTools1", "1A0", "0", "18", "5", "3", "3", "0,-50"))
         Dim view As BlockReference = SavedEntities("dgm_c50.dxf").OfType(Of BlockReference)().Single(Function(b) b.Layer = "HMap_Querprofil")
@@ -230,7 +230,7 @@ Public Class TerrainTests
     End Sub
 
     <Fact>
-    Public Sub C50_CrossSectionGridLinesOnTheAxisLayer()
+    Public Sub CrossSectionGridLinesOnTheAxisLayer()
         WithDgm()
         TestHost.Type("-LAYER", "_MAKE", "ANDERER", "")
         Click("CMD_AcadCrossSectionView_CreationTools1", "1A0", "0", "18", "5", "3", "3", "0,-50")
@@ -243,7 +243,7 @@ Public Class TerrainTests
     End Sub
 
     <Fact>
-    Public Sub C53_C54_CivilAlignmentWithProfileSampleLinesAndViews()
+    Public Sub CivilAlignmentWithProfileSampleLinesAndViews()
         WithDgm()
         Click("CMD_HMapCivilObj_AlignmentCreate", "1A0")
         Dim h As String = SavedEntities("dgm_c53.dxf").OfType(Of Alignment)().Single().Handle.ToString
@@ -263,7 +263,7 @@ Public Class TerrainTests
     End Sub
 
     <Fact>
-    Public Sub C48_ProfileExportedAsStationAndHeight()
+    Public Sub ProfileExportedAsStationAndHeight()
         WithProfile()
         Dim txt As String = Path.Combine(TestHost.OutDir, "dgm_surface.txt")
         File.Delete(txt)
@@ -275,7 +275,7 @@ Public Class TerrainTests
     End Sub
 
     <Fact>
-    Public Sub C46_ProfileExplodedIsNoLongerUpdated()
+    Public Sub ProfileExplodedIsNoLongerUpdated()
         WithProfile()
         Answering(Sub(f) Press(f, "Yes"), Function() Click("CMD_AcadProfil_CreationTools8", ProfileLines()(0).Handle.ToString, ""))
         Dim line As Polyline = SavedEntities("dgm_c46.dxf").OfType(Of Polyline)().Single(Function(p) p.Layer = "HMapProfil")
@@ -289,7 +289,7 @@ Public Class TerrainTests
     End Function
 
     <Fact>
-    Public Sub C42_SeveralStationValuesOnTheAxis()
+    Public Sub SeveralStationValuesOnTheAxis()
         WithProfile()
         Click("CMD_AcadProfil_CreationTools_SetMultipleStations", ProfileLines()(0).Handle.ToString, "10,10", "1000", "18,15", "2000", "")
         Dim ents = SavedEntities("dgm_c42.dxf")
@@ -302,7 +302,7 @@ Public Class TerrainTests
     End Sub
 
     <Fact>
-    Public Sub C42_EachStationTextDrawnOnce()
+    Public Sub EachStationTextDrawnOnce()
         WithProfile()
         Click("CMD_AcadProfil_CreationTools_SetMultipleStations", ProfileLines()(0).Handle.ToString, "6,7.5", "500", "14,12.5", "1500", "")
         Dim texts = SavedEntities("dgm_c42b.dxf").OfType(Of DBText)().Select(Function(t) t.TextString).ToList()
@@ -311,7 +311,7 @@ Public Class TerrainTests
     End Sub
 
     <Fact>
-    Public Sub C43_SurveyPointAddedToAProfile()
+    Public Sub SurveyPointAddedToAProfile()
         WithProfile()
         Dim hp As String = HpAt(10, 10)
         Click("CMD_AcadProfil_CreationTools2", ProfileLines()(0).Handle.ToString, hp, "")
@@ -321,7 +321,7 @@ Public Class TerrainTests
     End Sub
 
     <Fact>
-    Public Sub C49_ManualPointAddedToTheDiagram()
+    Public Sub ManualPointAddedToTheDiagram()
         WithProfile()
         Click("CMD_AcadProfil_CreationTools4", ProfileLines()(0).Handle.ToString, "100,20", "")
         Dim ents = SavedEntities("dgm_c49.dxf")
@@ -330,7 +330,7 @@ Public Class TerrainTests
     End Sub
 
     <Fact>
-    Public Sub C31_TinFromBlocksWithTheChosenHeightAttribute()
+    Public Sub TinFromBlocksWithTheChosenHeightAttribute()
         MainUI()
         TestHost.Open("dgm_points.dxf")
         Ctl(Of ComboBox)("COMB_DGMName").Text = "Attribut"
@@ -341,7 +341,7 @@ Public Class TerrainTests
     End Sub
 
     <Fact>
-    Public Sub B31_RasterDgmTMTakesTheBlocksCircleRadius()
+    Public Sub RasterDgmTMTakesTheBlocksCircleRadius()
         MainUI()
         TestHost.Open("dgm_circles.dxf")
         Ctl(Of ComboBox)("COMB_DGMName").Text = "TM"
@@ -373,7 +373,7 @@ Public Class TerrainTests
     End Function
 
     <Fact>
-    Public Sub C44_ProfileStyleCopiedToAnotherProfile()
+    Public Sub ProfileStyleCopiedToAnotherProfile()
         WithProfile()
         Click("CMD_AcadProfil_CreationTools1", "1A0", "Gelaende", "40,-100")
         Dim lines As List(Of Polyline) = ProfileLines()
@@ -387,7 +387,7 @@ Public Class TerrainTests
     End Sub
 
     <Fact>
-    Public Sub C51_C52_ImportedStyleShownAfterTheRefill()
+    Public Sub ImportedStyleShownAfterTheRefill()
         WithDgm()
         Dim styles = {"Alignment", "Profile", "ProfileView", "SectionLine", "SectionView"}.Select(Function(c) Ctl(Of ComboBox)("COMB_HMapCivilObj_" & c & "Style")).ToList()
         Dim names As Func(Of ComboBox, IEnumerable(Of String)) = Function(c) c.Items.Cast(Of Object)().Select(Function(o) o.ToString())

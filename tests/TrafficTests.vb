@@ -7,7 +7,7 @@ Imports TORTERIO.HMap
 Imports AcApp = Autodesk.AutoCAD.ApplicationServices.Core.Application
 
 ''' <summary>
-''' B1-B4, B21-B28, C55-C73: the traffic module (Verkehr): its commands typed at the command line and the traffic buttons
+''' The traffic module (Verkehr): its commands typed at the command line and the traffic buttons
 ''' of the palette "HMap", on small drawings. trf_signs.dxf is the sample traffic database drawn by the plug-in (masts
 ''' &amp;h1E/&amp;h20, views &amp;h27/&amp;h2D/&amp;h32, signs &amp;h41/&amp;h53/&amp;h65/&amp;h6E) with two leader markers moved off their parents
 ''' (view &amp;h27 to 50,50, sign &amp;h41 to 0,0). Tests that write to the traffic database reload its sample rows.
@@ -112,7 +112,7 @@ Public Class TrafficTests
 #Region "B: commands"
 
     <Fact>
-    Public Sub B1_ResetVerweisAttByID_PutsTheMarkersOnMastAndView()
+    Public Sub ResetVerweisAttByID_PutsTheMarkersOnMastAndView()
         TestHost.Open("trf_signs.dxf")
         TestHost.Type("HMapVerkehr_ResetVerweisAttByID")
         Dim a = Att("27", "$BLINSLINE_MAST;1")
@@ -122,7 +122,7 @@ Public Class TrafficTests
     End Sub
 
     <Fact>
-    Public Sub B2_UpdateVerweisLinienAll_RedrawsEveryLeaderLine()
+    Public Sub UpdateVerweisLinienAll_RedrawsEveryLeaderLine()
         TestHost.Open("trf_signs.dxf")
         TestHost.Type("HMapVerkehr_updateVerweisLinienAll")
         Assert.Null(Obj(Of Line)("2C"))
@@ -133,7 +133,7 @@ Public Class TrafficTests
     End Sub
 
     <Fact>
-    Public Sub B2_VerweisLinieDraw_RedrawsThePickedOnesOnly()
+    Public Sub VerweisLinieDraw_RedrawsThePickedOnesOnly()
         MainUI()
         TestHost.Open("trf_signs.dxf")
         Click("CMD_Verkehr_VerweisLinieDraw", "41", "")
@@ -144,7 +144,7 @@ Public Class TrafficTests
     End Sub
 
     <Fact>
-    Public Sub B3_ScaleVzGlobal_ScalesViewsAndSignsAboutTheirMast()
+    Public Sub ScaleVzGlobal_ScalesViewsAndSignsAboutTheirMast()
         TestHost.Open("trf_signs.dxf")
         TestHost.Type("HMapVerkehr_ScaleVzGlobal", "2")
         Assert.True(Near(Obj(Of BlockReference)("1E").Position, 100, 200))
@@ -154,7 +154,7 @@ Public Class TrafficTests
     End Sub
 
     <Fact>
-    Public Sub B4_SetDBIDSTR_fromGZFile_AddsTheGZOfEachLine()
+    Public Sub SetDBIDSTR_fromGZFile_AddsTheGZOfEachLine()
         TestHost.Open("trf_signs.dxf")
         Dim gz As String = Path.Combine(TestHost.OutDir, "trf_gz.txt")
         File.WriteAllText(gz, "1;A-99" & vbCrLf & "4 ;B-7" & vbLf & "9;X" & vbLf)
@@ -165,7 +165,7 @@ Public Class TrafficTests
     End Sub
 
     <Fact>
-    Public Sub B4_SetDBIDSTR_fromGZFile_AddsAGZThatBeginsAnExistingOne()
+    Public Sub SetDBIDSTR_fromGZFile_AddsAGZThatBeginsAnExistingOne()
         TestHost.Open("trf_signs.dxf")
         Dim gz As String = Path.Combine(TestHost.OutDir, "trf_gz_prefix.txt")
         File.WriteAllText(gz, "1;A-1" & vbCrLf)
@@ -174,7 +174,7 @@ Public Class TrafficTests
     End Sub
 
     <Fact>
-    Public Sub B4_SetDBIDSTR_fromGZFile_MissingFileIsReported()
+    Public Sub SetDBIDSTR_fromGZFile_MissingFileIsReported()
         TestHost.Open("trf_signs.dxf")
         Dim out As String = TestHost.Type("HMapVerkehr_SetDBIDSTR_fromGZFile", Path.Combine(TestHost.OutDir, "trf_none.txt"))
         Assert.Contains("Angegebene Datei existiert nicht", out)
@@ -182,7 +182,7 @@ Public Class TrafficTests
     End Sub
 
     <Fact>
-    Public Sub B21_SaveOldIDs_KeepsTheDBIDOnceInDBIDSTR()
+    Public Sub SaveOldIDs_KeepsTheDBIDOnceInDBIDSTR()
         TestHost.Open("trf_signs.dxf")
         TestHost.Type("HMapVerkehr_SaveOldIDs")
         TestHost.Type("HMapVerkehr_SaveOldIDs")
@@ -192,7 +192,7 @@ Public Class TrafficTests
     End Sub
 
     <Fact>
-    Public Sub B23_GetObjectsFromDWG_ListsTheTrafficObjects()
+    Public Sub GetObjectsFromDWG_ListsTheTrafficObjects()
         TestHost.Open("trf_signs.dxf")
         Dim out As String = TestHost.Type("HMapVerkehr_getObjectsFromDWG")
         Assert.Contains("9 Verkehrsobjekte in der Zeichnung", out)
@@ -201,7 +201,7 @@ Public Class TrafficTests
     End Sub
 
     <Fact>
-    Public Sub B24_DelMastObjsThatExistsInDB_DeletesKnownMastsWithTheirSigns()
+    Public Sub DelMastObjsThatExistsInDB_DeletesKnownMastsWithTheirSigns()
         MainUI()
         TestHost.Open("trf_signs.dxf")
         Login()
@@ -219,7 +219,7 @@ Public Class TrafficTests
     End Sub
 
     <Fact>
-    Public Sub B24_DelMastObjsThatExistsInDB_WithoutLoginDeletesNothing()
+    Public Sub DelMastObjsThatExistsInDB_WithoutLoginDeletesNothing()
         MainUI()
         TestHost.Open("trf_signs.dxf")
         Dim out As String = TestHost.Type("HMapVerkehr_delMastObjsThatExistsInDB")
@@ -229,7 +229,7 @@ Public Class TrafficTests
     End Sub
 
     <Fact>
-    Public Sub B25_VZQueryFromDB2_DrawsTheDatabaseOnce()
+    Public Sub VZQueryFromDB2_DrawsTheDatabaseOnce()
         MainUI()
         TestHost.Open()
         Login()
@@ -245,7 +245,7 @@ Public Class TrafficTests
     End Sub
 
     <Fact>
-    Public Sub B25_Version1_DrawsOnlySignsSinceTheDate()
+    Public Sub Version1_DrawsOnlySignsSinceTheDate()
         MainUI()
         TestHost.Open()
         Dim cfg = UC_HMapConfig.HMapSettings_VerkehrDBInterface.SharedRef
@@ -271,7 +271,7 @@ Public Class TrafficTests
     End Sub
 
     <Fact>
-    Public Sub B26_FindParkFlaechen_BuildsTheParkingArea()
+    Public Sub FindParkFlaechen_BuildsTheParkingArea()
         TestHost.Open("trf_park.dxf")
         TestHost.Type("HMapVerkehr_findParkFlaechen", "PKW")
         Assert.Equal(4, Inserts("PKW").Count)
@@ -280,7 +280,7 @@ Public Class TrafficTests
     End Sub
 
     <Fact>
-    Public Sub B27_ParkplatzZahlBeschriftung_LabelsTheStallCount()
+    Public Sub ParkplatzZahlBeschriftung_LabelsTheStallCount()
         TestHost.Open("trf_park.dxf")
         TestHost.Type("HMapVerkehr_ParkplatzZahlBeschriftung")
         Assert.Empty(Inserts("PKW"))
@@ -288,14 +288,14 @@ Public Class TrafficTests
     End Sub
 
     <Fact>
-    Public Sub B28_ParkflaechenAnzahlPerRegion_CountsMatchingBlocksInside()
+    Public Sub ParkflaechenAnzahlPerRegion_CountsMatchingBlocksInside()
         TestHost.Open("trf_count.dxf")
         TestHost.Type("HMapVerkehr_ParkflaechenAnzahlPerRegion", "ALL", "")
         Assert.Equal("P: 2", Att("10", "ANZ=COUNT;P;PKW").TextString)
     End Sub
 
     <Fact>
-    Public Sub B28_ParkflaechenAnzahlPerRegion_EmptySelectionIsReported()
+    Public Sub ParkflaechenAnzahlPerRegion_EmptySelectionIsReported()
         TestHost.Open("trf_count.dxf")
         Assert.Contains("Keine Blöcke für Zählung selektiert", TestHost.Type("HMapVerkehr_ParkflaechenAnzahlPerRegion", ""))
         Assert.Equal("?", Att("10", "ANZ=COUNT;P;PKW").TextString)
@@ -306,7 +306,7 @@ Public Class TrafficTests
 #Region "C: palette buttons"
 
     <Fact>
-    Public Sub C55_LinienTest_MakesTheChosenMarkingOnThePickedLine()
+    Public Sub LinienTest_MakesTheChosenMarkingOnThePickedLine()
         MainUI()
         TestHost.Open("trf_marks.dxf")
         WithCombo("COMB_Verkehr_BodenMarkierungen_Linien_Typ", "Leitlinie", Function() Click("CMD_Verkehr_LinienTest", "1", ""))
@@ -317,7 +317,7 @@ Public Class TrafficTests
     End Sub
 
     <Fact>
-    Public Sub C56_C57_MarkingAreaAndArrow()
+    Public Sub MarkingAreaAndArrow()
         MainUI()
         TestHost.Open("trf_marks.dxf")
         WithCombo("COMB_Verkehr_BodenMarkierungen_Flaechen_Typ", "Sperrflaeche", Function() Click("CMD_Verkehr_FlaechenTest1", "40,5"))
@@ -328,7 +328,7 @@ Public Class TrafficTests
     End Sub
 
     <Fact>
-    Public Sub C58_MountViewAndRoadText()
+    Public Sub MountViewAndRoadText()
         MainUI()
         TestHost.Open()
         Click("CMD_Verkehr_InsertBefestigung", "50,50", "0")
@@ -340,7 +340,7 @@ Public Class TrafficTests
     End Sub
 
     <Fact>
-    Public Sub C59_Zuweisungen_PutsTheViewUnderTheOtherMast()
+    Public Sub Zuweisungen_PutsTheViewUnderTheOtherMast()
         MainUI()
         TestHost.Open("trf_signs.dxf")
         Click("CMD_Verkehr_BasisPunkt_Zuweisungen", "20", "2D", "", "")
@@ -350,7 +350,7 @@ Public Class TrafficTests
     End Sub
 
     <Fact>
-    Public Sub C60_C61_C62_BackgroundGroupAndZoneEndBlocks()
+    Public Sub BackgroundGroupAndZoneEndBlocks()
         MainUI()
         TestHost.Open("trf_signs.dxf")
         Click("CMD_DrawVzBackgroundBlock", "41")
@@ -362,7 +362,7 @@ Public Class TrafficTests
     End Sub
 
     <Fact>
-    Public Sub C63_ConvertBMtoBLOCK_TurnsTheMarkingIntoABlock()
+    Public Sub ConvertBMtoBLOCK_TurnsTheMarkingIntoABlock()
         MainUI()
         TestHost.Open("trf_marks.dxf")
         WithCombo("COMB_Verkehr_BodenMarkierungen_Linien_Typ", "Leitlinie", Function() Click("CMD_Verkehr_LinienTest", "1", ""))
@@ -374,7 +374,7 @@ Public Class TrafficTests
     End Sub
 
     <Fact>
-    Public Sub C64_AcadPF_Create_MakesTheParkingArea()
+    Public Sub AcadPF_Create_MakesTheParkingArea()
         MainUI()
         TestHost.Open("trf_park.dxf")
         Click("CMD_AcadPF_Create", "5,0", "5,5", "0,2", "10,2")
@@ -383,7 +383,7 @@ Public Class TrafficTests
     End Sub
 
     <Fact>
-    Public Sub C64_AcadSig_Explode0_FreesAllFourCurvesOfTheParkingArea()
+    Public Sub AcadSig_Explode0_FreesAllFourCurvesOfTheParkingArea()
         MainUI()
         TestHost.Open("trf_park.dxf")
         Click("CMD_AcadPF_Create", "5,0", "5,5", "0,2", "10,2")
@@ -393,7 +393,7 @@ Public Class TrafficTests
     End Sub
 
     <Fact>
-    Public Sub C65_SignsToGreyAndBack()
+    Public Sub SignsToGreyAndBack()
         MainUI()
         TestHost.Open("trf_signs.dxf")
         Assert.Contains("4 Blöcke konvertiert, 0 konnten nicht", Click("CMD_convertToGrey"))
@@ -406,7 +406,7 @@ Public Class TrafficTests
     End Sub
 
     <Fact>
-    Public Sub C66_C72_WrongLayerAndMastSelection()
+    Public Sub WrongLayerAndMastSelection()
         MainUI()
         TestHost.Open("trf_signs.dxf")
         Login()
@@ -421,7 +421,7 @@ Public Class TrafficTests
     End Sub
 
     <Fact>
-    Public Sub C67_C68_LoginAndLogout()
+    Public Sub LoginAndLogout()
         MainUI()
         TestHost.Open()
         Login()
@@ -436,7 +436,7 @@ Public Class TrafficTests
     End Sub
 
     <Fact>
-    Public Sub C67_WrongPasswordIsRefused()
+    Public Sub WrongPasswordIsRefused()
         MainUI()
         TestHost.Open()
         Dim old As Object = TestHost.Setting("VALIS_ORA_LoginPwd")
@@ -454,7 +454,7 @@ Public Class TrafficTests
     End Sub
 
     <Fact>
-    Public Sub C69_VzSave_StoresANewMast()
+    Public Sub VzSave_StoresANewMast()
         MainUI()
         TestHost.Open()
         Click("CMD_Verkehr_InsertBefestigung", "50,50", "0")
@@ -470,7 +470,7 @@ Public Class TrafficTests
     End Sub
 
     <Fact>
-    Public Sub C70_VzDelete_DeletesThePickedSignAndMast()
+    Public Sub VzDelete_DeletesThePickedSignAndMast()
         MainUI()
         TestHost.Open("trf_signs.dxf")
         Login()
@@ -500,7 +500,7 @@ Public Class TrafficTests
     End Sub
 
     <Fact>
-    Public Sub C71_BmSaveAndDelete()
+    Public Sub BmSaveAndDelete()
         MainUI()
         TestHost.Open("trf_marks.dxf")
         WithCombo("COMB_Verkehr_BodenMarkierungen_Linien_Typ", "Sperrlinie", Function() Click("CMD_Verkehr_LinienTest", "1", ""))
@@ -516,7 +516,7 @@ Public Class TrafficTests
     End Sub
 
     <Fact>
-    Public Sub C73_MsgShow_ShowsTheMessages()
+    Public Sub MsgShow_ShowsTheMessages()
         MainUI()
         TestHost.Open("trf_signs.dxf")
         TestHost.Type("HMapVerkehr_SetDBIDSTR_fromGZFile", Path.Combine(TestHost.OutDir, "trf_none.txt"))

@@ -6,10 +6,10 @@ Imports Xunit
 Imports WinApp = System.Windows.Forms.Application
 Imports AcApp = Autodesk.AutoCAD.ApplicationServices.Application
 
-''' <summary>G: the Valis palette (UC_ValisMain) over the sample GIS database (project "Musterprojekt", ID 1), and HMapGis_GetData.</summary>
+''' <summary>The Valis palette (UC_ValisMain) over the sample GIS database (project "Musterprojekt", ID 1), and HMapGis_GetData.</summary>
 Public Class ValisTests
 
-    ''' <summary>The Valis palette, built with the palette set and shown (its Load prepares it: G1).</summary>
+    ''' <summary>The Valis palette, built with the palette set and shown (its Load prepares it).</summary>
     Private Shared Function Palette() As UC_ValisMain
         PaletteHost.Ensure()
         Dim ui = CType(GetType(HMapLoad).GetField("pHMapValisUI", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), UC_ValisMain)
@@ -47,7 +47,7 @@ Public Class ValisTests
         Return WinApp.OpenForms.Cast(Of Form).LastOrDefault(Function(f) f.GetType.Name = typeName)
     End Function
 
-    ''' <summary>A new drawing with the sample project queried by window and its display items drawn (G9, G12).</summary>
+    ''' <summary>A new drawing with the sample project queried by window and its display items drawn.</summary>
     Private Shared Function Queried() As Document
         Palette()
         Dim doc = TestHost.Open()
@@ -108,7 +108,7 @@ Public Class ValisTests
     ' ---- palette, database, connection ----
 
     <Fact>
-    Public Sub G1_Load_SelectsTheLastProjectTemplateAndScale()
+    Public Sub Load_SelectsTheLastProjectTemplateAndScale()
         Palette()
         Assert.Equal("Musterprojekt [1]", Ctl(Of ComboBox)("COMB_01_DbSelect").Text)
         Assert.Equal("Valis_Vorlage.dwt", Ctl(Of ComboBox)("COMB_02_NewTemplateFile").Text)
@@ -117,7 +117,7 @@ Public Class ValisTests
     End Sub
 
     <Fact>
-    Public Sub G2_FilterWhileTyping_NarrowsTheDatabaseList()
+    Public Sub FilterWhileTyping_NarrowsTheDatabaseList()
         Dim box = Ctl(Of TextBox)("TXT_01_DbSelect_Filter")
         Try
             KeyUp(box, "xyz")
@@ -130,7 +130,7 @@ Public Class ValisTests
     End Sub
 
     <Fact>
-    Public Sub G3_SqlDialog_StoresTheEditedStatement()
+    Public Sub SqlDialog_StoresTheEditedStatement()
         Palette()
         Dim sql As String = "SELECT ID, NAME FROM V_DATENBANK WHERE ID = 1"
         Try
@@ -146,7 +146,7 @@ Public Class ValisTests
     End Sub
 
     <Fact>
-    Public Sub G4_ProjectChosen_OffersItsGisTablesAsFilters()
+    Public Sub ProjectChosen_OffersItsGisTablesAsFilters()
         Ctl(Of ComboBox)("COMB_02_QryFilterTablename").Items.Clear()
         Click("TS01_CMD_Refresh")
         Assert.Contains("V_1_PUNKT", Items("COMB_02_QryFilterTablename"))
@@ -154,9 +154,9 @@ Public Class ValisTests
         Assert.Equal(1, TestHost.Setting("VALIS_SQL_DbLastSelectedID"))
     End Sub
 
-    ''' <summary>Issue 10: "Prüfen USER" over PostgreSQL reports success for the settings' login, failure for a wrong password.</summary>
+    ''' <summary>"Prüfen USER" over PostgreSQL reports success for the settings' login, failure for a wrong password.</summary>
     <Fact>
-    Public Sub G5_ConnectionCheck_SucceedsForTheLoginAndFailsForAWrongPassword()
+    Public Sub ConnectionCheck_SucceedsForTheLoginAndFailsForAWrongPassword()
         Dim pwd = Ctl(Of TextBox)("TXT_UserPwd")
         Dim ip = Ctl(Of TextBox)("TXT_IP")
         Dim good As String = pwd.Text, host As String = ip.Text
@@ -179,7 +179,7 @@ Public Class ValisTests
 
     ''' <summary>A database list that could not be read (wrong password) is read again once the login is right.</summary>
     <Fact>
-    Public Sub G5_DbListFailedOnce_IsReadAgainWithTheRightLogin()
+    Public Sub DbListFailedOnce_IsReadAgainWithTheRightLogin()
         Dim pwd = Ctl(Of TextBox)("TXT_UserPwd")
         Dim ip = Ctl(Of TextBox)("TXT_IP")
         Dim good As String = pwd.Text, host As String = ip.Text
@@ -202,7 +202,7 @@ Public Class ValisTests
     ' ---- environment, messages, template ----
 
     <Fact>
-    Public Sub G6_EnvironmentDialog_ShowsTheTableFiles()
+    Public Sub EnvironmentDialog_ShowsTheTableFiles()
         Palette()
         Dim f As Form = Nothing
         Try
@@ -228,7 +228,7 @@ Public Class ValisTests
     End Sub
 
     <Fact>
-    Public Sub G6_NoEnvironmentFileSet_GivesItsMessage()
+    Public Sub NoEnvironmentFileSet_GivesItsMessage()
         Palette()
         Dim old As Object = TestHost.Setting("VALIS_EnvironmentFile")
         Try
@@ -245,7 +245,7 @@ Public Class ValisTests
     End Sub
 
     <Fact>
-    Public Sub G6_TableEntriesOneAfterAnother_AllRead()
+    Public Sub TableEntriesOneAfterAnother_AllRead()
         Dim nodes As New List(Of String)
         WithEnvironment("ValisEntriesInARow",
                         Sub(tab)
@@ -289,7 +289,7 @@ Public Class ValisTests
     End Sub
 
     <Fact>
-    Public Sub G7_ShowMessages_ListsEarlierMessages()
+    Public Sub ShowMessages_ListsEarlierMessages()
         Palette()
         TORTERIO.TORTERIOTools.TORTERIOMessaging.MessageAdd2("Valis-Testmeldung G7")
         Assert.Contains("Valis-Testmeldung G7", Click("CMD_04_ShowErrMsg"))
@@ -308,7 +308,7 @@ Public Class ValisTests
     End Sub
 
     <Fact>
-    Public Sub G8_NewDrawingFromTemplate_BecomesActiveAndQueryable()
+    Public Sub NewDrawingFromTemplate_BecomesActiveAndQueryable()
         Palette()
         Dim before = TestHost.Open()
         Click("CMD_02_NewFile_Create")
@@ -324,7 +324,7 @@ Public Class ValisTests
     ' ---- query, layout, display ----
 
     <Fact>
-    Public Sub G9_WindowQuery_DrawsTheGisObjectsOnTheirBaseLayers()
+    Public Sub WindowQuery_DrawsTheGisObjectsOnTheirBaseLayers()
         Palette()
         Dim doc = TestHost.Open()
         Ctl(Of ComboBox)("COMB_02_QueryFunction").SelectedIndex = 1
@@ -339,7 +339,7 @@ Public Class ValisTests
     End Sub
 
     <Fact>
-    Public Sub G9_FilterQuery_DrawsTheObjectWithItsSegments()
+    Public Sub FilterQuery_DrawsTheObjectWithItsSegments()
         Palette()
         Dim doc = TestHost.Open()
         Ctl(Of ComboBox)("COMB_02_QueryFunction").SelectedIndex = 0 ' Qry:DB gesamt (mit Filter)
@@ -351,7 +351,7 @@ Public Class ValisTests
     End Sub
 
     <Fact>
-    Public Sub G9_FilterQueryAfterAnother_DrawsOnlyItsOwnObject()
+    Public Sub FilterQueryAfterAnother_DrawsOnlyItsOwnObject()
         Palette()
         TestHost.Open()
         Ctl(Of ComboBox)("COMB_02_QueryFunction").SelectedIndex = 0
@@ -367,7 +367,7 @@ Public Class ValisTests
     End Sub
 
     <Fact>
-    Public Sub G9_FilterQueryWithoutFilter_GivesItsMessage()
+    Public Sub FilterQueryWithoutFilter_GivesItsMessage()
         Palette()
         Dim doc = TestHost.Open()
         Ctl(Of ComboBox)("COMB_02_QueryFunction").SelectedIndex = 0
@@ -377,7 +377,7 @@ Public Class ValisTests
     End Sub
 
     <Fact>
-    Public Sub G10_PlotView_BuildsTheProjectLayout()
+    Public Sub PlotView_BuildsTheProjectLayout()
         Palette()
         Dim doc = TestHost.Open()
         Ctl(Of ComboBox)("COMB_02_QueryFunction").SelectedIndex = 5 ' PlotView
@@ -397,7 +397,7 @@ Public Class ValisTests
     End Sub
 
     <Fact>
-    Public Sub G11_Scale_MirroredToHMapAndGisPointsRescaled()
+    Public Sub Scale_MirroredToHMapAndGisPointsRescaled()
         Dim doc = Queried()
         Dim combo = Ctl(Of ComboBox)("COMB_ValisMassStab")
         Dim at1000 As Integer = OnLayers(doc, "ValisDispRep").Count
@@ -413,9 +413,9 @@ Public Class ValisTests
         Assert.Equal(at1000, OnLayers(doc, "ValisDispRep").Count)
     End Sub
 
-    ''' <summary>Issue 11: points, lines, symbols, areas and labels drawn on the layers the environment's LAYERTABELLE names.</summary>
+    ''' <summary>Points, lines, symbols, areas and labels drawn on the layers the environment's LAYERTABELLE names.</summary>
     <Fact>
-    Public Sub G12_Regen_DrawsTheDisplayOnTheEnvironmentsLayers()
+    Public Sub Regen_DrawsTheDisplayOnTheEnvironmentsLayers()
         Dim doc = Queried()
         Dim disp = OnLayers(doc, "ValisDispRep")
         Assert.Equal({"ValisDispRep_Gebaeude_", "ValisDispRep_Grenzen_", "ValisDispRep_Vegetation_"}, disp.Select(Function(e) e.Layer).Distinct.OrderBy(Function(l) l))
@@ -428,7 +428,7 @@ Public Class ValisTests
     End Sub
 
     <Fact>
-    Public Sub G12_Regen_ContinuousSymbolLine_SpacedAlongTheWholeLine()
+    Public Sub Regen_ContinuousSymbolLine_SpacedAlongTheWholeLine()
         Dim symbols As New List(Of BlockReference)
         WithEnvironment("ValisSymbolLineCont",
                         Sub(tab) IO.File.WriteAllText(IO.Path.Combine(tab, "linien.lin"), IO.File.ReadAllText(IO.Path.Combine(tab, "linien.lin")).Replace("SL01" & vbTab & "SEP", "SL01" & vbTab & "CONT")),
@@ -439,7 +439,7 @@ Public Class ValisTests
     End Sub
 
     <Fact>
-    Public Sub G13_DeleteDisplay_KeepsTheGisObjects()
+    Public Sub DeleteDisplay_KeepsTheGisObjects()
         Dim doc = Queried()
         Click("CMD_DispRepItems_Delete")
         Assert.Empty(OnLayers(doc, "ValisDispRep"))
@@ -447,7 +447,7 @@ Public Class ValisTests
     End Sub
 
     <Fact>
-    Public Sub G14_GisLayersOnOff_FreezesAndThawsTheBaseLayers()
+    Public Sub GisLayersOnOff_FreezesAndThawsTheBaseLayers()
         Dim doc = Queried()
         Dim frozen = Function()
                          Using tr = doc.Database.TransactionManager.StartTransaction()
@@ -462,7 +462,7 @@ Public Class ValisTests
     End Sub
 
     <Fact>
-    Public Sub G15_RemoveGisData_LeavesAPlainBlock()
+    Public Sub RemoveGisData_LeavesAPlainBlock()
         Dim doc = Queried()
         Dim pt = GisPoint(doc, 1000, 2000)
         Assert.Equal("1", GetData(doc, pt.Handle.ToString)("ID"))
@@ -472,7 +472,7 @@ Public Class ValisTests
     End Sub
 
     <Fact>
-    Public Sub G16_Background_SwitchesDarkAndLight()
+    Public Sub Background_SwitchesDarkAndLight()
         Palette()
         TestHost.Open()
         Dim display As Object = CType(AcApp.AcadApplication, Object).Preferences.Display
@@ -487,9 +487,9 @@ Public Class ValisTests
         Assert.Contains(1579292L, {second, third})
     End Sub
 
-    ''' <summary>Issue 11: a drawn object picked with HMapGis_GetData shows its database row in the property grid.</summary>
+    ''' <summary>A drawn object picked with HMapGis_GetData shows its database row in the property grid.</summary>
     <Fact>
-    Public Sub G17_GetData_ShowsTheRowOfThePickedObject()
+    Public Sub GetData_ShowsTheRowOfThePickedObject()
         Dim doc = Queried()
         Dim values = GetData(doc, GisPoint(doc, 1040, 2000).Handle.ToString)
         Assert.Equal({"V_1_PUNKT (1)"}, Items("COMB_02_SelectedObjects"))
@@ -500,7 +500,7 @@ Public Class ValisTests
     End Sub
 
     <Fact>
-    Public Sub G18_Records_BrowsedAndSelectedInTheDrawing()
+    Public Sub Records_BrowsedAndSelectedInTheDrawing()
         Dim doc = Queried()
         doc.Editor.SetImpliedSelection(New ObjectId() {})
         Click("CMD_02_SelectObjects", "ALL", "")
@@ -517,7 +517,7 @@ Public Class ValisTests
     End Sub
 
     <Fact>
-    Public Sub G19_GridEdit_MovesThePointAndKeepsTheValue()
+    Public Sub GridEdit_MovesThePointAndKeepsTheValue()
         Dim doc = Queried()
         Dim pt = GisPoint(doc, 1040, 2000)
         GetData(doc, pt.Handle.ToString)
@@ -527,7 +527,7 @@ Public Class ValisTests
     End Sub
 
     <Fact>
-    Public Sub G20_SqlForm_ShowsTheRowsOfTheSelectedRecords()
+    Public Sub SqlForm_ShowsTheRowsOfTheSelectedRecords()
         Dim doc = Queried()
         GetData(doc, GisPoint(doc, 1000, 2000).Handle.ToString)
         Click("CMD_03_ShowSqlForm")
@@ -545,7 +545,7 @@ Public Class ValisTests
     ' ---- panels, menus, editing ----
 
     <Fact>
-    Public Sub G21_Panel_CollapsesAndKeepsItsState()
+    Public Sub Panel_CollapsesAndKeepsItsState()
         Dim chk = Ctl(Of CheckBox)("CHK_01_PanVisible_DbSelect")
         Dim pan = Ctl(Of Panel)("PAN_01_DbSelect")
         Dim was As Boolean = chk.Checked
@@ -561,7 +561,7 @@ Public Class ValisTests
     End Sub
 
     <Fact>
-    Public Sub G22_TargetMenus_StoreTheChoice()
+    Public Sub TargetMenus_StoreTheChoice()
         Try
             Click("TS01_MSn_PSy")
             Assert.Equal(1, TestHost.Setting("VALIS_QRY_Geom_ModelSpacePaperSpace"))
@@ -575,7 +575,7 @@ Public Class ValisTests
     End Sub
 
     <Fact>
-    Public Sub G23_PlotViewTicked_TicksItsTables()
+    Public Sub PlotViewTicked_TicksItsTables()
         Click("TS01_CMD_Refresh")
         Dim view = Ctl(Of TreeView)("TREE_03_PlotViews").Nodes(0)
         Assert.Contains("V_1_PUNKT", view.Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
@@ -586,7 +586,7 @@ Public Class ValisTests
     End Sub
 
     <Fact>
-    Public Sub G24_SelectChanged_SelectsTheGridEditedObjects()
+    Public Sub SelectChanged_SelectsTheGridEditedObjects()
         Dim doc = Queried()
         Dim a = GisPoint(doc, 1040, 2000), b = GisPoint(doc, 1000, 2000)
         Assert.Contains("No objects modified", Click("CMD_Save_SelectChangedItems"))
@@ -598,7 +598,7 @@ Public Class ValisTests
     End Sub
 
     <Fact>
-    Public Sub G25_DeleteLines_RemovesOnlyLinesAndTheirDisplay()
+    Public Sub DeleteLines_RemovesOnlyLinesAndTheirDisplay()
         Dim doc = Queried()
         Dim dispBefore As Integer = OnLayers(doc, "ValisDispRep").Count
         Assert.Contains("2 Objekt(e) 'V_1_GRAFIK' gelöscht", Click("CMD_EditAndCreate_LineDelete", "ALL", ""))
@@ -608,7 +608,7 @@ Public Class ValisTests
     End Sub
 
     <Fact>
-    Public Sub G26_SelectInDrawing_SelectsTheRecordsObject()
+    Public Sub SelectInDrawing_SelectsTheRecordsObject()
         Dim doc = Queried()
         Dim pt = GisPoint(doc, 1040, 2030)
         GetData(doc, pt.Handle.ToString)
