@@ -1,4 +1,0 @@
-Partial Class UC_HMapMainUI
-    Inherits System.Windows.Forms.UserControl
-
-End Class
