@@ -277,8 +277,7 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             Dim x2 = xd.TransformBy(m), y2 = yd.TransformBy(m)
             Dim n2 = x2.CrossProduct(y2)
             If n2.Length < 0.000000000001 Then Throw New Exception(ErrorStatus.InvalidInput)
-            Dim pos = Position
-            m_position = pos.TransformBy(m)
+            m_position = Position.TransformBy(m)
             m_alignment = m_alignment.TransformBy(m)
             m_normal = n2.GetNormal()
             m_rotation = SegMath.OcsAngle2Pi(x2, m_normal)

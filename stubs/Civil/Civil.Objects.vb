@@ -119,8 +119,7 @@ Namespace Autodesk.Civil.DatabaseServices
 
         ''' <summary>For DxfIn: a list of doubles read one value after another.</summary>
         Friend Shared Function Append(ByVal values As Double(), ByVal value As String) As Double()
-            Dim r As Double() = values.Concat({DxfWriter.ToDouble(value)}).ToArray()
-            Return r
+            Return values.Concat({DxfWriter.ToDouble(value)}).ToArray()
         End Function
 
         ''' <summary>Adds a feature or surface to model space; returns its id.</summary>
