@@ -87,7 +87,7 @@ Namespace Autodesk.AutoCAD.ApplicationServices.Core
                 Case "CANNOSCALE"
                     If doc Is Nothing Then Exit Select
                     Dim sc As AnnotationScale = Nothing
-                    For Each c As AnnotationScale In doc.Database.ObjectContextManager.GetContextCollection("ACDB_ANNOTATIONSCALES")
+                    For Each c As AnnotationScale In doc.Database.ObjectContextManager.GetContextCollection(AnnotationScale.CollectionKey)
                         If String.Equals(c.Name, CStr(value), StringComparison.OrdinalIgnoreCase) Then sc = c
                     Next
                     If sc Is Nothing Then Throw New ArgumentException("eInvalidInput: no annotation scale " & CStr(value))
