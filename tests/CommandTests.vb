@@ -5,7 +5,7 @@ Imports Autodesk.AutoCAD.Geometry
 Imports TORTERIO.HMap
 Imports Xunit
 
-''' <summary>A (unload, undock, LISP switches) and the AutoCAD commands of B that are neither traffic nor terrain model.</summary>
+''' <summary>The plug-in's own commands (unload, undock, LISP switches) and its AutoCAD commands that are neither traffic nor terrain model.</summary>
 Public Class CommandTests
 
     ''' <summary>Opens the drawing with the symbol library read (HMapReinitSymbols).</summary>
@@ -32,7 +32,7 @@ Public Class CommandTests
         Return ((d Mod 360) + 360) Mod 360
     End Function
 
-    ' ---- A ----
+    ' ---- plug-in: LISP switches, undock, unload, support path ----
 
     <Fact>
     Public Sub LispSwitches_TurnTheDocumentEventsOffAndOn()
@@ -93,7 +93,7 @@ Public Class CommandTests
         End Try
     End Sub
 
-    ' ---- B, no symbols needed ----
+    ' ---- commands, no symbols needed ----
 
     <Fact>
     Public Sub TextLesbar_TurnsUpsideDownTextsUpright()
@@ -159,7 +159,7 @@ Public Class CommandTests
         Assert.Equal(2, doc.Editor.SelectImplied().Value.Count)
     End Sub
 
-    ' ---- B, symbol library ----
+    ' ---- commands, symbol library ----
 
     <Fact>
     Public Sub ReinitSymbols_ReadsTheLibraryIntoTheGroupCombo()
