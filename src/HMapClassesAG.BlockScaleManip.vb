@@ -511,7 +511,7 @@ Partial Public Class HMapClassesAG
                         For Each AcObjId As ObjectId In AcSelectionSet_Points
                             Dim AcBlockRef As BlockReference = CType(AcTrans.GetObject(AcObjId, OpenMode.ForWrite), BlockReference)
                             If HMapSymbols.torteRioMapKnownBlock(AcBlockRef.Name, False, False) Then
-                                Dim AcBlockRefObjId As ObjectId = DirectCast(AcBlockRef, DBObject).ObjectId
+                                Dim AcBlockRefObjId As ObjectId = AcBlockRef.ObjectId
                                 Dim HMapObj As New HMapObjects.HMapBlock(AcBlockRefObjId)
                                 ' Height and point number are each changed only when the cached
                                 ' data includes HOEHE or PNR respectively.
@@ -529,11 +529,11 @@ Partial Public Class HMapClassesAG
                                     End If
 
                                     If pPntNrChange AndAlso HMapObj.includes_PNR Then
-                                        Dim AcElementsId As ObjectId = DirectCast(AcBlockRef, DBObject).ObjectId
+                                        Dim AcElementsId As ObjectId = AcBlockRef.ObjectId
                                         ' A failed renumbering is reported with the block handle
                                         ' in hex, and the remaining blocks are still processed.
                                         If Not AppGlobal.renumPointsDetail(AcTrans, AcElementsId) Then
-                                            TORTERIOMessaging.MessageAdd2("Modifikation Punktnummer neu numerieren fehlgeschlagen (Handle: &h" & Hex(DirectCast(AcBlockRef, DBObject).ObjectId.Handle.Value) & "')", Nothing, TORTERIOMessaging.MsgTypes.All, False, Nothing)
+                                            TORTERIOMessaging.MessageAdd2("Modifikation Punktnummer neu numerieren fehlgeschlagen (Handle: &h" & Hex(AcBlockRef.ObjectId.Handle.Value) & "')", Nothing, TORTERIOMessaging.MsgTypes.All, False, Nothing)
                                         End If
                                     End If
                                 End If

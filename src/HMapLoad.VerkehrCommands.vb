@@ -531,7 +531,7 @@ Partial Public Class HMapLoad
 
                     Dim startWinkel As Double = myArc.StartAngle
 
-                    With CType(myArc, Autodesk.AutoCAD.DatabaseServices.Curve)
+                    With myArc
                         Dim splineStartPos As Double = .StartParam
 
                         Dim startDist As Double = .GetDistanceAtParameter(splineStartPos)

@@ -344,9 +344,9 @@ Partial Public Class HMapObjects
         Select Case strVal
             Case "BYLAYER"
                 ' 256 and 0 are the ACI index values for ByLayer and ByBlock.
-                Return CType(Autodesk.AutoCAD.Colors.Color.FromColorIndex(Autodesk.AutoCAD.Colors.ColorMethod.ByLayer, CShort(256)), Autodesk.AutoCAD.Colors.Color)
+                Return Autodesk.AutoCAD.Colors.Color.FromColorIndex(Autodesk.AutoCAD.Colors.ColorMethod.ByLayer, CShort(256))
             Case "BYBLOCK"
-                Return CType(Autodesk.AutoCAD.Colors.Color.FromColorIndex(Autodesk.AutoCAD.Colors.ColorMethod.ByBlock, CShort(0)), Autodesk.AutoCAD.Colors.Color)
+                Return Autodesk.AutoCAD.Colors.Color.FromColorIndex(Autodesk.AutoCAD.Colors.ColorMethod.ByBlock, CShort(0))
 
             Case Else
                 If strVal.IndexOf(",") < 0 Then
