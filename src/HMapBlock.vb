@@ -425,8 +425,7 @@ Partial Public Class HMapObjects
                                     Dim dbl_Num As Double
                                     dbl_Num = Val(sValueRet.Replace(",", "."))
                                     Try
-                                        Dim sValueStrFmt As String = Format(dbl_Num, BlPrp.PropNumberFormat)
-                                        sValueRet = sValueStrFmt
+                                        sValueRet = Format(dbl_Num, BlPrp.PropNumberFormat)
                                     Catch ex As Exception
                                         MessageAdd2("Error in FormatString '" & BlPrp.PropNumberFormat & "' for value: '" & sValueRet & "'",
                                                     ex,
@@ -441,8 +440,7 @@ Partial Public Class HMapObjects
                                         ' Dates are parsed with the current culture. Text that
                                         ' does not parse stays as it is, with no message.
                                         If Date.TryParse(sValueRet, dtm_Num) = True Then
-                                            Dim sValueStrFmt As String = Format(dtm_Num, BlPrp.PropNumberFormat)
-                                            sValueRet = sValueStrFmt
+                                            sValueRet = Format(dtm_Num, BlPrp.PropNumberFormat)
                                         End If
                                     Catch ex As Exception
                                         MessageAdd2("Error in FormatString '" & BlPrp.PropNumberFormat & "' for value: '" & sValueRet & "'",
