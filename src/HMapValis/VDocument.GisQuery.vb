@@ -380,7 +380,7 @@ Partial Public Class VDocument
 
                         'prüfen, ob layer existiert und bei Bedarf anlegen, Handle zurückgeben
                         If queryOk AndAlso Not dtPkt Is Nothing AndAlso dtPkt.Rows.Count > 0 Then
-                            Dim layerIDPoints As ObjectId = TORTERIOAcTools.createLayer(tr, doc.Database, "ValisGisBaseGeom_Point", 253, -1, 0)
+                            Dim layerIDPoints As ObjectId = TORTERIOAcTools.createLayer(tr, doc.Database, ValisGisBase_Point_LayerName, ValisGisBase_Point_LayerColor, -1, 0)
 
                             Dim blockPointsId As ObjectId = Me.prepareGisBasePointBlock(doc, tr, modelSpaceRecord, layerIDPoints, dtPkt.TableName)
 
@@ -400,7 +400,7 @@ Partial Public Class VDocument
                         End If
 
                         If queryOk AndAlso Not dtGrafik Is Nothing AndAlso dtGrafik.Rows.Count > 0 Then
-                            Dim layerIDLines As ObjectId = TORTERIOAcTools.createLayer(tr, doc.Database, "ValisGisBaseGeom_Line", 253, -1, 0)
+                            Dim layerIDLines As ObjectId = TORTERIOAcTools.createLayer(tr, doc.Database, ValisGisBase_Line_LayerName, ValisGisBase_Line_LayerColor, -1, 0)
                             If layerIDLines.IsValid Then
                                 Dim dtLineGIS As DataTable = getGisLinesFromDWG(doc, tr, dtGrafik)
                                 queryOk = createGisLinesFromTable(doc, tr, modelSpaceRecord, queryLayout, layerIDLines, dtGrafik, dtLineGIS, dtPkt)
@@ -418,13 +418,13 @@ Partial Public Class VDocument
                                 If drHook Is Nothing Then Continue For
                                 Dim entHandle As Object = drHook.Item("V_ObjID")
                                 Dim entId As ObjectId = If(entHandle Is Nothing, Nothing, CType(entHandle, ObjectId))
-                                Dim ent As Entity = CType(tr.GetObject(CType(entId, ObjectId), OpenMode.ForWrite), Entity)
+                                Dim ent As Entity = CType(tr.GetObject(entId, OpenMode.ForWrite), Entity)
                                 saveAttValuesToEntity(tr, ent, drSym)
                             Next
                         End If
 
                         If queryOk AndAlso Not dtHektar Is Nothing AndAlso dtHektar.Rows.Count > 0 Then
-                            Dim layerIDHektar As ObjectId = TORTERIOAcTools.createLayer(tr, doc.Database, "ValisGisBaseGeom_Hektar", 253, -1, 0)
+                            Dim layerIDHektar As ObjectId = TORTERIOAcTools.createLayer(tr, doc.Database, ValisGisBase_HektarMarker_LayerName, ValisGisBase_HektarMarker_LayerColor, -1, 0)
                             Dim blockHektarId As ObjectId = Me.prepareGisBasePointBlock(doc, tr, modelSpaceRecord, layerIDHektar, dtHektar.TableName)
                             If blockHektarId.IsValid AndAlso layerIDHektar.IsValid Then
                                 Dim dtPktGIS As DataTable = getGisPointsFromDWG(doc, tr, dtHektar)
@@ -440,7 +440,7 @@ Partial Public Class VDocument
                         End If
 
                         If queryOk AndAlso Not dtBesch Is Nothing AndAlso dtBesch.Rows.Count > 0 Then
-                            Dim layerIDBesch As ObjectId = TORTERIOAcTools.createLayer(tr, doc.Database, "ValisGisBaseGeom_Besch", 253, -1, 0)
+                            Dim layerIDBesch As ObjectId = TORTERIOAcTools.createLayer(tr, doc.Database, ValisGisBase_Beschriftung_LayerName, ValisGisBase_Beschriftung_LayerColor, -1, 0)
                             Dim blockBeschId As ObjectId = Me.prepareGisBasePointBlock(doc, tr, modelSpaceRecord, layerIDBesch, dtBesch.TableName)
                             If blockBeschId.IsValid AndAlso layerIDBesch.IsValid Then
                                 Dim dtPktGIS As DataTable = getGisPointsFromDWG(doc, tr, dtBesch)
@@ -456,7 +456,7 @@ Partial Public Class VDocument
                         End If
 
                         If queryOk AndAlso Not dtBemass Is Nothing AndAlso dtBemass.Rows.Count > 0 Then
-                            Dim layerIDBemass As ObjectId = TORTERIOAcTools.createLayer(tr, doc.Database, "ValisGisBaseGeom_Bemass", 253, -1, 0)
+                            Dim layerIDBemass As ObjectId = TORTERIOAcTools.createLayer(tr, doc.Database, ValisGisBase_BemassungBlock_LayerName, ValisGisBase_BemassungBlock_LayerColor, -1, 0)
                             If layerIDBemass.IsValid Then
                                 Dim dtBemassGIS As DataTable = getGisBemassungFromDWG(doc, tr, dtBemass)
                                 queryOk = createGisBemassungFromTable(doc, tr, modelSpaceRecord, layerIDBemass, dtBemass, dtBemassGIS, dtPkt)
@@ -468,7 +468,7 @@ Partial Public Class VDocument
                         End If
 
                         If queryOk AndAlso Not dtFlaeche Is Nothing AndAlso dtFlaeche.Rows.Count > 0 Then
-                            Dim layerIDFlaeche As ObjectId = TORTERIOAcTools.createLayer(tr, doc.Database, "ValisGisBaseGeom_Flaeche", 254, -1, 0)
+                            Dim layerIDFlaeche As ObjectId = TORTERIOAcTools.createLayer(tr, doc.Database, ValisGisBase_Flaeche_LayerName, ValisGisBase_Flaeche_LayerColor, -1, 0)
                             If layerIDFlaeche.IsValid Then
                                 Dim dtFlaecheGIS As DataTable = getGisFlaecheFromDWG(doc, tr, dtFlaeche)
                                 queryOk = createGisFlaechenFromTable(doc, tr, modelSpaceRecord, queryLayout, layerIDFlaeche, dtFlaeche, dtFlaecheGIS, dtGrafik, dtPkt)
