@@ -323,23 +323,23 @@ Partial Public Class VDocument
         End If
         Try
             Dim TakeCareExisting As Boolean = BemassExistTB IsNot Nothing AndAlso BemassExistTB.Rows.Count > 0
-            Dim YesDbConn As DataSet = Nothing
+            Dim BemassDS As DataSet = Nothing
             If TakeCareExisting Then
                 'Daten für eine Verknüpfung bieten
                 '====================================
-                YesDbConn = New DataSet
+                BemassDS = New DataSet
                 ' A DataSet refuses two tables with the same name. This matters when the drawing
                 ' table was cloned from the same structure as the source.
                 If BemassExistTB.TableName = SourceTB.TableName Then BemassExistTB.TableName = BemassExistTB.TableName & "_DWG"
                 ' A DataTable can belong to only one DataSet, so neither table may already be in
-                ' another one, or Tables.Add throws. Both stay in YesDbConn after this function
+                ' another one, or Tables.Add throws. Both stay in BemassDS after this function
                 ' returns.
-                YesDbConn.Tables.Add(SourceTB)
-                YesDbConn.Tables.Add(BemassExistTB)
+                BemassDS.Tables.Add(SourceTB)
+                BemassDS.Tables.Add(BemassExistTB)
                 ' This relation links source rows to drawing rows with the same ID; both ID
                 ' columns must have the same data type. With constraints off, duplicate IDs and
                 ' drawing rows with no source row are accepted.
-                YesDbConn.Relations.Add("TempRelation", SourceTB.Columns("ID"), BemassExistTB.Columns("ID"), False)
+                BemassDS.Relations.Add("TempRelation", SourceTB.Columns("ID"), BemassExistTB.Columns("ID"), False)
             Else
                 'nur eintragen möglich, nix zu checken
                 '=========================================
@@ -493,19 +493,19 @@ Partial Public Class VDocument
         End If
         Try
             Dim TakeCareExisting As Boolean = FlaechenExistTB IsNot Nothing AndAlso FlaechenExistTB.Rows.Count > 0
-            Dim YesDbConn As DataSet = Nothing
+            Dim FlaechenDS As DataSet = Nothing
             If TakeCareExisting Then
                 'Daten für eine Verknüpfung bieten
                 '====================================
-                YesDbConn = New DataSet
+                FlaechenDS = New DataSet
                 ' A DataSet refuses two tables with the same name. The same single-DataSet rule as
                 ' for the dimension lines applies to both tables.
                 If FlaechenExistTB.TableName = SourceTB.TableName Then FlaechenExistTB.TableName = FlaechenExistTB.TableName & "_DWG"
-                YesDbConn.Tables.Add(SourceTB)
-                YesDbConn.Tables.Add(FlaechenExistTB)
+                FlaechenDS.Tables.Add(SourceTB)
+                FlaechenDS.Tables.Add(FlaechenExistTB)
                 ' With constraints off, duplicate IDs and drawing rows with no source row are
                 ' accepted; child rows mark areas already in the drawing.
-                YesDbConn.Relations.Add("TempRelation", SourceTB.Columns("ID"), FlaechenExistTB.Columns("ID"), False)
+                FlaechenDS.Relations.Add("TempRelation", SourceTB.Columns("ID"), FlaechenExistTB.Columns("ID"), False)
             Else
                 'nur eintragen möglich, nix zu checken
                 '=========================================

@@ -216,22 +216,22 @@ Namespace HMapValis
                 Dim AppName As String = "ValisGisBaseData"
                 ' An application name must be in the RegAppTable before xdata can be attached
                 ' under it. The Has check keeps reruns from adding a duplicate name.
-                Dim XrecDict As RegAppTable = TrAct.GetObject(AcadDoc.Database.RegAppTableId, OpenMode.ForWrite, False)
-                If XrecDict.Has(AppName) = False Then
-                    Dim BouneryXRec As RegAppTableRecord = New RegAppTableRecord
-                    BouneryXRec.Name = AppName
-                    XrecDict.Add(BouneryXRec)
-                    TrAct.TransactionManager.AddNewlyCreatedDBObject(BouneryXRec, True)
+                Dim RegAppTbl As RegAppTable = TrAct.GetObject(AcadDoc.Database.RegAppTableId, OpenMode.ForWrite, False)
+                If RegAppTbl.Has(AppName) = False Then
+                    Dim RegAppTblRec As RegAppTableRecord = New RegAppTableRecord
+                    RegAppTblRec.Name = AppName
+                    RegAppTbl.Add(RegAppTblRec)
+                    TrAct.TransactionManager.AddNewlyCreatedDBObject(RegAppTblRec, True)
                 End If
 
                 ' (2) IMPORTANT: Adding a 2nd regapp for table-name.....
                 AppName = "ValisTable_" & TableName
-                XrecDict = TrAct.GetObject(AcadDoc.Database.RegAppTableId, OpenMode.ForWrite, False)
-                If XrecDict.Has(AppName) = False Then
-                    Dim BouneryXRec As RegAppTableRecord = New RegAppTableRecord
-                    BouneryXRec.Name = AppName
-                    XrecDict.Add(BouneryXRec)
-                    TrAct.TransactionManager.AddNewlyCreatedDBObject(BouneryXRec, True)
+                RegAppTbl = TrAct.GetObject(AcadDoc.Database.RegAppTableId, OpenMode.ForWrite, False)
+                If RegAppTbl.Has(AppName) = False Then
+                    Dim RegAppTblRec As RegAppTableRecord = New RegAppTableRecord
+                    RegAppTblRec.Name = AppName
+                    RegAppTbl.Add(RegAppTblRec)
+                    TrAct.TransactionManager.AddNewlyCreatedDBObject(RegAppTblRec, True)
                 End If
 
                 ' Set Return Value....
