@@ -1051,17 +1051,17 @@ Public Class UC_HMapDrawUI
         Dim BPolyData As TORTERIOAcBPoly.BPolyData = Nothing
 
         Try
-            Dim XXXPtCol As Point3dCollection = TORTERIOAcBPoly.getActiveViewPortCorners(AcadDoc, TrAct)
+            Dim ViewportCorners As Point3dCollection = TORTERIOAcBPoly.getActiveViewPortCorners(AcadDoc, TrAct)
             Dim ModelSpace As BlockTableRecord = TORTERIOAcTools.getModelSpace(TrAct, AcadDoc.Database, OpenMode.ForWrite)
-            Dim BPSelection As ObjectIdCollection = TORTERIOAcBPoly.getBaseSelection(AcadDoc, TrAct, XXXPtCol, "*Line*")
+            Dim BPSelection As ObjectIdCollection = TORTERIOAcBPoly.getBaseSelection(AcadDoc, TrAct, ViewportCorners, "*Line*")
 
             If (Not (BPSelection Is Nothing)) AndAlso (BPSelection.Count > 0) Then
                 BPolyData = TORTERIOAcBPoly.prepareBaseSelection(AcadDoc, TrAct, BPSelection)
 
                 If Not (BPolyData Is Nothing) AndAlso (BPolyData.isReady) Then
-                    Dim XXXInnerPt As Point3d = TORTERIOAcBPoly.getInnerPoint(AcadDoc)
+                    Dim InnerPt As Point3d = TORTERIOAcBPoly.getInnerPoint(AcadDoc)
 
-                    Dim Curve As Curve = TORTERIOAcBPoly.findOutline(AcadDoc, TrAct, XXXInnerPt, BPolyData)
+                    Dim Curve As Curve = TORTERIOAcBPoly.findOutline(AcadDoc, TrAct, InnerPt, BPolyData)
                     If Not (Curve Is Nothing) Then
                         Curve.SetDatabaseDefaults()
                         ModelSpace.AppendEntity(Curve)
@@ -1198,7 +1198,7 @@ Public Class UC_HMapDrawUI
                     Ht.SetHatchPattern(HatchPatternType.CustomDefined, "SOLID")
                     Ht.HatchStyle = HatchStyle.Normal
                     Ht.Associative = False
-                    CType(Ht, Entity).LayerId = CType(Curve, Entity).LayerId
+                    Ht.LayerId = Curve.LayerId
 
                     'Hatches are the only object type that allow outer loops to be converted to inner loops
                     Dim CurveID As ObjectIdCollection = New ObjectIdCollection()
@@ -1480,8 +1480,8 @@ Public Class UC_HMapDrawUI
         If (ReturnVal) Then
             Dim AppEx As System.Exception = Nothing
             Dim SortVals As DoubleCollection = New DoubleCollection
-            For Each XXObi In IntPtCol
-                Dim IntersectPt As Point3d = CType(XXObi, Point3d)
+            For Each IntPtObj In IntPtCol
+                Dim IntersectPt As Point3d = CType(IntPtObj, Point3d)
                 Dim PointDist As Double = Item1.GetDistAtPoint(Item1.GetClosestPointTo(IntersectPt, False))
                 If PointDist > 0 Then SortVals.Add(PointDist)
             Next
@@ -1515,9 +1515,9 @@ Public Class UC_HMapDrawUI
             Dim ModelSpace As BlockTableRecord = TORTERIOAcTools.getModelSpace(TrAct, AcadDoc.Database, OpenMode.ForWrite)
 
             For Each DBItem As Entity In DBObjColl_Item1
-                DBItem.SetPropertiesFrom(CType(Item1, Entity))
+                DBItem.SetPropertiesFrom(Item1)
                 ModelSpace.AppendEntity(DBItem)
-                TrAct.AddNewlyCreatedDBObject(CType(DBItem, DBObject), True)
+                TrAct.AddNewlyCreatedDBObject(DBItem, True)
             Next
 
             If DBObjColl_Item1.Count > 0 Then
@@ -1526,9 +1526,9 @@ Public Class UC_HMapDrawUI
 
 
             For Each DBItem As Entity In DBObjColl_Item2
-                DBItem.SetPropertiesFrom(CType(Item2, Entity))
+                DBItem.SetPropertiesFrom(Item2)
                 ModelSpace.AppendEntity(DBItem)
-                TrAct.AddNewlyCreatedDBObject(CType(DBItem, DBObject), True)
+                TrAct.AddNewlyCreatedDBObject(DBItem, True)
             Next
 
             If DBObjColl_Item2.Count > 0 Then
