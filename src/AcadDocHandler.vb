@@ -68,7 +68,7 @@ Public Class AcadDocHandler
     Public Shared ReadOnly Property AcadDocCOM As IAcadDocument
         Get
             If pAcadDoc Is Nothing Then Return Nothing
-            Return CType(TORTERIO.TORTERIOAcadConn.AcadVersionSpecific.getAcadDocCOM(pAcadDoc, False), IAcadDocument)
+            Return TORTERIO.TORTERIOAcadConn.AcadVersionSpecific.getAcadDocCOM(pAcadDoc, False)
         End Get
     End Property
 
