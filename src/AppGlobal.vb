@@ -103,8 +103,7 @@ Partial Public Class AppGlobal
                         ' HMapCommandBeforeStart accepts it only while HMapCommand is the active
                         ' command.
                         pHMapLastCommand = HMapFunctionName
-                        Dim cmd As String = "HMapCommand" & vbCr   'start HMapCommand
-                        TORTERIOAcConn.AcSendCommand(cmd)
+                        TORTERIOAcConn.AcSendCommand("HMapCommand" & vbCr)   'start HMapCommand
                     Else
                         TORTERIOMessaging.MessageAdd("Kein gültiger Befehl '" & HMapFunctionName & "'", "TORTERIO.HMap.AppGlobal.HMapCommandStart")
                     End If
@@ -148,7 +147,6 @@ Partial Public Class AppGlobal
     Private Shared pLastErrID As Long
     Public Shared Function HMapCommandStartFromCommandLine() As Boolean
         Dim ret As Boolean
-        Dim VorgErr As Long = TORTERIOTools.TORTERIOMessaging.MessagesLastID
         If HMapCommandBeforeStart() Then
             Try
                 Try
@@ -190,7 +188,7 @@ Partial Public Class AppGlobal
                 ' Layer and OSMODE are saved so HMapCommandAfterEnd can restore them. pLastErrID
                 ' marks the message log, so only messages added during the command are shown at
                 ' the end.
-                pAcadSave_CurrentLayer = CType(pAcadDocHandler.AcadDocCOM.ActiveLayer, IAcadLayer).Name
+                pAcadSave_CurrentLayer = pAcadDocHandler.AcadDocCOM.ActiveLayer.Name
                 pAcadSave_Osnap = CType(pAcadDocHandler.AcadDocCOM.GetVariable("OSMODE"), Integer)
                 TORTERIOAcConn.AcSetFocus()
                 pLastErrID = TORTERIOTools.TORTERIOMessaging.MessagesLastID()
@@ -209,11 +207,11 @@ Partial Public Class AppGlobal
         Dim ok As Boolean = True
         Try
             Try
-                Dim newLayer As String = CType(pAcadDocHandler.AcadDocCOM.ActiveLayer, IAcadLayer).Name
+                Dim newLayer As String = pAcadDocHandler.AcadDocCOM.ActiveLayer.Name
                 If newLayer <> pAcadSave_CurrentLayer Then
                     ' If the saved layer no longer exists, Item throws. The error is logged, ok
                     ' becomes False, and the undo mark is still closed in the Finally.
-                    pAcadDocHandler.AcadDocCOM.ActiveLayer = CType(pAcadDocHandler.AcadDocCOM.Layers, IAcadLayers).Item(pAcadSave_CurrentLayer)
+                    pAcadDocHandler.AcadDocCOM.ActiveLayer = pAcadDocHandler.AcadDocCOM.Layers.Item(pAcadSave_CurrentLayer)
                 End If
                 Dim newOsnap As Integer = CType(pAcadDocHandler.AcadDocCOM.GetVariable("OSMODE"), System.Int32)
                 If newOsnap <> pAcadSave_Osnap Then
@@ -237,7 +235,6 @@ Partial Public Class AppGlobal
     End Function
 
     Public Shared Function HMapUpdateStartFromCommandLine() As Boolean
-        Dim VorgErr As Long = TORTERIOTools.TORTERIOMessaging.MessagesLastID
         If HMapCommandBeforeStart() Then
             Try
                 If pAcadDocHandler IsNot Nothing Then
@@ -360,20 +357,20 @@ Partial Public Class AppGlobal
     End Function
 
     ''' <summary>
-    ''' Returns True on success despite the variable name. Stores the current HMapDWGMassstab and
+    ''' Returns True on success. Stores the current HMapDWGMassstab and
     ''' the Windows user name with the given annotation scales; the scale itself is not changed.
     ''' </summary>
     Public Shared Function setDwgScale(ByVal activeHMapAnnoScaleNames() As String, ByVal HMapAnnoScalesEnabled As Boolean) As Boolean
-        Dim err As Boolean = True
+        Dim ok As Boolean = True
         Try
             pAcadDocHandler.setDwgHMapProperties(HMapDWGMassstab, System.Environment.UserName, activeHMapAnnoScaleNames, HMapAnnoScalesEnabled)
         Catch ex As Exception
-            err = False
+            ok = False
         End Try
-        Return err
+        Return ok
     End Function
     Public Shared Function setDwgScale(ByVal HMapDwgScale As Double) As Boolean
-        Dim err As Boolean = True
+        Dim ok As Boolean = True
         Try
             ' The properties are written first, and HMapDWGMassstab changes only if that write
             ' succeeds. The result of setVlxSettings does not affect the return value.
@@ -402,13 +399,13 @@ Partial Public Class AppGlobal
             HMapDWGMassstab = HMapDwgScale
             setVlxSettings(HMapDwgScale)
         Catch ex As Exception
-            err = False
+            ok = False
         End Try
-        Return err
+        Return ok
     End Function
 
     Public Shared Function setVlxSettings(ByVal NewDwgScale As Double) As Boolean
-        Dim err As Boolean = True
+        Dim ok As Boolean = True
         Dim acadApp As IAcadApplication = pAcadDocHandler.AcadAppCOM
         Dim cmd As String = ""
         '(ADR_HMAP_Setup_GST HMap_Gnr HMap_Eigentuemer HMap_SymbName_Gnr1zeilig HMap_SymbName_Gnr2zeilig HMap_SymbName_Gnr1zeiligGK HMap_SymbName_Gnr2zeiligGK )
@@ -441,7 +438,7 @@ Partial Public Class AppGlobal
                 Call TORTERIOAcadLisp.LispEval(acadApp, cmd)
             Catch ex As Exception
                 TORTERIOTools.TORTERIOMessaging.MessageAdd("Fehler bei Einstellen der Grundstücksblock-/-Layerinformationen", "TORTERIO.HMap.AppGlobal.setVlxSettings", ex)
-                err = False
+                ok = False
             End Try
         Else
             Dim gstError As Boolean = False
@@ -462,7 +459,7 @@ Partial Public Class AppGlobal
             Catch ex As Exception
                 TORTERIOTools.TORTERIOMessaging.MessageAdd("Fehler bei Einstellen der Grundstücksblock-/-Layerinformationen", "TORTERIO.HMap.AppGlobal.setVlxSettings", ex)
                 gstError = True
-                err = False
+                ok = False
             End Try
 
             Try
@@ -478,14 +475,14 @@ Partial Public Class AppGlobal
             Catch ex As Exception
                 TORTERIOTools.TORTERIOMessaging.MessageAdd("Fehler bei Einstellen der Hektarnetzblock-/-Layerinformationen", "TORTERIO.HMap.AppGlobal.setVlxSettings", ex)
                 gstError = True
-                err = False
+                ok = False
             End Try
 
             If Not gstError Then
                 Try
                 Catch ex As Exception
                     TORTERIOTools.TORTERIOMessaging.MessageAdd("Fehler bei Einstellen der Grundstücksblock-/Hektarnetzblock-/-Layerinformationen", "TORTERIO.HMap.AppGlobal.setVlxSettings", ex)
-                    err = False
+                    ok = False
                 End Try
             End If
         End If
@@ -503,7 +500,7 @@ Partial Public Class AppGlobal
         Catch ex As Exception
         End Try
 
-        Return err
+        Return ok
     End Function
 
     Public Shared Sub AcadSelectionChanged(ByVal HMapObjectsSelected As HMapSelection)
