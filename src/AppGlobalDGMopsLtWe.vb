@@ -76,7 +76,7 @@ Partial Public Class AppGlobal
             ' Otherwise it is not restored later.
             If pAcadDocCOM.UserCoordinateSystems.Count > 0 Then
                 Try
-                    pSavedUCS = CType(pAcadDocCOM.ActiveUCS, Autodesk.AutoCAD.Interop.Common.AcadUCS)
+                    pSavedUCS = pAcadDocCOM.ActiveUCS
                 Catch ex As Exception
                     pSavedUCS = Nothing
                 End Try
@@ -85,7 +85,7 @@ Partial Public Class AppGlobal
             End If
 
             pSavedOSMODE = pAcadDocCOM.GetVariable("OSMODE")
-            pSavedLayer = CType(pAcadDocCOM.ActiveLayer, Autodesk.AutoCAD.Interop.Common.AcadLayer).Name
+            pSavedLayer = pAcadDocCOM.ActiveLayer.Name
         End Sub
 
         ''' <summary>
