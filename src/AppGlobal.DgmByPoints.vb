@@ -357,7 +357,6 @@ Partial Public Class AppGlobal
 	''' </summary>
 	Public Shared Sub eraseDgmByPoints3()
 		Dim DGMName As String = pHMapMainUI.COMB_DGMName.Text
-		Dim oldDGMCollection As New Collection
 		If DGMName IsNot Nothing AndAlso DGMName.Trim.Length > 0 Then
 			Dim act_doc As Document = AcadDocHandler.AcadDoc
 			Dim DocumentLocker As DocumentLock = Nothing
