@@ -492,7 +492,7 @@ Partial Public Class AppGlobal
                         getObjectExtents(AchsEnt, StPkt, EndPkt)
                         ' The window uses the axis extents with Z set to 0, so the zoom is a plain
                         ' 2D window around the axis.
-                        CType(AcadAppCOM, Autodesk.AutoCAD.Interop.IAcadApplication).ZoomWindow({StPkt.X, StPkt.Y, 0.0}, {EndPkt.X, EndPkt.Y, 0.0})
+                        AcadAppCOM.ZoomWindow({StPkt.X, StPkt.Y, 0.0}, {EndPkt.X, EndPkt.Y, 0.0})
 
                         'Get SortedList with Station-Points actual data
                         Dim crv = CType(AchsEnt, Curve)
