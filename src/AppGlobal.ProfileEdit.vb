@@ -113,7 +113,7 @@ Partial Public Class AppGlobal
                                         colBaseStation.Remove(objBRef.ObjectId)
 
                                         'highlight off
-                                        setObjectHighlight(CType(objBRef, Entity), False)
+                                        setObjectHighlight(objBRef, False)
 
                                         'von Entity Key streichen
                                         Dim intCodes(0) As Short, varValues(0) As Object
@@ -132,7 +132,7 @@ Partial Public Class AppGlobal
                                         colBaseStation.Add(objBRef.ObjectId)
 
                                         'highlight on
-                                        setObjectHighlight(CType(objBRef, Entity), True)
+                                        setObjectHighlight(objBRef, True)
 
                                         'übergeb Key an Entity
                                         Dim intCodes(2) As Short, varValues(2) As Object
@@ -637,7 +637,6 @@ Partial Public Class AppGlobal
                         If prEntResult.Status = PromptStatus.Keyword Then
                             bAdd = True
                         ElseIf prEntResult.Status = PromptStatus.OK Then
-                            Dim objPointEnt As ObjectId = prEntResult.ObjectId
                             Dim ptLoc As Point3d = prEntResult.PickedPoint
                             If objProfile.ManualPointRemove(objTrans, objAcDoc, ptLoc) AndAlso objProfile.saveCacheData(objTrans, objAcDoc, False, True) Then objTrans.Commit()
                         Else
