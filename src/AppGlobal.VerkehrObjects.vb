@@ -557,7 +557,7 @@ Partial Public Class AppGlobal
                                                                            Autodesk.AutoCAD.DatabaseServices.OpenMode.ForRead)
                 If Not acAttRef Is Nothing Then
                   ' AttributeReference derives from DBText, so this cast always succeeds.
-                  Geo1 = DirectCast(acAttRef, Autodesk.AutoCAD.DatabaseServices.DBText).Position
+                  Geo1 = acAttRef.Position
                 End If
 
                 Geo2 = acBlkRef.Position
@@ -763,7 +763,6 @@ Partial Public Class AppGlobal
       acadDocLock = acadDoc.LockDocument
       Transaction = acadDoc.Database.TransactionManager.StartTransaction
 
-      Dim VerkPunktCounter As Integer = 0
 
       Dim acBlkRef As Autodesk.AutoCAD.DatabaseServices.BlockReference = TORTERIO.TORTERIOAcadConn.TORTERIOAcTools.selectSingle_byGeomName(Transaction,
                                                          acadDoc,
