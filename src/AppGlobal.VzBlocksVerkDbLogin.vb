@@ -26,10 +26,10 @@ Partial Public Class AppGlobal
 			oDocLock = oDoc.LockDocument
 
 			Dim oVzGrpRef As BlockReference = Nothing
-			Dim fickCount As Boolean = False
+			Dim groupBlockChosen As Boolean = False
 			Do
 				oTrans = oDoc.Database.TransactionManager.StartTransaction
-				If fickCount = False Then
+				If groupBlockChosen = False Then
 					' This prompt is shown only while no group block has been settled; Enter, or
 					' picking a block whose name does not start with VT_VZ_VZ00_GROUP, leads to a
 					' new pick or a new group.
@@ -38,17 +38,17 @@ Partial Public Class AppGlobal
 						' The name check ignores case because of ToUpper. A block with another
 						' name leaves the flag False, so the group prompt comes back on the next
 						' pass.
-						fickCount = TORTERIOAcTools.getBlockName(oTrans, oVzGrpRef).ToUpper.StartsWith("VT_VZ_VZ00_GROUP")
+						groupBlockChosen = TORTERIOAcTools.getBlockName(oTrans, oVzGrpRef).ToUpper.StartsWith("VT_VZ_VZ00_GROUP")
 					Else
 						'neuer Gruppierungsblock
-						fickCount = True
+						groupBlockChosen = True
 					End If
 
 				End If
 
 				' Once the flag is True it stays True, so every later pass only asks for one more
 				' sign block to add to the same group.
-				If fickCount Then
+				If groupBlockChosen Then
 					Dim oVzRef As BlockReference = CType(TORTERIOAcTools.selectSingle_byGeomName(oTrans, oDoc, "Verkehrszeichenblock wählen: ", GetType(BlockReference).ToString, OpenMode.ForRead, True), BlockReference)
 					If oVzRef IsNot Nothing Then
 
@@ -61,8 +61,7 @@ Partial Public Class AppGlobal
 						oVzGrpRef = HMapVerkDB.HMapSkatInt.BlNames.BlInsDefItem.drawGroupBlRef(oDoc, oTrans, oModSpaceRead, sBlName, oVzRef, oVzGrpRef, Nothing, -1, False)
 
 						If oVzGrpRef IsNot Nothing Then
-							Dim idOrder As ObjectId = oVzGrpRef.ObjectId
-							TORTERIOAcTools.setObjectDrawOrder(oDoc, idOrder)
+							TORTERIOAcTools.setObjectDrawOrder(oDoc, oVzGrpRef.ObjectId)
 						Else
 							TORTERIOMessaging.MessageAdd("Fehler bei Einsetzen des Gruppierungs-Blocks ('VT_VZ_VZ00_Group')", "TORTERIO.HMap.AppGlobal.drawVzGroupBlock")
 							' Leaving here skips the commit, so disposing the transaction in
@@ -111,10 +110,10 @@ Partial Public Class AppGlobal
 			oDocLock = oDoc.LockDocument
 
 			Dim oVzGrpRef As BlockReference = Nothing
-			Dim fickCount As Boolean = False
+			Dim groupBlockChosen As Boolean = False
 			Do
 				oTrans = oDoc.Database.TransactionManager.StartTransaction
-				If fickCount = False Then
+				If groupBlockChosen = False Then
 					oVzGrpRef = CType(TORTERIOAcTools.selectSingle_byGeomName(oTrans, oDoc, "bestehenden Gruppierungsblock wählen: ", GetType(BlockReference).ToString, OpenMode.ForRead, True), BlockReference)
 					If oVzGrpRef IsNot Nothing Then
 						' Any other block gives a message and the prompt comes back on the next
