@@ -142,12 +142,12 @@ Partial Public Class AppGlobal
                                                     i += 1
                                                     'für jedes attribut ersetzen
                                                     For Each attrId As ObjectId In BlkRef.AttributeCollection
-                                                        Dim attDef As AttributeReference = TORTERIOAcadConn.TORTERIOAcTools.getObjectByObjectID(TrAct, attrId, OpenMode.ForRead)
+                                                        Dim attRef As AttributeReference = TORTERIOAcadConn.TORTERIOAcTools.getObjectByObjectID(TrAct, attrId, OpenMode.ForRead)
                                                         ' MText attributes keep their text in
                                                         ' MTextAttribute.Contents, so that text replaces
                                                         ' TextString for them.
-                                                        Dim sVal As String = CType(attDef, DBText).TextString
-                                                        If attDef.IsMTextAttribute Then sVal = attDef.MTextAttribute.Contents
+                                                        Dim sVal As String = attRef.TextString
+                                                        If attRef.IsMTextAttribute Then sVal = attRef.MTextAttribute.Contents
 
                                                         If sVal.Contains("<<FAMNAME;" & i.ToString & ">>") Then sVal = sVal.Replace("<<FAMNAME;" & i.ToString & ">>", currEzItem.ET_FamName)
                                                         If sVal.Contains("<<VORNAME;" & i.ToString & ">>") Then sVal = sVal.Replace("<<VORNAME;" & i.ToString & ">>", currEzItem.ET_VorName)
@@ -173,7 +173,7 @@ Partial Public Class AppGlobal
                                                         ' replaced. Spaces before commas and any commas at
                                                         ' the start or end are removed first. For example,
                                                         ' "Muster , Hans ," becomes "Muster, Hans".
-                                                        If (Not attDef.IsMTextAttribute AndAlso sVal <> CType(attDef, DBText).TextString) OrElse (attDef.IsMTextAttribute AndAlso sVal <> attDef.MTextAttribute.Contents) Then
+                                                        If (Not attRef.IsMTextAttribute AndAlso sVal <> attRef.TextString) OrElse (attRef.IsMTextAttribute AndAlso sVal <> attRef.MTextAttribute.Contents) Then
                                                             Do Until Not sVal.Contains(" ,")
                                                                 sVal = sVal.Replace(" ,", ",")
                                                             Loop
@@ -187,15 +187,15 @@ Partial Public Class AppGlobal
                                                             Loop
                                                             sVal = sVal.Trim
 
-                                                            If attDef.IsMTextAttribute Then
+                                                            If attRef.IsMTextAttribute Then
                                                                 'Text setzen
-                                                                If Not attDef.IsWriteEnabled Then attDef.UpgradeOpen()
-                                                                CType(attDef, DBText).TextString = sVal.Trim
-                                                                attDef.UpdateMTextAttribute()
+                                                                If Not attRef.IsWriteEnabled Then attRef.UpgradeOpen()
+                                                                attRef.TextString = sVal.Trim
+                                                                attRef.UpdateMTextAttribute()
                                                             Else
-                                                                If Not attDef.IsWriteEnabled Then attDef.UpgradeOpen()
+                                                                If Not attRef.IsWriteEnabled Then attRef.UpgradeOpen()
 
-                                                                CType(attDef, DBText).TextString = sVal.Trim
+                                                                attRef.TextString = sVal.Trim
                                                             End If
                                                         End If
                                                     Next
@@ -209,9 +209,9 @@ Partial Public Class AppGlobal
                                                 ' <<VORNAME;2>>" becomes "Muster\P, " and then
                                                 ' "Muster".
                                                 For Each attrId As ObjectId In BlkRef.AttributeCollection
-                                                    Dim attDef As AttributeReference = TORTERIOAcadConn.TORTERIOAcTools.getObjectByObjectID(TrAct, attrId, OpenMode.ForRead)
-                                                    Dim sBefore As String = CType(attDef, DBText).TextString
-                                                    If attDef.IsMTextAttribute Then sBefore = attDef.MTextAttribute.Contents
+                                                    Dim attRef As AttributeReference = TORTERIOAcadConn.TORTERIOAcTools.getObjectByObjectID(TrAct, attrId, OpenMode.ForRead)
+                                                    Dim sBefore As String = attRef.TextString
+                                                    If attRef.IsMTextAttribute Then sBefore = attRef.MTextAttribute.Contents
 
                                                     Dim sVal As String = ""
                                                     If sBefore.Contains("<<") AndAlso sBefore.Contains(">>") Then
@@ -256,12 +256,12 @@ Partial Public Class AppGlobal
                                                             sVal = ""
                                                         End If
 
-                                                        If Not attDef.IsWriteEnabled Then attDef.UpgradeOpen()
-                                                        If attDef.IsMTextAttribute Then
-                                                            CType(attDef, DBText).TextString = sVal.Trim
-                                                            attDef.UpdateMTextAttribute()
+                                                        If Not attRef.IsWriteEnabled Then attRef.UpgradeOpen()
+                                                        If attRef.IsMTextAttribute Then
+                                                            attRef.TextString = sVal.Trim
+                                                            attRef.UpdateMTextAttribute()
                                                         Else
-                                                            CType(attDef, DBText).TextString = sVal.Trim
+                                                            attRef.TextString = sVal.Trim
                                                         End If
                                                     End If
                                                 Next
