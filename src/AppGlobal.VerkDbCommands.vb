@@ -45,7 +45,7 @@ Partial Public Class AppGlobal
     Public Shared Sub HMapVerkDB_selectSkatElements()
         Dim doc As Document = Core.Application.DocumentManager.MdiActiveDocument
         Dim psr As PromptSelectionResult = doc.Editor.GetSelection(New PromptSelectionOptions With {.MessageForAdding = "Masten/Betrachtungen wählen: "},
-                                                                    New SelectionFilter({New TypedValue(0, "INSERT")}))
+                                                                    New SelectionFilter({New TypedValue(DxfCode.Start, "INSERT")}))
         If psr.Status <> PromptStatus.OK Then Return
         Dim result As New HashSet(Of ObjectId)(psr.Value.GetObjectIds)
         Using tr As Transaction = doc.TransactionManager.StartTransaction
