@@ -35,8 +35,6 @@ Partial Public Class AppGlobal
   Public Shared Function AcadInsertSimulatePostProcess(ByRef AcadDoc As Document, ByRef BlRef As AcadBlockReference, ByRef BlDef As Type2Block, _
                                                        Optional ByVal NewZ As Double = Double.MinValue, Optional ByVal CodeStr As String = "") As Boolean
 
-    Dim pSys As System.Globalization.NumberFormatInfo = System.Globalization.NumberFormatInfo.CurrentInfo
-
     Dim pAcadIApp As IAcadApplication = AcadDocHandler.AcadApp
     Dim pACadIDoc As IAcadDocument = AcadVersionSpecific.getAcadDocCOM(AcadDoc, False)
 
@@ -157,8 +155,7 @@ Partial Public Class AppGlobal
                           End Try
                           ' The angle is measured in the world XY plane, counterclockwise from the
                           ' X axis, in radians.
-                          Dim lBlRot As Double = p1.GetVectorTo(p2).AngleOnPlane(New Plane())
-                          NewRotation = lBlRot
+                          NewRotation = p1.GetVectorTo(p2).AngleOnPlane(New Plane())
                           ' The first matching object in the selection order decides the rotation.
                           Exit For
 
@@ -406,7 +403,6 @@ Partial Public Class AppGlobal
     Dim ObjTrans As Transaction
     ObjTrans = Nothing
 
-    Dim OldEnabled As Boolean
     Try
 
       ' Events stay off while the drawing is changed in bulk. The Finally block always sets them
@@ -456,9 +452,9 @@ Partial Public Class AppGlobal
         ' Dimension styles and dimensions are updated even when no symbols were found.
         ObjTrans = .Database.TransactionManager.StartTransaction()
 
-        Dim pDimStilById As DimStyleTable = TORTERIOAcTools.getObjectByObjectID(ObjTrans, .Database.DimStyleTableId, OpenMode.ForRead)
+        Dim pDimStilTable As DimStyleTable = TORTERIOAcTools.getObjectByObjectID(ObjTrans, .Database.DimStyleTableId, OpenMode.ForRead)
 
-        For Each pDimStilId As ObjectId In pDimStilById
+        For Each pDimStilId As ObjectId In pDimStilTable
           If pDimStilId.IsValid AndAlso Not pDimStilId.IsErased Then
             ' Open the dimension style for write
             Dim pDimStilEl As DimStyleTableRecord = TORTERIOAcTools.getObjectByObjectID(ObjTrans, pDimStilId, OpenMode.ForWrite)
@@ -522,7 +518,7 @@ Partial Public Class AppGlobal
     AcadDoc = Nothing
     Dim DocLock As DocumentLock = Nothing
     Dim ObjTrans As Transaction = Nothing
-    Dim BlockTable As BlockTableRecord = Nothing
+    Dim ModelSpaceRec As BlockTableRecord = Nothing
     Dim OldEnabled As Boolean = AcadDocHandler.EnableEvents
     Try
 
@@ -535,13 +531,13 @@ Partial Public Class AppGlobal
         DocLock = AcadDoc.LockDocument
         ObjTrans = AcadDoc.Database.TransactionManager.StartTransaction()
 
-        BlockTable = TORTERIOAcTools.getModelSpace(ObjTrans, AcadDoc.Database, OpenMode.ForWrite)
-        Dim oK As ObjectId = TORTERIOAcTools.BlockRefInsert(ObjTrans, AcadDoc, _
-                                              BlockTable, _
+        ModelSpaceRec = TORTERIOAcTools.getModelSpace(ObjTrans, AcadDoc.Database, OpenMode.ForWrite)
+        Dim TemplateRefID As ObjectId = TORTERIOAcTools.BlockRefInsert(ObjTrans, AcadDoc, _
+                                              ModelSpaceRec, _
                                               pTemplatePath, New Point3d(0, 0, 0), Nothing, 1, 0, True, TORTERIOTools.TORTERIOMessaging.MsgTypes.MsgError)
-        If oK.IsValid Then
+        If TemplateRefID.IsValid Then
           'Lösche Block wieder
-          TORTERIOAcTools.getObjectByObjectID(ObjTrans, oK, OpenMode.ForWrite).Erase(True)
+          TORTERIOAcTools.getObjectByObjectID(ObjTrans, TemplateRefID, OpenMode.ForWrite).Erase(True)
 
           F_HMapScaleListEdit.updateAnnoSettings()
 
