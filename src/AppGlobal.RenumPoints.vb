@@ -10,7 +10,6 @@ Partial Public Class AppGlobal
     Dim AcDoc As Autodesk.AutoCAD.ApplicationServices.Document = Nothing
     Dim acDocLock As Autodesk.AutoCAD.ApplicationServices.DocumentLock = Nothing
     Dim acTrans As Autodesk.AutoCAD.DatabaseServices.Transaction = Nothing
-    Dim acBlkTblRec As Autodesk.AutoCAD.DatabaseServices.BlockTableRecord = Nothing
     Dim colRasterObjIDs As Microsoft.VisualBasic.Collection
 
     Try
