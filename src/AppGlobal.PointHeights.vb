@@ -494,7 +494,6 @@ Partial Public Class AppGlobal
                 'Punkt ist vorhanden
                 Dim hmapBlk As HMapObjects.HMapBlock = pnrList.Item("TORTERIOKey_" & sortstr)
 
-                Dim zMidPosit() As Double = {hmapBlk.PntX, hmapBlk.PntY, hmapBlk.PntZ}
                 ' The window extends ZoomFactor * 10 drawing units on each side of the point; a
                 ' factor of 1 gives a 20 x 20 window.
                 Dim zMargin As Double = ZoomFactor * 10
@@ -596,7 +595,6 @@ Partial Public Class AppGlobal
             ' 30 window.
             Dim hmapBlk As HMapObjects.HMapBlock = pnrList(0)
 
-            Dim zMidPosit() As Double = {hmapBlk.PntX, hmapBlk.PntY, hmapBlk.PntZ}
             Dim zMargin As Double = 15
             Dim zP1() As Double = {hmapBlk.PntX - zMargin, hmapBlk.PntY - zMargin, 0}
             Dim zP2() As Double = {hmapBlk.PntX + zMargin, hmapBlk.PntY + zMargin, 0}
