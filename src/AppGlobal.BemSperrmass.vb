@@ -36,7 +36,6 @@ Partial Public Class AppGlobal
             'warten bis beendet
             doclockAcadDoc = docAcadDoc.LockDocument()
 
-            Dim styleDimStyle As Autodesk.AutoCAD.Interop.Common.AcadDimStyle = Nothing
             Try
 
                 AcSetFocus()
@@ -232,7 +231,6 @@ Partial Public Class AppGlobal
         Dim doclockAcadDoc As DocumentLock = Nothing
         Dim tr As Transaction = Nothing
 
-        Dim pntDimPoint As New Point3d
 
         Try
 
@@ -246,7 +244,6 @@ Partial Public Class AppGlobal
             ' Start a transaction
             tr = docAcadDoc.Database.TransactionManager.StartTransaction()
 
-            Dim styleDimStyle As Autodesk.AutoCAD.Interop.Common.AcadDimStyle = Nothing
 
 
             Dim spc As BlockTableRecord = getModelSpace(tr, docAcadDoc.Database, OpenMode.ForWrite)
