@@ -46,17 +46,17 @@ Partial Public Class AppGlobal
             'aus dem Zeichenraum
             Dim P1L(2) As Double
 
-            ' Each step runs only while Paliasneg is True after the previous GetPoint. A False
+            ' Each step runs only while PointOk is True after the previous GetPoint. A False
             ' result skips everything below, and the command ends without creating anything.
-            Dim Paliasneg As Boolean = False
+            Dim PointOk As Boolean = False
             Dim PL1 As Point3d
             Dim PU_Line As Double()
 
             If True Then
 
                 'nach der Basis fragen
-                GetPoint(Acad.Editor, vbCrLf & "Basis des Laufmaß: ", PL1, Paliasneg, 1029, False)
-                If Paliasneg Then
+                GetPoint(Acad.Editor, vbCrLf & "Basis des Laufmaß: ", PL1, PointOk, 1029, False)
+                If PointOk Then
                     ' The picked point is turned into WCS and its Z is dropped, so all later math
                     ' is done in the XY plane.
                     PL1 = getWcsPoint(Acad, PL1)
@@ -69,11 +69,11 @@ Partial Public Class AppGlobal
                 'nach der Richtung fragen
                 Dim PL2 As Point3d
                 PU_Line = Nothing
-                If Paliasneg Then
-                    Paliasneg = False
+                If PointOk Then
+                    PointOk = False
                     PL2 = getUcsPoint(Acad, PL1)
-                    GetPoint(Acad.Editor, vbCrLf & "Richtung des Laufmaß: ", PL2, Paliasneg, 1029, True)
-                    If Paliasneg Then
+                    GetPoint(Acad.Editor, vbCrLf & "Richtung des Laufmaß: ", PL2, PointOk, 1029, True)
+                    If PointOk Then
                         PL2 = getWcsPoint(Acad, PL2)
                         PU_Line = New Double() {PL2.X, PL2.Y, 0.0}
                     End If
@@ -81,7 +81,7 @@ Partial Public Class AppGlobal
 
                 'jetzt kann die Bemaßung gemacht werden 
                 'also das HMap-UCS im ACAD als aktuelles UCS setzen
-                If Paliasneg Then
+                If PointOk Then
                     'temporär aufbauen 
                     Dim UCSOX_DX(2) As Double
                     Dim UCSOY_DX(2) As Double
@@ -102,8 +102,8 @@ Partial Public Class AppGlobal
                     NewUCS.Origin = P1L
                     AcadCom.ActiveUCS = NewUCS
 
-                    Dim UCSower As Double
-                    UCSower = getAngle(P1L, PU_Line)
+                    Dim UCSAngle As Double
+                    UCSAngle = getAngle(P1L, PU_Line)
 
                     Dim POrtho90 As Double()
                     POrtho90 = tempPolarpoint(P1L, getAngle(P1L, PU_Line) + (PI / 2), 1.0)
@@ -129,10 +129,10 @@ Partial Public Class AppGlobal
                                 If UseBemLinie Then
                                     PU_Temp = PU_Line
                                 Else
-                                    Paliasneg = False
+                                    PointOk = False
                                     Dim PW_Temp = getUcsPoint(Acad, PL1)
-                                    GetPoint(Acad.Editor, vbCrLf & "Bemassungspunkt: ", PW_Temp, Paliasneg, 1061, True)
-                                    If Paliasneg Then
+                                    GetPoint(Acad.Editor, vbCrLf & "Bemassungspunkt: ", PW_Temp, PointOk, 1061, True)
+                                    If PointOk Then
                                         PW_Temp = getWcsPoint(Acad, PW_Temp)
                                         PU_Temp = New Double() {PW_Temp.X, PW_Temp.Y, 0.0}
                                     Else
@@ -238,7 +238,7 @@ Partial Public Class AppGlobal
                                             ' The text moves half a text height across the running
                                             ' line. Example: Dimtxt 2.5 and Dimscale 0.5 move it
                                             ' by 0.625.
-                                            Dim PLMTxt As Point3d = getPolarPoint(OrdiDimWCS.TextPosition, OrdiDimWCS.Dimtxt * OrdiDimWCS.Dimscale / 2, UCSower + (PI / 2))
+                                            Dim PLMTxt As Point3d = getPolarPoint(OrdiDimWCS.TextPosition, OrdiDimWCS.Dimtxt * OrdiDimWCS.Dimscale / 2, UCSAngle + (PI / 2))
                                             .TextPosition = PLMTxt
                                         End With
 
@@ -276,7 +276,7 @@ Partial Public Class AppGlobal
                                                 ' 0.5.
                                                 BlkPfeilRefID = BlockRefInsert(TrActADoc, Acad, ModSp, BlkPfeilDef, _
                                                                               New Point3d(P1L), ndwgLayID, _
-                                                                              HMapDWGMassstab / 1000, UCSower, True, MsgTypes.All)
+                                                                              HMapDWGMassstab / 1000, UCSAngle, True, MsgTypes.All)
                                                 If BlkPfeilRefID.IsValid Then
                                                     Dim PfeilRef As BlockReference = getObjectByObjectID(TrActADoc, BlkPfeilRefID, OpenMode.ForRead)
                                                     PfeilRef.Draw()
@@ -300,11 +300,11 @@ Partial Public Class AppGlobal
                                                 ' line and then one full text height back toward the
                                                 ' base. Example: Dimtxt 2.5 and Dimscale 1 give 1.25
                                                 ' across and 2.5 back.
-                                                PWBG = getPolarPoint(PWBG, OrdiDimWCS.Dimtxt * OrdiDimWCS.Dimscale / 2, UCSower + (PI / 2))
-                                                PWBG = getPolarPoint(PWBG, OrdiDimWCS.Dimtxt * OrdiDimWCS.Dimscale, UCSower - PI)
+                                                PWBG = getPolarPoint(PWBG, OrdiDimWCS.Dimtxt * OrdiDimWCS.Dimscale / 2, UCSAngle + (PI / 2))
+                                                PWBG = getPolarPoint(PWBG, OrdiDimWCS.Dimtxt * OrdiDimWCS.Dimscale, UCSAngle - PI)
                                                 BlkWBGrefID = BlockRefInsert(TrActADoc, Acad, ModSp, BlkWBGDef, _
                                                                               PWBG, ndwgLayID, _
-                                                                              HMapDWGMassstab / 1000, UCSower + (PI / 2), True, MsgTypes.All)
+                                                                              HMapDWGMassstab / 1000, UCSAngle + (PI / 2), True, MsgTypes.All)
                                                 If BlkWBGrefID.IsValid Then
                                                     Dim WBGRef As BlockReference = getObjectByObjectID(TrActADoc, BlkWBGrefID, OpenMode.ForRead)
                                                     WBGRef.Draw()
