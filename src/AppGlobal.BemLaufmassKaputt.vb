@@ -212,7 +212,6 @@ Partial Public Class AppGlobal
         Dim doc As Document = Nothing
         Dim docLock As DocumentLock = Nothing
         Dim trans As Transaction = Nothing
-        Dim blkTblRecSym As BlockTableRecord = Nothing
 
         Try
             doc = TORTERIOAcadConn.TORTERIOAcConn.AcadDocument_Current
