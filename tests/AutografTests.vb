@@ -172,27 +172,13 @@ Public Class AutografTests
         Dim xlsx As String = Path.Combine(TestHost.OutDir, "draw_list.xlsx")
         KeepSettings(Sub()
                          Act("AGPunktListe", Sub(s)
-                                                         s.FileName = xlsx : s.FileOverwrite = True : s.FileOpenAfterExport = False : s.CoordRound = 2 : s.ElevRound = 1
-                                                     End Sub, "1A2", "")
-                         Using pkg As New OfficeOpenXml.ExcelPackage(New FileInfo(xlsx))
-                             Dim ws = pkg.Workbook.Worksheets(1)
-                             Dim row As Integer = Enumerable.Range(1, ws.Dimension.End.Row).Single(Function(r) Equals(ws.Cells(r, 5).Value, "VP"))
-                             Assert.Equal({"2", "10", "0", "6"}, Enumerable.Range(1, 4).Select(Function(c) Convert.ToString(ws.Cells(row, c).Value)).ToArray())
-                         End Using
-                     End Sub)
-    End Sub
-
-    <Fact>
-    Public Sub PointsList_NoDecimalsFormattedWithoutPoint()
-        TestHost.Open("draw_ag.dxf")
-        Dim xlsx As String = Path.Combine(TestHost.OutDir, "draw_list0.xlsx")
-        KeepSettings(Sub()
-                         Act("AGPunktListe", Sub(s)
                                                          s.FileName = xlsx : s.FileOverwrite = True : s.FileOpenAfterExport = False : s.CoordRound = 0 : s.ElevRound = 0
                                                      End Sub, "1A2", "")
                          Using pkg As New OfficeOpenXml.ExcelPackage(New FileInfo(xlsx))
                              Dim ws = pkg.Workbook.Worksheets(1)
                              Dim row As Integer = Enumerable.Range(1, ws.Dimension.End.Row).Single(Function(r) Equals(ws.Cells(r, 5).Value, "VP"))
+                             Assert.Equal({"2", "10", "0", "6"}, Enumerable.Range(1, 4).Select(Function(c) Convert.ToString(ws.Cells(row, c).Value)).ToArray())
+                             ' no decimals: a whole-number format, without a trailing point
                              Assert.Equal({"0", "0", "0"}, Enumerable.Range(2, 3).Select(Function(c) ws.Cells(row, c).Style.Numberformat.Format).ToArray())
                          End Using
                      End Sub)
