@@ -401,7 +401,7 @@ Partial Public Class HMapLoad
             Try
                 AcadDoc = Autodesk.AutoCAD.ApplicationServices.Core.Application.DocumentManager.MdiActiveDocument
                 DocLock = AcadDoc.LockDocument()
-                ' Errors from createBPoly end the command without a message; the lock is still
+                ' Errors from createBPoly end the command with a message; the lock is still
                 ' released in Finally.
                 TORTERIOAcBPoly.createBPoly(AcadDoc)
             Catch ex As System.Exception

@@ -333,7 +333,7 @@ Namespace HMapValis
 
         ''' <summary>
         ''' Draws a polyline for each SourceTB row that has no matching ID in LinesExistTB. Returns
-        ''' False on bad arguments or an exception.
+        ''' False on bad arguments, a failed save or an exception.
         ''' </summary>
         Private Function createGisLinesFromTable(ByRef AcadDoc As Document, ByRef TrAct As Transaction, ByRef ModSp As BlockTableRecord, ByRef VLayout As ValisLayout, ByVal LayID As ObjectId, ByRef SourceTB As DataTable, ByRef LinesExistTB As DataTable, ByRef PointsTB As DataTable) As Boolean
             Dim ret As Boolean = False
