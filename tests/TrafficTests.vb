@@ -282,7 +282,7 @@ Public Class TrafficTests
     <Fact>
     Public Sub ParkplatzZahlBeschriftung_LabelsTheStallCount()
         TestHost.Open("trf_park.dxf")
-        TestHost.Type("HMapVerkehr_ParkplatzZahlBeschriftung")
+        Assert.DoesNotContain("Fehler", TestHost.Type("HMapVerkehr_ParkplatzZahlBeschriftung"))
         Assert.Empty(Inserts("PKW"))
         Assert.Equal("4", TestHost.BlockAttributes(AcApp.DocumentManager.MdiActiveDocument).Single(Function(a) a.ContainsKey("ANZAHL"))("ANZAHL"))
     End Sub
