@@ -374,7 +374,7 @@ Public Class UC_HMapDrawUI
                     DGV_LayerReplaces.Rows.Clear()
 
                     Dim serializer As New System.Xml.Serialization.XmlSerializer(GetType(HMapDrawFuncConfig))
-                    stream = New System.IO.FileStream(FullFileName, IO.FileMode.Open)
+                    stream = New System.IO.FileStream(FullFileName, IO.FileMode.Open, IO.FileAccess.Read)
                     Dim Cfg As New HMapDrawFuncConfig
                     Cfg = CType(serializer.Deserialize(stream), HMapDrawFuncConfig)
 
