@@ -75,11 +75,10 @@ Partial Public Class UC_HMapAsciiInOut
             COMB_LayerSourceToUseForImport.SelectedIndex = 0
         End If
 
-        ' Must run before the checkbox is restored: with no code lists it disables the checkbox
-        ' and unchecks it, and that change is written to the settings by the CheckedChanged
-        ' handler.
+        ' Must run before the checkbox is restored: with no code lists it disables the checkbox,
+        ' and without a list the checkbox stays unchecked whatever the saved choice.
         InitializeCodelistControls()
-        CHK_AsciiImport_UseBlockNameFromList.Checked = My.Settings.AppForm_AsciiInOut_CodeListUse
+        CHK_AsciiImport_UseBlockNameFromList.Checked = My.Settings.AppForm_AsciiInOut_CodeListUse AndAlso COMB_AsciiImport_UseBlockNameFromList.Items.Count > 0
 
     End Sub
     Public Sub setOwnCombos(ByRef PalSet As Autodesk.AutoCAD.Windows.PaletteSet)
