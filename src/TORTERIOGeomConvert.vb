@@ -619,11 +619,11 @@ Public Class TORTERIOGeomConvert
             ' Each side is capped at 10000 pixels and the aspect ratio is kept, so 25000 × 5000
             ' becomes 10000 × 2000.
             If iWidth > 10000 Then
-                iHeight = CInt((iHeight * 10000) / iWidth)
+                iHeight = CInt((iHeight * 10000.0) / iWidth)
                 iWidth = 10000
             End If
             If iHeight > 10000 Then
-                iWidth = CInt((iWidth * 10000) / iHeight)
+                iWidth = CInt((iWidth * 10000.0) / iHeight)
                 iHeight = 10000
             End If
 

@@ -303,6 +303,8 @@ Public Class GeomConvertTests
         TestHost.Open()
         Dim bm As String = Folder("draw_bm")
         File.Copy(Path.Combine(TestHost.DataDir, "draw_ag.dxf"), Path.Combine(bm, "Pfeil.DWG"))
+        ' a drawing over 2147 units high: capped at 10000 pixels, its shape kept
+        File.WriteAllText(Path.Combine(bm, "Hoch.DWG"), String.Join(vbLf, {"0", "SECTION", "2", "ENTITIES", "0", "LINE", "8", "0", "10", "0", "20", "0", "11", "200", "21", "3000", "0", "ENDSEC", "0", "EOF"}))
         Dim old As String = HMapVerkDB2.VerkehrConfig.DirectoryUserBM
         Try
             HMapVerkDB2.VerkehrConfig.DirectoryUserBM = bm
@@ -312,6 +314,9 @@ Public Class GeomConvertTests
         End Try
         Using img = System.Drawing.Image.FromFile(Path.Combine(bm, "Pfeil.TIF"))
             Assert.True(img.Width > 0)
+        End Using
+        Using img = System.Drawing.Image.FromFile(Path.Combine(bm, "Hoch.TIF"))
+            Assert.True(img.Height > 10 * img.Width)
         End Using
         Directory.Delete(bm, True)
     End Sub
