@@ -468,6 +468,7 @@ Imports Autodesk.Civil
                     'Refresh screen to show the modifications
                     AcadDocHandler.AcadDocED.UpdateScreen()
                 Catch ex As System.Exception
+                    TORTERIO.TORTERIOTools.TORTERIOMessaging.MessageAdd("Fehler beim Speichern der Objekteigenschaften", "TORTERIO.HMap.HMapSelection.saveObjectProperties", ex)
                 Finally
                     If Not Trans Is Nothing Then
                         Trans.Dispose()

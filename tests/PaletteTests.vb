@@ -374,6 +374,22 @@ Public Class PaletteTests
     End Sub
 
     <Fact>
+    Public Sub GridEditOfASignatureWithAnErasedBorderReportsTheFailedSave()
+        Dim doc = Open("pal_edges.dxf")
+        Click("CMD_AcadSig_Zaun0", "A3")
+        Dim fence = Assert.Single(Blocks("HMapZaun"))
+        doc.Editor.SetImpliedSelection({fence.ObjectId})
+        Dim grid = Ctl(Of PropertyGrid)("PG_HMapMain")
+        Using tr = doc.Database.TransactionManager.StartTransaction()
+            tr.GetObject(doc.Database.GetObjectId(False, New Handle(&HA3), 0), OpenMode.ForWrite).Erase()
+            tr.Commit()
+        End Using
+        TypeDescriptor.GetProperties(grid.SelectedObject)("SigDist").SetValue(grid.SelectedObject, 5.0)
+        Dim output = TestHost.Answer(Sub() GetType(PropertyGrid).GetMethod("OnPropertyValueChanged", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {New PropertyValueChangedEventArgs(Nothing, 2.0)}), {})
+        Assert.Contains("Fehler beim Speichern", output)
+    End Sub
+
+    <Fact>
     Public Sub PointOptionsAreKeptInTheSettings()
         Dim txt = Ctl(Of TextBox)("TXT_Point_VorgabePNr")
         Dim chk = Ctl(Of CheckBox)("CHK_BlockInsert_DrawBlockOnZ0")
