@@ -118,11 +118,11 @@ Partial Public Class HMapObjects
                                 ' drawing steps receive Nothing.
                                 If ix > 0 Then
                                     '---sort the tempArray
-                                    Array.Sort(sortedArray, tmpProjectedGeomPoints)
+                                    Array.Sort(sortedArray, tmpProjectedGeomPoints, 0, ix)
 
                                     '---items to a Collectionindexed
                                     pProjectedCollDictionary = New Generic.Dictionary(Of Integer, projectedGeomPoints)
-                                    For i As Integer = tmpProjectedGeomPoints.GetLowerBound(0) To tmpProjectedGeomPoints.GetUpperBound(0)
+                                    For i As Integer = 0 To ix - 1
                                         pProjectedCollDictionary.Add(i + 1, tmpProjectedGeomPoints(i))
                                     Next
                                 Else
@@ -179,6 +179,7 @@ Partial Public Class HMapObjects
                 End If
             Catch ex As Exception
                 TORTERIOMessaging.MessageAdd("Fehler beim Erstellen von ProfilDiagramm-Teilen", "TORTERIO.HMap.HMapObjects.HMapProfile.createSlaveObjects", ex)
+                sucess = False
             End Try
             Return sucess
         End Function
@@ -259,7 +260,7 @@ Partial Public Class HMapObjects
                             If String.IsNullOrWhiteSpace(tmpLayerFilter) Then tmpLayerFilter = "*"
                             ' The wildcards match every type name containing LINE or TEXT, such as
                             ' LWPOLYLINE, SPLINE and MTEXT, plus block inserts and points.
-                            Dim ss2 As SelectionSet = getSelectionSet_ByObjectType(AcadDoc.Editor, "INSERT,*LINE*,*TEXT*,POINT", My.Settings.HMapPro_ProjGeom_LayerFilter)
+                            Dim ss2 As SelectionSet = getSelectionSet_ByObjectType(AcadDoc.Editor, "INSERT,*LINE*,*TEXT*,POINT", tmpLayerFilter)
                             If Not ss2 Is Nothing AndAlso ss2.Count > 0 Then
                                 For Each ID As ObjectId In ss2.GetObjectIds
                                     If ID.IsValid AndAlso Not ID.IsErased Then

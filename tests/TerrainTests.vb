@@ -183,6 +183,20 @@ Public Class TerrainTests
         Assert.Equal(New Point2d(5, 5), ents.OfType(Of Polyline)().Single(Function(p) p.Handle.ToString = "1A2").GetPoint2dAt(0))
     End Sub
 
+    ''' <summary>A blank layer filter of the projected geometry counts as "*": a line drawn in the diagram moves with it.</summary>
+    <Fact>
+    Public Sub LineInTheDiagramMovedWithItUnderABlankLayerFilter()
+        WithProfile()
+        TestHost.Type("LINE", "100,20", "120,25", "")
+        Try
+            TestHost.Setting("HMapPro_ProjGeom_LayerFilter") = " "
+            Click("CMD_AcadProfil_CreationToolsA01", ProfileLines()(0).Handle.ToString, "40,0", "40,-100")
+        Finally
+            TestHost.Setting("HMapPro_ProjGeom_LayerFilter") = "*"
+        End Try
+        Assert.Single(Entities(AcApp.DocumentManager.MdiActiveDocument).OfType(Of Line)(), Function(l) l.StartPoint = New Point3d(100, -80, 0))
+    End Sub
+
     ''' <summary>The derived profile lies inside the diagram: its vertical lines are projected into the update too.</summary>
     <Fact>
     Public Sub DerivedProfileThenProfileUpdated()
