@@ -556,6 +556,7 @@ Partial Public Class AppGlobal
                 End If
             End If
         Catch ex As Exception
+            TORTERIOTools.TORTERIOMessaging.MessageAdd("Profil konnte nicht exportiert werden", "TORTERIO.HMap.AppGlobal.exportProfileToAscii", ex)
         Finally
             If Not objTrans Is Nothing Then
                 objTrans.Dispose()

@@ -289,6 +289,22 @@ Public Class TerrainTests
     End Sub
 
     <Fact>
+    Public Sub ProfileExportToAnUnwritableTargetGivesTheMessage()
+        WithProfile()
+        ' the target offered (the drawing's name with .txt) is a folder: the file cannot be written
+        Dim target As String = Path.Combine(TestHost.OutDir, "dgm_surface.txt")
+        File.Delete(target)
+        Directory.CreateDirectory(target)
+        Dim out As String
+        Try
+            out = Answering(Sub(f) Press(f, "Save"), Function() Click("CMD_AcadProfil_CreationTools9", ProfileLines()(0).Handle.ToString, ""))
+        Finally
+            Directory.Delete(target)
+        End Try
+        Assert.Contains("Profil konnte nicht exportiert werden", out)
+    End Sub
+
+    <Fact>
     Public Sub ProfileExplodedIsNoLongerUpdated()
         WithProfile()
         Answering(Sub(f) Press(f, "Yes"), Function() Click("CMD_AcadProfil_CreationTools8", ProfileLines()(0).Handle.ToString, ""))
