@@ -232,7 +232,7 @@ Partial Public Class HMapObjects
                 ElseIf geomTyp = GetType(Autodesk.AutoCAD.DatabaseServices.Polyline2d).Name Then
                     Dim pl As Autodesk.AutoCAD.DatabaseServices.Polyline2d = geomEnt
                     For Each vID As Autodesk.AutoCAD.DatabaseServices.ObjectId In pl
-                        Dim v2d As Autodesk.AutoCAD.DatabaseServices.Vertex2d = TrAct.GetObject(vID, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForWrite)
+                        Dim v2d As Autodesk.AutoCAD.DatabaseServices.Vertex2d = TrAct.GetObject(vID, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForRead)
                         Dim pp As projectedGeomPoint = projectedGeomPoint.getStaElev(v2d.Position, profile)
                         ' Vertices are keyed by station, and where two vertices project to the
                         ' same station only the first is kept. Bulges are not carried over;
@@ -391,7 +391,7 @@ Partial Public Class HMapObjects
                 ' pIsValid stays at its default unless the conversion succeeds.
                 If getProfCoord(ProfObj, PntCAD, Pdist0, Pz) Then
                     'OK, Fahrbahnaxsenwert wurde ermittelt
-                    Me.pDist0 = Pdist0
+                    Me.pDist0 = Pdist0 - ProfObj.StationBaseOffset
                     Me.pHeight = Pz
                     Me.pCadCoordOK = False
                     Me.pIsValid = True
