@@ -350,6 +350,57 @@ Public Class ValisTests
         Assert.NotNull(GisPoint(doc, 1060, 2010))
     End Sub
 
+    ''' <summary>The sample table's rows, then copies of its first row with the columns given changed (name, value, ...), as a query reads them.</summary>
+    Private Shared Function SampleRows(ByVal table As String, ParamArray copies As Object()()) As DataTable
+        Dim tb = ValisDbConnect.getData("SELECT * FROM " & table, False, False, table).Copy()
+        For Each c In copies
+            Dim v = tb.Rows(0).ItemArray
+            For i = 0 To c.Length - 1 Step 2 : v(tb.Columns.IndexOf(CStr(c(i)))) = c(i + 1) : Next
+            tb.Rows.Add(v)
+        Next
+        tb.PrimaryKey = {tb.Columns("ID")}
+        Return tb
+    End Function
+
+    ''' <summary>Calls the query's drawing function of the drawing (doc, a transaction and model space, then args), commits; returns its result.</summary>
+    Private Shared Function DrawRows(ByVal doc As Document, ByVal fn As String, ParamArray args As Object()) As Boolean
+        Using tr = doc.Database.TransactionManager.StartTransaction()
+            Dim ms = CType(tr.GetObject(SymbolUtilityServices.GetBlockModelSpaceId(doc.Database), OpenMode.ForWrite), BlockTableRecord)
+            Dim m = GetType(HMapValis.VDocument).GetMethod(fn, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            Dim ok = CBool(m.Invoke(HMapValis.VApplication.activeDocument, New Object() {doc, tr, ms}.Concat(args).ToArray))
+            tr.Commit()
+            Return ok
+        End Using
+    End Function
+
+    ''' <summary>Areas whose line or point is in no table are skipped, the next ones drawn; a circle line 1-3-1 is a full circle with diameter 1-3.</summary>
+    <Fact>
+    Public Sub AreaRows_MissingLineOrPointSkipped_CircleDrawnRound()
+        Palette()
+        Dim doc = TestHost.Open()
+        Dim grafik = SampleRows("V_1_GRAFIK", {"ID", 103, "ANZ", 3, "PUNKT_ID", New Integer() {1, 3, 1}, "KONSTART", 10}, {"ID", 104, "PUNKT_ID", New Integer() {1, 2, 998, 1}})
+        Dim areas = SampleRows("V_1_FLAECHE", {"ID", 302, "VERB_ID", New Integer() {999}}, {"ID", 304, "VERB_ID", New Integer() {104}}, {"ID", 303, "VERB_ID", New Integer() {103}})
+        Assert.True(DrawRows(doc, "createGisFlaechenFromTable", Nothing, doc.Database.Clayer, areas, Nothing, grafik, Nothing))
+        Dim regions = Entities(doc).OfType(Of Region).ToList
+        Assert.Equal(2, regions.Count) ' 301 and the circle
+        Dim circle = regions(1).GeometricExtents ' centre 1020,2015, radius 25
+        Assert.Equal(995, circle.MinPoint.X, 6) : Assert.Equal(1990, circle.MinPoint.Y, 6)
+        Assert.Equal(1045, circle.MaxPoint.X, 6) : Assert.Equal(2040, circle.MaxPoint.Y, 6)
+    End Sub
+
+    ''' <summary>A dimension or a line whose point is in no table is skipped, the next one drawn.</summary>
+    <Fact>
+    Public Sub DimensionAndLineRows_MissingPointSkipped_NextDrawn()
+        Palette()
+        Dim doc = TestHost.Open()
+        Dim rows = SampleRows("V_1_BEMASS", {"ID", 602, "PUNKT_ID", New Integer() {1, 997}}, {"ID", 603, "PUNKT_ID", New Integer() {2, 3}})
+        Assert.True(DrawRows(doc, "createGisBemassungFromTable", doc.Database.Clayer, rows, Nothing, Nothing))
+        Assert.Equal(2, Entities(doc).OfType(Of Polyline).Count)
+        Dim lines = SampleRows("V_1_GRAFIK", {"ID", 105, "PUNKT_ID", New Integer() {1, 996}}, {"ID", 106, "PUNKT_ID", New Integer() {2, 3}})
+        Assert.True(DrawRows(doc, "createGisLinesFromTable", Nothing, doc.Database.Clayer, lines, Nothing, Nothing))
+        Assert.Equal(2 + 3, Entities(doc).OfType(Of Polyline).Count) ' 101, 102 and 106
+    End Sub
+
     <Fact>
     Public Sub FilterQueryAfterAnother_DrawsOnlyItsOwnObject()
         Palette()

@@ -36,6 +36,8 @@ Partial Public Class VDocument
                 If PtDataTmp IsNot Nothing AndAlso PtDataTmp.Rows.Count > 0 Then
                     PointsTB = addDbContent(PtDataTmp, PointsTB.TableName)
                 End If
+                ' A point that is not in the database either gives no curve.
+                If Not PointsTB.Rows.Contains(PtID) Then Return Nothing
             End If
         Next
 
@@ -46,7 +48,6 @@ Partial Public Class VDocument
                 Dim NewPoly As New Polyline
                 Dim PolyPtCnt As Integer = 0
                 For Each PtID As Integer In VerbPtID
-                    ' PointRow is Nothing when the point was not found in the database either.
                     Dim PointRow As DataRow = PointsTB.Rows.Find(PtID)
                     Dim NewVGeomPnt As VGeom.VGeomPoint = VDbDataRowWrapper.getPointFromRow2D(PointRow)
                     NewPoly.AddVertexAt(PolyPtCnt, NewVGeomPnt.Pnt2D, 0, 0, 0)
@@ -79,7 +80,8 @@ Partial Public Class VDocument
                     Next
                     Dim ArcPoly As Polyline = createPolyForArc3Pnts(AcPnt2DColl(0), AcPnt2DColl(1), AcPnt2DColl(2))
                     ' Same first and last point ID, or ends closer than 0.0001, means a full
-                    ' circle. Closing it adds the segment back to the start.
+                    ' circle; createPolyForArc3Pnts returns it closed when the first and last point
+                    ' coincide. Closing an arc adds the segment back to the start.
                     If VerbPtID(0) = VerbPtID(2) OrElse ArcPoly.StartPoint.DistanceTo(ArcPoly.EndPoint) < 0.0001 Then
                         ArcPoly.Closed = True
                     End If
@@ -144,7 +146,7 @@ Partial Public Class VDocument
         Dim RetCurve As Curve = Nothing
 
         ' The graphic row is loaded from the database only when it is not yet in memory. TestDR
-        ' stays Nothing when the ID is not in the database at all.
+        ' stays Nothing when the ID is not in the database at all; then Nothing is returned.
         Dim TestDR As DataRow = GrafikTB.Rows.Find(GrafikItemID)
         If TestDR Is Nothing Then
             Dim GrafikTailTBtmp As DataTable = getDbContentByIDs(GrafikItemID.ToString, GrafikTB.TableName, "ID")
@@ -156,7 +158,7 @@ Partial Public Class VDocument
         'nun wird eine Kopie des Wertes erstellt, so dass Find in inneren Funktionsaufruf nicht streikt
         Dim GrafikDr As DataRow = TestDR
         ' PointsTB is passed on ByRef, so points loaded inside reach the caller of this overload.
-        RetCurve = createPolyline2DFromGrafik(GrafikDr, PointsTB)
+        If GrafikDr IsNot Nothing Then RetCurve = createPolyline2DFromGrafik(GrafikDr, PointsTB)
 
         Return RetCurve
     End Function
@@ -178,8 +180,12 @@ Partial Public Class VDocument
             If verifyPointsAlongLine(Pnt1, Pnt2, Pnt3) Then
                 'Punkte liegen in einer Linie
                 Dim newArcPoly3 As New Polyline()
-                newArcPoly3.AddVertexAt(0, Pnt1, 0, 0, 0)
-                newArcPoly3.AddVertexAt(1, Pnt3, 0, 0, 0)
+                ' Pnt1 = Pnt3 is a full circle: Pnt1 and Pnt2 are the ends of its diameter, two half
+                ' circles (bulge 1) of a closed polyline.
+                Dim FullCircle As Boolean = Pnt1.GetDistanceTo(Pnt3) < 0.0001
+                newArcPoly3.AddVertexAt(0, Pnt1, If(FullCircle, 1, 0), 0, 0)
+                newArcPoly3.AddVertexAt(1, If(FullCircle, Pnt2, Pnt3), If(FullCircle, 1, 0), 0, 0)
+                newArcPoly3.Closed = FullCircle
                 newArcPolyTmp = newArcPoly3
             Else
                 'Need to know to which site this belong ? and at which direction to go for Angle (CW or CCW)
@@ -372,8 +378,7 @@ Partial Public Class VDocument
                     For Each PtID As Integer In VerbPtID
                         Dim PtRow As DataRow = PointsTB.Rows.Find(PtID)
                         ' All point IDs of the row are loaded at once. If the point is still
-                        ' missing afterwards, PtRow is Nothing and the next line throws. The Catch
-                        ' then ends the whole loop and returns False.
+                        ' missing afterwards, PtRow is Nothing and this row is skipped below.
                         If PtRow Is Nothing Then
                             'In dem Fall wurden nicht alle Punkte in den Memory gelesen, falls doch vorhanden, dann auch nicht alle im Polygon!!!
                             'Die Punkte sind elementar wichtig, deshalb müssen sie vorhanden sein im Memory
@@ -384,11 +389,17 @@ Partial Public Class VDocument
                             'nochmals suchen
                             PtRow = PointsTB.Rows.Find(PtID)
                         End If
+                        If PtRow Is Nothing Then Exit For
 
                         'Pnts in Liste eintragen
                         newPolyTmp.AddVertexAt(cnt, New Point2d(Double.Parse(PtRow("X").ToString), Double.Parse(PtRow("Y").ToString)), 0, 0, 0)
                         cnt += 1
                     Next
+                    If cnt < VerbPtID.Count Then
+                        TORTERIOMessaging.MessageAdd2("Fehler bei Erstellung der Bemaßung, Punkt nicht gefunden. BemassID = " & SrcRow("ID").ToString & " / PUNKT_ID = " & VerbPtID(cnt).ToString)
+                        newPolyTmp.Dispose()
+                        Continue For
+                    End If
 
                     ' Database defaults set the layer too, so they must come before LayerId, or
                     ' the layer set below would be overwritten.
@@ -595,6 +606,12 @@ Partial Public Class VDocument
 
                         Else
                             TORTERIOMessaging.MessageAdd2("Fehler bei Polygon-/Flächenerstellung, Anzahl aus Liniensegmenten erstelltes Polygon <> 1")
+                            ' These regions were never added to the database, so they are disposed here.
+                            If NewPolyTmp2 IsNot Nothing Then
+                                For Each itm As Entity In NewPolyTmp2
+                                    itm.Dispose()
+                                Next
+                            End If
                         End If
                     End If
                     ' The boundary curves were never added to the database; they are disposed

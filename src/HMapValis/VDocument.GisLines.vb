@@ -398,6 +398,10 @@ Namespace HMapValis
                             Dim RegLine As Boolean = True
                             Dim polycurve2d As Curve
                             polycurve2d = createPolyline2DFromGrafik(myrow, PointsTB)
+                            If polycurve2d Is Nothing Then
+                                TORTERIO.TORTERIOTools.TORTERIOMessaging.MessageAdd2("Fehler bei Erstellung der Linie. GrafikID = " & myrow("ID").ToString)
+                                Continue For
+                            End If
                             Dim SpaceTyp As Integer
                             Dim TargetSpace As BlockTableRecord = Nothing
                             Try
