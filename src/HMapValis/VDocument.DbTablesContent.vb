@@ -388,18 +388,20 @@ Namespace HMapValis
 
             ' All three caches are keyed by the upper-cased table name, so lookups ignore the
             ' caller's casing.
-            If pCachedTables.ContainsKey(SourceTableName.ToUpper) Then
-                RetDaTa = pCachedTables(SourceTableName.ToUpper)
-                nuCache = False
-            End If
+            SyncLock pCachedTablesLock
+                If pCachedTables.ContainsKey(SourceTableName.ToUpper) Then
+                    RetDaTa = pCachedTables(SourceTableName.ToUpper)
+                    nuCache = False
+                End If
 
-            If pCachedWindowCoords.ContainsKey(SourceTableName.ToUpper) Then
-                pCachedWindowCoordsInternal = pCachedWindowCoords(SourceTableName.ToUpper)
-            End If
+                If pCachedWindowCoords.ContainsKey(SourceTableName.ToUpper) Then
+                    pCachedWindowCoordsInternal = pCachedWindowCoords(SourceTableName.ToUpper)
+                End If
 
-            If pCachedSqlWhere.ContainsKey(SourceTableName.ToUpper) Then
-                pCachedSqlWhereInternal = pCachedSqlWhere(SourceTableName.ToUpper)
-            End If
+                If pCachedSqlWhere.ContainsKey(SourceTableName.ToUpper) Then
+                    pCachedSqlWhereInternal = pCachedSqlWhere(SourceTableName.ToUpper)
+                End If
+            End SyncLock
 
             ' Check where-clause
             If nuCache = False Then
@@ -454,15 +456,17 @@ Namespace HMapValis
                     RetDaTa = Nothing
                 End If
 
-                If pCachedTables.ContainsKey(SourceTableName.ToUpper) Then
-                    pCachedTables.Remove(SourceTableName.ToUpper)
-                End If
-                If pCachedWindowCoords.ContainsKey(SourceTableName.ToUpper) Then
-                    pCachedWindowCoords.Remove(SourceTableName.ToUpper)
-                End If
-                If pCachedSqlWhere.ContainsKey(SourceTableName.ToUpper) Then
-                    pCachedSqlWhere.Remove(SourceTableName.ToUpper)
-                End If
+                SyncLock pCachedTablesLock
+                    If pCachedTables.ContainsKey(SourceTableName.ToUpper) Then
+                        pCachedTables.Remove(SourceTableName.ToUpper)
+                    End If
+                    If pCachedWindowCoords.ContainsKey(SourceTableName.ToUpper) Then
+                        pCachedWindowCoords.Remove(SourceTableName.ToUpper)
+                    End If
+                    If pCachedSqlWhere.ContainsKey(SourceTableName.ToUpper) Then
+                        pCachedSqlWhere.Remove(SourceTableName.ToUpper)
+                    End If
+                End SyncLock
 
                 pCachedSqlWhereInternal = SqlWhere
 
@@ -513,11 +517,13 @@ Namespace HMapValis
                     RetValTable.AcceptChanges()
                     RetDaTa = RetValTable
                     pCachedWindowCoordsInternal = WindowCoords
-                    pCachedTables.Add(SourceTableName.ToUpper, RetDaTa)
-                    pCachedWindowCoords.Add(SourceTableName.ToUpper, pCachedWindowCoordsInternal)
-                    If String.IsNullOrWhiteSpace(pCachedSqlWhereInternal) = False Then
-                        pCachedSqlWhere.Add(SourceTableName.ToUpper, pCachedSqlWhereInternal)
-                    End If
+                    SyncLock pCachedTablesLock
+                        pCachedTables.Add(SourceTableName.ToUpper, RetDaTa)
+                        pCachedWindowCoords.Add(SourceTableName.ToUpper, pCachedWindowCoordsInternal)
+                        If String.IsNullOrWhiteSpace(pCachedSqlWhereInternal) = False Then
+                            pCachedSqlWhere.Add(SourceTableName.ToUpper, pCachedSqlWhereInternal)
+                        End If
+                    End SyncLock
                 End If
 
             End If

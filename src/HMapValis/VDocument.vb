@@ -36,6 +36,11 @@ Partial Public Class VDocument
     ''' </summary>
     Private pCachedWindowCoords As New System.Collections.Generic.Dictionary(Of String, System.Collections.Generic.List(Of VGeom.VGeomPoint))
     Private pCachedSqlWhere As New System.Collections.Generic.Dictionary(Of String, String)
+    ''' <summary>
+    ''' Lock for the three caches above while getDbContent runs in parallel; an object of its own,
+    ''' since clearCachedTables replaces the dictionaries.
+    ''' </summary>
+    Private ReadOnly pCachedTablesLock As New Object
     Private Const DbFieldDelimiter As String = ","
 
     ''' <summary>
